@@ -1,0 +1,48 @@
+using System;
+using DAL = QuataRo.Tariscope.DAL;
+
+namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
+{
+    /// <summary>
+    /// Moves the stored next date forward by whole periods until it is no longer in the past.
+    /// </summary>
+    static class NextRunDate
+    {
+        internal static DateTime? Get(DAL.Job task)
+        {
+            // With no stored date the loop starts at DateTime.MinValue, so it steps from year 1;
+            // with small periods that can take a very long time.
+            var nextDate = task.NextDate ?? new DateTime();
+            switch (task.Period)
+            {
+                // ReSharper disable once RedundantCaseLabel
+                case DAL.JobPeriodEnum.Startup:
+                default:
+                    return new DateTime?();
+                case DAL.JobPeriodEnum.MinMinute:
+                    // A PeriodEvery of zero or less never moves nextDate forward, so this loop
+                    // never ends.
+                    while (DateTime.Now > nextDate) { nextDate = nextDate.AddMinutes(task.PeriodEvery); }
+                    break;
+                case DAL.JobPeriodEnum.Hour:
+                    while (DateTime.Now > nextDate) { nextDate = nextDate.AddHours(task.PeriodEvery); }
+                    break;
+                case DAL.JobPeriodEnum.Day:
+                    while (DateTime.Now > nextDate) { nextDate = nextDate.AddDays(task.PeriodEvery); }
+                    break;
+                case DAL.JobPeriodEnum.Week:
+                    // A week is counted as 7 days, so PeriodEvery 2 gives a 14-day step.
+                    while (DateTime.Now > nextDate) { nextDate = nextDate.AddDays(7 * task.PeriodEvery); }
+                    break;
+                case DAL.JobPeriodEnum.Month:
+                    while (DateTime.Now > nextDate) { nextDate = nextDate.AddMonths(task.PeriodEvery); }
+                    break;
+                case DAL.JobPeriodEnum.Year:
+                    while (DateTime.Now > nextDate) { nextDate = nextDate.AddYears(task.PeriodEvery); }
+                    break;
+            }
+
+            return nextDate;
+        }
+    }
+}

@@ -1,0 +1,5 @@
+namespace QuataRo.Tariscope.DataSource.WebServicesOXO.Source {
+    /// <remarks/>
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "4.6.1055.0")]
+    public delegate void LogoutCompletedEventHandler(object sender, LogoutCompletedEventArgs e);
+}

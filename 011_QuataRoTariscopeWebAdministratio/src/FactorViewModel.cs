@@ -1,0 +1,10 @@
+namespace QuataRo.Tariscope.WebAdministration.Models
+{
+    /// <summary>
+    /// Purpose of the factor step.
+    /// </summary>
+    public class FactorViewModel
+    {
+        public string Purpose { get; set; }
+    }
+}

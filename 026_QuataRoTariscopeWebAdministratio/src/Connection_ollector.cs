@@ -1,0 +1,88 @@
+using System.Collections.Generic;
+using System.Net;
+
+namespace QuataRo.Tariscope.WebAdministration.TCX
+{
+    /// <summary>
+    /// Per-device session cookies and base URLs held for the process lifetime. The dictionaries
+    /// have no locking, so concurrent workers share them unsynchronised.
+    /// </summary>
+    public static class ConnectionСollector
+    {
+        private static Dictionary<int, CookieCollection?> Connections = new Dictionary<int, CookieCollection?>();
+
+        private static Dictionary<int, string> BaseURLs = new Dictionary<int, string>();
+
+        public static CookieCollection? GetCookie(int DeviceID)
+        {
+            if (Connections.ContainsKey(DeviceID))
+            {
+                return Connections[DeviceID];
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// Adds or overwrites; a null cookie still counts as a stored connection for HasConnection.
+        /// </summary>
+        public static void UpdateCookie(int DeviceID, CookieCollection? Cookie)
+        {
+            if (Connections.ContainsKey(DeviceID))
+            {
+                Connections[DeviceID] = Cookie;
+            } else
+            {
+                Connections.Add(DeviceID, Cookie);
+            }
+        }
+
+        public static string GetBaseURL(int DeviceID)
+        {
+            if (BaseURLs.ContainsKey(DeviceID))
+            {
+                return BaseURLs[DeviceID];
+            }
+            return string.Empty;
+        }
+
+        public static void UpdateBaseURL(int DeviceID, string BaseURL)
+        {
+            if (BaseURLs.ContainsKey(DeviceID))
+            {
+                BaseURLs[DeviceID] = BaseURL;
+            } else
+            {
+                BaseURLs.Add(DeviceID, BaseURL);
+            }
+        }
+
+        public static bool HasConnection(int DeviceID)
+        {
+            return Connections.ContainsKey(DeviceID);
+        }
+
+        /// <summary>
+        /// Requires a non-empty cookie collection.
+        /// </summary>
+        public static bool IsConnected(int DeviceID)
+        {
+            return Connections.ContainsKey(DeviceID) && Connections[DeviceID]!.Count > 0;
+        }
+
+        /// <summary>
+        /// Removes both entries so the next connection for the device starts fresh.
+        /// </summary>
+        public static void ResetData(int DeviceID)
+        {
+            if (Connections.ContainsKey(DeviceID))
+            {
+                Connections.Remove(DeviceID);
+            }
+
+            if (BaseURLs.ContainsKey(DeviceID))
+            {
+                BaseURLs.Remove(DeviceID);
+            }
+        }
+    }
+}

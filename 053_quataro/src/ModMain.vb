@@ -1,0 +1,14 @@
+Friend Module ModMain
+
+    Public Sub Main()
+        Try
+            ' Errors are ignored so setup always exits quietly.
+            quataro.QuataRo.Licensing.ApplicationLicense.SetTrialStartDate(Now, quataro.QuataRo.Licensing.ApplicationLicense.DecodeString("J30SzAxYysc/Mu+Seg41slKOv+8mysAw6wPQrXy1kUw="))
+        Catch ex As Exception
+
+        End Try
+        End
+
+    End Sub
+
+End Module

@@ -1,0 +1,11 @@
+using System;
+
+/// <summary>
+/// Ascending or descending order for a sorted column.
+/// </summary>
+[Serializable]
+public enum SortDirection
+{
+    Asc,
+    Desc
+}

@@ -1,0 +1,8 @@
+namespace QuataRo.Shared.ViewModels
+{
+    public enum SortDirection
+    {
+        Asc,
+        Desc
+    }
+}

@@ -1,0 +1,38 @@
+Imports Microsoft.Win32
+Public Class PersistVariables
+
+    Private Const RegKeyPath As String = "SOFTWARE\QuataRo\Tariscope"
+
+    ''' <summary>
+    ''' All values live under SOFTWARE\QuataRo\Tariscope. A missing key makes OpenSubKey return
+    ''' Nothing, and that failure, like any other, yields DefaultValue.
+    ''' </summary>
+    Public Shared Function ReadValue(Key As String, DefaultValue As String, Optional IsHKLM As Boolean = False) As String
+        Try
+            Dim CurKey As RegistryKey
+            If (IsHKLM) Then
+                CurKey = Registry.LocalMachine
+            Else
+                CurKey = Registry.CurrentUser
+            End If
+            Return CStr(CurKey.OpenSubKey(RegKeyPath, False).GetValue(Key, DefaultValue, RegistryValueOptions.None))
+        Catch ex As Exception
+            Return DefaultValue
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' CreateSubKey opens or creates the key. Errors propagate, for example when writing HKLM
+    ''' without administrator rights.
+    ''' </summary>
+    Public Shared Sub SaveValue(Key As String, Value As String, Optional IsHKLM As Boolean = False)
+        Dim CurKey As RegistryKey
+        If (IsHKLM) Then
+            CurKey = Registry.LocalMachine
+        Else
+            CurKey = Registry.CurrentUser
+        End If
+        CurKey.CreateSubKey(RegKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree).SetValue(Key, Value)
+    End Sub
+
+End Class

@@ -1,0 +1,22 @@
+using Microsoft.Data.SqlClient;
+using System.Text;
+
+namespace QuataRo.Tariscope.WebAdministration.TCX.Integration.Models
+{
+    public class TSResponse
+    {
+        public long ID { get; set; }
+        public string Terminator { get; set; }
+
+        public TSResponse() { }
+
+        /// <summary>
+        /// Expects column 0 as a 64-bit ID and column 1 as a non-null string, as GET_CALL_CHAIN
+        /// returns them.
+        /// </summary>
+        public TSResponse(SqlDataReader rs) { 
+            ID = rs.GetInt64(0);
+            Terminator = rs.GetString(1);
+        }
+    }
+}
