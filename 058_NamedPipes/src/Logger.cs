@@ -11,9 +11,16 @@ public class Logger
   private string LogPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "QuataRo");
   private object thisLock = new object();
 
-  private Logger()
+  protected Logger()
   {
   }
+
+  public delegate void EventAddedHandler(LogLevels LogLevel, string EventText);
+
+  /// <summary>Raised for each message that passes the level filter.</summary>
+  public event EventAddedHandler EventAdded;
+
+  public LogLevels Loglevel => this.MaxLogLevel;
 
   private static object SerializeLock = new object();
   private static volatile Logger _Instance = null;
@@ -86,9 +93,18 @@ public class Logger
 
   public static void Debug<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1, (object) param2), LogLevels.Debug);
 
+  /// <summary>The message is built only when the debug level is enabled.</summary>
+  public static void Debug(Func<string> MessageText)
+  {
+    if (LogLevels.Debug <= Logger.Instance.MaxLogLevel)
+      Logger.Instance.WriteLog(MessageText(), LogLevels.Debug);
+  }
+
   public static void Warning(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Warning);
 
   public static void Info(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Info);
+
+  public static void Info<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1), LogLevels.Info);
 
   public static void Advice(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Advice);
 
@@ -98,6 +114,7 @@ public class Logger
     // MaxLogLevel, so the default Error setting keeps only levels ordered at or below Error.
     if (LogLevel > this.MaxLogLevel)
       return;
+    this.EventAdded?.Invoke(LogLevel, MessageText);
     // The lock serialises rotation and append within this process only; other processes writing
     // the same file are not coordinated.
     lock (this.thisLock)

@@ -29,6 +29,8 @@ Public Enum AutoCreatePeriod
     EveryWeek = 2
     EveryMonth = 3
     EveryYear = 4
+    EveryImport = 5
+    FixedSizeChunk = 6
 End Enum
 
 ''' <summary>
@@ -198,6 +200,7 @@ Public Enum TariscopeViewType
     Calls = 1                          ' Tariscope View to show calls
     IPTraffic = 2                       ' Tariscope View to show IPTraffic
     Services = 3
+    Abonents = 4
 End Enum
 
 #Region "Class definitions"

@@ -186,7 +186,7 @@ Public Class LimitingProfileController
         ' profile.
         Dim DisplayName = "Tariscope Limiting Service"
         If Not ServiceInstallerAPI.IsServiceInstalled(ServiceName) Then
-            ServiceInstallerAPI.InstallService(ImagePath, ServiceName, Desc, Nothing, Nothing, DisplayName)
+            ServiceInstallerAPI.InstallService(ImagePath, ServiceName, DisplayName, Nothing, Nothing, Desc)
         End If
     End Sub
 

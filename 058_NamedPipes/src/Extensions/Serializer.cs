@@ -1,0 +1,23 @@
+namespace QuataRo.Shared.Extensions
+{
+  /// <summary>
+  /// XML serializer extensions under the names the QuataRo.Shared parts call; the work is done by
+  /// SerializeExtensions.Serializer.
+  /// </summary>
+  public static class Serializer
+  {
+    /// <summary>Returns false on any error.</summary>
+    public static bool ToXmlFile<T>(this T toSerialize, string xmlFilename) => SerializeExtensions.Serializer.ToXMLFile(toSerialize, xmlFilename);
+
+    /// <summary>Returns an empty string on any error.</summary>
+    public static string ToXml<T>(this T toSerialize) => SerializeExtensions.Serializer.ToXML(toSerialize);
+
+    /// <summary>target only picks the type; malformed XML throws.</summary>
+    public static T FromXml<T>(this T target, string xmlText) => SerializeExtensions.Serializer.FromXML(target, xmlText);
+
+    /// <summary>For a target typed as object: T is given by the caller.</summary>
+    public static T FromXml<T>(this object target, string xmlText) => SerializeExtensions.Serializer.FromXML(default(T), xmlText);
+
+    public static T FromXmlFile<T>(this T target, string xmlFilename) => SerializeExtensions.Serializer.FromXMLFile(target, xmlFilename);
+  }
+}
