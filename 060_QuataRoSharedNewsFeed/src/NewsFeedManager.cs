@@ -44,12 +44,12 @@ namespace QuataRo.Shared.NewsFeed
             {
                 try
                 {
-                    Logger.Exception(ex);
+                    Logger.Logger.Exception(ex);
                     return await GetLocalizedNewsAsync(string.Format(_uri, "en"), cancellationToken);
                 }
                 catch (Exception exn)
                 {
-                    Logger.Exception(exn);
+                    Logger.Logger.Exception(exn);
                     return new News(new System.Collections.Generic.List<Article>());
                 }
             }

@@ -26,7 +26,7 @@ namespace QuataRo.Shared.ViewModels
 
             sql.Append(GetSelectSqlPart(view, isGrouped));
             sql.AppendFormat(" FROM {0}", view.Source);
-            sql.Append(GetWhereSqlPart(view.Filter));
+            sql.Append(GetWhereSqlPart(view.GetSqlFilter()));
 
             if (isGrouped)
             {

@@ -2,12 +2,12 @@ namespace QuataRo.Shared.ViewModels
 {
     public enum GroupFunction
     {
-        Default,
-        Grouped,
-        Avg,
-        Count,
-        Max,
-        Min,
-        Sum
+        [GroupFunction("")] Default,
+        [GroupFunction("")] Grouped,
+        [GroupFunction("AVG")] Avg,
+        [GroupFunction("COUNT")] Count,
+        [GroupFunction("MAX")] Max,
+        [GroupFunction("MIN")] Min,
+        [GroupFunction("SUM")] Sum
     }
 }

@@ -222,7 +222,7 @@ namespace QuataRo.Shared.Export
             // absolute widths instead of scaling to the page.
             pdfTable.SetTotalWidth(columnWidths.ToArray());
             pdfTable.SetWidths(columnWidths.ToArray());
-            AddColumnsTitle(pdfTable, startColumn, endColumn, iTextSharp.text.BaseColor.LIGHT_GRAY);
+            AddColumnsTitle(pdfTable, startColumn, endColumn, iTextSharp.text.BaseColor.LightGray);
 
             //Устраивает процент выполнения и для PDF
             var timeStamp = DateTime.Now;
