@@ -149,6 +149,14 @@ Friend Class RestoreStateClass
                 Exit Sub
             End If
         End If
+        PrepareRestoreCommand(sBackupFile)
+        cmd.BeginExecuteReader(AddressOf OnExecuteComplete, Me)
+    End Sub
+
+    ''' <summary>
+    ''' Sets the RESTORE statement and its parameters for the file at CurrentIndex on cmd.
+    ''' </summary>
+    Friend Sub PrepareRestoreCommand(sBackupFile As String)
         ' 0 removes the time limit, since a restore can run long.
         cmd.CommandTimeout = 0
         ' Every file except the last is restored WITH NORECOVERY so the next file can be applied.
@@ -167,7 +175,6 @@ Friend Class RestoreStateClass
             cmd.Parameters.AddWithValue("@LogPartitionName", If(LogPartitionName, ""))
             cmd.Parameters.AddWithValue("@LogFile", IO.Path.Combine(DirectoryName, DatabaseName & "_log.ldf"))
         End If
-        cmd.BeginExecuteReader(AddressOf OnExecuteComplete, Me)
     End Sub
 
     Private Sub OnExecuteComplete(Ar As IAsyncResult)

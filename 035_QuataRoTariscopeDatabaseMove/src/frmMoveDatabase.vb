@@ -45,6 +45,31 @@ Public Class frmMoveDatabase
             End With
         End Sub
 
+        ''' <summary>
+        ''' Moves each file into DirectoryName and returns the statement that attaches the moved files.
+        ''' </summary>
+        Friend Function MoveFiles(ByVal files As List(Of String)) As String
+            Dim f As String
+            'Trasferimento dei files
+            Dim DBFNames As New List(Of String)
+            For Each f In files
+                SetStatus(String.Format(My.Resources.SQLRestore.MovingFile, System.IO.Path.GetFileName(f)))
+                ' Only the file name is kept, so every file lands in the one folder, and
+                ' File.Move throws if a file with that name is already there.
+                Dim newFileName As String = System.IO.Path.Combine(DirectoryName, System.IO.Path.GetFileName(f))
+                Try
+                    System.IO.File.Move(f, newFileName)
+                Catch ex As Exception
+                    Throw New Exception(ex.Message & ":" & newFileName)
+                End Try
+                DBFNames.Add(String.Format("( FILENAME = N'{0}')", Replace(newFileName, "'", "''")))
+            Next
+            SetStatus(String.Format(My.Resources.SQLRestore.AttachingDatabase, DatabaseName))
+            ' With two files this gives, e.g., CREATE DATABASE [Sales] ON ( FILENAME =
+            ' N'D:\Data\Sales.mdf'),( FILENAME = N'D:\Data\Sales_log.ldf') FOR ATTACH.
+            Return String.Format(SQL_CREATEDATABASEONFORATTACH, Replace(DatabaseName, "]", "]]"), String.Join(",", DBFNames.ToArray))
+        End Function
+
         Public Sub DoRestore()
             ' The work runs off the UI thread so the form keeps painting; every control access
             ' goes through Invoke.
@@ -101,24 +126,7 @@ Public Class frmMoveDatabase
                         End If
                     End If
                 End Try
-                'Trasferimento dei files
-                Dim DBFNames As New List(Of String)
-                For Each f In files
-                    SetStatus(String.Format(My.Resources.SQLRestore.MovingFile, System.IO.Path.GetFileName(f)))
-                    ' Only the file name is kept, so every file lands in the one folder, and
-                    ' File.Move throws if a file with that name is already there.
-                    Dim newFileName As String = System.IO.Path.Combine(DirectoryName, System.IO.Path.GetFileName(f))
-                    Try
-                        System.IO.File.Move(f, newFileName)
-                    Catch ex As Exception
-                        Throw New Exception(ex.Message & ":" & newFileName)
-                    End Try
-                    DBFNames.Add(String.Format("( FILENAME = N'{0}')", Replace(newFileName, "'", "''")))
-                Next
-                SetStatus(String.Format(My.Resources.SQLRestore.AttachingDatabase, DatabaseName))
-                ' With two files this gives, e.g., CREATE DATABASE [Sales] ON ( FILENAME =
-                ' N'D:\Data\Sales.mdf'),( FILENAME = N'D:\Data\Sales_log.ldf') FOR ATTACH.
-                cmd.CommandText = String.Format(SQL_CREATEDATABASEONFORATTACH, Replace(DatabaseName, "]", "]]"), String.Join(",", DBFNames.ToArray))
+                cmd.CommandText = MoveFiles(files)
                 cmd.ExecuteNonQuery()
                 If frmUI.InvokeRequired Then
                     frmUI.Invoke(Sub()

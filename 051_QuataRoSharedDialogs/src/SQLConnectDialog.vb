@@ -133,7 +133,7 @@ Public Class SQLConnectDialog
     Private Sub GetServerInstances()
         Dim servers As Object
         Try
-            servers = ServerHelper.GetNetworkServerNames(True)
+            servers = SQLConnectionHelper.EnumerateServers(True)
         Catch ex As Exception
             ' On failure the placeholder stays in the list, so later drop-downs do not browse
             ' again unless Cancel clears it.
@@ -200,7 +200,7 @@ Public Class SQLConnectDialog
         Dim dbs As List(Of String)
         Try
             con.Open()
-            dbs = ServerHelper.GetDatabaseNames(con)
+            dbs = SQLConnectionHelper.EnumerateDatabases(con)
             con.Close()
         Catch ex As Exception
             dbs = Nothing

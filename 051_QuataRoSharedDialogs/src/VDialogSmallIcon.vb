@@ -1,17 +1,17 @@
 Imports System.Drawing
 
 ''' <summary>
-''' 16x16 status images, loaded from DialogResources once and shared by all callers. Disposing
+''' 16x16 status images, loaded from vdialogdata once and shared by all callers. Disposing
 ''' one would break every other user of it.
 ''' </summary>
 Public Module VDialogSmallIcon
-    Public ReadOnly Question As Image = DialogResources.Question_16x16
-    Public ReadOnly Information As Image = DialogResources.Information_16x16
-    Public ReadOnly Warning As Image = DialogResources.Warning_16x16
-    Public ReadOnly [Error] As Image = DialogResources.Error_16x16
-    Public ReadOnly Security As Image = DialogResources.Security_16x16
-    Public ReadOnly SecuritySuccess As Image = DialogResources.SecuritySuccess_16x16
-    Public ReadOnly SecurityQuestion As Image = DialogResources.SecurityQuestion_16x16
-    Public ReadOnly SecurityWarning As Image = DialogResources.SecurityWarning_16x16
-    Public ReadOnly SecurityError As Image = DialogResources.SecurityError_16x16
+    Public ReadOnly Question As Image = My.Resources.vdialogdata.SmallQuestion
+    Public ReadOnly Information As Image = My.Resources.vdialogdata.SmallInformation
+    Public ReadOnly Warning As Image = My.Resources.vdialogdata.SmallWarning
+    Public ReadOnly [Error] As Image = My.Resources.vdialogdata.SmallError
+    Public ReadOnly Security As Image = My.Resources.vdialogdata.SmallSecurity
+    Public ReadOnly SecuritySuccess As Image = My.Resources.vdialogdata.SmallSecuritySucess
+    Public ReadOnly SecurityQuestion As Image = My.Resources.vdialogdata.SmallSecurityQuestion
+    Public ReadOnly SecurityWarning As Image = My.Resources.vdialogdata.SmallSecurityWarning
+    Public ReadOnly SecurityError As Image = My.Resources.vdialogdata.SmallSecurityError
 End Module

@@ -54,145 +54,145 @@ Partial Class frmFind
         '
         'lblSearchWhat
         '
-        resources.ApplyResources(Me.lblSearchWhat, "")
-        Me.lblSearchWhat.Name = ""
+        resources.ApplyResources(Me.lblSearchWhat, "lblSearchWhat")
+        Me.lblSearchWhat.Name = "lblSearchWhat"
         '
         'txtFindText
         '
-        resources.ApplyResources(Me.txtFindText, "")
-        Me.txtFindText.Name = ""
+        resources.ApplyResources(Me.txtFindText, "txtFindText")
+        Me.txtFindText.Name = "txtFindText"
         '
         'cmdFind
         '
-        resources.ApplyResources(Me.cmdFind, "")
-        Me.cmdFind.Name = ""
+        resources.ApplyResources(Me.cmdFind, "cmdFind")
+        Me.cmdFind.Name = "cmdFind"
         Me.cmdFind.UseVisualStyleBackColor = True
         '
         'cmdStop
         '
-        resources.ApplyResources(Me.cmdStop, "")
-        Me.cmdStop.Name = ""
+        resources.ApplyResources(Me.cmdStop, "cmdStop")
+        Me.cmdStop.Name = "cmdStop"
         Me.cmdStop.UseVisualStyleBackColor = True
         '
         'cmdClose
         '
-        resources.ApplyResources(Me.cmdClose, "")
+        resources.ApplyResources(Me.cmdClose, "cmdClose")
         Me.cmdClose.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.cmdClose.Name = ""
+        Me.cmdClose.Name = "cmdClose"
         Me.cmdClose.UseVisualStyleBackColor = True
         '
         'grpStartFrom
         '
-        resources.ApplyResources(Me.grpStartFrom, "")
+        resources.ApplyResources(Me.grpStartFrom, "grpStartFrom")
         Me.grpStartFrom.Controls.Add(Me.optStartLastFound)
         Me.grpStartFrom.Controls.Add(Me.optStartCurrent)
         Me.grpStartFrom.Controls.Add(Me.optStartTop)
-        Me.grpStartFrom.Name = ""
+        Me.grpStartFrom.Name = "grpStartFrom"
         Me.grpStartFrom.TabStop = False
         '
         'optStartLastFound
         '
-        resources.ApplyResources(Me.optStartLastFound, "")
-        Me.optStartLastFound.Name = ""
+        resources.ApplyResources(Me.optStartLastFound, "optStartLastFound")
+        Me.optStartLastFound.Name = "optStartLastFound"
         Me.optStartLastFound.TabStop = True
         Me.optStartLastFound.UseVisualStyleBackColor = True
         '
         'optStartCurrent
         '
-        resources.ApplyResources(Me.optStartCurrent, "")
-        Me.optStartCurrent.Name = ""
+        resources.ApplyResources(Me.optStartCurrent, "optStartCurrent")
+        Me.optStartCurrent.Name = "optStartCurrent"
         Me.optStartCurrent.TabStop = True
         Me.optStartCurrent.UseVisualStyleBackColor = True
         '
         'optStartTop
         '
-        resources.ApplyResources(Me.optStartTop, "")
-        Me.optStartTop.Name = ""
+        resources.ApplyResources(Me.optStartTop, "optStartTop")
+        Me.optStartTop.Name = "optStartTop"
         Me.optStartTop.TabStop = True
         Me.optStartTop.UseVisualStyleBackColor = True
         '
         'optUp
         '
-        resources.ApplyResources(Me.optUp, "")
-        Me.optUp.Name = ""
+        resources.ApplyResources(Me.optUp, "optUp")
+        Me.optUp.Name = "optUp"
         Me.optUp.TabStop = True
         Me.optUp.UseVisualStyleBackColor = True
         '
         'optDown
         '
-        resources.ApplyResources(Me.optDown, "")
-        Me.optDown.Name = ""
+        resources.ApplyResources(Me.optDown, "optDown")
+        Me.optDown.Name = "optDown"
         Me.optDown.TabStop = True
         Me.optDown.UseVisualStyleBackColor = True
         '
         'grpDirection
         '
-        resources.ApplyResources(Me.grpDirection, "")
+        resources.ApplyResources(Me.grpDirection, "grpDirection")
         Me.grpDirection.Controls.Add(Me.optUp)
         Me.grpDirection.Controls.Add(Me.optDown)
-        Me.grpDirection.Name = ""
+        Me.grpDirection.Name = "grpDirection"
         Me.grpDirection.TabStop = False
         '
         'picInfo
         '
-        resources.ApplyResources(Me.picInfo, "")
+        resources.ApplyResources(Me.picInfo, "picInfo")
         Me.picInfo.Image = My.Resources.Resources.InfoIcon
-        Me.picInfo.Name = ""
+        Me.picInfo.Name = "picInfo"
         Me.picInfo.TabStop = False
         '
         'lblMessage
         '
-        resources.ApplyResources(Me.lblMessage, "")
+        resources.ApplyResources(Me.lblMessage, "lblMessage")
         Me.lblMessage.AutoEllipsis = True
-        Me.lblMessage.Name = ""
+        Me.lblMessage.Name = "lblMessage"
         '
         'chkMatchCase
         '
-        resources.ApplyResources(Me.chkMatchCase, "")
-        Me.chkMatchCase.Name = ""
+        resources.ApplyResources(Me.chkMatchCase, "chkMatchCase")
+        Me.chkMatchCase.Name = "chkMatchCase"
         Me.chkMatchCase.UseVisualStyleBackColor = True
         '
         'chkWholeWord
         '
-        resources.ApplyResources(Me.chkWholeWord, "")
-        Me.chkWholeWord.Name = ""
+        resources.ApplyResources(Me.chkWholeWord, "chkWholeWord")
+        Me.chkWholeWord.Name = "chkWholeWord"
         Me.chkWholeWord.UseVisualStyleBackColor = True
         '
         'LayoutTable
         '
-        resources.ApplyResources(Me.LayoutTable, "")
+        resources.ApplyResources(Me.LayoutTable, "LayoutTable")
         Me.LayoutTable.Controls.Add(Me.pnlSearchOptions2, 0, 2)
         Me.LayoutTable.Controls.Add(Me.pnlSearchOptions1, 0, 1)
         Me.LayoutTable.Controls.Add(Me.pnlSearch, 0, 0)
-        Me.LayoutTable.Name = ""
+        Me.LayoutTable.Name = "LayoutTable"
         '
         'pnlSearchOptions2
         '
-        resources.ApplyResources(Me.pnlSearchOptions2, "")
+        resources.ApplyResources(Me.pnlSearchOptions2, "pnlSearchOptions2")
         Me.pnlSearchOptions2.Controls.Add(Me.chkMatchCase)
         Me.pnlSearchOptions2.Controls.Add(Me.picInfo)
         Me.pnlSearchOptions2.Controls.Add(Me.chkWholeWord)
         Me.pnlSearchOptions2.Controls.Add(Me.lblMessage)
-        Me.pnlSearchOptions2.Name = ""
+        Me.pnlSearchOptions2.Name = "pnlSearchOptions2"
         '
         'pnlSearchOptions1
         '
-        resources.ApplyResources(Me.pnlSearchOptions1, "")
+        resources.ApplyResources(Me.pnlSearchOptions1, "pnlSearchOptions1")
         Me.pnlSearchOptions1.Controls.Add(Me.grpDirection)
         Me.pnlSearchOptions1.Controls.Add(Me.grpStartFrom)
-        Me.pnlSearchOptions1.Name = ""
+        Me.pnlSearchOptions1.Name = "pnlSearchOptions1"
         '
         'pnlSearch
         '
-        resources.ApplyResources(Me.pnlSearch, "")
+        resources.ApplyResources(Me.pnlSearch, "pnlSearch")
         Me.pnlSearch.Controls.Add(Me.lblSearchWhat)
         Me.pnlSearch.Controls.Add(Me.txtFindText)
-        Me.pnlSearch.Name = ""
+        Me.pnlSearch.Name = "pnlSearch"
         '
         'frmFind
         '
         Me.AcceptButton = Me.cmdFind
-        resources.ApplyResources(Me, "")
+        resources.ApplyResources(Me, "$this")
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.cmdClose
         Me.Controls.Add(Me.LayoutTable)
@@ -201,7 +201,7 @@ Partial Class frmFind
         Me.Controls.Add(Me.cmdFind)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
-        Me.Name = ""
+        Me.Name = "frmFind"
         Me.grpStartFrom.ResumeLayout(False)
         Me.grpStartFrom.PerformLayout()
         Me.grpDirection.ResumeLayout(False)
