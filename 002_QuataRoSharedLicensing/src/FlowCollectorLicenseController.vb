@@ -65,7 +65,7 @@ Public Class FlowCollectorLicenseController
     End Sub
     Public Sub UploadKey(KeyContent As Byte())
         Dim FileName As String = IO.Path.Combine(PersistVariables.GetCommonFolder, ACTIVATIONKEY_FILENAME)
-        Logger.Debug(String.Format("Set key content from file: {0}", FileName))
+        Global.Logger.Debug(String.Format("Set key content from file: {0}", FileName))
 
         File.WriteAllBytes(FileName, KeyContent)
         PersistVariables.SaveValue(REG_KEY_LICENSEPATH, FileName, True)
@@ -83,7 +83,7 @@ Public Class FlowCollectorLicenseController
     Public Shared Function GetPublicKey() As String
         Return keydata
     End Function
-    Public Function Key() As ApplicationKey
+    Friend Function Key() As ApplicationKey
         Return ThisLicense.Key
     End Function
 End Class

@@ -239,7 +239,7 @@ Public Class LicenseController
         End Try
     End Function
 
-    Public ReadOnly Property Key As ApplicationKey
+    Friend ReadOnly Property Key As ApplicationKey
         Get
             Return CurrentKey
         End Get

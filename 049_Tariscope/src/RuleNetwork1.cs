@@ -63,9 +63,9 @@ public class RuleNetwork1 : System.IComparable
 
     public int CompareTo(object obj)
     {
-        RuleNetwork cObj = (RuleNetwork)obj;
+        RuleNetwork1 cObj = (RuleNetwork1)obj;
 
-        if (this.fromIp >= cObj.FromAddress) return 1; else  return -1;
+        if (this.fromIp >= cObj.FromIp) return 1; else  return -1;
     }
 
 

@@ -48,6 +48,7 @@ public class tsCollector : ServiceBase
         {
             tmrLook = new System.Timers.Timer(3600  * 1000);
             tmrLook.Elapsed += tmrLook_Elapsed;
+            tmrLook.Start();
 
             FlowsStorageInstance = new FlowsStorage();
             CollectorInstance = new Collector(FlowsStorageInstance, manualResetEvent); 
@@ -115,14 +116,14 @@ public class tsCollector : ServiceBase
                 Logger.Status(Messages.LogsFolder, Configuration.TextLogPath);
                 Logger.Status(Messages.LogCompression, Configuration.CompressionMode.ToString());
 
-                Logger.Status(Configuration.AggregateType == AggregatorType.TariscopeStatisticsOnly ? string.Format(Messages.StatisticsSubsystemEnabled, Configuration.MaxRecordsInBuffer) : Messages.NoStatistics);
+                Logger.Status(Configuration.AggregateType == AggregatorType.FenbelixDatabase ? string.Format(Messages.StatisticsSubsystemEnabled, Configuration.MaxRecordsInBuffer) : Messages.NoStatistics);
             }
 
-            if (Configuration.AggregateType == AggregatorType.Standalone)
+            if (Configuration.AggregateType == AggregatorType.CustomDatabase)
             {
                 LicenseSource = new FlowCollectorLicenseController();
                 LicenseSource.Load(string.Empty);
-                if (LicenseSource.Validate() != EnumVerifyResult.vrNoError)
+                if (LicenseSource.Validate() != EnumVerifyResult.OK)
                 {
                     Logger.Error(LicenseController.DecodeString("J96pNUFcfti1qTQ+EmUnVvbHu8mT6lJuHW1EXHOUJ7d9r9AkroJHOWtl1XKLlFcSK/8MUBPKYGTzdVXC/FEmVExb28ni+JTZy5Hmn7C6yYYHhH36mi2k8eDzLPNzsBx2"), EventLogEntryType.Error);
                     processTerminator.start();
@@ -164,6 +165,7 @@ public class tsCollector : ServiceBase
             Logger.Exception("Stop", e);
         }
 
+        FlowsStorageInstance.IsCollectorTerminated = true;
         Logger.Status(Messages.ServiceStopped);
         ExitCode = 0;
     }
@@ -272,7 +274,7 @@ public class tsCollector : ServiceBase
         try
         {
             Configuration = Serializer.FromXmlFile<FlowCollectorConfig>(Configuration, ConfigFile);
-            Configuration.AggregateType = AggregatorType.Standalone;
+            Configuration.AggregateType = AggregatorType.CustomDatabase;
             Configuration.ServiceID = ProfileName;
             PathHelpers.EnsurePathExists(Configuration.BinLogPath);
         }
@@ -281,7 +283,7 @@ public class tsCollector : ServiceBase
             if (ProfileName == "tariscope")
             {
                 Configuration.ConnectionString = "Data Source=.;Initial Catalog=Tariscope;Integrated Security=True";
-                Configuration.AggregateType = AggregatorType.Tariscope;
+                Configuration.AggregateType = AggregatorType.TariscopeDatabase;
             }
         }
 
@@ -349,12 +351,12 @@ public class tsCollector : ServiceBase
     {
         switch (Configuration.AggregateType)
         {
-            case AggregatorType.Tariscope:
+            case AggregatorType.TariscopeDatabase:
                 {
                     AggregatorInstance = new TariscopeAggregator(FlowsStorageInstance, manualResetEvent);
                     break;
                 }
-            case AggregatorType.Standalone:
+            case AggregatorType.CustomDatabase:
                 {
                     AggregatorInstance = new StandaloneAggregator(FlowsStorageInstance, manualResetEvent);
                     break;
@@ -378,7 +380,7 @@ public class tsCollector : ServiceBase
 
     private void tmrLook_Elapsed(object sender, ElapsedEventArgs e)
     {
-        if (Configuration.AggregateType == AggregatorType.Tariscope || Configuration.AggregateType == AggregatorType.TariscopeStatisticsOnly)
+        if (Configuration.AggregateType == AggregatorType.TariscopeDatabase || Configuration.AggregateType == AggregatorType.FenbelixDatabase)
         {
             return;
         }
@@ -387,7 +389,7 @@ public class tsCollector : ServiceBase
         {
             if (LicenseSource == null) return;
 
-            if (LicenseSource.Validate() == EnumVerifyResult.vrNoError)
+            if (LicenseSource.Validate() == EnumVerifyResult.OK)
             {
                 return;
             }

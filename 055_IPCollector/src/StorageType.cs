@@ -1,4 +1,4 @@
-using QuataRo.FlowCollector.Localization;
+using QuataRo.FlowCollector.Configuration;
 
 /// <summary>
 /// Members take implicit values 0, 1, 2 in declaration order, so reordering or inserting changes

@@ -5,8 +5,8 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
-using Conversion;
-using Config; using TemplateFieldType;   
+using QuataRo.Shared.Binary;
+using QuataRo.FlowCollector.Storage; using QuataRo.FlowCollector.Protocols;   
 
 public class FileStorage : StorageBase 
 {
@@ -54,18 +54,18 @@ public class FileStorage : StorageBase
 	{
 		switch (fieldId)
 		{
-			case TemplateType.FlowExporterIPv4Address:
+			case TemplateType.EXPORTER_IP_V4_ADDRESS:
 				var ipv4 = record.FlowExporter.Address.GetAddressBytes();
 				if (ipv4.Length == 4)
-					return Conversion.NetworkConverter.GetHexString(ipv4);
+					return NetworkConverter.GetHexString(ipv4);
 				else
-					return Conversion.NetworkConverter.GetHexString(new byte[4]);
-			case TemplateType.FlowExporterIPv6Address:
+					return NetworkConverter.GetHexString(new byte[4]);
+			case TemplateType.EXPORTER_IP_V6_ADDRESS:
 				var ipv6 = record.FlowExporter.Address.GetAddressBytes();
 				if (ipv6.Length == 16)
-					return Conversion.NetworkConverter.GetHexString(ipv6);
+					return NetworkConverter.GetHexString(ipv6);
 				else
-					return Conversion.NetworkConverter.GetHexString(new byte[16]);
+					return NetworkConverter.GetHexString(new byte[16]);
 		}
 
 		if (fieldId == TemplateType.RecordCollected)
@@ -150,7 +150,7 @@ public class FileStorage : StorageBase
 
 				foreach (var record in _records)
 				{
-					var exporterIp = GetCommandValue(TemplateType.FlowExporterIPv4Address, record);
+					var exporterIp = GetCommandValue(TemplateType.EXPORTER_IP_V4_ADDRESS, record);
 					if (!separatedRecords.ContainsKey(exporterIp))
 						separatedRecords.Add(exporterIp, new List<String>());
 

@@ -4,7 +4,8 @@ using System.Data;
 using System.Data.SqlClient;
 using System.Linq;
 using System.Text;
-using Conversion;
+using QuataRo.Shared.Binary;
+using QuataRo.FlowCollector.Storage; using QuataRo.FlowCollector.Protocols;
 
 public class MsSqlStorage : StorageBase
 {
@@ -200,10 +201,10 @@ public class MsSqlStorage : StorageBase
 	{
 		switch (parameter)
 		{
-			case TemplateType.FlowExporterIPv4Address:
+			case TemplateType.EXPORTER_IP_V4_ADDRESS:
 				var addr = record.FlowExporter.Address.GetAddressBytes();
 				return EndianBitConverter.Big.ToUInt32(addr, 0);
-			case TemplateType.FlowExporterIPv6Address:
+			case TemplateType.EXPORTER_IP_V6_ADDRESS:
 				return record.FlowExporter.Address.GetAddressBytes();
 		}
 

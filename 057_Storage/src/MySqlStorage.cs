@@ -5,8 +5,8 @@ using System.Globalization;
 using System.Linq;
 using System.Text;
 using MySql.Data.MySqlClient;
-using Conversion;
-using Config; using TemplateFieldType;   
+using QuataRo.Shared.Binary;
+using QuataRo.FlowCollector.Storage; using QuataRo.FlowCollector.Protocols;   
 
 public class MySqlStorage : StorageBase
 {
@@ -121,18 +121,18 @@ public class MySqlStorage : StorageBase
 	{
 		switch (parameter)
 		{
-			case TemplateType.FlowExporterIPv4Address:
+			case TemplateType.EXPORTER_IP_V4_ADDRESS:
 				var addr = record.FlowExporter.Address.GetAddressBytes();
 				if (addr.Length == 4)
-					return "X'" + Conversion.NetworkConverter.GetHexString(addr) + "'";
+					return "X'" + NetworkConverter.GetHexString(addr) + "'";
 				else
-					return "X'" + Conversion.NetworkConverter.GetHexString(new byte[4]) + "'";
-			case TemplateType.FlowExporterIPv6Address:
+					return "X'" + NetworkConverter.GetHexString(new byte[4]) + "'";
+			case TemplateType.EXPORTER_IP_V6_ADDRESS:
 				var addr6 = record.FlowExporter.Address.GetAddressBytes();
 				if (addr6.Length == 16)
-					return "X'" + Conversion.NetworkConverter.GetHexString(addr6) + "'";
+					return "X'" + NetworkConverter.GetHexString(addr6) + "'";
 				else
-					return "X'" + Conversion.NetworkConverter.GetHexString(new byte[12]) + Conversion.NetworkConverter.GetHexString(addr6) + "'";
+					return "X'" + NetworkConverter.GetHexString(new byte[12]) + NetworkConverter.GetHexString(addr6) + "'";
 		}
 
 		if (parameter == TemplateType.RecordCollected)

@@ -1,3 +1,5 @@
+using QuataRo.FlowCollector.Storage;
+
 public static class StorageFactory
 {
     public static StorageBase GetStorage(StorageProperties config)
@@ -14,7 +16,7 @@ public static class StorageFactory
                 storage = new MySqlStorage();
                 break;
 
-            case StorageType.File:
+            case StorageType.TextFile:
                 storage = new FileStorage();
                 break;
         }

@@ -1,5 +1,5 @@
 using System.ComponentModel;
-using QuataRo.Shared.Components.Enums;
+using QuataRo.FlowCollector.Configuration;
 
 
 namespace IPCollector

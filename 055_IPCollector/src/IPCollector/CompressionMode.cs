@@ -1,5 +1,4 @@
-using QuataRo.FlowCollector.Localization;
-using QuataRo.Shared.Components.Enums;
+using QuataRo.FlowCollector.Configuration;
 using System.ComponentModel;
 
 namespace IPCollector

@@ -182,14 +182,14 @@ namespace NFCollector.NFClasses
                         row[6] = record.DstPort;
                         row[7] = record.ProtocolID;
                         row[8] = record.TypeOfService;
-                        row[9] = new SqlInt64(record.InBytes);
-                        row[10] = new SqlInt64(record.OutBytes);
+                        row[9] = new SqlInt64((long)record.inBytes);
+                        row[10] = new SqlInt64((long)record.outBytes);
                         row[16] = (int)record.InPKTS;
                         row[17] = (int)record.OutPKTS;
 
                         row[18] = NetworkConverter.GetHexString(record.TryGetField(TemplateType.IN_SRC_MAC)) ?? (object)DBNull.Value;
                         row[19] = NetworkConverter.GetHexString(record.TryGetField(TemplateType.IN_DST_MAC)) ?? (object)DBNull.Value;
-                        row[20] = record.NextHopIp;
+                        row[20] = record.NextHopIP;
 
                         UInt32 DeltaTime = record.GetDeltaSeconds();
                         // DeltaTime is unsigned, so this only replaces 0 with 1; a zero duration

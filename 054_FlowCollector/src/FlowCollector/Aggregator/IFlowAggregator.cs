@@ -1,7 +1,6 @@
 using System;
 using System.Threading;
 using Microsoft.Win32;
-using QuataRo.FlowCollector.Protocols.NetFlow;
 using QuataRo.FlowCollector;
 using QuataRo.FlowCollector.Protocols;
 using IPCollector;
@@ -18,7 +17,7 @@ namespace FlowCollector.Aggregator
 
 		public virtual FlowCollectorConfig Configuration { get; set; }
 
-		public Logger Logger { get; set; } 
+		public Logger Logger { get; set; } = Logger.Instance;
 
 		public delegate void WriteConfigurationEventHandler(object sender, SaveConfigurationEventArgs e);
 		public event WriteConfigurationEventHandler WriteConfiguration;

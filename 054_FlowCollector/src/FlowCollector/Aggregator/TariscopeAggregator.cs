@@ -7,7 +7,6 @@ using System.ServiceProcess;
 using System.Threading;
 using System.Data.SqlClient;
 using System.Data;
-using System.Runtime.Hosting;
 using QuataRo.FlowCollector.Aggregator;
 using FlowCollector.Aggregator.AggregatorTariscope;
 using FlowCollector.Aggregator.Tariscope;
@@ -120,18 +119,18 @@ namespace FlowCollector.Aggregator
 										if (SrcNetworkInfo.IsInternal == true && DstNetworkInfo.IsInternal == false)
 										{
 											// outcoming traffic
-											if (SpecialOptions.AggregateMode == FlowCollectorConfig.AggregateModeEnum.DestAndNetworkAddr)
+											if (SpecialOptions.AggregateMode == AggregateModeEnum.Network)
 												IpDst = DstNetworkInfo.NetworkIP;
 										}
 										else if (SrcNetworkInfo.IsInternal == false && DstNetworkInfo.IsInternal == true)
 										{
 											// incoming traffic
-											if (SpecialOptions.AggregateMode == FlowCollectorConfig.AggregateModeEnum.DestAndNetworkAddr)
+											if (SpecialOptions.AggregateMode == AggregateModeEnum.Network)
 												IpSrc = SrcNetworkInfo.NetworkIP;
 										}
 										else if (SrcNetworkInfo.IsInternal == false && DstNetworkInfo.IsInternal == false)
 										{
-											if (SpecialOptions.AggregateMode == FlowCollectorConfig.AggregateModeEnum.DestAndNetworkAddr)
+											if (SpecialOptions.AggregateMode == AggregateModeEnum.Network)
 											{
 												IpDst = DstNetworkInfo.NetworkIP;
 												IpSrc = SrcNetworkInfo.NetworkIP;
@@ -159,8 +158,8 @@ namespace FlowCollector.Aggregator
 									FlowRecord SavedRecord;
 									if (BufferedFlows.TryGetValue(Key, out SavedRecord) == true)
 									{
-										AggregateProcessor.TryAggregateField(SavedRecord.Fields, rec.Fields, TemplateType.outBytes, Standalone.AggregationType.Sum);
-										AggregateProcessor.TryAggregateField(SavedRecord.Fields, rec.Fields, TemplateType.inBytes, Standalone.AggregationType.Sum);
+										AggregateProcessor.TryAggregateField(SavedRecord.Fields, rec.Fields, TemplateType.OUT_BYTES, Standalone.AggregationType.Sum);
+										AggregateProcessor.TryAggregateField(SavedRecord.Fields, rec.Fields, TemplateType.IN_BYTES, Standalone.AggregationType.Sum);
 									}
 									else
 									{
@@ -268,7 +267,7 @@ namespace FlowCollector.Aggregator
 				{
 					SpecialOptions = new TariscopeAggregatorConfiguration()
 					{
-						AggregateMode = FlowCollectorConfig.AggregateModeEnum.FromInternalToExternalAddr,
+						AggregateMode = AggregateModeEnum.Address,
 						AggregatePort = true,
 						AggregateTime = AggregateTimeModeEnum.OnePerHour,
                         OnlineCharging = false,

@@ -1,6 +1,5 @@
 using System.ComponentModel;
 using IPCollector;
-using IPCollector.Standalone;
 using QuataRo.FlowCollector;
 
 namespace FlowCollector.Aggregator.Tariscope
@@ -22,7 +21,7 @@ namespace FlowCollector.Aggregator.Tariscope
         
 		[Category("SQL Server")]
 		[Description("Specifies how often records should be flushed to the SQL Server database.")]
-		public FlowCollectorConfig.AggregateModeEnum AggregateMode { get; set; }
+		public AggregateModeEnum AggregateMode { get; set; }
 
 		[Category("Aggregation Options")]
 		[Description("Specifies whether to aggregate or not the source and destination port fields.")]

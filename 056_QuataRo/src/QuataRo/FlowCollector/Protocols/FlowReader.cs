@@ -4,6 +4,7 @@ namespace QuataRo.FlowCollector.Protocols
     using QuataRo.FlowCollector.Shared.Sys;
     using System;
     using System.Collections.Generic;
+    using System.IO;
     using System.Net;
 
     /// <summary>
@@ -24,11 +25,15 @@ namespace QuataRo.FlowCollector.Protocols
         /// True if flow records date should be converted to local time.
         /// </summary>
         public bool RespectTimeZone = true;
+        /// <summary>
+        /// Folder of the collector's template files; the service makes sure it exists at start.
+        /// </summary>
+        public static readonly string TemplatesConfigurationPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "QuataRo", "NetFlowCollector", "Templates");
 
         /// <summary>
         /// Holds V9 records templates.
         /// </summary>
-        private Dictionary<TemplateKey, V9Template> v9Templates = new Dictionary<TemplateKey, V9Template>();
+        private Dictionary<TemplateKey, IpfixTemplate> v9Templates = new Dictionary<TemplateKey, IpfixTemplate>();
         /// <summary>
         /// Holds IPFIX records templates.
         /// </summary>

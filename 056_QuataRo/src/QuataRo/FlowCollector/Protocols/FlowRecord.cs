@@ -1,5 +1,6 @@
 namespace QuataRo.FlowCollector.Protocols
 {
+    using QuataRo.Shared.Binary;
     using System;
     using System.Collections.Generic;
     using System.Text;
@@ -256,7 +257,7 @@ namespace QuataRo.FlowCollector.Protocols
             {
                 return string.Empty;
             }
-            return Conversion.EndianBitConverter.ToString(data, 0);
+            return EndianBitConverter.ToString(data, 0);
         }
         /// <summary>
         /// Gets a hexadecimal string of the field values.
@@ -285,7 +286,7 @@ namespace QuataRo.FlowCollector.Protocols
             }
             else if (data.Length >= 2)
             {
-                return Conversion.EndianBitConverter.Big.ToUInt16(data, 0);
+                return EndianBitConverter.Big.ToUInt16(data, 0);
             }
             else
             {
@@ -308,11 +309,11 @@ namespace QuataRo.FlowCollector.Protocols
             }
             else if (data.Length >= 4)
             {
-                return Conversion.EndianBitConverter.Big.ToUInt32(data, 0);
+                return EndianBitConverter.Big.ToUInt32(data, 0);
             }
             else if (data.Length == 2) //some old Cisco equipment?
             {
-                return Conversion.EndianBitConverter.Big.ToUInt16(data, 0);
+                return EndianBitConverter.Big.ToUInt16(data, 0);
             }
             else
             {
@@ -335,15 +336,15 @@ namespace QuataRo.FlowCollector.Protocols
             }
             else if (data.Length >= 8)
             {
-                return Conversion.EndianBitConverter.Big.ToUInt64(data, 0);
+                return EndianBitConverter.Big.ToUInt64(data, 0);
             }
             else if (data.Length == 4)
             {
-                return Conversion.EndianBitConverter.Big.ToUInt32(data, 0);
+                return EndianBitConverter.Big.ToUInt32(data, 0);
             }
             else if (data.Length == 2)
             {
-                return Conversion.EndianBitConverter.Big.ToUInt16(data, 0);
+                return EndianBitConverter.Big.ToUInt16(data, 0);
             }
             else
             {

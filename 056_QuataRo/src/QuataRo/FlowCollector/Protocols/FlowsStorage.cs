@@ -1,7 +1,6 @@
 namespace QuataRo.FlowCollector.Protocols
 {
     using Configuration;
-    using Shared.Components2.Classes;
     using System;
     using System.Collections.Generic;
 

@@ -88,11 +88,11 @@ namespace QuataRo.FlowCollector.Protocols
                                 flows.Add(rec);
                                 recordBuff = recordBuff.Increment((int)template.PduSize);
                             }//if records count
-                            intptrBuff = intptrBuff.Increment((int)fsHdr.setLength);
+                            intptrBuff = intptrBuff.Increment((int)fsHdr.setLength - Marshal.SizeOf(typeof(Structures.IpfixFlowsetHeader)));
                         }//if template exists
                         else //if template is missing, increment the buffer then discard the flows for now
                         {
-                            intptrBuff = intptrBuff.Increment((int)fsHdr.setLength);
+                            intptrBuff = intptrBuff.Increment((int)fsHdr.setLength - Marshal.SizeOf(typeof(Structures.IpfixFlowsetHeader)));
                         }
                     }
                     catch (Exception e) { Logger.Exception(Strings.GetResString(48), e); }
@@ -148,7 +148,7 @@ namespace QuataRo.FlowCollector.Protocols
                 {
                     try
                     {
-                        intptrBuff = intptrBuff.Increment((int)fsHdr.setLength);
+                        intptrBuff = intptrBuff.Increment((int)fsHdr.setLength - Marshal.SizeOf(typeof(Structures.IpfixFlowsetHeader)));
                     }
                     catch (Exception e) { Logger.Exception(Strings.GetResString(49), e); }
                 }//Option Template flowset id

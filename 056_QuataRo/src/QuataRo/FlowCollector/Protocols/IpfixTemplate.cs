@@ -69,13 +69,13 @@ namespace QuataRo.FlowCollector.Protocols
         {
             get
             {
-                Structures.IpfixTemplateField field;
+                Structures.IpfixTemplateField @field;
                 ushort length = 8;
 
                 foreach (var obj in _fields)
                 {
-                    field = (Structures.IpfixTemplateField)obj;
-                    if (field.IsEnterpriseField)
+                    @field = (Structures.IpfixTemplateField)obj;
+                    if (@field.IsEnterpriseField)
                     {
                         length += 8;
                     }

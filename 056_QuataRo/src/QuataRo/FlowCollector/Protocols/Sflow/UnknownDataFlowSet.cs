@@ -1,5 +1,3 @@
-using FS.FlowCollector.Configuration;
-
 namespace QuataRo.FlowCollector.Protocols.Sflow
 {
     /// <summary>
