@@ -38,7 +38,7 @@ namespace QuataRo.Tariscope.DataSource.WebServicesOXO
         /// </summary>
         public override Stream DataStream { get { return null; } }
 
-        public override List<StreamDataSourceCaps> Capabilities { get { return new List<StreamDataSourceCaps> { StreamDataSourceCaps.Custom, StreamDataSourceCaps.Configurable }; } }
+        public override List<StreamDataSourceCaps> Capabilities { get { return new List<StreamDataSourceCaps> { StreamDataSourceCaps.Custom, StreamDataSourceCaps.Settings }; } }
 
         public override string Configuration
         {

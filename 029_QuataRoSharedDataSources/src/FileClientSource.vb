@@ -50,7 +50,7 @@ Public Class FileClientSource
 
     Public Overrides ReadOnly Property Capabilities As List(Of StreamDataSourceCaps)
         Get
-            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.Recive, StreamDataSourceCaps.ListenOnly}
+            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.ReceiveData, StreamDataSourceCaps.ListenOnly}
         End Get
     End Property
 
@@ -68,7 +68,7 @@ Public Class FileClientSource
         ' Timer_Elapsed.
         tmrScanner.Change(1, Timeout.Infinite)
         Logger.Info($"File/Folder scanner opened with update interval: {_configuration.RefreshInterval}")
-        MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     Public Overrides Sub Send(DataToSend() As Byte)

@@ -24,7 +24,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
     Private _scannerTimer As Threading.Timer
     Public Overrides ReadOnly Property Capabilities As List(Of StreamDataSourceCaps)
         Get
-            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.Settings, StreamDataSourceCaps.Receiver}
+            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.Settings, StreamDataSourceCaps.ReceiveData}
         End Get
     End Property
     ''' <summary>
@@ -72,7 +72,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
             _scannerTimer.Dispose
             _scannerTimer = Nothing
         End If
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Disconnected))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
     End Sub
 
     ''' <summary>
@@ -137,7 +137,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
             If _configuration.Passive Then
                 connectionType = FtpDataConnectionType.AutoPassive
             End If
-            Using ftp As New FtpClient With {.Host = host, .Port = port, .Credentials = New NetworkCredential(_configuration.Login, _configuration.Password), .DataConnectionType = connectionType}
+            Using ftp As New FtpClient With {.Host = host, .Port = port, .Credentials = New NetworkCredential(_configuration.Login, _configuration.Password), .Config = New FtpConfig With {.DataConnectionType = connectionType}}
 
                 ftp.Connect()
                 ' LastDate changes only after the whole listing is done. Every file is compared
@@ -148,12 +148,12 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
 
                 For Each item In ftpitems
                     Logger.Info($"File: {item.Name} date: {item.Modified}")
-                    If item.Type = FtpFileSystemObjectType.File AndAlso item.Name.IsLike(_configuration.FileMask) AndAlso
+                    If item.Type = FtpObjectType.File AndAlso item.Name.IsLike(_configuration.FileMask) AndAlso
                         item.Modified > _configuration.LastDate AndAlso _scannerTimer IsNot Nothing Then
                         Logger.Debug($"Processing file: {item.Name}")
                         ' The whole file is held in memory.
                         Using ms As New MemoryStream
-                            ftp.Download(ms, item.FullName)
+                            ftp.DownloadStream(ms, item.FullName)
                             ms.Position = 0
                             If _configuration.Decompress7Zip Then
                                 Try

@@ -48,7 +48,7 @@ Public Class FtpServerSource
     Public Overrides ReadOnly Property Capabilities As List(Of StreamDataSourceCaps)
         Get
             Return New List(Of StreamDataSourceCaps) From {
-                StreamDataSourceCaps.CanReceive,
+                StreamDataSourceCaps.ReceiveData,
                 StreamDataSourceCaps.CanAppend
             }
         End Get
@@ -108,7 +108,7 @@ Public Class FtpServerSource
         '
         ' raise the event
         '
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     ''' <summary>
@@ -383,7 +383,7 @@ Public Class FtpServerSource
         '
         ' log
         '
-        fullFileName = GetFtpFullFileNamePath(CombineFullPath(session.CurrentDir), e.FileName)
+        fullFileName = GetFtpFullFileNamePath(session.CurrentDir, e.FileName)
         e.FileSize = New FileInfo(fullFileName).Length
     End Sub
 

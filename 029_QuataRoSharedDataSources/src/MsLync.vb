@@ -47,7 +47,7 @@ Public Class MsLync
 
     Public Overrides ReadOnly Property Capabilities As List(Of StreamDataSourceCaps)
         Get
-            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.IsFetcher, StreamDataSourceCaps.IsProvider}
+            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.IsFetcher, StreamDataSourceCaps.ReceiveData}
         End Get
     End Property
 
@@ -76,7 +76,7 @@ Public Class MsLync
         _scannerTimer = New Threading.Timer(New Threading.TimerCallback(AddressOf Timer_Elapsed))
         _scannerTimer.Change(1, -1)
         OnMessage(Me, New DataSourceMessageEventArgs(String.Format("MsLync scanner opened with update interval: {0}", _configuration.RefreshInterval)))
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     Public Overrides Sub Send(DataToSend As Byte())

@@ -56,7 +56,7 @@ Public Class MsSqlClientSource
 
     Public Overrides ReadOnly Property Capabilities As List(Of StreamDataSourceCaps)
         Get
-            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.IsFetcher, StreamDataSourceCaps.IsProvider}
+            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.IsFetcher, StreamDataSourceCaps.ReceiveData}
         End Get
     End Property
 
@@ -84,7 +84,7 @@ Public Class MsSqlClientSource
         ' overlap.
         _scannerTimer.Change(1, -1)
         OnMessage(Me, New DataSourceMessageEventArgs(String.Format("MsSql scanner opened with update interval: {0}", _configuration.RefreshInterval)))
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     Public Overrides Sub Send(DataToSend As Byte())

@@ -47,7 +47,7 @@ Public Class MySqlClientSource
 
     Public Overrides ReadOnly Property Capabilities As List(Of StreamDataSourceCaps)
         Get
-            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.IsFetcher, StreamDataSourceCaps.IsProvider}
+            Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.IsFetcher, StreamDataSourceCaps.ReceiveData}
         End Get
     End Property
 
@@ -63,7 +63,7 @@ Public Class MySqlClientSource
         _scannerTimer = New System.Threading.Timer(New System.Threading.TimerCallback(AddressOf Timer_Elapsed))
         _scannerTimer.Change(1, -1)
         OnMessage(Me, New DataSourceMessageEventArgs(String.Format("MySql scanner opened with update interval: {0}", _configuration.RefreshInterval)))
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     Public Overrides Sub Send(DataToSend As Byte())

@@ -58,9 +58,9 @@ Public Class RLoginClientSource
 
   Public Overrides ReadOnly Property Capabilities() As List(Of StreamDataSourceCaps)
     Get
-      Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.Read,
-                                                     StreamDataSourceCaps.Send,
-                                                     StreamDataSourceCaps.Configurable,
+      Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.ReceiveData,
+                                                     StreamDataSourceCaps.SendData,
+                                                     StreamDataSourceCaps.Settings,
                                                      StreamDataSourceCaps.Single}
     End Get
   End Property
@@ -89,12 +89,12 @@ Public Class RLoginClientSource
         Dim socketSession As New SocketSession(_clientSocket)
         ars = New TCPAsyncReceiveArgs With {.Session = socketSession}
 
-        ' The session starts as Authorizing when either a login or a password is set, so the
+        ' The session starts as Authenticating when either a login or a password is set, so the
         ' receive handler watches for prompts.
         If Not _configuration.Login.IsNullOrWhitespace OrElse Not _configuration.Password.IsNullOrWhitespace Then
-          ars.Session.Status = DataSourceConnectionState.Authorizing
+          ars.Session.Status = DataSourceConnectionState.Authenticating
         Else
-          ars.Session.Status = DataSourceConnectionState.Established
+          ars.Session.Status = DataSourceConnectionState.Connected
         End If
 
         ' The status is set before the first receive, so its callback already sees it. ars.data
@@ -167,13 +167,13 @@ Public Class RLoginClientSource
     Dim ReceivedData() As Byte = ars.data.Take(receivedAmount).ToArray()
 
     Try
-      If socketSession.Status = DataSourceConnectionState.Authorizing Then
+      If socketSession.Status = DataSourceConnectionState.Authenticating Then
 
-        ' After 100 seconds in Authorizing, the session is treated as established without a
+        ' After 100 seconds in Authenticating, the session is treated as established without a
         ' login.
         If socketSession.Created.AddSeconds(100) < Date.Now Then
           Logger.Error("Authentication timeout. Assume no login required.")
-          socketSession.Status = DataSourceConnectionState.Established
+          socketSession.Status = DataSourceConnectionState.Connected
           MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(socketSession.Status))
           MyBase.OnReceiveData(ars.Session, New DataSourceReceiveEventArgs(ReceivedData))
         Else
@@ -190,7 +190,7 @@ Public Class RLoginClientSource
             socketSession.ReceivedString = String.Empty
             ' The session counts as established as soon as the password prompt is seen. No reply
             ' from the host is awaited.
-            socketSession.Status = DataSourceConnectionState.Established
+            socketSession.Status = DataSourceConnectionState.Connected
             Logger.Debug("Sending password")
             SendCommand(socketSession, _configuration.Password & vbCr)
             MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(socketSession.Status))

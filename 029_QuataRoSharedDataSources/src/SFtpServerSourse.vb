@@ -45,8 +45,8 @@ Public Class SFtpServerSourse
     Public Overrides ReadOnly Property Capabilities() As List(Of StreamDataSourceCaps)
         Get
             Return New List(Of StreamDataSourceCaps)() From {
-                StreamDataSourceCaps.Receive,
-                StreamDataSourceCaps.Configurable
+                StreamDataSourceCaps.ReceiveData,
+                StreamDataSourceCaps.Settings
             }
         End Get
     End Property
@@ -168,7 +168,7 @@ Public Class SFtpServerSourse
 
         Logger.Status($"SFTP Server opened at port {_config.PortNumber} with root: {_config.FolderName}")
 
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     ''' <summary>

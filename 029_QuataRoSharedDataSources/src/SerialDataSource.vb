@@ -52,7 +52,7 @@ Public Class SerialDataSource
 
   Public Overrides ReadOnly Property Capabilities() As List(Of StreamDataSourceCaps)
     Get
-      Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.Read, StreamDataSourceCaps.Send, StreamDataSourceCaps.Configurable, StreamDataSourceCaps.Single}
+      Return New List(Of StreamDataSourceCaps) From {StreamDataSourceCaps.ReceiveData, StreamDataSourceCaps.SendData, StreamDataSourceCaps.Settings, StreamDataSourceCaps.Single}
     End Get
   End Property
 
@@ -63,9 +63,9 @@ Public Class SerialDataSource
   End Sub
 
   Public Overrides Sub Open()
-    ' If opening throws, no Established event is raised.
+    ' If opening throws, no Connected event is raised.
     _serialPort.Open()
-    MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Established))
+    MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
   End Sub
 
   Public Overrides Function IsOpened() As Boolean

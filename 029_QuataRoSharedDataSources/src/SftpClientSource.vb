@@ -54,7 +54,7 @@ Public Class SftpClientSource
     ''' </summary>
     Public Overrides ReadOnly Property Capabilities() As List(Of StreamDataSourceCaps)
         Get
-            Return New List(Of StreamDataSourceCaps)() From {StreamDataSourceCaps.Receive, StreamDataSourceCaps.Configurable}
+            Return New List(Of StreamDataSourceCaps)() From {StreamDataSourceCaps.ReceiveData, StreamDataSourceCaps.Settings}
         End Get
     End Property
 
@@ -152,7 +152,7 @@ Public Class SftpClientSource
         _scannerTimer = New Timer(AddressOf Timer_Elapsed)
         _scannerTimer.Change(1, -1) 'start a timer
         Logger.Debug($"SFTP Client scanner opened with update interval: {_configuration.RefreshInterval}")
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Opened))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
 
     ''' <summary>

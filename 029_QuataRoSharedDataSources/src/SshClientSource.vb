@@ -68,9 +68,9 @@ Public Class SshClientSource
         Get
             Return New List(Of StreamDataSourceCaps) From {
                 StreamDataSourceCaps.TextSupport,
-                StreamDataSourceCaps.Configuration,
-                StreamDataSourceCaps.AllowSend,
-                StreamDataSourceCaps.AllowReceive
+                StreamDataSourceCaps.Settings,
+                StreamDataSourceCaps.SendData,
+                StreamDataSourceCaps.ReceiveData
             }
         End Get
     End Property
@@ -84,7 +84,7 @@ Public Class SshClientSource
     End Sub
 
     Public Function GetConnectionInfo() As ConnectionInfo
-        If _configuration.AuthMethod = SshAuthMethod.Password Then
+        If _configuration.AuthMethod = AuthMethodEnum.PasswordFix Then
             Return New ConnectionInfo(_configuration.Host, _configuration.Port, _configuration.Login, New AuthenticationMethod() {New PasswordAuthenticationMethod(_configuration.Login, _configuration.Password)})
         Else
 

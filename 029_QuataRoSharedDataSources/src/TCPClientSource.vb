@@ -79,9 +79,9 @@ Public Class TCPClientSource
         Get
             Return New List(Of StreamDataSourceCaps) From {
                 StreamDataSourceCaps.TextSupport,
-                StreamDataSourceCaps.Configuration,
-                StreamDataSourceCaps.AllowSend,
-                StreamDataSourceCaps.AllowReceive
+                StreamDataSourceCaps.Settings,
+                StreamDataSourceCaps.SendData,
+                StreamDataSourceCaps.ReceiveData
             }
         End Get
     End Property
@@ -127,7 +127,7 @@ Public Class TCPClientSource
                 }
 
                 If Not _configuration.Login.IsNullOrWhitespace() OrElse Not _configuration.Password.IsNullOrWhitespace() Then
-                    taa.Session.Status = DataSourceConnectionState.Authentication
+                    taa.Session.Status = DataSourceConnectionState.Authenticating
                 Else
                     taa.Session.Status = DataSourceConnectionState.Connected
                 End If
@@ -165,7 +165,7 @@ Public Class TCPClientSource
                 Logger.Error(ex.Message)
             End If
             _socket = Nothing
-            OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Disconnected))
+            OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
             Return
         End Try
 
@@ -175,7 +175,7 @@ Public Class TCPClientSource
             Logger.Debug("Socket closed with error: " & receiveError)
             Me.Close()
             _socket = Nothing
-            OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Disconnected))
+            OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
         Else
             If data > 0 Then
                 session.Socket.BeginReceive(newTaa.data, 0, newTaa.data.Length, SocketFlags.None, New AsyncCallback(AddressOf AsyncReceive), newTaa)
@@ -184,7 +184,7 @@ Public Class TCPClientSource
                 Dim d = taa.data.Take(data).ToArray()
 
                 Try
-                    If session.Status = DataSourceConnectionState.Authentication Then
+                    If session.Status = DataSourceConnectionState.Authenticating Then
                         ' pokud už se nedotážeme, tak...
                         If DateTime.Compare(session.Created.AddSeconds(60), DateTime.Now) < 0 Then
                             Logger.[Error]("Authentication timeout. Assume no login required.")
@@ -219,7 +219,7 @@ Public Class TCPClientSource
                 Logger.Debug("Socket closed")
                 ' socket byl uzavren nami, nemusime vypisovat...
                 _socket = Nothing
-                OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Disconnected))
+                OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
             End If
         End If
     End Sub

@@ -63,7 +63,7 @@ Public Class TCPServerSource
             {
                 StreamDataSourceCaps.HasCloseMethod,
                 StreamDataSourceCaps.HasOpenMethod,
-                StreamDataSourceCaps.HasSendMethod,
+                StreamDataSourceCaps.SendData,
                 StreamDataSourceCaps.OpenNeededBeforeSend
             }
         End Get
@@ -85,8 +85,8 @@ Public Class TCPServerSource
             ' removes the sessions from the list.
             _activeClients.ForEach(Sub(x) x.Socket.Close())
         End If
-        ' Disconnected is raised even when the server was not open.
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Disconnected))
+        ' Closed is raised even when the server was not open.
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
     End Sub
     Public Overrides Sub Open()
         _server = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
@@ -298,7 +298,7 @@ End Enum
 
 Friend Class SocketSession
     Public Socket As Socket
-    Public Status As DataSourceConnectionState = DataSourceConnectionState.Disconnected
+    Public Status As DataSourceConnectionState = DataSourceConnectionState.Closed
     Public ConnectStep As EnumConnectState = EnumConnectState.Unknown
     Public ReceivedString As String = String.Empty
     Public Created As DateTime

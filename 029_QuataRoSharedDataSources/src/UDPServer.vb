@@ -61,7 +61,7 @@ Public Class UDPServerSource
         ' Call this only while open, because _server is used without a check.
         _server.Close()
         _server = Nothing
-        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Disconnected))
+        OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
     End Sub
 
     Public Overrides Sub Open()

@@ -7,11 +7,20 @@ Public Enum DataSourceConnectionState
 End Enum
 
 ''' <summary>
-''' Values run 0 to 3, not bit flags: SendData Or ReceiveData gives 3, equal to Immediate.
+''' Plain values, not bit flags: SendData Or ReceiveData gives 3, equal to Immediate.
 ''' </summary>
 Public Enum StreamDataSourceCaps
     Settings
     SendData
     ReceiveData
     Immediate
+    HasOpenMethod
+    HasCloseMethod
+    OpenNeededBeforeSend
+    ListenOnly
+    IsFetcher
+    CanAppend
+    Custom
+    [Single]
+    TextSupport
 End Enum

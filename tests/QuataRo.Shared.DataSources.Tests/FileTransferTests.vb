@@ -1,0 +1,109 @@
+Imports System.Collections.Concurrent
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports FluentFTP
+Imports QuataRo.Shared.DataSources
+Imports Renci.SshNet
+
+''' <summary>
+''' The FTP and SFTP server sources receive uploads on loopback; the FTP client source then fetches
+''' the uploaded file back from the FTP server source.
+''' </summary>
+Public Class FileTransferTests
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    Private Shared Function NewFolder() As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "ds-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    Private Shared Function Collect(source As StreamDataSource) As BlockingCollection(Of Byte())
+        Dim chunks As New BlockingCollection(Of Byte())
+        AddHandler source.ReceiveData, Sub(s, e) chunks.Add(e.Data)
+        Return chunks
+    End Function
+
+    Private Shared Function WaitFor(chunks As BlockingCollection(Of Byte()), expected As String) As String
+        Dim text As New StringBuilder
+        Dim deadline = DateTime.UtcNow.AddSeconds(15)
+        Do While Not text.ToString().Contains(expected)
+            Dim chunk As Byte() = Nothing
+            Dim left = deadline - DateTime.UtcNow
+            If left <= TimeSpan.Zero OrElse Not chunks.TryTake(chunk, left) Then Exit Do
+            text.Append(Encoding.UTF8.GetString(chunk))
+        Loop
+        Return text.ToString()
+    End Function
+
+    <Fact>
+    Public Sub FtpServer_ReceivesUploads_AndFtpClientFetchesThem()
+        Dim root = NewFolder()
+        Dim local = NewFolder()
+        Dim port = FreePort()
+        Dim server As New FtpServerSource With {
+            .Configuration = New FtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret"}.ToString()
+        }
+        Dim serverData = Collect(server)
+        server.Open()
+        Dim client As New FtpClientSource With {
+            .Configuration = New FtpClientSourceSettings With {
+                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .Passive = True,
+                .RemoteFolder = "/", .FileMask = "*.cdr", .FolderName = local}.ToString()
+        }
+        Dim clientData = Collect(client)
+        Try
+            Using ftp As New FtpClient("127.0.0.1", "pbx", "wrong", port)
+                Assert.ThrowsAny(Of Exception)(Sub() ftp.Connect())
+            End Using
+            Using ftp As New FtpClient("127.0.0.1", "pbx", "secret", port)
+                ftp.Connect()
+                ftp.UploadBytes(Encoding.UTF8.GetBytes("100;200;35" & vbCrLf), "/calls.cdr")
+            End Using
+            Assert.Equal("100;200;35" & vbCrLf, WaitFor(serverData, vbCrLf))
+            Assert.Equal("100;200;35" & vbCrLf, File.ReadAllText(Path.Combine(root, "calls.cdr")))
+
+            client.Open()
+            Assert.Equal("100;200;35" & vbCrLf, WaitFor(clientData, vbCrLf))
+            Assert.True(File.Exists(Path.Combine(local, "calls.cdr")))
+        Finally
+            client.Close()
+            server.Close()
+            Directory.Delete(root, True)
+            Directory.Delete(local, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SftpServer_DeliversUploadedFiles()
+        Dim root = NewFolder()
+        Dim port = FreePort()
+        Dim server As New SFtpServerSourse With {
+            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.cdr"}.ToString()
+        }
+        Dim data = Collect(server)
+        server.Open()
+        Try
+            Using sftp As New SftpClient("127.0.0.1", port, "pbx", "secret")
+                sftp.Connect()
+                Using ms As New MemoryStream(Encoding.UTF8.GetBytes("101;201;60" & vbCrLf))
+                    sftp.UploadFile(ms, "/calls.cdr")
+                End Using
+                Assert.Contains("calls.cdr", sftp.ListDirectory("/").Select(Function(x) x.Name))
+            End Using
+            Assert.EndsWith("101;201;60" & vbCrLf, WaitFor(data, vbCrLf))
+        Finally
+            server.Close()
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+End Class
