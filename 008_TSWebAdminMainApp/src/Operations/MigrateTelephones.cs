@@ -5,7 +5,7 @@ namespace TSWebAdmin.MainApp.Operations
     using System;
     using System.Drawing;
     using System.Windows.Forms;
-    using global::Microsoft.Data.SqlClient;
+    using global::System.Data.SqlClient;
     using TSWebAdmin.MainApp.Core;
     using TSWebAdmin.MainApp.Strings;
 

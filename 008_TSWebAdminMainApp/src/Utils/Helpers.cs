@@ -4,7 +4,7 @@ using System.Net.NetworkInformation;
 using System.ServiceProcess;
 using System.Windows.Forms;
 
-using Microsoft.Data.SqlClient;
+using System.Data.SqlClient;
 
 using TSWebAdmin.MainApp.Strings;
 
