@@ -34,7 +34,7 @@ namespace QuataRo.Tariscope.WebAdministration.Share
         /// <typeparam name="T"></typeparam>
         /// <param name="FilePath"></param>
         /// <param name="model"></param>
-        public static void Save<T>(string FilePath, T model)
+        public static void Save<T>(this string FilePath, T model)
         {
             if (File.Exists(FilePath))
             {

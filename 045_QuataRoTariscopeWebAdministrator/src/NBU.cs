@@ -8,8 +8,9 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange {
     /// API: https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?date=20200630&json
     /// </summary>
     public class NBU {
-        private const string NBU_EXCHANGHE_URL = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?json";
-        private const string NBU_EXCHANGHE_BY_DATE_URL = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?date={0}&json";
+        // Settings: a host may point these at another address (its settings file); the defaults are the published API.
+        public static string NBU_EXCHANGHE_URL { get; set; } = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?json";
+        public static string NBU_EXCHANGHE_BY_DATE_URL { get; set; } = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?date={0}&json";
         private readonly string MainCurrency;
         private readonly int MainCurrencyCode;
         public string Message { get; set; }

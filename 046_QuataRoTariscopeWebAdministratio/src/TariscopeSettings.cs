@@ -226,6 +226,11 @@ namespace QuataRo.Tariscope.WebAdministration.Settings
                 }
             }
 
+            /// <summary>
+            /// The level the main server's log is configured with at start.
+            /// </summary>
+            public static LogLevels MinLogLevel { get; set; } = LogLevels.Status;
+
             public static string MainLogFile = "Main";
             public static string ReporterLogFile = "Reporter";
             public static string SchedulerLogFile = "Scheduler";

@@ -45,7 +45,7 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Hub
         {
             mainServer.UnregisterService(request);
             
-            return base.Unregister(request, context);
+            return Task.FromResult(new Google.Protobuf.WellKnownTypes.Empty());
         }
 
         public override async Task<PingResponse> Ping(PingRequest request, ServerCallContext context)
@@ -148,6 +148,7 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Hub
             var attachments = mainServer.CreateAttachmentFiles(request.Attachments);
 
             var result = await mainServer.SendEmailAsync(request.Address, false, request.Subject, request.Body, attachments);
+            mainServer.ReleaseAttachmentFiles(attachments);
             
             return new SendEmailResponse()
             {

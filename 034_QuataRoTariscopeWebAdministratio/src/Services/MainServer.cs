@@ -48,7 +48,48 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Services
             Observers = new ConcurrentDictionary<string, ObserverItem>();
             Reports = new ConcurrentDictionary<string, Reporter.ReportResponse>();
             ReportUserNotify = new ConcurrentDictionary<string, List<string>>();
+
+            // Posted events are sent, one at a time, to the stream of the instance they name.
+            EventsBuffer.LinkTo(new ActionBlock<SubscriptionEvent>(SendEventAsync));
         }
+
+        #region Streamer
+
+        internal void AddSubscriber(string InstanceName, Grpc.Core.IServerStreamWriter<Streamer.Event> Writer)
+        {
+            lock (SubscriberWritersMap)
+                SubscriberWritersMap[InstanceName] = Writer;
+        }
+
+        internal void RemoveSubscriber(string InstanceName, Grpc.Core.IServerStreamWriter<Streamer.Event> Writer)
+        {
+            lock (SubscriberWritersMap)
+                if (SubscriberWritersMap.TryGetValue(InstanceName, out var current) && current == Writer)
+                    SubscriberWritersMap.Remove(InstanceName);
+        }
+
+        private async Task SendEventAsync(SubscriptionEvent item)
+        {
+            Grpc.Core.IServerStreamWriter<Streamer.Event> writer;
+
+            lock (SubscriberWritersMap)
+                SubscriberWritersMap.TryGetValue(item.InstanceName, out writer);
+
+            // An event for an instance that is not subscribed is dropped.
+            if (writer == null)
+                return;
+
+            try
+            {
+                await writer.WriteAsync(item.Event);
+            }
+            catch
+            {
+                RemoveSubscriber(item.InstanceName, writer);
+            }
+        }
+
+        #endregion
 
         #region Service hub
 
@@ -405,7 +446,7 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Services
                         });
                 }
 
-                var mail = new Mailer(conf);
+                var mail = new Mailer.Mailer(conf);
                 return mail.SendAsync(Destination, Subject, Body, Attachments);
             }
             catch(Exception ex)

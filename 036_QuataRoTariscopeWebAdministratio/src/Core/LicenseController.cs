@@ -418,6 +418,8 @@ namespace QuataRo.Tariscope.WebAdministration.License.Core
         /// <param name="xmlstring"></param>
         private bool ImportKey(string xmlstring, bool IsPrivate)
         {
+            // Undecodable key data imports no key, so no key file can verify against it.
+            if (xmlstring == null) return false;
             RSACryptoServiceProvider rsap = new RSACryptoServiceProvider();
             rsap.FromXmlString(xmlstring);
             // With IsPrivate false only the public part is exported, which is enough for

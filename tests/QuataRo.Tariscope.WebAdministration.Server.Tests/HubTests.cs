@@ -1,0 +1,149 @@
+using System;
+using System.Linq;
+using System.Net;
+using System.Threading;
+using System.Threading.Tasks;
+using Google.Protobuf.WellKnownTypes;
+using Grpc.Net.Client;
+using Microsoft.AspNetCore.Builder;
+using Microsoft.AspNetCore.Hosting;
+using Microsoft.AspNetCore.Hosting.Server;
+using Microsoft.AspNetCore.Hosting.Server.Features;
+using Microsoft.AspNetCore.Server.Kestrel.Core;
+using Microsoft.Extensions.DependencyInjection;
+using QuataRo.Tariscope.WebAdministration.License.Services;
+using QuataRo.Tariscope.WebAdministration.Observer.Managers;
+using QuataRo.Tariscope.WebAdministration.Server.Hub;
+using QuataRo.Tariscope.WebAdministration.Server.Services;
+using QuataRo.Tariscope.WebAdministration.Server.Streamer;
+using Xunit;
+
+namespace QuataRo.Tariscope.WebAdministration.Server.Tests
+{
+    /// <summary>
+    /// The main server's gRPC services on a Kestrel host on loopback, as the web server maps them.
+    /// </summary>
+    public sealed class ServerFixture : IAsyncLifetime
+    {
+        public WebApplication App { get; private set; }
+        public GrpcChannel Channel { get; private set; }
+        public MainServer MainServer => App.Services.GetRequiredService<MainServer>();
+
+        public async Task InitializeAsync()
+        {
+            var builder = WebApplication.CreateBuilder();
+            builder.WebHost.ConfigureKestrel(k => k.Listen(IPAddress.Loopback, 0, o => o.Protocols = HttpProtocols.Http2));
+            builder.Services.AddGrpc();
+            builder.Services.AddDistributedMemoryCache();
+            builder.Services.AddSingleton<HardwareIdentityService>();
+            builder.Services.AddSingleton<LicenseService>();
+            builder.Services.AddSingleton<ObserverManager>();
+            builder.Services.AddSingleton<MainServer>();
+
+            App = builder.Build();
+            App.MapGrpcService<HubService>();
+            App.MapGrpcService<StreamerService>();
+            await App.StartAsync();
+
+            string address = App.Services.GetRequiredService<IServer>().Features.Get<IServerAddressesFeature>().Addresses.First();
+            Channel = GrpcChannel.ForAddress(address);
+        }
+
+        public async Task DisposeAsync()
+        {
+            Channel.Dispose();
+            await App.StopAsync();
+            await App.DisposeAsync();
+        }
+    }
+
+    public class HubTests : IClassFixture<ServerFixture>
+    {
+        private readonly ServerFixture server;
+
+        public HubTests(ServerFixture server)
+        {
+            this.server = server;
+        }
+
+        private static TariscopeService Scheduler => new TariscopeService { InstanceName = "TariscopeScheduler", ServiceType = ServiceType.Scheduler };
+
+        [Fact]
+        public async Task WithoutAKeyTheHubAnswersInvalidLicense()
+        {
+            var client = new Hub.Hub.HubClient(server.Channel);
+
+            var register = await client.RegisterAsync(new RegisterRequest { TariscopeService = Scheduler });
+            Assert.Equal(RegisterResponse.ResultOneofCase.Error, register.ResultCase);
+            Assert.Equal(ErrorType.InvalidLicense, register.Error);
+
+            var ping = await client.PingAsync(new PingRequest { InstanceName = "TariscopeScheduler" });
+            Assert.Equal(ErrorType.InvalidLicense, ping.Error);
+
+            var connection = await client.GetConnectionStringAsync(new ConnectionStringRequest());
+            Assert.Equal(ConnectionStringResponse.ResultOneofCase.Error, connection.ResultCase);
+            Assert.Equal(ErrorType.InvalidLicense, connection.Error);
+
+            Assert.IsType<Empty>(await client.UnregisterAsync(new UnregisterRequest { TariscopeService = Scheduler }));
+        }
+
+        [Fact]
+        public void RegisteredServiceIsPingedUntilItUnregisters()
+        {
+            // Behind the licence gate: the registry itself.
+            var main = new MainServer();
+
+            Assert.Equal(ErrorType.NotRegistered, main.PingService(new PingRequest { InstanceName = "Observer.Main" }).Error);
+
+            main.RegisterService(new RegisterRequest { TariscopeService = new TariscopeService { InstanceName = "Observer.Main", ServiceType = ServiceType.Observer } });
+            Assert.True(main.PingService(new PingRequest { InstanceName = "Observer.Main" }).Success);
+            Assert.True(main.IsOnline("Observer.Main"));
+            Assert.Equal("Observer.Main", Assert.Single(main.GetObservers()).InstanceName);
+
+            main.UnregisterService(new UnregisterRequest { TariscopeService = new TariscopeService { InstanceName = "Observer.Main", ServiceType = ServiceType.Observer } });
+            Assert.Equal(ErrorType.NotRegistered, main.PingService(new PingRequest { InstanceName = "Observer.Main" }).Error);
+            Assert.False(main.IsOnline("Observer.Main"));
+            Assert.Empty(main.GetObservers());
+        }
+
+        [Fact]
+        public async Task PostedEventReachesTheSubscribedService()
+        {
+            var received = new TaskCompletionSource<Streamer.Event>(TaskCreationOptions.RunContinuationsAsynchronously);
+            var subscriber = new Subscriber(new Streamer.Streamer.StreamerClient(server.Channel));
+            subscriber.OnEvent += (s, e) => received.TrySetResult(e.Event);
+
+            var subscription = subscriber.Subscribe("Observer.Events", CancellationToken.None);
+            for (int i = 0; i < 100 && !server.MainServer.SubscriberWritersMap.ContainsKey("Observer.Events"); i++)
+                await Task.Delay(50);
+
+            server.MainServer.PostServiceEvent<int>("Observer.Events", EventType.GetLog);
+
+            var e = await received.Task.WaitAsync(TimeSpan.FromSeconds(10));
+            Assert.Equal(EventType.GetLog, e.Type);
+            Assert.Equal("0", e.DetailJson);
+
+            subscriber.Unsubscribe();
+            await subscription.WaitAsync(TimeSpan.FromSeconds(10));
+            Assert.Throws<Exception>(() => server.MainServer.PostServiceEvent<int>("Observer.Events", EventType.NewCall));
+        }
+
+        [Fact]
+        public void QueuedReportIsAnnouncedToTheReporterAndPoppedOnce()
+        {
+            var main = new MainServer();
+            var data = new Reporting.Models.ReportRunData(new Reporting.Models.ReportPageSettings(), "/reports/calls.rdl", "{}", "PDF", "/tmp", "admin");
+
+            string id = main.ReportQueue(data);
+            main.UpdateReportState(id, Reporter.ReportStateType.Completed);
+
+            var state = Assert.Single(main.GetReportsStates("admin"));
+            Assert.Equal(Reporter.ReportStateType.Completed, state.State);
+            Assert.Equal("/reports/calls.rdl", state.ReportFilePath);
+
+            Assert.NotNull(main.ReportPop("admin", id));
+            Assert.Null(main.ReportPop("admin", id));
+            Assert.Empty(main.GetReportsStates("admin"));
+        }
+    }
+}
