@@ -1,3 +1,4 @@
+using QuataRo.Tariscope.Parser;
 /// <summary>
 /// Возможные типы направлений вызова. 
 /// </summary>

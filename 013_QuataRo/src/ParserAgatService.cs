@@ -1,3 +1,4 @@
+using QuataRo.Tariscope.Parser;
 /// <summary>
 /// Типы служебных услуг. 
 /// </summary>

@@ -140,40 +140,40 @@ public class ParserLgGhx : ParserTextStream
         switch (fields[FIELD_TYPE].ToUpper())
         {
             case "I":
-                call.CallDirection = CallDirection.IncomingCall;
+                call.CallDirection = CallDirection.Incoming;
                 call.Originator = trunk;
                 call.Terminator = fields[FIELD_EXTENSION];
                 call.CLID = dialnumber;
                 break;
 
             case "O":
-                call.CallDirection = CallDirection.OutgoingCall;
+                call.CallDirection = CallDirection.Outgoing;
                 call.Dialnumber = dialnumber;
                 call.Originator = fields[FIELD_EXTENSION];
                 call.Terminator = trunk;
                 break;
 
             case "T":
-                call.CallDirection = CallDirection.NotSpecified;
-                call.RecordType = RecordTypeEnum.CallCostContinuation;
+                call.CallDirection = CallDirection.Unknown;
+                call.RecordType = RecordTypeEnum.Transfer;
                 break;
         }
 
         // A continuation record has no direction of its own; it takes the parties from the last
         // incoming or outgoing call seen on the same trunk. With no cached parent it is saved
         // without parties or a parent link.
-        if (call.RecordType == RecordTypeEnum.CallCostContinuation)
+        if (call.RecordType == RecordTypeEnum.Transfer)
         {
             if (RecordsCache.TryGetValue(trunk, out CallItem parentCall))
             {
                 switch (parentCall.CallDirection)
                 {
-                    case CallDirection.IncomingCall:
+                    case CallDirection.Incoming:
                         call.Originator = trunk;
                         call.Terminator = fields[FIELD_EXTENSION];
                         call.CLID = dialnumber;
                         break;
-                    case CallDirection.OutgoingCall:
+                    case CallDirection.Outgoing:
                         call.Originator = fields[FIELD_EXTENSION];
                         call.Terminator = trunk;
                         call.Dialnumber = dialnumber;
@@ -183,7 +183,7 @@ public class ParserLgGhx : ParserTextStream
                 call.ParentCallID = parentCall.ID;
             }
         }
-        else if (call.CallDirection == CallDirection.IncomingCall || call.CallDirection == CallDirection.OutgoingCall)
+        else if (call.CallDirection == CallDirection.Incoming || call.CallDirection == CallDirection.Outgoing)
         {
             // Only the latest call per trunk is kept, so a continuation links to the most recent
             // call on that trunk. The parent's ID is read after Save, so it is whatever the writer

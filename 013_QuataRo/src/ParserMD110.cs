@@ -141,14 +141,14 @@ public class ParserMD110 : ParserTextStream
         {
             case "J":
             case "NJ":
-                call.CallDirection = CallDirection.MPCFromCPE;
+                call.CallDirection = CallDirection.Internal;
                 call.Originator = numeroMarcado;
                 call.Terminator = numeroLlamado;
 
                 break;
 
             case "I":
-                call.CallDirection = CallDirection.IncomingCall;
+                call.CallDirection = CallDirection.Incoming;
                 // Incoming calls with no trunk get a fixed placeholder originator so the field is
                 // never empty.
                 call.Originator = tronco == "" ? "L000000" : tronco;
@@ -158,7 +158,7 @@ public class ParserMD110 : ParserTextStream
 
             // Every type other than J, NJ and I, including an empty one, is treated as outgoing.
             default:
-                call.CallDirection = CallDirection.OutgoingCall;
+                call.CallDirection = CallDirection.Outgoing;
                 call.Originator = numeroMarcado;
                 call.Terminator = tronco;
                 call.Dialnumber = GetDialnumber(tronco, numeroLlamado, extension);

@@ -237,7 +237,7 @@ public class ParserMsLync : ParserTextStream
                 call.Dialnumber = toNumber;
                 break;
 
-            case CallDirection.Leg2Leg:
+            case CallDirection.Transit:
                 call.Originator = ParserCommon.FormatGateway(fromGateway);
                 call.CLID = fromNumber;
                 call.Terminator = ParserCommon.FormatGateway(toGateway);
@@ -266,7 +266,7 @@ public class ParserMsLync : ParserTextStream
             return CallDirection.Outgoing;
         }
 
-        return CallDirection.Leg2Leg;
+        return CallDirection.Transit;
     }
 
     /// <summary>

@@ -302,7 +302,7 @@ public class ParserNec : ParserBase
             newCall.ProjectCode = row.Substring(0, 2);
 
             var callType = row.Substring(3, 4).Trim();
-            if (!this.UpdateCallType(newCall, callType)) // O, OA, OP, OT, I, IA, IV, IP
+            if (!UpdateCallType(newCall, callType)) // O, OA, OP, OT, I, IA, IV, IP
             {
                 return;
             }
@@ -364,7 +364,7 @@ public class ParserNec : ParserBase
                 case CallDirection.Incoming:
                     if (row.Length > 70 && row.Substring(70, 10).Trim() == "NO ANSWER")
                     {
-                        newCall.TerminateReason = EnumTerminateReason.Unanswered;
+                        newCall.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted;
                         newCall.CallDurationSeconds = 0;
                     }
                     else
@@ -518,7 +518,7 @@ public class ParserNec : ParserBase
 
         // Parse the record type.
         var callType = row.Substring(0, 4).Trim().ToUpper();
-        if (!this.UpdateCallType(newCall, callType))
+        if (!UpdateCallType(newCall, callType))
         {
             return;
         }
@@ -579,10 +579,10 @@ public class ParserNec : ParserBase
 
         if (row.Contains("NO ANSWER"))
         {
-            newCall.TerminateReason = EnumTerminateReason.Unanswered;
+            newCall.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted;
         }
 
-        this.UpdateCallParties(newCall, recordTrunk, recordDN, recordDialNumber);
+        UpdateCallParties(newCall, recordTrunk, recordDN, recordDialNumber);
         // Saved asynchronously, unlike the other formats.
         DatabaseWriter.SaveAsync(newCall);
     }
@@ -605,14 +605,14 @@ public class ParserNec : ParserBase
 
             case "ALB": // Alarm
                 newCall.CallDirection = CallDirection.Incoming;
-                newCall.RecordType = RecordTypeEnum.ContinOfPrevious;
-                newCall.TerminateReason = EnumTerminateReason.Exceeded;
+                newCall.RecordType = RecordTypeEnum.Transfer;
+                newCall.TerminateReason = EnumTerminateReason.Unknown;
                 break;
 
             case "BRD": // UCD Break
                 newCall.CallDirection = CallDirection.Outgoing;
-                newCall.RecordType = RecordTypeEnum.ContinOfPrevious;
-                newCall.TerminateReason = EnumTerminateReason.Drop;
+                newCall.RecordType = RecordTypeEnum.Transfer;
+                newCall.TerminateReason = EnumTerminateReason.NormalUnspecified;
                 break;
 
             case "ITRS": // Inward Dwell to Outward Dial

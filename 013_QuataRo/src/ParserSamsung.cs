@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Text.RegularExpressions;
 
 using QuataRo.Tariscope.Parser;
+using QuataRo.Tariscope.Parser.Samsung.Equipment2;
 using QuataRo.Tariscope.Common;
 
 public class ParserSamsung:ParserTextStream{
@@ -78,7 +79,7 @@ public class ParserSamsung:ParserTextStream{
 
         var call = new ExtendedSamsungCallItem(DatabaseWriter.CreateCall());
         call.CIndex = cIndex;
-        call.RecordType = RecordTypeEnum.Call;
+        call.RecordType = RecordTypeEnum.Regular;
 
         // Fixed columns: from 4-7, auth code 9-12, to 14-17, date/time 19-32, duration 34-41,
         // record type 43-44, dialled digits from 46, CLID from 87.
@@ -135,7 +136,7 @@ public class ParserSamsung:ParserTextStream{
             UpdateParentId(call);
         }
 
-        if (call.CallDirection == CallDirection.In)
+        if (call.CallDirection == CallDirection.Incoming)
         {
             call.Originator = toPart;
             call.Terminator = fromPart;
@@ -158,7 +159,7 @@ public class ParserSamsung:ParserTextStream{
         // type.
         if ((ParserCommon.IsExternal(call.Originator) && ParserCommon.IsExternal(call.Terminator)))
         {
-            call.CallDirection = CallDirection.InOut;
+            call.CallDirection = CallDirection.Transit;
         }
 
         SaveCall(call);
@@ -253,7 +254,7 @@ public class ParserSamsung:ParserTextStream{
             // busy.
             if (oldCall.CallDirection != NewCall.CallDirection)
             {
-                oldCall.CallType = EnumCallType.ForwardedOnBusy;
+                oldCall.CallType = EnumCallType.Transit;
             }
             oldCall.CallDirection = NewCall.CallDirection;
             RecordsCache[oldCall.CIndex] = oldCall;
@@ -309,10 +310,10 @@ public class ParserSamsung:ParserTextStream{
         {
             // An incoming call whose Originator is cached becomes a redirect of that entry, and
             // the entry is consumed.
-            if ( NewCall.RecordType == RecordTypeEnum.Call && NewCall.CallDirection == CallDirection.In && RecordsCache.TryGetValue(NewCall.Originator, out var oldcall))
+            if ( NewCall.RecordType == RecordTypeEnum.Regular && NewCall.CallDirection == CallDirection.Incoming && RecordsCache.TryGetValue(NewCall.Originator, out var oldcall))
             {
                 NewCall.ParentCallID = oldcall.ID;
-                NewCall.RecordType = RecordTypeEnum.Redirect;
+                NewCall.RecordType = RecordTypeEnum.Transfer;
                 RecordsCache.Remove(NewCall.Originator);
                 return;
             }
@@ -339,7 +340,7 @@ public class ParserSamsung:ParserTextStream{
             {
                 return;
             }
-            if (NewCall.CallDirection == CallDirection.Undefined)
+            if (NewCall.CallDirection == CallDirection.Unknown)
             {
                 NewCall.CallDirection = OldCall.CallDirection;
             }
@@ -388,60 +389,60 @@ public class ParserSamsung:ParserTextStream{
         {
             case RecordTypeSamsung.IncomingRelocate:
             {
-                NewCall.CallDirection = CallDirection.In;
+                NewCall.CallDirection = CallDirection.Incoming;
                 break;
             }
             case RecordTypeSamsung.Incoming:
             {
-                NewCall.CallDirection = CallDirection.In;
+                NewCall.CallDirection = CallDirection.Incoming;
                 break;
             }
             case RecordTypeSamsung.Outgoing:
             {
-                NewCall.CallDirection = CallDirection.Out;
+                NewCall.CallDirection = CallDirection.Outgoing;
                 break;
             }
             case RecordTypeSamsung.OutgoingTransfer:
             {
-                NewCall.RecordType = RecordTypeEnum.Redirect;
-                NewCall.CallDirection = CallDirection.Out;
+                NewCall.RecordType = RecordTypeEnum.Transfer;
+                NewCall.CallDirection = CallDirection.Outgoing;
                 break;
             }
             case RecordTypeSamsung.IncomingAnswered:
             {
-                NewCall.CallDirection = CallDirection.In;
+                NewCall.CallDirection = CallDirection.Incoming;
                 break;
             }
             case RecordTypeSamsung.IncomingTransfer:
             {
-                NewCall.CallDirection = CallDirection.In;
-                NewCall.RecordType = RecordTypeEnum.Redirect;
+                NewCall.CallDirection = CallDirection.Incoming;
+                NewCall.RecordType = RecordTypeEnum.Transfer;
                 break;
             }
             case RecordTypeSamsung.Transfer:
             {
-                NewCall.CallDirection = CallDirection.Undefined;
-                NewCall.RecordType = RecordTypeEnum.Redirect;
+                NewCall.CallDirection = CallDirection.Unknown;
+                NewCall.RecordType = RecordTypeEnum.Transfer;
                 NewCall.TerminateReason = EnumTerminateReason.CallRejected;
                 break;
             }
             case RecordTypeSamsung.IteratedTransfer:
             {
-                NewCall.CallDirection = CallDirection.Undefined;
-                NewCall.RecordType = RecordTypeEnum.Redirect;
+                NewCall.CallDirection = CallDirection.Unknown;
+                NewCall.RecordType = RecordTypeEnum.Transfer;
                 break;
             }
             case RecordTypeSamsung.AbandonedCall:
             {
-                NewCall.CallDirection = CallDirection.Undefined;
-                NewCall.RecordType = RecordTypeEnum.Abandoned;
+                NewCall.CallDirection = CallDirection.Unknown;
+                NewCall.RecordType = RecordTypeEnum.NotAnswered;
                 NewCall.TerminateReason=EnumTerminateReason.CallRejected;
                 break;
             }
             case "C":
             {
-                NewCall.CallDirection = CallDirection.Out;
-                NewCall.RecordType = RecordTypeEnum.Redirect;
+                NewCall.CallDirection = CallDirection.Outgoing;
+                NewCall.RecordType = RecordTypeEnum.Transfer;
                 break;
             }
             case "IC":
@@ -451,12 +452,12 @@ public class ParserSamsung:ParserTextStream{
             }
             case "FO":
             {
-                NewCall.CallDirection = CallDirection.Out;
+                NewCall.CallDirection = CallDirection.Outgoing;
                 break;
             }
             case "FI":
             {
-                NewCall.CallDirection = CallDirection.Out;
+                NewCall.CallDirection = CallDirection.Outgoing;
                 break;
             }
 

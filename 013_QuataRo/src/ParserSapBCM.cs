@@ -288,7 +288,7 @@ public class ParserSapBCM : ParserTextStream
     private void HandleIncomingCall(string row)
     {
         var NewCall = DatabaseWriter.CreateCall();
-        NewCall.CallDirection = CallDirection.Inbound;
+        NewCall.CallDirection = CallDirection.Incoming;
         GetDateId(row, ref NewCall);
         NewCall.Originator = ParserCommon.FormatGateway(GetValue(row, "IP"));
         NewCall.Terminator = GetValue(row, "CALLED");
@@ -303,7 +303,7 @@ public class ParserSapBCM : ParserTextStream
     private void HandleOutgoingCall(string row)
     {
         var NewCall = DatabaseWriter.CreateCall();
-        NewCall.CallDirection = CallDirection.Outbound;
+        NewCall.CallDirection = CallDirection.Outgoing;
         GetDateId(row, ref NewCall);
         var NewId = CallId(row);
         NewCall.ProjectCode = NewId;
@@ -348,7 +348,7 @@ public class ParserSapBCM : ParserTextStream
     private void HandleQueueTransfer(String row)
     {
         var newInternalCall = DatabaseWriter.CreateCall();
-        newInternalCall.CallDirection = CallDirection.Forward;
+        newInternalCall.CallDirection = CallDirection.Internal;
         GetDateId(row, ref newInternalCall);
         newInternalCall.Terminator = GetValue(row, "ADDR");
         string newInternalId = CallId(row);
@@ -369,7 +369,7 @@ public class ParserSapBCM : ParserTextStream
     private void HandleOperatorTransfer(String row)
     {
         var newInternalCall = DatabaseWriter.CreateCall();
-        newInternalCall.CallDirection = CallDirection.Forward;
+        newInternalCall.CallDirection = CallDirection.Internal;
         GetDateId(row, ref newInternalCall);
         newInternalCall.Terminator = GetValue(row, ";ADDR");
         string newInternalId = CallId(row);
@@ -390,7 +390,7 @@ public class ParserSapBCM : ParserTextStream
     private void HandleDTMFTransfer(String row)
     {
         var newInternalCall = DatabaseWriter.CreateCall();
-        newInternalCall.CallDirection = CallDirection.Forward;
+        newInternalCall.CallDirection = CallDirection.Internal;
         GetDateId(row, ref newInternalCall);
         var terminator = GetValue(row, ";ADDR");
         // Strips every non-digit, for example "*12#" becomes "12".
@@ -535,7 +535,7 @@ public class ParserSapBCM : ParserTextStream
                         // For outbound, reject, outbound, the next leg takes the rejected leg's
                         // originator. The text prefix is 19 characters, read back later with
                         // Substring(19).
-                        if (bitrixCalls[i - 1].CallDirection == CallDirection.Outbound && i + 1 < bitrixCalls.Count && bitrixCalls[i + 1].CallDirection == CallDirection.Outbound)
+                        if (bitrixCalls[i - 1].CallDirection == CallDirection.Outgoing && i + 1 < bitrixCalls.Count && bitrixCalls[i + 1].CallDirection == CallDirection.Outgoing)
                         {
                             bitrixCalls[i + 1].RawData = "OriginatorOverride " + bitrixCalls[i - 1].Originator;
                         }
@@ -545,7 +545,7 @@ public class ParserSapBCM : ParserTextStream
                             last = true;
                         }
                         // Assumes a leg precedes the reject. A reject sorted first would index -1.
-                        bitrixCalls[i - 1].TerminateReason = EnumTerminateReason.Answered_elsewhereOrCallRejected;
+                        bitrixCalls[i - 1].TerminateReason = EnumTerminateReason.NonSelectedUserClearing;
                         // After RemoveAt, index i already holds the next item, and the code below
                         // continues with it.
                         bitrixCalls.RemoveAt(i);
@@ -620,7 +620,7 @@ public class ParserSapBCM : ParserTextStream
                 // ringing give 48 seconds.
                 bitrixCall.CallDurationSeconds = (int)(call.CallDateTime - bitrixCall.CallDateTime).TotalSeconds - bitrixCall.RingTimeSeconds;
                 bitrixCall.AuthCode = "Saved";
-                if (bitrixCall.CallDirection == CallDirection.Outbound & bitrixCall.RingTimeSeconds == 0)
+                if (bitrixCall.CallDirection == CallDirection.Outgoing & bitrixCall.RingTimeSeconds == 0)
                 {
                     bitrixCall.RingTimeSeconds = bitrixCall.CallDurationSeconds;
                     bitrixCall.CallDurationSeconds = 0;

@@ -158,7 +158,7 @@ Friend Class CiscoIosCallData
                     End If
 
                     ThisPhoneCall.CallItem.DNIS = ParserCommon.GetFirstNotEmpty(TWCLeg.DNIS, OtherLeg.DNIS)
-                    ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.IncomingExternal
+                    ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Regular
                     ThisPhoneCall.CallItem.TerminateReason = TWCLeg.GetCallTerminationReason
 
                     ThisPhoneCall.CallItem.AuthCode = TWCLeg.GetW(CallLegField.authCodeDescription)
@@ -170,7 +170,7 @@ Friend Class CiscoIosCallData
                     ' terminator. The direction is computed after this, so it sees the change.
                     If ThisPhoneCall.CallItem.Dialnumber.IsLike("A##*") Then
                         ThisPhoneCall.CallItem.Dialnumber = "C" & ThisPhoneCall.CallItem.Dialnumber.Substring(1)
-                        ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Pickup
+                        ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
                         ThisPhoneCall.IsTerminatorExternal = False
                     End If
                     ThisPhoneCall.CallItem.CallDirection = ParserCommon.GetCallDirection(ThisPhoneCall.IsOriginatorExternal, ThisPhoneCall.IsTerminatorExternal)
@@ -217,8 +217,8 @@ Friend Class CiscoIosCallData
                             ThisPhoneCall.CallItem.CallDurationSeconds = CInt((TWCOriginateLeg.GetConnectTime() - TWCLeg.GetConnectTime()).TotalSeconds)
                         End If
                     End If
-                    If AddRelatedLegs(AllLegs, LegTypeEnum.BXFER, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
-                    If AddRelatedLegs(AllLegs, LegTypeEnum.BXFER, OtherLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
+                    If AddRelatedLegs(AllLegs, LegTypeEnum.BXFER, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
+                    If AddRelatedLegs(AllLegs, LegTypeEnum.BXFER, OtherLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
 
                     ' A separate related record is built only when a CXFER leg carries the TWC
                     ' leg's CallID, AllLegs then holds exactly four CXFER legs of any CallID, and
@@ -236,7 +236,7 @@ Friend Class CiscoIosCallData
                                 AllLegs.Remove(AllCXFERLegs(2))
                                 AllLegs.Remove(AllCXFERLegs(3))
                                 With ThisCall.CallItem
-                                    .RecordType = RecordTypeEnum.Related
+                                    .RecordType = RecordTypeEnum.Transfer
                                     .CallDateTime = CiscoIosGeneric.ConvertDateTime(AllCXFERLegs(3).GetW(CallLegField.ConnectTime), Not ignoreZone)
                                     ' The duration is the gap between the last two legs' session
                                     ' durations, e.g. 120 and 45 seconds give 75.
@@ -247,7 +247,7 @@ Friend Class CiscoIosCallData
                                     ' Forwarded calls swap the forward fields relative to incoming
                                     ' and outgoing calls. For any other direction, CLID stays from
                                     ' the first leg and Dialnumber is left unset.
-                                    If ThisPhoneCall.CallItem.CallDirection = CallDirection.Forward Then
+                                    If ThisPhoneCall.CallItem.CallDirection = CallDirection.Transit Then
                                         .CLID = AllCXFERLegs(3).ForwardToID
                                         .Dialnumber = AllCXFERLegs(3).ForwardeeID
                                     ElseIf ThisPhoneCall.CallItem.CallDirection = CallDirection.Incoming OrElse ThisPhoneCall.CallItem.CallDirection = CallDirection.Outgoing Then
@@ -260,10 +260,10 @@ Friend Class CiscoIosCallData
                     End If
                     ' Hold and resume legs are attached without changing the record type. CFBY and
                     ' CFA legs are attached only in the single-leg branch.
-                    If AddRelatedLegs(AllLegs, LegTypeEnum.CXFER, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
-                    If AddRelatedLegs(AllLegs, LegTypeEnum.CXFER, OtherLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
-                    If AddRelatedLegs(AllLegs, LegTypeEnum.CFNA, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
-                    If AddRelatedLegs(AllLegs, LegTypeEnum.CFNA, OtherLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
+                    If AddRelatedLegs(AllLegs, LegTypeEnum.CXFER, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
+                    If AddRelatedLegs(AllLegs, LegTypeEnum.CXFER, OtherLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
+                    If AddRelatedLegs(AllLegs, LegTypeEnum.CFNA, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
+                    If AddRelatedLegs(AllLegs, LegTypeEnum.CFNA, OtherLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
                     AddRelatedLegs(AllLegs, LegTypeEnum.HOLD, TWCLeg.GetCallID, ThisPhoneCall.Legs)
                     AddRelatedLegs(AllLegs, LegTypeEnum.HOLD, OtherLeg.GetCallID, ThisPhoneCall.Legs)
                     AddRelatedLegs(AllLegs, LegTypeEnum.RESUME_CALL, TWCLeg.GetCallID, ThisPhoneCall.Legs)
@@ -304,7 +304,7 @@ Friend Class CiscoIosCallData
                         .CLID = ParserCommon.GetFirstNotEmpty(TWCLeg.CLID, XlatedClid)
                         .Dialnumber = TWCLeg.GetTerminator
                         .Dialnumber = ParserCommon.GetFirstNotEmpty(.Dialnumber, TWCLeg.GetW(CallLegField.gw_collected_cdn).Replace("T", String.Empty))
-                        .RecordType = RecordTypeEnum.IncomingExternal
+                        .RecordType = RecordTypeEnum.Regular
                         .TerminateReason = TWCLeg.GetCallTerminationReason
                         ThisPhoneCall.IsOriginatorExternal = Not ParserCiscoIOS.IsInDNPlane(.CLID, ActiveDnPlanes)
                         ThisPhoneCall.IsTerminatorExternal = Not ParserCiscoIOS.IsInDNPlane(.Dialnumber, ActiveDnPlanes)
@@ -345,12 +345,12 @@ Friend Class CiscoIosCallData
                             .CallDurationSeconds = CInt((OriginateTWCLeg.GetConnectTime() - TWCLeg.GetConnectTime()).TotalSeconds)
                         End If
                     End With
-                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.BXFER, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Related
+                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.BXFER, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
                     ' Forwarding is checked after BXFER, so a call with both legs ends up as
                     ' CallForwarding.
-                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.CFNA, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.CallForwarding
-                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.CFBY, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.CallForwarding
-                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.CFA, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.CallForwarding
+                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.CFNA, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
+                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.CFBY, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
+                    If Me.AddRelatedLegs(AllLegs, LegTypeEnum.CFA, TWCLeg.GetCallID, ThisPhoneCall.Legs) Then ThisPhoneCall.CallItem.RecordType = RecordTypeEnum.Transfer
                     Me.AddRelatedLegs(AllLegs, LegTypeEnum.HOLD, TWCLeg.GetCallID, ThisPhoneCall.Legs)
                     Me.AddRelatedLegs(AllLegs, LegTypeEnum.RESUME_CALL, TWCLeg.GetCallID, ThisPhoneCall.Legs)
                     ' These termination reasons force a zero duration. This runs after every

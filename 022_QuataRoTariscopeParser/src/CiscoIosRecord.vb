@@ -19,9 +19,9 @@ Class CiscoIosRecord
 
             ' A call with zero duration is always stored as unanswered. A termination reason
             ' that is already known is kept.
-            If .CallDurationSeconds = 0 AndAlso .RecordType <> RecordTypeEnum.CallNoAnswer Then
-                .RecordType = RecordTypeEnum.CallNoAnswer
-                If .TerminateReason = EnumTerminateReason.Unknown Then .TerminateReason = EnumTerminateReason.NoAnswer
+            If .CallDurationSeconds = 0 AndAlso .RecordType <> RecordTypeEnum.NotAnswered Then
+                .RecordType = RecordTypeEnum.NotAnswered
+                If .TerminateReason = EnumTerminateReason.Unknown Then .TerminateReason = EnumTerminateReason.NoAnswerUserAlterted
             End If
 
             ' Incoming moves CLID to Originator, Outgoing moves Dialnumber to Terminator, and
@@ -54,7 +54,7 @@ Class CiscoIosRecord
 
             ' This check runs after the zero-duration rule, so zero-length calls are skipped
             ' too. In that case 0 is returned instead of an ID.
-            If _cdrFormat.IgnoreNoAnswered AndAlso .RecordType = RecordTypeEnum.CallNoAnswer Then
+            If _cdrFormat.IgnoreNoAnswered AndAlso .RecordType = RecordTypeEnum.NotAnswered Then
                 Return 0
             Else
                 databaseWriter.Save(CallItem, Sub(cn As SqlConnection)

@@ -5,6 +5,7 @@ Public Module Extensions
     ''' Reads digits and the first "." and skips spaces. It stops at any other character and returns
     ''' 0 if no digits were read. For example, "12 3.4.5" gives 123.4 and "-5" gives 0.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Function Val(ByVal expression As String) As Double
         Dim result As String = String.Empty
         For Each character As Char In expression
@@ -107,6 +108,7 @@ Public Module Extensions
         Return str1.Substring(start - 1, lenght)
     End Function
 
+    <Runtime.CompilerServices.Extension>
     Public Function TimeValue(ByVal obj As Object) As DateTime
         ' Nothing for DateTime is DateTime.MinValue, which is returned when parsing fails. Parsing
         ' uses the current culture.
@@ -116,5 +118,19 @@ Public Module Extensions
             result = parsed
         End If
         Return result
+    End Function
+
+    ''' <summary>
+    ''' A copy of original that shares no object with it, made by an XML round trip of its public
+    ''' fields and properties.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function DeepClone(Of T)(ByVal original As T) As T
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(T))
+        Using stream As New IO.MemoryStream()
+            serializer.Serialize(stream, original)
+            stream.Position = 0
+            Return CType(serializer.Deserialize(stream), T)
+        End Using
     End Function
 End Module

@@ -155,7 +155,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
 
         ' A blank call type means transit, and any letter not listed here counts as outgoing.
         If callType = "D" Then
-            _callItem.CallDirection = CallDirection.Intern
+            _callItem.CallDirection = CallDirection.Internal
         ElseIf callType = String.Empty Then
             _callItem.CallDirection = CallDirection.Transit
         ElseIf callType = "E" OrElse callType = "F" OrElse callType = "J" OrElse callType = "K" OrElse callType = "M" OrElse callType = "N" Then
@@ -165,7 +165,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
         End If
 
         ' Zero-duration calls are still saved, only marked as failed.
-        If _callItem.CallDurationSeconds = 0 Then _callItem.RecordType = RecordTypeEnum.Failed
+        If _callItem.CallDurationSeconds = 0 Then _callItem.RecordType = RecordTypeEnum.NotAnswered
 
         ' In an incoming call the first-row subscriber is the called party, the trunk is the
         ' caller, and the second-row number is the caller ID.
@@ -174,7 +174,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
             _callItem.Originator = ParserCommon.FormatTrunkLeg(trunkNode, trunkGroupIdentifier)
             _callItem.CLID = _callItem.Dialnumber
             _callItem.Dialnumber = String.Empty
-        ElseIf _callItem.CallDirection = CallDirection.Intern Then
+        ElseIf _callItem.CallDirection = CallDirection.Internal Then
             _callItem.Terminator = _callItem.Dialnumber
             _callItem.Dialnumber = String.Empty
         ElseIf _callItem.CallDirection = CallDirection.Transit Then
@@ -242,12 +242,12 @@ Public Class ParserAlcatel : Inherits ParserTextStream
         'Duplicate the call itemto create a child-call
         Dim callItem2 = CType(DeepClone(_callItem), CallItem)
 
-        ' This branch sets the direction to Intern, so the Outgoing branch below never also runs
+        ' This branch sets the direction to Internal, so the Outgoing branch below never also runs
         ' on the same item. Keep this order.
         If _callItem.CallDirection = CallDirection.Incoming Then
             _callItem.Originator = transferInitiator
             _callItem.CLID = String.Empty
-            _callItem.CallDirection = CallDirection.Intern
+            _callItem.CallDirection = CallDirection.Internal
             callItem2.Terminator = transferInitiator
         End If
 
@@ -255,7 +255,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
             _callItem.Terminator = _callItem.Originator
             _callItem.Originator = transferInitiator
             _callItem.Dialnumber = String.Empty
-            _callItem.CallDirection = CallDirection.Intern
+            _callItem.CallDirection = CallDirection.Internal
 
             ' When false, the external leg is charged to the transferring extension instead of the
             ' party who actually spoke.
@@ -323,14 +323,14 @@ Public Class ParserAlcatel : Inherits ParserTextStream
                 _callItem.CallDurationSeconds = CInt(Val(GetField(row, "Duration", "").Trim))
             End If
 
-            If _callItem.CallDurationSeconds = 0 Then _callItem.RecordType = RecordTypeEnum.Failed
+            If _callItem.CallDurationSeconds = 0 Then _callItem.RecordType = RecordTypeEnum.NotAnswered
 
             ' CallType must be numeric text; an empty or non-numeric value throws here.
             Select Case CInt(GetField(row, "CallType", ""))
                 Case 0, 1
                     _callItem.CallDirection = CallDirection.Outgoing
                 Case 3, 14
-                    _callItem.CallDirection = CallDirection.Intern
+                    _callItem.CallDirection = CallDirection.Internal
                 Case 4, 5
                     _callItem.CallDirection = CallDirection.Incoming
                 Case 6
@@ -363,7 +363,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
                     _callItem.TerminatorAux = userID
                     _callItem.DNIS = initialDialledDN
 
-                Case CallDirection.Intern
+                Case CallDirection.Internal
                     _callItem.Originator = originator
                     _callItem.Terminator = dnis
                     _callItem.DNIS = initialDialledDN
@@ -386,7 +386,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
             End If
 
             If GetField(row, "RedirectedCallIndicator", "") = "1" Then
-                _callItem.RecordType = RecordTypeEnum.InternalTransfer
+                _callItem.RecordType = RecordTypeEnum.Transfer
             End If
             _callItem.AuthCode = GetField(row, "AccessCode", "").Trim
 
@@ -399,7 +399,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
                     ' The child is moved past the parent's talk time. A parent starting at
                     ' 10:00:00 with 120 seconds gives the child 10:02:00.
                     _callItem.CallDateTime = _callItem.CallDateTime.AddSeconds(parentCall.CallDurationSeconds)
-                    _callItem.RecordType = RecordTypeEnum.InternalTransfer
+                    _callItem.RecordType = RecordTypeEnum.Transfer
                     ' Removed so that each buffered parent is matched at most once.
                     _transitBuffer.Remove(parentCall)
                 End If
@@ -409,7 +409,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
 
             ' Added after Save, so the entry records the ID the item holds after saving, along
             ' with the shifted start time that the next leg in a chain will match.
-            If _callItem.RecordType = RecordTypeEnum.InternalTransfer Then
+            If _callItem.RecordType = RecordTypeEnum.Transfer Then
                 _transitBuffer.Add(New AlcatelOXETempData With {.ID = _callItem.ID,
                                    .StartDateTime = _callItem.CallDateTime,
                                    .CalledNumber = dnis,
@@ -437,8 +437,8 @@ Public Class ParserAlcatel : Inherits ParserTextStream
         End Try
     End Function
     Private Shared Function DeepClone(ByVal original As Object) As Object
-        'Create a binary formatter
-        Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+        'Create an XML serializer (BinaryFormatter is gone from .NET 9 on)
+        Dim formatter As New Xml.Serialization.XmlSerializer(original.GetType())
 
         'Create a memory stream
         Dim stream As New System.IO.MemoryStream()

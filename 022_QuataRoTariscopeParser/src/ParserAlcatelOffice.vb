@@ -177,9 +177,9 @@ Public Class ParserAlcatelOffice
             ' the row without saving.
             Select Case GetField(cdrRow, "Type", "-->")
                 Case "-->"
-                    item.CallDirection = CallDirection.OUTGOING_CALL
+                    item.CallDirection = CallDirection.Outgoing
                 Case "<--"
-                    item.CallDirection = CallDirection.INCOMING_CALL
+                    item.CallDirection = CallDirection.Incoming
                 Case Else
                     Return
             End Select
@@ -194,7 +194,7 @@ Public Class ParserAlcatelOffice
             Dim Facilities = GetField(cdrRow, "Facilities", "")
 
             '-- Common part
-            If item.CallDirection = CallDirection.INCOMING_CALL Then
+            If item.CallDirection = CallDirection.Incoming Then
                 item.Originator = ConvAlcatelUser(UserID)
                 ' With no line given, the trunk side falls back to leg 0.
                 If item.Originator = String.Empty Then
@@ -252,7 +252,7 @@ Public Class ParserAlcatelOffice
             item.CallDurationSeconds = CInt(TimeSpan.Parse(CallDuration).TotalSeconds)
             Select Case CommunicationType.ToLower
                 Case "outgoing", "outgoingtransfer", "outgoingtransit", "outgoingtransfertransit", "outgoingdiverted", "outgoingpriority", "outgoingdivertedprivate", "outgoingprivate", "outgoingtransferprivate"
-                    item.CallDirection = CallDirection.OUTGOING_CALL
+                    item.CallDirection = CallDirection.Outgoing
                     item.Originator = doc.Root.Element("ChargedUserID").Value.ToString
                     ' TrunkID must be an integer; otherwise CInt throws and the record is dropped.
                     item.Terminator = FormatTrunkLeg(CInt(doc.Root.Element("TrunkID").Value.ToString))
@@ -261,9 +261,9 @@ Public Class ParserAlcatelOffice
                     ' record.
                     If CommunicationType.ToLower.Contains("transfer") Then item.RecordType = RecordTypeEnum.TRANSFER
                 Case "incoming", "incomingtransfer"
-                    item.CallDirection = CallDirection.INCOMING_CALL
+                    item.CallDirection = CallDirection.Incoming
                     ' An incoming call with zero duration is marked as lost.
-                    If item.CallDurationSeconds = 0 Then item.RecordType = RecordTypeEnum.CALLLOST
+                    If item.CallDurationSeconds = 0 Then item.RecordType = RecordTypeEnum.NotAnswered
                     item.Terminator = doc.Root.Element("ChargedUserID").Value.ToString
                     item.Originator = FormatTrunkLeg(CInt(doc.Root.Element("TrunkID").Value.ToString))
                     ' A missing DialledNumber element makes .Value throw, so it is wrapped in

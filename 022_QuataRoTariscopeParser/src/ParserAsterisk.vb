@@ -193,9 +193,9 @@ Public Class ParserAsterisk : Inherits ParserTextStream
 
         Dim SrcChannel = GetItemAmi(row, AsteriskFields.Field_SrcChannel)
         Dim DstChannel As String = GetItemAmi(row, AsteriskFields.Ami_DestinationChannel)
-        If Not Dst.IsNullOrEmpty() AndAlso DstChannel.IsNullOrEmpty() AndAlso ThisCall.CallDirection = CallDirection.DstInsider Then
+        If Not Dst.IsNullOrEmpty() AndAlso DstChannel.IsNullOrEmpty() AndAlso ThisCall.CallDirection = CallDirection.Transit Then
             'For whatever reason some gateways are not putting the destination channel for incoming/outgoing calls
-            ThisCall.CallDirection = CallDirection.SrcInsider
+            ThisCall.CallDirection = CallDirection.Incoming
         End If
 
         DstChannel = DstChannel.SubstringFrom("FMPR-")
@@ -224,7 +224,7 @@ Public Class ParserAsterisk : Inherits ParserTextStream
         ' transferring leg is held back until the target leg arrives. A target leg that
         ' arrives first finds no LinkedCall and is saved on its own at the end of this method.
         If _transfers.TryGetValue(UniqueId, transfer) Then
-            ThisCall.RecordType = RecordTypeEnum.Transferred
+            ThisCall.RecordType = RecordTypeEnum.Transfer
             If transfer.UniqueId = UniqueId Then
                 transfer.LinkedCall = ThisCall
                 If transfer.TargetCall Is Nothing Then Return
@@ -301,9 +301,9 @@ Public Class ParserAsterisk : Inherits ParserTextStream
         ThisCall.DetectCallDirection(Not IsInDnPlan(Src), Not IsInDnPlan(Dst))
         Dim SrcChannel = GetItem(Recwords, AsteriskFields.Field_SrcChannel)
         Dim DstChannel As String = GetItem(Recwords, AsteriskFields.Field_DstChannel)
-        If Not Dst.IsNullOrEmpty() AndAlso DstChannel.IsNullOrEmpty() AndAlso ThisCall.CallDirection = CallDirection.DstInsider Then
+        If Not Dst.IsNullOrEmpty() AndAlso DstChannel.IsNullOrEmpty() AndAlso ThisCall.CallDirection = CallDirection.Transit Then
             'For whatever reason some gateways are not putting the destination channel for incoming/outgoing calls
-            ThisCall.CallDirection = CallDirection.SrcInsider
+            ThisCall.CallDirection = CallDirection.Incoming
         End If
 
         DstChannel = DstChannel.SubstringFrom("FMPR-")
@@ -326,20 +326,20 @@ Public Class ParserAsterisk : Inherits ParserTextStream
     Private Shared Sub DetectRecordType(ThisCall As CallItem, Disposition As String)
         Select Case Disposition
             Case AsteriskFields.STR_ANSWERED
-                ThisCall.TerminateReason = EnumTerminateReason.CallCompleted
+                ThisCall.TerminateReason = EnumTerminateReason.NormalCallClearing
             Case AsteriskFields.STR_NOANSWER
-                ThisCall.RecordType = RecordTypeEnum.NoAnswer
-                ThisCall.TerminateReason = EnumTerminateReason.NoAnswer
+                ThisCall.RecordType = RecordTypeEnum.NotAnswered
+                ThisCall.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted
             Case AsteriskFields.STR_BUSY
-                ThisCall.RecordType = RecordTypeEnum.NoAnswer
-                ThisCall.TerminateReason = EnumTerminateReason.Busy
+                ThisCall.RecordType = RecordTypeEnum.NotAnswered
+                ThisCall.TerminateReason = EnumTerminateReason.UserBusy
             Case AsteriskFields.STR_FAILED
-                ThisCall.RecordType = RecordTypeEnum.NoAnswer
-                ThisCall.TerminateReason = EnumTerminateReason.NotSet
+                ThisCall.RecordType = RecordTypeEnum.NotAnswered
+                ThisCall.TerminateReason = EnumTerminateReason.Unknown
             Case Else
                 Logger.Debug("Unknown disposition type: {0}", Disposition)
-                ThisCall.RecordType = RecordTypeEnum.NoAnswer
-                ThisCall.TerminateReason = EnumTerminateReason.NotSet
+                ThisCall.RecordType = RecordTypeEnum.NotAnswered
+                ThisCall.TerminateReason = EnumTerminateReason.Unknown
         End Select
     End Sub
 
@@ -350,14 +350,14 @@ Public Class ParserAsterisk : Inherits ParserTextStream
         End If
 
         Select Case ThisCall.CallDirection
-            Case CallDirection.SrcOutsider
+            Case CallDirection.Internal
                 ThisCall.Originator = Src
                 ThisCall.OriginatorAux = SrcChannel
                 ThisCall.Terminator = Dst
                 ThisCall.TerminatorAux = dc
                 ThisCall.Dialnumber = String.Empty
                 ThisCall.CLID = String.Empty
-            Case CallDirection.SrcInsider
+            Case CallDirection.Incoming
                 If Clid.IsNullOrEmpty() AndAlso Not Src.IsNullOrEmpty() Then
                     Clid = Src
                 End If
@@ -369,14 +369,14 @@ Public Class ParserAsterisk : Inherits ParserTextStream
                 ThisCall.TerminatorAux = dc
                 ' Only the text between "<" and ">" is kept: "<2103>" gives "2103".
                 ThisCall.CLID = Clid.SubstringFrom("<").SubstringUntil(">")
-            Case CallDirection.DstOutsider
+            Case CallDirection.Outgoing
                 ThisCall.Originator = Src
                 ThisCall.OriginatorAux = SrcChannel
                 ThisCall.Terminator = ParserCommon.FormatGateway(DstChannel.SubstringUntil("-"))
                 ThisCall.TerminatorAux = dc
                 ThisCall.Dialnumber = Dst
                 ThisCall.CLID = String.Empty
-            Case CallDirection.DstInsider
+            Case CallDirection.Transit
                 ThisCall.Originator = ParserCommon.FormatGateway(SrcChannel.SubstringUntil("-"))
                 ThisCall.OriginatorAux = SrcChannel
                 ThisCall.Terminator = ParserCommon.FormatGateway(DstChannel.SubstringUntil("-"))

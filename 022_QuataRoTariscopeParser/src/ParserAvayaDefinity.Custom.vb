@@ -207,21 +207,21 @@ Public Class ParserAvayaDefinity
         If Not StringExtension.IsNullOrWhitespace(outCrtId) AndAlso Not StringExtension.IsNullOrWhitespace(inCrtId) Then
             ' Outgoing call
             newCall.CallDirection = CallDirection.Outgoing
-            newCall.Originator = ParserCommon.FormatTrunkLeg(Val(inTrkCode), Val(inCrtId))  ' iTrunk and iChannel
-            newCall.Terminator = ParserCommon.FormatTrunkLeg(Val(codeUsed), Val(outCrtId))  ' oTrunk and oChannel
+            newCall.Originator = ParserCommon.FormatTrunkLeg(CInt(Val(inTrkCode)), CInt(Val(inCrtId)))  ' iTrunk and iChannel
+            newCall.Terminator = ParserCommon.FormatTrunkLeg(CInt(Val(codeUsed)), CInt(Val(outCrtId)))  ' oTrunk and oChannel
             newCall.Dialnumber = dialedNum.Replace("#", String.Empty)   ' When dialing with '#' Avaya adds this character to the number
             newCall.CLID = callingNum
         ElseIf Not StringExtension.IsNullOrWhitespace(callingNum) AndAlso (Not StringExtension.IsNullOrWhitespace(outCrtId) OrElse Not StringExtension.IsNullOrWhitespace(codeUsed)) Then
             ' Call from an exension to PBX trunk
-            newCall.CallDirection = CallDirection.Unanswered
+            newCall.CallDirection = CallDirection.Outgoing
             newCall.Originator = callingNum
-            newCall.Terminator = ParserCommon.FormatTrunkLeg(Val(codeUsed), Val(outCrtId)) ' oTrunk and oChannel
+            newCall.Terminator = ParserCommon.FormatTrunkLeg(CInt(Val(codeUsed)), CInt(Val(outCrtId))) ' oTrunk and oChannel
             newCall.Dialnumber = dialedNum.Replace("#", String.Empty)
             newCall.CLID = String.Empty
         ElseIf Not StringExtension.IsNullOrWhitespace(dialedNum) AndAlso (Not StringExtension.IsNullOrWhitespace(inCrtId) OrElse Not IsFieldConfigured(AvayaDefinityField.FieldInCrtId)) AndAlso condCode <> AvayaDefinityCondCode.Internal Then
             ' Incoming call (or transit call)
             newCall.CallDirection = CallDirection.Incoming
-            newCall.Originator = ParserCommon.FormatTrunkLeg(Val(inTrkCode), Val(inCrtId))
+            newCall.Originator = ParserCommon.FormatTrunkLeg(CInt(Val(inTrkCode)), CInt(Val(inCrtId)))
             newCall.Terminator = dialedNum
             newCall.Dialnumber = String.Empty
             newCall.CLID = callingNum
@@ -236,14 +236,14 @@ Public Class ParserAvayaDefinity
             Else
                 If condCode = AvayaDefinityCondCode.Unanswered Then
                     ' Incoming unanswered call
-                    newCall.CallDirection = CallDirection.Unanswered
+                    newCall.CallDirection = CallDirection.Incoming
                     newCall.Originator = callingNum
                     newCall.Dialnumber = dialedNum
                     ' With no trunk known, the terminator is the 0/0 trunk leg.
                     newCall.Terminator = ParserCommon.FormatTrunkLeg(0, 0)
                     newCall.CLID = String.Empty
                 Else
-                    newCall.CallDirection = CallDirection.Unanswered
+                    newCall.CallDirection = CallDirection.Transit
                     newCall.Originator = ParserCommon.FormatTrunkLeg(0, 0)
                     newCall.Terminator = ParserCommon.FormatTrunkLeg(0, 0)
                     newCall.Dialnumber = dialedNum
@@ -362,21 +362,21 @@ Public Class ParserAvayaDefinity
                 Exit Select
 
             Case AvayaDefinityCondCode.Unanswered
-                newCall.RecordType = RecordTypeEnum.Unanswered
-                newCall.TerminateReason = EnumTerminateReason.NoAnswer
+                newCall.RecordType = RecordTypeEnum.NotAnswered
+                newCall.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted
                 Exit Select
 
             Case AvayaDefinityCondCode.UnansweredAccessForbidden
-                newCall.RecordType = RecordTypeEnum.Unanswered
-                newCall.TerminateReason = EnumTerminateReason.Connected
+                newCall.RecordType = RecordTypeEnum.NotAnswered
+                newCall.TerminateReason = EnumTerminateReason.NormalCallClearing
                 Exit Select
 
             Case AvayaDefinityCondCode.CallStartRecord
                 Exit Select
 
             Case AvayaDefinityCondCode.UnansweredSystemCancelled
-                newCall.RecordType = RecordTypeEnum.Unanswered
-                newCall.TerminateReason = EnumTerminateReason.Connected
+                newCall.RecordType = RecordTypeEnum.NotAnswered
+                newCall.TerminateReason = EnumTerminateReason.NormalCallClearing
                 ' Code H moves the whole measured time into ring time and leaves a zero
                 ' duration.
                 newCall.RingTimeSeconds = newCall.CallDurationSeconds
@@ -384,8 +384,8 @@ Public Class ParserAvayaDefinity
                 Exit Select
 
             Case AvayaDefinityCondCode.UnansweredUserBusy
-                newCall.RecordType = RecordTypeEnum.Unanswered
-                newCall.TerminateReason = EnumTerminateReason.NoAnswer
+                newCall.RecordType = RecordTypeEnum.NotAnswered
+                newCall.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted
                 Exit Select
 
             Case AvayaDefinityCondCode.IncomingAnfPr

@@ -663,19 +663,19 @@ Public Class ParserAvayaMeridian
 
 			Select Case _currentCall.RecType
 				Case "N", "L"
-					CallDetails.RecordType = Common.RecordTypeEnum.Normal
+					CallDetails.RecordType = Common.RecordTypeEnum.Regular
 				Case "S", "X", "E"
-					CallDetails.RecordType = Common.RecordTypeEnum.Transferred
+					CallDetails.RecordType = Common.RecordTypeEnum.Transfer
 				Case "B"
-					CallDetails.RecordType = Common.RecordTypeEnum.Unanswered
+					CallDetails.RecordType = Common.RecordTypeEnum.NotAnswered
 				Case "Q"
-					CallDetails.RecordType = Common.RecordTypeEnum.Meetme
+					CallDetails.RecordType = Common.RecordTypeEnum.Conference
 				Case "R"
-					CallDetails.RecordType = Common.RecordTypeEnum.HiCapacity
+					CallDetails.RecordType = Common.RecordTypeEnum.Regular
 				Case "F"
-					CallDetails.RecordType = Common.RecordTypeEnum.InternationalFormat
+					CallDetails.RecordType = Common.RecordTypeEnum.Regular
 				Case Else
-					CallDetails.RecordType = Common.RecordTypeEnum.Resource
+					CallDetails.RecordType = Common.RecordTypeEnum.Unknown
 			End Select
 
 			' Hour100 counts whole 100-hour blocks that the duration field cannot hold. For
@@ -686,7 +686,7 @@ Public Class ParserAvayaMeridian
 			' RealTerminator still has its raw prefix here. TTA is cleared so the ring time set
 			' from Duration is not overwritten by the TTA parse below.
 			If _currentCall.RealTerminator.StartsWith("T") AndAlso _cdrFormat.AgressiveUnanswered Then
-				CallDetails.RecordType = Common.RecordTypeEnum.Unanswered
+				CallDetails.RecordType = Common.RecordTypeEnum.NotAnswered
 				CallDetails.RingTimeSeconds = _currentCall.Duration
 				_currentCall.TTA = String.Empty
 				_currentCall.Duration = 0
@@ -711,17 +711,17 @@ Public Class ParserAvayaMeridian
 				Call Logger.Debug(String.Format("Parse TTA & TWT exception: {0}; TTA: {1} TWT: {2}", ex.Message, _currentCall.TTA, _currentCall.TWT))
 			End Try
 
-			If CallDetails.RecordType = Common.RecordTypeEnum.Unanswered Then
+			If CallDetails.RecordType = Common.RecordTypeEnum.NotAnswered Then
 				Select Case _currentCall.Redir
 					Case "B"
-						CallDetails.TerminateReason = Common.EnumTerminateReason.Dropped
+						CallDetails.TerminateReason = Common.EnumTerminateReason.NormalUnspecified
 					Case "N"
-						CallDetails.TerminateReason = Common.EnumTerminateReason.Abandoned
+						CallDetails.TerminateReason = Common.EnumTerminateReason.NoAnswerUserAlterted
 					Case Else
-						CallDetails.TerminateReason = Common.EnumTerminateReason.Answered
+						CallDetails.TerminateReason = Common.EnumTerminateReason.NormalCallClearing
 				End Select
 			Else
-				CallDetails.TerminateReason = Common.EnumTerminateReason.Normal
+				CallDetails.TerminateReason = Common.EnumTerminateReason.NormalCallClearing
 			End If
 
 			Dim transferedFromCall As Common.CallItem = Nothing

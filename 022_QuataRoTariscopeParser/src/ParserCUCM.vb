@@ -520,7 +520,7 @@ Public Class ParserCUCM
         Logger.Debug("Call direction: {0}", newCall.CallDirection)
 
         Select Case newCall.CallDirection
-            Case CallDirection.IncomingTrunk
+            Case CallDirection.Incoming
                 newCall.Originator = ParserCommon.FormatGateway(TryIpToString(origIpAddr))
                 newCall.Terminator = calledNumber
                 newCall.Dialnumber = String.Empty
@@ -533,7 +533,7 @@ Public Class ParserCUCM
                     newCall.TerminatorAux = TryIpToString(destIpAddr)
                 End If
 
-            Case CallDirection.InternalCall
+            Case CallDirection.Internal
                 newCall.Originator = callingNumber
                 newCall.Terminator = calledNumber
                 newCall.Dialnumber = String.Empty
@@ -546,7 +546,7 @@ Public Class ParserCUCM
                     newCall.OriginatorAux = TryIpToString(origIpAddr)
                     newCall.TerminatorAux = TryIpToString(destIpAddr)
                 End If
-            Case CallDirection.TransitCall
+            Case CallDirection.Transit
                 newCall.Originator = ParserCommon.FormatGateway(TryIpToString(origIpAddr))
                 newCall.Terminator = ParserCommon.FormatGateway(TryIpToString(destIpAddr))
                 newCall.Dialnumber = calledNumber
@@ -568,7 +568,7 @@ Public Class ParserCUCM
 
         ' Uzklausa QEX43 del dialnumerio pakeitimo
         If _cdrFormat.EnableOutpulsedAsDialed Then
-            If newCall.CallDirection = CallDirection.TransitCall OrElse newCall.CallDirection = CallDirection.OutgoingTrunk2 Then
+            If newCall.CallDirection = CallDirection.Transit OrElse newCall.CallDirection = CallDirection.Outgoing Then
                 newCall.Dialnumber = Me.GetItem(fields, "outpulsedCalledPartyNumber")
             End If
         End If
@@ -674,7 +674,7 @@ Public Class ParserCUCM
                         End If
 
                         If _cdrFormat.EnableOutpulsedAsDialed And
-                           (newCall.CallDirection = CallDirection.TransitCall Or newCall.CallDirection = CallDirection.OutgoingTrunk2) Then
+                           (newCall.CallDirection = CallDirection.Transit Or newCall.CallDirection = CallDirection.Outgoing) Then
                             newCall.Dialnumber = Me.GetItem(fields, "outpulsedCalledPartyNumber")
                         End If
 
@@ -691,7 +691,7 @@ Public Class ParserCUCM
                 Case 4  'Conference call
                     HandleConferenceCall(newCall, cucmOrigIdCallId, cucmDestLegCallID, cucmGlobalCallID)
                 Case 27  '#CONFERENCE_CALL
-                    If newCall.CallDirection = CallDirection.IncomingTrunk Then
+                    If newCall.CallDirection = CallDirection.Incoming Then
                         'DO NOT WRITE REPEATED RECORD FOR TRANSFER
                         Return
                     End If
@@ -721,13 +721,13 @@ Public Class ParserCUCM
 
                         Dim items As List(Of CallItem) = New List(Of CallItem)
                         Select Case newCall.CallDirection
-                            Case CallDirection.InternalCall
+                            Case CallDirection.Internal
                                 items = SplitCallForInternal(newCall, NewNumbers)
-                            Case CallDirection.IncomingTrunk
+                            Case CallDirection.Incoming
                                 items = SplitCallForIncoming(newCall, NewNumbers)
-                            Case CallDirection.OutgoingTrunk2
+                            Case CallDirection.Outgoing
                                 items = SplitCallForOutgoing(newCall, NewNumbers)
-                            Case CallDirection.TransitCall
+                            Case CallDirection.Transit
                                 items = SplitCallForTransit(newCall, NewNumbers)
                         End Select
 
@@ -738,7 +738,7 @@ Public Class ParserCUCM
 
                         newCall = items(1)
                         If _cdrFormat.EnableOutpulsedAsDialed Then
-                            If newCall.CallDirection = CallDirection.TransitCall OrElse newCall.CallDirection = CallDirection.OutgoingTrunk2 Then
+                            If newCall.CallDirection = CallDirection.Transit OrElse newCall.CallDirection = CallDirection.Outgoing Then
                                 newCall.Dialnumber = Me.GetItem(fields, "outpulsedCalledPartyNumber")
                             End If
                         End If
@@ -820,8 +820,8 @@ Public Class ParserCUCM
         Using cn As SqlConnection = MSSQL.GetNewConnection(_connectionString)
             ' An earlier leg that went out on a trunk makes this leg, seen as incoming, be
             ' recorded as outgoing. Its ends and numbers are swapped to match.
-            If Part1.CallDirection = CallDirection.OutgoingTrunk2 AndAlso NewCall.CallDirection = CallDirection.IncomingTrunk Then
-                NewCall.CallDirection = CallDirection.OutgoingTrunk2
+            If Part1.CallDirection = CallDirection.Outgoing AndAlso NewCall.CallDirection = CallDirection.Incoming Then
+                NewCall.CallDirection = CallDirection.Outgoing
                 Dim x As String = NewCall.Originator
                 NewCall.Originator = NewCall.Terminator
                 NewCall.Terminator = x
@@ -950,13 +950,13 @@ Public Class ParserCUCM
         Original.Terminator = Numbers("originalCalledPartyNumber")
         Original.Dialnumber = String.Empty
         Original.CLID = Numbers("callingPartyNumber")
-        Original.CallDirection = CallDirection.IncomingTrunk
+        Original.CallDirection = CallDirection.Incoming
 
         Dim Altered As CallItem = CloneCallItem(InitialCall)
         Altered.Originator = Numbers("originalCalledPartyNumber")
         Altered.Dialnumber = String.Empty
         Altered.CLID = String.Empty
-        Altered.CallDirection = CallDirection.InternalCall
+        Altered.CallDirection = CallDirection.Internal
 
         Dim result As New List(Of CallItem)
         result.Add(Original)
@@ -969,13 +969,13 @@ Public Class ParserCUCM
         Original.Terminator = Numbers("originalCalledPartyNumber")
         Original.Dialnumber = String.Empty
         Original.CLID = String.Empty
-        Original.CallDirection = CallDirection.IncomingTrunk
+        Original.CallDirection = CallDirection.Incoming
 
         Dim Altered As CallItem = CloneCallItem(InitialCall)
         Altered.Originator = Numbers("originalCalledPartyNumber")
         Altered.Dialnumber = String.Empty
         Altered.CLID = String.Empty
-        Altered.CallDirection = CallDirection.InternalCall
+        Altered.CallDirection = CallDirection.Internal
 
         Dim result As New List(Of CallItem)
         result.Add(Original)
@@ -992,11 +992,11 @@ Public Class ParserCUCM
         Original.Terminator = Numbers("originalCalledPartyNumber")
         Original.Dialnumber = String.Empty
         Original.CLID = String.Empty
-        Original.CallDirection = CallDirection.InternalCall
+        Original.CallDirection = CallDirection.Internal
 
         Dim Altered As CallItem = CloneCallItem(InitialCall)
         Altered.Originator = Numbers("originalCalledPartyNumber")
-        Altered.CallDirection = CallDirection.OutgoingTrunk2
+        Altered.CallDirection = CallDirection.Outgoing
         Altered.Dialnumber = Numbers("finalCalledPartyNumber")
         Altered.CLID = String.Empty
 
@@ -1015,13 +1015,13 @@ Public Class ParserCUCM
         Original.Terminator = Numbers("originalCalledPartyNumber")
         Original.Dialnumber = String.Empty
         Original.CLID = Numbers("callingPartyNumber")
-        Original.CallDirection = CallDirection.IncomingTrunk
+        Original.CallDirection = CallDirection.Incoming
 
         Dim Altered As CallItem = CloneCallItem(InitialCall)
         Altered.Originator = Numbers("originalCalledPartyNumber")
         Altered.Dialnumber = Numbers("finalCalledPartyNumber")
         Altered.CLID = String.Empty
-        Altered.CallDirection = CallDirection.OutgoingTrunk2
+        Altered.CallDirection = CallDirection.Outgoing
 
         Dim result As New List(Of CallItem)
         result.Add(Original)

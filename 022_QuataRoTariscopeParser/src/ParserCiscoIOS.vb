@@ -41,7 +41,7 @@ Public Class ParserCiscoIOS
         Select Case featureType
             Case _
                 PbxParserFeature.CostPerEquation,
-                PbxParserFeature.NumberingPlan,
+                PbxParserFeature.RequireNumberingPlan,
                 PbxParserFeature.ReverseEntries,
                 PbxParserFeature.IpAddress
                 Return True
@@ -227,7 +227,7 @@ Public Class ParserCiscoIOS
             For Each chiamata As CiscoIosCallData In
                 _activeCalls.Where(Function(x) x.IsInThisCall(currentleg)).ToList()
 
-                Logger.DebugExpression(Function() $"Leg is a part of known call: {chiamata}")
+                Logger.Debug(Function() $"Leg is a part of known call: {chiamata}")
 
                 chiamata.AddLeg(currentleg)
 
@@ -235,7 +235,7 @@ Public Class ParserCiscoIOS
                 ' not that call is finished.
                 If Not chiamata.IsFinished() Then Return
 
-                Logger.DebugExpression(Function() $"Now call is finished: {chiamata}, ConfIds: {chiamata.ConfIDs.Count}, Total legs: {chiamata.Legs.Count}")
+                Logger.Debug(Function() $"Now call is finished: {chiamata}, ConfIds: {chiamata.ConfIDs.Count}, Total legs: {chiamata.Legs.Count}")
 
                 chiamata.Process(DatabaseWriter, _extendedInsertDbCommand, EquipmentNumberingPlan, _cdrFormat.IgnoreZone)
                 _activeCalls.Remove(chiamata)

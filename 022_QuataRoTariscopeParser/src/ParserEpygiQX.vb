@@ -192,12 +192,12 @@ Public Class ParserEpygiQX
             Case "SC"
 
             Case "UC"
-                item.RecordType = RecordTypeEnum.Original
-                item.TerminateReason = EnumTerminateReason.Success
+                item.RecordType = RecordTypeEnum.Regular
+                item.TerminateReason = EnumTerminateReason.NormalCallClearing
 
             Case "MC"
-                item.RecordType = RecordTypeEnum.Original
-                item.TerminateReason = EnumTerminateReason.DispatchedFromHunt
+                item.RecordType = RecordTypeEnum.Regular
+                item.TerminateReason = EnumTerminateReason.NonSelectedUserClearing
 
             Case Else
                 Throw New Exception()

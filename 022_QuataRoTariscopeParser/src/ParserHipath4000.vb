@@ -191,26 +191,26 @@ Public Class ParserHipath4000
             End Try
         End If
 
-        ' Custom layout codes: "1" is outbound, "2" is inbound, and anything else, including
-        ' empty, is local.
+        ' Custom layout codes: "1" is incoming (trunk to station), "2" is internal, and anything else, including
+        ' empty, is outgoing.
         Select Case ConnType
             Case "1"
-                NewCall.CallDirection = CallDirection.Outbound
+                NewCall.CallDirection = CallDirection.Incoming
 
             Case "2"
-                NewCall.CallDirection = CallDirection.Inbound
+                NewCall.CallDirection = CallDirection.Internal
 
             Case "0"
-                NewCall.CallDirection = CallDirection.Local
+                NewCall.CallDirection = CallDirection.Outgoing
 
             Case Else
-                NewCall.CallDirection = CallDirection.Local
+                NewCall.CallDirection = CallDirection.Outgoing
         End Select
-        If NewCall.CallDirection = CallDirection.Outbound Then
+        If NewCall.CallDirection = CallDirection.Incoming Then
             NewCall.Originator = ParserCommon.FormatTrunkLeg(RouteNumber, TrunkNumber)
             NewCall.Terminator = CallingParty
             NewCall.CLID = CalledParty
-        ElseIf NewCall.CallDirection = CallDirection.Inbound Then
+        ElseIf NewCall.CallDirection = CallDirection.Internal Then
             NewCall.Originator = CallingParty
             NewCall.Terminator = CalledParty
         Else
@@ -222,8 +222,8 @@ Public Class ParserHipath4000
         ' This runs after the cause is read, so a zero duration overrides any parsed cause with
         ' LineBusy.
         If NewCall.CallDurationSeconds = 0 Then
-            NewCall.RecordType = RecordTypeEnum.Cancelled
-            NewCall.TerminateReason = Common.EnumTerminateReason.LineBusy
+            NewCall.RecordType = RecordTypeEnum.NotAnswered
+            NewCall.TerminateReason = Common.EnumTerminateReason.UserBusy
         End If
         If IsDeleted = False Then
             DatabaseWriter.SaveAsync(NewCall, Nothing, Nothing)
@@ -257,7 +257,7 @@ Public Class ParserHipath4000
         ConnType = GetField(Fields, KEY_FIELD_CONNTYPE)
 
         ' This is an ordinal Equals, so padded text such as " 99999" does not match. It must run
-        ' before the Select so that the forced "S" makes the call Inbound.
+        ' before the Select so that the forced "S" makes the call Internal.
         If TrunkNumber.Equals("99999") Then
             ConnType = "S"
         End If
@@ -271,25 +271,25 @@ Public Class ParserHipath4000
         End If
 
         Select Case ConnType
-            ' HiPath codes: "0" or "I" is outbound, "S" is inbound, and the rest is local. Option
+            ' HiPath codes: "0" or "I" is incoming, "S" is internal, and the rest is outgoing. Option
             ' Compare Text lets "i" and "s" match too.
             Case "0", "I"
-                NewCall.CallDirection = CallDirection.Outbound
+                NewCall.CallDirection = CallDirection.Incoming
 
             Case "S"
-                NewCall.CallDirection = CallDirection.Inbound
+                NewCall.CallDirection = CallDirection.Internal
 
             Case "1"
-                NewCall.CallDirection = CallDirection.Local
+                NewCall.CallDirection = CallDirection.Outgoing
 
             Case Else
-                NewCall.CallDirection = CallDirection.Local
+                NewCall.CallDirection = CallDirection.Outgoing
         End Select
-        If NewCall.CallDirection = CallDirection.Outbound Then
+        If NewCall.CallDirection = CallDirection.Incoming Then
             NewCall.Originator = ParserCommon.FormatTrunkLeg(RouteNumber, TrunkNumber)
             NewCall.Terminator = CalledParty
             NewCall.CLID = CallingParty
-        ElseIf NewCall.CallDirection = CallDirection.Inbound Then
+        ElseIf NewCall.CallDirection = CallDirection.Internal Then
             NewCall.Originator = CallingParty
             NewCall.Terminator = CalledParty
         Else
@@ -300,8 +300,8 @@ Public Class ParserHipath4000
 
         ' This overrides any cause read above. It must stay after it.
         If NewCall.CallDurationSeconds = 0 Then
-            NewCall.RecordType = RecordTypeEnum.Cancelled
-            NewCall.TerminateReason = Common.EnumTerminateReason.LineBusy
+            NewCall.RecordType = RecordTypeEnum.NotAnswered
+            NewCall.TerminateReason = Common.EnumTerminateReason.UserBusy
         End If
 
         DatabaseWriter.SaveAsync(NewCall, Nothing, Nothing)
@@ -347,35 +347,35 @@ Public Class ParserHipath4000
 
         Select Case ConnType
             Case OpenScapeConnType.INCO.ToString()
-                ' An INCO row whose calling party is a known trunk is recorded as an incoming
-                ' internal call.
+                ' An INCO row whose calling party is a known trunk is recorded as a transit
+                ' call.
                 If IsTrunk(CallingParty) Then
-                    NewCall.CallDirection = CallDirection.IncomingInternalCall
+                    NewCall.CallDirection = CallDirection.Transit
                 Else
-                    NewCall.CallDirection = CallDirection.Outbound
+                    NewCall.CallDirection = CallDirection.Incoming
                 End If
 
             Case OpenScapeConnType.INTERN.ToString()
-                NewCall.CallDirection = CallDirection.Inbound
+                NewCall.CallDirection = CallDirection.Internal
 
             Case OpenScapeConnType.OUTGO.ToString()
                 If IsTrunk(CallingParty) Then
-                    NewCall.CallDirection = CallDirection.IncomingInternalCall
+                    NewCall.CallDirection = CallDirection.Transit
                 Else
-                    NewCall.CallDirection = CallDirection.Local
+                    NewCall.CallDirection = CallDirection.Outgoing
                 End If
 
             Case Else
-                NewCall.CallDirection = CallDirection.Local
+                NewCall.CallDirection = CallDirection.Outgoing
         End Select
-        If NewCall.CallDirection = CallDirection.Outbound Then
+        If NewCall.CallDirection = CallDirection.Incoming Then
             NewCall.Originator = ParserCommon.FormatTrunkLeg(RouteNumber, TrunkNumber)
             NewCall.Terminator = CalledParty
             NewCall.CLID = CallingParty
-        ElseIf NewCall.CallDirection = CallDirection.Inbound Then
+        ElseIf NewCall.CallDirection = CallDirection.Internal Then
             NewCall.Originator = CallingParty
             NewCall.Terminator = CalledParty
-        ElseIf NewCall.CallDirection = CallDirection.IncomingInternalCall Then
+        ElseIf NewCall.CallDirection = CallDirection.Transit Then
             ' IsTrunk returned True, so CallingParty parsed as Int16 there. A negative value would
             ' still throw here, and nothing in this method catches it.
             NewCall.Originator = ParserCommon.FormatTrunkLeg(Convert.ToUInt16(CallingParty))
@@ -388,8 +388,8 @@ Public Class ParserHipath4000
         End If
 
         If NewCall.CallDurationSeconds = 0 Then
-            NewCall.RecordType = RecordTypeEnum.Cancelled
-            NewCall.TerminateReason = Common.EnumTerminateReason.LineBusy
+            NewCall.RecordType = RecordTypeEnum.NotAnswered
+            NewCall.TerminateReason = Common.EnumTerminateReason.UserBusy
         End If
 
         DatabaseWriter.SaveAsync(NewCall, Nothing, Nothing)
@@ -416,7 +416,7 @@ Public Class ParserHipath4000
             End Using
         Catch ex As Exception
             ' A lookup or conversion failure means "not a trunk", so the row falls back to
-            ' Outbound or Local instead of IncomingInternalCall.
+            ' Incoming or Outgoing instead of Transit.
             IsTrunk = False
         End Try
 

@@ -134,11 +134,11 @@ Public Class ParserOpenScape
             Dim dur As Integer
             Integer.TryParse(Fields(3), dur)
             ' Field 3 counts tenths of a second, so 125 gives 12.5. An unparseable value gives 0,
-            ' and the record then becomes Forward.
+            ' and the record then becomes Transfer.
             cdr.CallDurationSeconds = dur / 10
 
             If cdr.CallDurationSeconds = 0 Then
-                cdr.RecordType = RecordTypeEnum.Forward
+                cdr.RecordType = RecordTypeEnum.Transfer
             End If
 
             Dim TerminateCode As Integer
@@ -186,8 +186,8 @@ Public Class ParserOpenScape
         TmpDt = Fields(5)
         Cd0.CallDurationSeconds = New TimeSpan(TmpDt.Hour, TmpDt.Minute, TmpDt.Second).TotalSeconds
         If Cd0.CallDurationSeconds = 0 Then
-            Cd0.RecordType = RecordTypeEnum.Forward
-            Cd0.TerminateReason = EnumTerminateReason.NormalHangup
+            Cd0.RecordType = RecordTypeEnum.Transfer
+            Cd0.TerminateReason = EnumTerminateReason.NormalCallClearing
         End If
         ' The printed time is taken as the call's end. A time of 10:05:00 with 150 seconds gives a
         ' start of 10:02:30.
@@ -219,7 +219,7 @@ Public Class ParserOpenScape
 
     ''' <summary>
     ''' Only the pairs 901/903, 900/903, 900/902 and 901/902 are classified. Every other pair, and
-    ''' any unmatched endpoint case, yields Other.
+    ''' any unmatched endpoint case, yields Unknown.
     ''' </summary>
     Private Function GetDirection(OriginationID As String, TerminationID As String, IngressEndPoint As String, EgressEndPoint As String) As CallDirection
         Dim ret As CallDirection
@@ -235,7 +235,7 @@ Public Class ParserOpenScape
                 If IsIPAddress(EgressEndPoint) Then
                     ret = CallDirection.Incoming
                 Else
-                    ret = CallDirection.Other
+                    ret = CallDirection.Unknown
                 End If
             End If
         ElseIf OriginationID = "900" And TerminationID = "903" Then
@@ -250,10 +250,10 @@ Public Class ParserOpenScape
             If IsIPAddress(EgressEndPoint) Then
                 ret = CallDirection.Internal
             Else
-                ret = CallDirection.Other
+                ret = CallDirection.Unknown
             End If
         Else
-            ret = CallDirection.Other
+            ret = CallDirection.Unknown
         End If
         Return ret
     End Function

@@ -143,7 +143,7 @@ Public Class ParserPanasonic
                 End If
             ElseIf f.IsLike("T#*") Then
                 If Leg1.IsNullOrEmpty Then
-                    CallItem.CallDirection = CallDirection.Other
+                    CallItem.CallDirection = CallDirection.Unknown
                     Leg1 = f.Substring(1)
                 Else
                     Leg2 = f.Substring(1)
@@ -157,7 +157,7 @@ Public Class ParserPanasonic
             ElseIf f.IsLike("<I>*") OrElse f = RECORD_INCOMING1 OrElse f.IsLike("<D>*") OrElse f.IsLike("*<I>") OrElse f = RECORD_INCOMING2 Then
                 ' A "T" leg seen before the incoming mark swaps the two legs and keeps the
                 ' direction Other.
-                If CallItem.CallDirection = CallDirection.Other Then
+                If CallItem.CallDirection = CallDirection.Unknown Then
                     Dim t As String = Leg1
                     Leg1 = Leg2
                     Leg2 = t
@@ -211,10 +211,10 @@ Public Class ParserPanasonic
             ElseIf f.IsNumeric AndAlso IncomingInfo Then
                 CallItem.AuthCode = f
             ElseIf f = RECORD_CD_NOTANSWERED Then
-                CallItem.RecordType = RecordTypeEnum.Forward
-                CallItem.TerminateReason = EnumTerminateReason.NAC
+                CallItem.RecordType = RecordTypeEnum.NotAnswered
+                CallItem.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted
             ElseIf f = RECORD_CD_TRANSFER Then
-                CallItem.RecordType = RecordTypeEnum.ChangeOfCallState
+                CallItem.RecordType = RecordTypeEnum.Transfer
             ElseIf f = "RC" OrElse f = "AN" OrElse f = "D0" Then
                 ' DO NOTHING
             Else
@@ -249,7 +249,7 @@ Public Class ParserPanasonic
             CallItem.Originator = If(AlternateCalledNr.IsNullOrWhitespace, Leg1, AlternateCalledNr)
             CallItem.Terminator = CalledNumber
             CallItem.Dialnumber = CalledNumber
-        ElseIf CallItem.CallDirection = CallDirection.Other Then
+        ElseIf CallItem.CallDirection = CallDirection.Unknown Then
             Dim trunk As String = If(Leg1.IsNullOrWhitespace, Leg2, Leg1)
             Dim tord As String = If(AlternateCalledNr.IsNullOrWhitespace, "000000", AlternateCalledNr)
             ' The last three characters of each are joined. For example, trunk "12" and "000000"
@@ -299,7 +299,7 @@ Public Class ParserPanasonic
 
         ' The parent is found among Original calls cached under an external leg before this record
         ' is cached.
-        If CallItem.RecordType = RecordTypeEnum.ChangeOfCallState Then
+        If CallItem.RecordType = RecordTypeEnum.Transfer Then
             If ParserCommon.IsExternal(CallItem.Originator) Then
                 If _recordsCache.ContainsKey(CallItem.Originator) Then
                     CallItem.ParentCallID = _recordsCache(CallItem.Originator).ID
@@ -318,7 +318,7 @@ Public Class ParserPanasonic
     ''' Only Original records are indexed. Transfer and forward records never become parents.
     ''' </summary>
     Private Sub UpdateRecordsCache(NewCall As CallItem)
-        If NewCall.RecordType = RecordTypeEnum.Original Then
+        If NewCall.RecordType = RecordTypeEnum.Regular Then
             UpdateRecordsCacheByKey(NewCall.Originator, NewCall)
             UpdateRecordsCacheByKey(NewCall.Terminator, NewCall)
         End If

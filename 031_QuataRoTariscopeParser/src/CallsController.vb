@@ -20,7 +20,7 @@ Public Class CallsController
 
     Public Function CreateCall() As CallItem Implements ICallsController.CreateCall
         ' The PBX id is taken from the parser when the call is created, not when it is saved.
-        Return New CallItem With {.RecordType = RecordTypeEnum.Call, .PBXID = Me._parser.ActivePbxId}
+        Return New CallItem With {.RecordType = RecordTypeEnum.Regular, .PBXID = Me._parser.ActivePbxId}
     End Function
 
     ''' <summary>

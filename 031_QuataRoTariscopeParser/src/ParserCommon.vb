@@ -141,9 +141,9 @@ Public Class ParserCommon
         ElseIf Not IsOriginatorExternal AndAlso IsTerminatorExternal Then
             Return CallDirection.Outgoing
         ElseIf IsOriginatorExternal AndAlso IsTerminatorExternal Then
-            Return CallDirection.Outside
+            Return CallDirection.Transit
         Else
-            Return CallDirection.Inside
+            Return CallDirection.Internal
         End If
 
     End Function

@@ -12,6 +12,14 @@ Public Module StringExtension
         Return Not String.IsNullOrEmpty(a)
     End Function
 
+    ''' <summary>
+    ''' Digits only: "-1", "1.5" and " 7" are not numeric. Nothing is not numeric.
+    ''' </summary>
+    <Extension()>
+    Public Function IsNumeric(ByVal a As String) As Boolean
+        Return a IsNot Nothing AndAlso Single.TryParse(a, Globalization.NumberStyles.None, Globalization.CultureInfo.CurrentCulture, Nothing)
+    End Function
+
     <Extension()>
     Public Function IsNullOrWhitespace(ByVal a As String) As Boolean
         ' A null string counts as whitespace, as does the empty string.

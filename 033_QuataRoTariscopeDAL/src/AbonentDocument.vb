@@ -14,26 +14,26 @@ Public Class AbonentDocument
     ''' </summary>
     Public Sub New(rs As SqlDataReader)
         With rs
-            Me.ID = DAL.DataReader.GetInt32Value(rs, "ID")
-            Me.AbonentID = DAL.DataReader.GetInt32Value(rs, "AbonentID")
-            Me.DocumentType = DAL.DataReader.GetInt32Value(rs, "DocumentTypeID")
-            Me.Number = DAL.DataReader.GetStringValue(rs, "Number")
-            Me.Description = DAL.DataReader.GetStringValue(rs, "Description")
-            Me.Attributes = DAL.DataReader.GetStringValue(rs, "Attributes")
+            Me.ID = [Shared].Components.DAL.DataReader.GetInt32Value(rs, "ID")
+            Me.AbonentID = [Shared].Components.DAL.DataReader.GetInt32Value(rs, "AbonentID")
+            Me.DocumentType = [Shared].Components.DAL.DataReader.GetInt32Value(rs, "DocumentTypeID")
+            Me.Number = [Shared].Components.DAL.DataReader.GetStringValue(rs, "Number")
+            Me.Description = [Shared].Components.DAL.DataReader.GetStringValue(rs, "Description")
+            Me.Attributes = [Shared].Components.DAL.DataReader.GetStringValue(rs, "Attributes")
 
-            Me.CreateDate = DAL.DataReader.GetDate(rs, "CreateDate")
+            Me.CreateDate = [Shared].Components.DAL.DataReader.GetDate(rs, "CreateDate")
             ' Only CreateDate is read as a required date; the update and validity-range dates
             ' stay Nothing when the column is null.
-            Me.UpdateDate = DAL.DataReader.GetNullableDate(rs, "UpdateDate")
-            Me.FromDate = DAL.DataReader.GetNullableDate(rs, "FromDate")
-            Me.ToDate = DAL.DataReader.GetNullableDate(rs, "ToDate")
+            Me.UpdateDate = [Shared].Components.DAL.DataReader.GetNullableDate(rs, "UpdateDate")
+            Me.FromDate = [Shared].Components.DAL.DataReader.GetNullableDate(rs, "FromDate")
+            Me.ToDate = [Shared].Components.DAL.DataReader.GetNullableDate(rs, "ToDate")
 
-            Me.Name = DAL.DataReader.GetStringValue(rs, "Name")
-            Me.UserCreated = DAL.DataReader.GetStringValue(rs, "UserCreated")
-            Me.AssignTo = DAL.DataReader.GetStringValue(rs, "AssignTo")
-            Me.HasContent = DAL.DataReader.GetBooleanValue(rs, "HasContent")
-            Me.ContentSize = DAL.DataReader.GetInt64Value(rs, "ContentSize")
-            Me.VisibleToAbonent = DAL.DataReader.GetBooleanValue(rs, "VisibleToAbonent")
+            Me.Name = [Shared].Components.DAL.DataReader.GetStringValue(rs, "Name")
+            Me.UserCreated = [Shared].Components.DAL.DataReader.GetStringValue(rs, "UserCreated")
+            Me.AssignTo = [Shared].Components.DAL.DataReader.GetStringValue(rs, "AssignTo")
+            Me.HasContent = [Shared].Components.DAL.DataReader.GetBooleanValue(rs, "HasContent")
+            Me.ContentSize = [Shared].Components.DAL.DataReader.GetInt64Value(rs, "ContentSize")
+            Me.VisibleToAbonent = [Shared].Components.DAL.DataReader.GetBooleanValue(rs, "VisibleToAbonent")
         End With
     End Sub
 

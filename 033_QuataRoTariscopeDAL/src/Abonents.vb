@@ -361,7 +361,7 @@ Public Class Abonents
         If NodeID > 0 Then
             cmdAbonents.Parameters("@nodeid").Value = NodeID
         End If
-        Return cmdAbonents.ExecuteReader().Using(Function(rs) rs.GetList(Of Abonent)())
+        Return cmdAbonents.ExecuteReader().Using(Function(rs) MSSQL.GetList(Of Abonent)(rs))
     End Function
 
     Public Function GetAddAbonentCmd() As SqlCommand

@@ -73,7 +73,7 @@ Public Class BillingEngine
                                      Optional authCode As String = "") As CallActualizeInfo
         Dim cmd As SqlCommand = MSSQL.NewCommand(cn, "[ab_engine_actualizecall]", True)
         cmd.Parameters("@pbxid").Value = pbxID
-        cmd.Parameters("@rectype").Value = RecordTypeEnum.Call
+        cmd.Parameters("@rectype").Value = RecordTypeEnum.Regular
         ' Originator and terminator swap with the direction, and so do the dial number and CLID
         ' below. Both pairs must follow the same direction.
         If direction = CallDirection.Incoming Then

@@ -25,7 +25,7 @@ Public Class CallProviders
     Public Function Load() As List(Of CallProvider)
         ' The procedure is called without an @id, unlike Details, and every returned row
         ' becomes one CallProvider.
-        Return New SqlCommand("ab_mc_callproviderdetails", Me._cn).ExecuteReader().Using(Function(rs) rs.GetList(Of CallProvider)())
+        Return New SqlCommand("ab_mc_callproviderdetails", Me._cn).ExecuteReader().Using(Function(rs) MSSQL.GetList(Of CallProvider)(rs))
     End Function
 
     ''' <summary>

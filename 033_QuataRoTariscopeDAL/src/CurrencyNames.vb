@@ -12,7 +12,7 @@ Public Class CurrencyNames
         Dim retval As New List(Of CurrencyName)
         ' This uses the same procedure as Details but never assigns @id. Each row it returns
         ' becomes one CurrencyName.
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_currencydetails", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_currencydetails", True)
         Using rs As Microsoft.Data.SqlClient.SqlDataReader = cmd.ExecuteReader
             While rs.Read
                 Dim itm As New CurrencyName(rs)
@@ -23,7 +23,7 @@ Public Class CurrencyNames
     End Function
 
     Public Function Details(ID As Integer) As CurrencyName
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_currencydetails", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_currencydetails", True)
         cmd.Parameters("@id").Value = ID
         Using rs As Microsoft.Data.SqlClient.SqlDataReader = cmd.ExecuteReader
             If rs.Read Then
@@ -53,7 +53,7 @@ Public Class CurrencyNames
 
     Public Function SetMainCurrency(ID As Integer) As Integer
         Try
-            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_setmaincurrency", True)
+            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_setmaincurrency", True)
             cmd.Parameters("@id").Value = ID
             cmd.ExecuteNonQuery()
             ' The first parameter is read only after ExecuteNonQuery, when the command's output
@@ -66,7 +66,7 @@ Public Class CurrencyNames
         End Try
     End Function
     Public Function Add(Name As String, Description As String, Code As String) As Integer
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_currencyadd", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_currencyadd", True)
         cmd.Parameters("@name").Value = Name
         cmd.Parameters("@description").Value = Description
         cmd.Parameters("@code").Value = Code
@@ -78,7 +78,7 @@ Public Class CurrencyNames
         ' Only an existing row (ID > 0) can be saved. New currencies go through Add, and anything
         ' else throws.
         If itm.ID > 0 Then
-            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_currencysave", True)
+            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_currencysave", True)
             With cmd.Parameters
                 .Item("@id").Value = itm.ID
                 .Item("@name").Value = itm.Name
@@ -99,7 +99,7 @@ Public Class CurrencyNames
     Public Function Delete(id As Integer) As Boolean
         ' Ids of zero or below never reach the database and return False.
         If id > 0 Then
-            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_currencydelete", True)
+            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_currencydelete", True)
             cmd.Parameters("@id").Value = id
             cmd.ExecuteNonQuery()
             ' True only when the first parameter comes back positive.

@@ -11,7 +11,7 @@ Public Class CurrencyRates
         Dim retval As New List(Of CurrencyRate)
         ' Load and Details share this procedure. Load sets only @currencyid, and Details sets only
         ' @id.
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_ratedetails", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_ratedetails", True)
         cmd.Parameters("@currencyid").Value = CurrencyID
         Using rs As Microsoft.Data.SqlClient.SqlDataReader = cmd.ExecuteReader
             While rs.Read
@@ -23,7 +23,7 @@ Public Class CurrencyRates
     End Function
 
     Public Function Details(ID As Integer) As CurrencyRate
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_ratedetails", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_ratedetails", True)
         cmd.Parameters("@id").Value = ID
         Using rs As Microsoft.Data.SqlClient.SqlDataReader = cmd.ExecuteReader
             ' The reader is disposed as the Return leaves the Using. This is fine because the
@@ -37,7 +37,7 @@ Public Class CurrencyRates
         ' move a rate to another currency. Rates with ID of zero or below must be created with
         ' Add.
         If itm.ID > 0 Then
-            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_ratesave", True)
+            Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_ratesave", True)
             With cmd.Parameters
                 .Item("@id").Value = itm.ID
                 .Item("@recdate").Value = itm.RateDate
@@ -55,7 +55,7 @@ Public Class CurrencyRates
     ''' values.
     ''' </summary>
     Public Function Delete(ID As Integer) As Boolean
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_ratedelete", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_ratedelete", True)
         cmd.Parameters("@id").Value = ID
         cmd.ExecuteNonQuery()
         Return CInt(cmd.Parameters(0).Value) > 0
@@ -69,7 +69,7 @@ Public Class CurrencyRates
         End If
     End Function
     Public Function Add(CurrencyID As Integer, RecDate As Date, Rate As Decimal) As Integer
-        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.DAL.MSSQL.NewCommand(cn, "ab_mc_rateadd", True)
+        Dim cmd As Microsoft.Data.SqlClient.SqlCommand = QuataRo.Tariscope.MSSQL.NewCommand(cn, "ab_mc_rateadd", True)
         cmd.Parameters("@currencyid").Value = CurrencyID
         cmd.Parameters("@recdate").Value = RecDate
         cmd.Parameters("@rate").Value = Rate

@@ -4,6 +4,7 @@ Public Module DatabaseModelExtensions
     ''' <summary>
     ''' NumberStyles.None accepts digits only, so "-1", "1.5" and " 7" return False.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function IsNumeric(obj As Object) As Boolean
         Dim dummy As Single
         Return Single.TryParse(

@@ -32,7 +32,7 @@ Public Class PBXs
        End Sub
 
 	Public Function Load() As List(Of PBX)
-		Return Load(Nothing)
+		Return Load(CType(Nothing, Integer?))
 	End Function
 
 	''' <summary>

@@ -719,7 +719,7 @@ Public Class ProvidersManager
 
         ' Keys are the ToString of each setting and must match TarifSetting.GetKey, and
         ' duplicates keep the first ID.
-        Return (From x In items Group By x.ToString Into g = Group
+        Return (From x In items Group By Key = x.ToString Into g = Group
                 Select g.First).ToDictionary(Function(y) y.ToString, Function(y) y.ID)
     End Function
 #End Region

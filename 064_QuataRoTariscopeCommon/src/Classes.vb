@@ -99,6 +99,15 @@ Public Enum EnumTerminateReason
     ' подписан на терминейтед
     <LocalizedDescription("CallSplitCisco")> 'The call been transfered
     CallsplitCisco = 393216
+    ' Q.850 causes that the Cisco IOS parser reads from gateway records.
+    <LocalizedDescription(NameOf(BearerCapabilityNotAuthorized))> 'The requested bearer capability is not authorized
+    BearerCapabilityNotAuthorized = 57
+    <LocalizedDescription(NameOf(BearerCapabilityNotAvailable))> 'The requested bearer capability is not available now
+    BearerCapabilityNotAvailable = 58
+    <LocalizedDescription(NameOf(RequestedCallIdentityCleared))> 'The call having the requested call identity has been cleared
+    RequestedCallIdentityCleared = 86
+    <LocalizedDescription(NameOf(RecoveryOnTimerExpiry))> 'A procedure timer expired
+    RecoveryOnTimerExpiry = 102
 End Enum
 
 ''' <summary>
@@ -187,6 +196,7 @@ Public Enum EnumCallType
     SMS = 13        'Record type 12: text message SMS call
     <LocalizedDescription("CallType_MMS")>
     MMS = 14        'record type 13: MMS message
+    Outgoing = 15   'An outgoing call whose line is read from the originator
     ''' <summary>
     ''' Marks "keep the existing call type". It is negative so it cannot clash with a real type.
     ''' </summary>

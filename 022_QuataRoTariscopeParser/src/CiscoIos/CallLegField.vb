@@ -1,7 +1,7 @@
 Namespace CiscoIos
 ''' <summary>
-''' The values have gaps and must stay as written. There are 44 members, but the highest value is
-''' 124.
+''' The values have gaps and must stay as written. There are 45 members, but the highest value is
+''' 125.
 ''' </summary>
 Public Enum CallLegField
     UnixTime = 0
@@ -52,5 +52,6 @@ Public Enum CallLegField
     FeatureField11 = 122
     FeatureField12 = 123
     FeatureField13 = 124
+    authCodeDescription = 125
 End Enum
 End Namespace

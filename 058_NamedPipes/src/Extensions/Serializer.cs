@@ -19,5 +19,8 @@ namespace QuataRo.Shared.Extensions
     public static T FromXml<T>(this object target, string xmlText) => SerializeExtensions.Serializer.FromXML(default(T), xmlText);
 
     public static T FromXmlFile<T>(this T target, string xmlFilename) => SerializeExtensions.Serializer.FromXMLFile(target, xmlFilename);
+
+    /// <summary>A copy that shares no object with the original, made by an XML round trip.</summary>
+    public static T DeepClone<T>(this T original) => SerializeExtensions.Serializer.FromXML(default(T), SerializeExtensions.Serializer.ToXML(original));
   }
 }

@@ -131,7 +131,7 @@ namespace QuataRo.Tariscope.Parser
             // this through the party assignment.
             if (fields[13] == "1")
             {
-                _call.CallDirection = CallDirection.Termination;
+                _call.CallDirection = CallDirection.Incoming;
             }
 
             _call.DNIS = fields[15];
@@ -159,11 +159,11 @@ namespace QuataRo.Tariscope.Parser
         {
             // Later checks override earlier ones: any unanswered status takes precedence over a
             // voicemail or transfer type.
-            ThisCall.RecordType = RecordTypeEnum.Normal;
+            ThisCall.RecordType = RecordTypeEnum.Regular;
 
             if (DetailsFields[DetailsRowField.SpecDstType] == "VM")
             {
-                ThisCall.RecordType = RecordTypeEnum.VoiceMail;
+                ThisCall.RecordType = RecordTypeEnum.Regular;
             }
 
             // More than one detail row is treated as a transfer chain.
@@ -176,19 +176,19 @@ namespace QuataRo.Tariscope.Parser
             {
                 case Status_NotAnswered:
                     ThisCall.TerminateReason = EnumTerminateReason.NoUserResponding;
-                    ThisCall.RecordType = RecordTypeEnum.Notanswered;
+                    ThisCall.RecordType = RecordTypeEnum.NotAnswered;
                     break;
                 case Status_DestBusy:
                     ThisCall.TerminateReason = EnumTerminateReason.UserBusy;
-                    ThisCall.RecordType = RecordTypeEnum.Notanswered;
+                    ThisCall.RecordType = RecordTypeEnum.NotAnswered;
                     break;
                 case Status_DestNotAvailable:
-                    ThisCall.TerminateReason = EnumTerminateReason.DestinationOutOfOrder;
-                    ThisCall.RecordType = RecordTypeEnum.Notanswered;
+                    ThisCall.TerminateReason = EnumTerminateReason.Destinationoutoforder;
+                    ThisCall.RecordType = RecordTypeEnum.NotAnswered;
                     break;
                 case Status_DestUnknown:
                     ThisCall.TerminateReason = EnumTerminateReason.Unknown;
-                    ThisCall.RecordType = RecordTypeEnum.Notanswered;
+                    ThisCall.RecordType = RecordTypeEnum.NotAnswered;
                     // An unknown destination is forced down the transit path with trunk line 0.
                     // This changes the shared header fields for the rest of the call's detail
                     // rows.
@@ -374,7 +374,7 @@ namespace QuataRo.Tariscope.Parser
 
             // For an unanswered call the whole duration is ring time and the talk time is 0.
             // RecordType must already be set, so this step runs after ParseDetectRecordType.
-            if (call.RecordType == RecordTypeEnum.Notanswered)
+            if (call.RecordType == RecordTypeEnum.NotAnswered)
             {
                 call.RingTimeSeconds = call.CallDurationSeconds;
                 call.CallDurationSeconds = 0;

@@ -83,7 +83,7 @@ namespace QuataRo.Tariscope.Parser
                 {
                     call.RecordType = RecordTypeEnum.Transfer;
                     childrenCalls[childrenCalls.Count - 1].CallDurationSeconds = durationSeconds;
-                    if (childrenCalls[childrenCalls.Count - 1].CallDirection == CallDirection.Origination)
+                    if (childrenCalls[childrenCalls.Count - 1].CallDirection == CallDirection.Outgoing)
                     {
                         call.CallDurationSeconds = durationSeconds;
                     }
@@ -152,7 +152,7 @@ namespace QuataRo.Tariscope.Parser
                     }
 
                     break;
-                case CallDirection.Termination:
+                case CallDirection.Incoming:
                     call.Originator = ParserCommon.FormatTrunkLeg(Int32.Parse(fields[TcxCdrFieldType.FromDn]));
                     call.Terminator = fields[TcxCdrFieldType.DialNo].Replace("-", "");
                     call.CLID = fields[TcxCdrFieldType.FromNo];
@@ -169,7 +169,7 @@ namespace QuataRo.Tariscope.Parser
                         }
                     }
                     break;
-                case CallDirection.Origination:
+                case CallDirection.Outgoing:
                     call.Originator = fields[TcxCdrFieldType.FromDn];
                     try
                     {
@@ -226,7 +226,7 @@ namespace QuataRo.Tariscope.Parser
                         {
                             if (cellList[i].StartsWith("Ext.") && i > 0)
                             {
-                                call.CallDirection = CallDirection.Termination;
+                                call.CallDirection = CallDirection.Incoming;
                                 call.Originator = ParserCommon.FormatTrunkLeg(Int32.Parse(fields[TcxCdrFieldType.FromDn]));
                                 call.Terminator = fields[TcxCdrFieldType.DialNo];
                                 call.CLID = fields[TcxCdrFieldType.FromNo];
@@ -235,7 +235,7 @@ namespace QuataRo.Tariscope.Parser
                                 tempCall.Originator = fields[TcxCdrFieldType.DialNo];
                                 tempCall.Terminator = ParserCommon.FormatTrunkLeg(Int32.Parse(fields[TcxCdrFieldType.ToDn].Replace("+", "")));
                                 tempCall.Dialnumber = fields[TcxCdrFieldType.FinalDn];
-                                tempCall.CallDirection = CallDirection.Origination;
+                                tempCall.CallDirection = CallDirection.Outgoing;
                                 childrenCalls.Add(tempCall);
                                 return;
                             }
@@ -259,11 +259,11 @@ namespace QuataRo.Tariscope.Parser
             }
             else if (fields[TcxCdrFieldType.FromNo].StartsWith("Ext."))
             {
-                direction = CallDirection.Origination;
+                direction = CallDirection.Outgoing;
             }
             else if (fields[TcxCdrFieldType.ToNo].StartsWith("Ext.") || (fields[TcxCdrFieldType.FromNo].Length >= 10 && !fields[TcxCdrFieldType.ToNo].StartsWith("Ext.")))
             {
-                direction = CallDirection.Termination;
+                direction = CallDirection.Incoming;
             }
 
             return direction;

@@ -126,8 +126,8 @@ namespace QuataRo.Tariscope.Parser
                 // dropped.
                 ci.CallDirection =
                     RecordType[FieldName.InternalCall].GetStringValue(record) == "INT" ? CallDirection.Internal :
-                    RecordType[FieldName.CallDirection].GetStringValue(record) == "Y" ? CallDirection.Received :
-                    CallDirection.Transferred;
+                    RecordType[FieldName.CallDirection].GetStringValue(record) == "Y" ? CallDirection.Incoming :
+                    CallDirection.Outgoing;
 
                 DateTime dt = RecordType[FieldName.Date].GetDateTimeValue(record);
                 TimeSpan ts = RecordType[FieldName.Time].GetTimeSpanValue(record);
@@ -145,7 +145,7 @@ namespace QuataRo.Tariscope.Parser
                 string clid = "";
                 // Only calls that go over a trunk carry a trunk group and number. Internal calls
                 // keep trunkNum 0 and an empty trunkLeg.
-                if (ci.CallDirection == CallDirection.Transferred || ci.CallDirection == CallDirection.Received)
+                if (ci.CallDirection == CallDirection.Outgoing || ci.CallDirection == CallDirection.Incoming)
                 {
                     int trunkGroupNum = RecordType[FieldName.TrunkGroup].GetInt32Value(record);
                     trunkNum = RecordType[FieldName.TrunkNumber].GetInt32Value(record);
@@ -187,13 +187,13 @@ namespace QuataRo.Tariscope.Parser
                 {
                     switch (ci.CallDirection)
                     {
-                        case CallDirection.Received:
+                        case CallDirection.Incoming:
                             ci.Originator = trunkLeg;
                             ci.Terminator = stationNumber;
                             ci.CLID = dialnumber;
                             break;
 
-                        case CallDirection.Transferred:
+                        case CallDirection.Outgoing:
                             ci.Originator = stationNumber;
                             ci.Terminator = trunkLeg;
                             ci.Dialnumber = dialnumber;
@@ -213,13 +213,13 @@ namespace QuataRo.Tariscope.Parser
                 {
                     switch (ci.CallDirection)
                     {
-                        case CallDirection.Received:
+                        case CallDirection.Incoming:
                             ci.Originator = trunkLeg;
                             ci.Terminator = stationNumber;
                             ci.CLID = clid;
                             break;
 
-                        case CallDirection.Transferred:
+                        case CallDirection.Outgoing:
                             ci.Originator = stationNumber;
                             ci.Terminator = trunkLeg;
                             ci.Dialnumber = dialnumber;

@@ -168,7 +168,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                 case "1":
                 case "3": //ARS
                 case "5":
-                    newCall.CallDirection = CallDirection.CallDirectionIncoming;
+                    newCall.CallDirection = CallDirection.Incoming;
                     break;
                 case "41": //DDI out
                 case "42":
@@ -176,32 +176,32 @@ namespace QuataRo.Tariscope.Parser.Equipment
                 case "2":
                 case "4": //ARS
                 case "6":
-                    newCall.CallDirection = CallDirection.CallDirectionOutgoing;
+                    newCall.CallDirection = CallDirection.Outgoing;
                     break;
                 case "7":
-                    newCall.CallDirection = CallDirection.CallDirectionIncoming;
-                    newCall.RecordType = RecordTypeEnum.ParentOfCommon2;
+                    newCall.CallDirection = CallDirection.Incoming;
+                    newCall.RecordType = RecordTypeEnum.Regular;
                     break;
                 // Type 79 rows are discarded, and nothing is written for them.
                 case "79":
                     skipRecord = true;
                     break;
                 case "8":
-                    newCall.CallDirection = CallDirection.CallDirectionOutgoing;
-                    newCall.RecordType = RecordTypeEnum.ParentOfCommon2;
+                    newCall.CallDirection = CallDirection.Outgoing;
+                    newCall.RecordType = RecordTypeEnum.Regular;
                     break;
                 case "39":                  
                 case "36":
                 case "9":
-                    newCall.CallDirection = CallDirection.CallDirectionOutgoing;
-                    newCall.RecordType = RecordTypeEnum.Common2;
+                    newCall.CallDirection = CallDirection.Outgoing;
+                    newCall.RecordType = RecordTypeEnum.Transfer;
                     break;
                 case "37":
-                    newCall.CallDirection = CallDirection.CallDirectionIncoming;
-                    newCall.RecordType = RecordTypeEnum.Common2;
+                    newCall.CallDirection = CallDirection.Incoming;
+                    newCall.RecordType = RecordTypeEnum.Transfer;
                     break;
                 default:
-                    newCall.CallDirection = CallDirection.CallDirectionUnknown;
+                    newCall.CallDirection = CallDirection.Unknown;
                     break;
             }
 
@@ -213,11 +213,11 @@ namespace QuataRo.Tariscope.Parser.Equipment
             // Unknown-direction calls are saved without Originator or Terminator.
             switch (newCall.CallDirection)
             {
-                case CallDirection.CallDirectionInternal:
+                case CallDirection.Internal:
                     newCall.Originator = Fields[3]; //Line
                     newCall.Terminator = Fields[6]; //Number
                     break;
-                case CallDirection.CallDirectionIncoming:
+                case CallDirection.Incoming:
                     if (Fields[7]=="X8")
                     {
                         // Builds the incoming originator as "L" followed by the attendant
@@ -249,7 +249,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                             newCall.DNIS = Fields[13];
                     }
                     break;
-                case CallDirection.CallDirectionOutgoing:
+                case CallDirection.Outgoing:
                     newCall.Originator = Fields[3];//trunk
                     newCall.Terminator = ParserCommon.FormatTrunkLeg(Fields[2], Fields[6].Length > 3 ? Fields[6].Substring(0, 3) : Fields[6]);//number
                     newCall.Dialnumber = Fields[6];

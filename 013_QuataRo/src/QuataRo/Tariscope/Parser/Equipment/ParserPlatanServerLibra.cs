@@ -100,13 +100,13 @@ namespace QuataRo.Tariscope.Parser.Equipment
             switch (int.Parse(fields[FieldName.RecType]))
             {
                 case 0: //MO/MT 
-                    call.CallDirection = CallDirection.CallDirectionInternal;
+                    call.CallDirection = CallDirection.Internal;
                     call.Originator = fields[FieldName.Ext];
                     call.Terminator = fields[FieldName.DialNumber];
                     break;
 
                 case 1: //MO-CO
-                    call.CallDirection = CallDirection.CallDirectionOutgoing;
+                    call.CallDirection = CallDirection.Outgoing;
                     call.Originator = fields[FieldName.Ext];                    
                     // Dashes in the CO field become zeros so that int.Parse accepts it. Example:
                     // "-5-" becomes "050", which parses as 50.
@@ -116,7 +116,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                     break;
 
                 case 2: //MT-mTF/CO
-                    call.CallDirection = CallDirection.CallDirectionIncoming;
+                    call.CallDirection = CallDirection.Incoming;
                     call.Originator = ParserCommon.FormatTrunkLeg(int.Parse(fields[FieldName.CO]));
                     call.Terminator = fields[FieldName.Ext];
                     call.CLID = fields[FieldName.DialNumber];

@@ -159,7 +159,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
         private void ParseRecordHiCom130(string record)
         {
             var newCall = DatabaseWriter.CreateCall();
-            newCall.CallDirection = record.Substring(0, 3) == IncomingCall ? CallDirection.CallDirectionIncoming : CallDirection.CallDirectionOutgoing;
+            newCall.CallDirection = record.Substring(0, 3) == IncomingCall ? CallDirection.Incoming : CallDirection.Outgoing;
             newCall.CallDateTime = DateTime.ParseExact(record.Substring(5, 8), "dd/MM/yy", System.Globalization.CultureInfo.InvariantCulture) + TimeSpan.Parse(record.Substring(13, 8));
             newCall.CallDurationSeconds = (int)TimeSpan.Parse(record.Substring(21, 8)).TotalSeconds;
             var trunk = int.Parse(record.Substring(60, 2));
@@ -173,12 +173,12 @@ namespace QuataRo.Tariscope.Parser.Equipment
             }
             switch (newCall.CallDirection)
             {
-                case CallDirection.CallDirectionIncoming:
+                case CallDirection.Incoming:
                     newCall.Originator = ParserCommon.FormatTrunkLeg(trunk);
                     newCall.Terminator = extension;
                     newCall.CLID = dialnumber;
                     break;
-                case CallDirection.CallDirectionOutgoing:
+                case CallDirection.Outgoing:
                     newCall.Originator = extension;
                     newCall.Terminator = ParserCommon.FormatTrunkLeg(trunk);
                     newCall.Dialnumber = dialnumber;
@@ -221,7 +221,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                     // The parent link must be set before saving, because the cache holds only
                     // calls that were saved earlier.
                     TrySetParentCallId(newCall, route);
-                    newCall.RecordType = RecordTypeEnum.Common2;
+                    newCall.RecordType = RecordTypeEnum.Transfer;
                     ConfigureIncomingCall(newCall, callerNumber, dialnumber, route);
                     break;
                 case "36":
@@ -241,7 +241,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
             
             // Only the first parent per route is kept. Later parent records on the same route do
             // not replace it, so follow-on legs always link to that first call.
-            if (newCall.RecordType != RecordTypeEnum.Common2 && !_recordsCache.ContainsKey(route))
+            if (newCall.RecordType != RecordTypeEnum.Transfer && !_recordsCache.ContainsKey(route))
             {
                 // newCall.ID is read after Save, so Save has to populate the ID for the link to
                 // mean anything.
@@ -277,7 +277,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                 case "45":
                 case "5":
                     TrySetParentCallId(newCall, route);
-                    newCall.RecordType = RecordTypeEnum.Common2;
+                    newCall.RecordType = RecordTypeEnum.Transfer;
                     ConfigureIncomingCall(newCall, callerNumber, dialnumber, route);
                     break;
                 case "36":
@@ -297,7 +297,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
             newCall.AuthCode = fields[9];
 
             DatabaseWriter.Save(newCall);
-            if (newCall.RecordType != RecordTypeEnum.Common2 && !_recordsCache.ContainsKey(route))
+            if (newCall.RecordType != RecordTypeEnum.Transfer && !_recordsCache.ContainsKey(route))
             {
                 _recordsCache.Add(route, newCall.ID);
             }
@@ -325,7 +325,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                     break;
                 case "5":
                     TrySetParentCallId(newCall, route);
-                    newCall.RecordType = RecordTypeEnum.Common2;
+                    newCall.RecordType = RecordTypeEnum.Transfer;
                     ConfigureIncomingCall(newCall, callerNumber, dialnumber, route);
                     break;
                 case "6":
@@ -342,7 +342,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
             DatabaseWriter.Save(newCall);
 
-            if (newCall.RecordType != RecordTypeEnum.Common2 && !_recordsCache.ContainsKey(route))
+            if (newCall.RecordType != RecordTypeEnum.Transfer && !_recordsCache.ContainsKey(route))
             {
                 _recordsCache.Add(route, newCall.ID);
             }
@@ -350,7 +350,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
         private static void ConfigureIncomingCall(CallItem newCall, string callerNumber, string dialnumber, string route)
         {
-            newCall.CallDirection = CallDirection.CallDirectionIncoming;
+            newCall.CallDirection = CallDirection.Incoming;
             newCall.Originator = route;
             // For incoming calls the internal party is the Terminator, and the external number
             // from the record goes to the CLID.
@@ -360,7 +360,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
         private static void ConfigureOutgoingCall(CallItem newCall, string callerNumber, string dialnumber, string route)
         {
-            newCall.CallDirection = CallDirection.CallDirectionOutgoing;
+            newCall.CallDirection = CallDirection.Outgoing;
             newCall.Originator = callerNumber;
             newCall.Terminator = route;
             newCall.Dialnumber = dialnumber;

@@ -112,8 +112,8 @@ namespace QuataRo.Tariscope.Parser.Equipment
         {
             var newCall = DatabaseWriter.CreateCall();
             var direction = GetItem(fields, VoicehostFields.direction); 
-            newCall.CallDirection = direction == "I" ? CallDirection.CallDirectionIncoming : CallDirection.CallDirectionOutgoing;
-            if (newCall.CallDirection == CallDirection.CallDirectionOutgoing)
+            newCall.CallDirection = direction == "I" ? CallDirection.Incoming : CallDirection.Outgoing;
+            if (newCall.CallDirection == CallDirection.Outgoing)
             {
                 // Voicehost gives no trunk, so a fixed placeholder gateway leg is used.
                 newCall.Terminator = "G0.0.0.0";

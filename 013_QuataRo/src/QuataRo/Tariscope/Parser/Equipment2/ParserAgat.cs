@@ -117,8 +117,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 						call.Originator = originator;
 						call.Terminator = ParserCommon.FormatTrunkLeg(int.Parse(GetLineNumber(outChannel)));
 						break;
-					case CallDirection.BetweenChannels:
-						if (terminator.IsIP())
+					case CallDirection.Transit:
+						if (Validators.IsIP(terminator))
 						{
 							call.Terminator = ParserCommon.FormatGateway(terminator);
 						}
@@ -128,7 +128,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 							call.Dialnumber = terminator;
 						}
 
-						if (originator.IsIP())
+						if (Validators.IsIP(originator))
 						{
 							call.Originator = ParserCommon.FormatGateway(originator);
 						}
@@ -147,7 +147,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
 				if (inChannel == _conference || outChannel == _conference)
 				{
-					call.RecordType = RecordTypeEnum.Audioconference;
+					call.RecordType = RecordTypeEnum.Conference;
 				}
 
 				if (inChannel == _hold || outChannel == _hold)
@@ -252,8 +252,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 					// fewer counts as an internal extension, so two short numbers, or a short
 					// number with an IP peer, make the call Internal.
 					if (calleeNumber.Length <= 4 && callerNumber.Length <= 4
-						|| calleeNumber.Length <= 4 && callerNumber.IsIP()
-						|| callerNumber.Length <= 4 && calleeNumber.IsIP())
+						|| calleeNumber.Length <= 4 && Validators.IsIP(callerNumber)
+						|| callerNumber.Length <= 4 && Validators.IsIP(calleeNumber))
 					{
 						callDirection = CallDirection.Internal;
 					}
@@ -275,7 +275,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 				case ParserAgatDirEx.PassthroughConnectionWANOutgoingLocal:
 				case ParserAgatDirEx.PassthroughConnectionWANOutgoingIntercity:
 				case ParserAgatDirEx.PassthroughConnectionNET:
-					return CallDirection.BetweenChannels;
+					return CallDirection.Transit;
 				case ParserAgatDirEx.Undefined:
 				case ParserAgatDirEx.ServiceService:
 				default:

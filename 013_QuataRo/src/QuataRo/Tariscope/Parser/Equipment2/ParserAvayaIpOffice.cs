@@ -83,7 +83,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
 			if (!this.ValidateRow(arrayRow))
 			{
-				this.Logger.Debug(string.Concat("Invalid string format: ", row));
+				Logger.Debug(string.Concat("Invalid string format: ", row));
 				return;
 			}
 

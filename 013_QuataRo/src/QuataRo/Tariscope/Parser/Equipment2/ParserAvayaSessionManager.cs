@@ -38,7 +38,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 					return "SFTP Client";
 				case "SETYEAR":
 					this._forceYear = int.Parse(parameters[1]);
-					this.Logger.Debug("Force year:" + this._forceYear);
+					Logger.Debug("Force year:" + this._forceYear);
 					break;
 			}
 			return base.CustomCommand(parameters);
@@ -107,13 +107,13 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 				switch (avaya.ConditionCode)
 				{
 					case "I":
-						call.TerminateReason = EnumTerminateReason.Voip_TerminationReason_BusyOnline;
+						call.TerminateReason = EnumTerminateReason.UserBusy;
 						break;
 					case "G":
-						call.TerminateReason = EnumTerminateReason.Voip_TerminationReason_DestinationNoAnswer;
+						call.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted;
 						break;
 					case "6":
-						call.TerminateReason = EnumTerminateReason.Voip_TerminationReason_UnallocatedNumber;
+						call.TerminateReason = EnumTerminateReason.UnassignedNumber;
 						break;
 				}
 
@@ -133,7 +133,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 						call.Terminator = ParserCommon.FormatGateway(avaya.TerminatingSIP);
 						call.Dialnumber = avaya.DialNumber;
 						break;
-					case CallDirection.BetweenChannels:
+					case CallDirection.Transit:
 						call.Terminator = ParserCommon.FormatGateway(avaya.TerminatingSIP);
 						call.Originator = ParserCommon.FormatGateway(avaya.OriginatingSIP);
 						call.CLID = avaya.CallingNumber;
@@ -145,7 +145,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 			}
 			catch (Exception e)
 			{
-				this.Logger.Exception(e);
+				Logger.Exception(e);
 			}
 		}
 

@@ -69,7 +69,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
         {
             switch (featureType)
             {
-                case PbxParserFeature.CanProcessBinaryData:
+                case PbxParserFeature.BinaryCdr:
                     return true;
 
                 case PbxParserFeature.CanProcessTcp:
@@ -284,7 +284,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             }
             else
             {   // call was not answered
-                newCall.RecordType = RecordTypeEnum.Missed;
+                newCall.RecordType = RecordTypeEnum.NotAnswered;
                 newCall.CallDateTime = cdbTimepoint;  // there is no answered timepoint, hence no start time
             }
         }

@@ -50,7 +50,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
         {
             switch (featureType)
             {
-                case PbxParserFeature.CanProcessBinaryData:
+                case PbxParserFeature.BinaryCdr:
                     return true;
 
                 default:
@@ -115,7 +115,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                     }
                     else
                     {
-                        newCall.RecordType = RecordTypeEnum.Missed;
+                        newCall.RecordType = RecordTypeEnum.NotAnswered;
                         newCall.CallDurationSeconds = 0;
                     }
                 }
@@ -151,17 +151,17 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 }
                 if (call_analysis_results.Contains("R"))
                 {
-                    newCall.RecordType = RecordTypeEnum.Answered;
+                    newCall.RecordType = RecordTypeEnum.Regular;
                     callIsConference = true;
                 }
                 if (call_analysis_results.Contains("C"))
                 {
-                    newCall.RecordType = RecordTypeEnum.Answered;
+                    newCall.RecordType = RecordTypeEnum.Regular;
                     callIsConference = true;
                 }
                 if (call_analysis_results.Contains("T"))    //Disconnected
                 {
-                    newCall.RecordType = RecordTypeEnum.Disconnected;
+                    newCall.RecordType = RecordTypeEnum.Regular;
                 }
                 if (call_analysis_results.Contains("O"))
                 {   //On Hook Flash

@@ -114,7 +114,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             // A zero-length call is stored as a setup attempt. The direction switch still runs for
             // it.
             if (call.CallDurationSeconds == 0)
-                call.RecordType = RecordTypeEnum.CallSetupAttempt;
+                call.RecordType = RecordTypeEnum.NotAnswered;
             // The type field only matches 0 to 3, so the default branch cannot be reached from a
             // matched row.
             switch ((ElcomCallType)Convert.ToInt32(values[FieldsIndex.Type]))

@@ -129,7 +129,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             // stored as a setup attempt with a length of 0.
             if (System.Text.RegularExpressions.Regex.IsMatch(v, @"^ *$"))
             {
-                call.RecordType = RecordTypeEnum.CallSetupAttempt;
+                call.RecordType = RecordTypeEnum.NotAnswered;
                 v = "0";
             }
             call.CallDurationSeconds = Convert.ToInt32(v);
@@ -241,7 +241,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             Call.CallDateTime = Call.CallDateTime.AddSeconds(-1 * Call.CallDateTime.Second);
 
             if (Call.CallDurationSeconds == 0)
-                Call.RecordType = RecordTypeEnum.CallSetupAttempt;
+                Call.RecordType = RecordTypeEnum.NotAnswered;
 
             // Taken here for every type. The wake-up branch sets it again to the same value.
             Call.Originator = GetString(str, 19, 4);
@@ -306,9 +306,9 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             call.CallDateTime = Dat.AddSeconds(-1 * call.CallDurationSeconds);
             call.CallDateTime = call.CallDateTime.AddSeconds(-1 * call.CallDateTime.Second);
             if (call.CallDurationSeconds == 0)
-                call.RecordType = RecordTypeEnum.CallSetupAttempt;
+                call.RecordType = RecordTypeEnum.NotAnswered;
             else
-                call.RecordType = RecordTypeEnum.Call;
+                call.RecordType = RecordTypeEnum.Regular;
             call.Originator = GetString(str,19,4);
             string CallType = GetString(str, 93, 1);
             string Value;

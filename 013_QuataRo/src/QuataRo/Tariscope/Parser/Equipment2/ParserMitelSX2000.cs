@@ -167,7 +167,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             }
             else
             {
-                call.RecordType = RecordTypeEnum.NoAnswer;
+                call.RecordType = RecordTypeEnum.NotAnswered;
             }
 
             // A blank or non-numeric ring time leaves zero.
@@ -179,7 +179,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             string valueTerminator = string.Empty;
             switch (call.CallDirection)
             {
-                case CallDirection.Inbound:
+                case CallDirection.Incoming:
                     call.Originator = "L000000";
 
                     call.Terminator = row.Substring(61, 4).Trim();
@@ -203,7 +203,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
                     if (row.Substring(59, 1) == "B")
                     {
-                        call.TerminateReason = EnumTerminateReason.Busy;
+                        call.TerminateReason = EnumTerminateReason.UserBusy;
                     }
 
                     string Transfer = row.Substring(67, 4).Trim();
@@ -226,7 +226,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                     }
              
                     break;
-                case CallDirection.Outbound:
+                case CallDirection.Outgoing:
                     call.Originator = row.Substring(23, 4).Trim();
 
                     call.Terminator = row.Substring(61, 4).Trim();
@@ -238,7 +238,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
                     if (row.Substring(59, 1) == "B")
                     {
-                        call.TerminateReason = EnumTerminateReason.Busy;
+                        call.TerminateReason = EnumTerminateReason.UserBusy;
                     }
                     break;
 
@@ -356,7 +356,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 }
                 else
                 {
-                    call.RecordType = RecordTypeEnum.NoAnswer;
+                    call.RecordType = RecordTypeEnum.NotAnswered;
                 }
                 call.CallDirection = DetectCallDirection(row);
 
@@ -372,7 +372,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 string validationField = string.Empty;
                 switch (call.CallDirection)
                 {
-                    case CallDirection.Inbound:
+                    case CallDirection.Incoming:
                         // The trunk number at 29..32 is kept after "L00", for example "0123"
                         // becomes "L000123". With no trunk, the placeholder "L000000" is used.
                         if (row.Substring(28, 5).Trim().Length > 0)
@@ -410,7 +410,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                         {
                             case "****":
                                 call.RingTimeSeconds = 0;
-                                call.RecordType = RecordTypeEnum.NoAnswer;
+                                call.RecordType = RecordTypeEnum.NotAnswered;
                                 break;
                             case "    ":
                                 call.RingTimeSeconds = 0;
@@ -556,7 +556,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                             call.CLID = RemovePrefixes(call.CLID, prefixes);
                         }
                         break;
-                    case CallDirection.Outbound:
+                    case CallDirection.Outgoing:
                         call.Originator = row.Substring(28, 7).Trim();
 
                         call.Terminator = row.Substring(69, 7).Trim();
@@ -565,7 +565,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                         {
                             case "****":
                                 call.RingTimeSeconds = 0;
-                                call.RecordType = RecordTypeEnum.NoAnswer;
+                                call.RecordType = RecordTypeEnum.NotAnswered;
                                 break;
                             case "    ":
                                 call.RingTimeSeconds = 0;
@@ -726,9 +726,9 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 {
                     retVal = true;
                 }
-                else if (parentCallDirection == (int)CallDirection.Inbound)
+                else if (parentCallDirection == (int)CallDirection.Incoming)
                 { // parent direction 2
-                    if (call.CallDirection == CallDirection.Inbound || call.CallDirection == CallDirection.Internal)
+                    if (call.CallDirection == CallDirection.Incoming || call.CallDirection == CallDirection.Internal)
                     {
                         if (OriginatorOrClid == parentOriginator && DialnumberOrTerminator == parentTerminator)
                         {
@@ -738,7 +738,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 }
                 if (parentCallDirection == (int)CallDirection.Internal)
                 { // parent direction 3
-                    if (call.CallDirection == CallDirection.Internal || call.CallDirection == CallDirection.Inbound)
+                    if (call.CallDirection == CallDirection.Internal || call.CallDirection == CallDirection.Incoming)
                     {
                         // For an internal parent the columns come in the other order, so the
                         // originator and dial number are compared with the two halves instead.
@@ -855,7 +855,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 // On this line, "I" in the completion flag is mapped to outbound and "A" to
                 // internal.
                 case "I":
-                    return CallDirection.Outbound;
+                    return CallDirection.Outgoing;
                                         
                 case "A": // internal transfer
                     return CallDirection.Internal;
@@ -868,23 +868,23 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                         {
                             return CallDirection.Internal;
                         }
-                        return CallDirection.Inbound;
+                        return CallDirection.Incoming;
                     }
                     // More than five dialed characters in a standard row means an external number,
                     // so the call is inbound. Five or fewer means an extension was dialed.
                     if (row.Substring(33, 10).Trim().Length > 5)
                     {
-                        return CallDirection.Inbound;
+                        return CallDirection.Incoming;
                     }
                     else
                     {
-                        return CallDirection.Outbound;
+                        return CallDirection.Outgoing;
                     }
                     
                 case " ":
                     if (row.Length == 207)
                     {
-                        return CallDirection.Inbound;
+                        return CallDirection.Incoming;
                     }
                     if (row.Substring(61, 1) == " ")
                     {
@@ -896,17 +896,17 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                         }
                         else
                         {
-                            return CallDirection.Inbound;
+                            return CallDirection.Incoming;
                         }
                     }
                     else
                     {
-                        return CallDirection.Inbound;
+                        return CallDirection.Incoming;
                     }
 
                 default:
                     // Any unknown flag falls back to inbound.
-                    return CallDirection.Inbound;
+                    return CallDirection.Incoming;
             }
         }
 

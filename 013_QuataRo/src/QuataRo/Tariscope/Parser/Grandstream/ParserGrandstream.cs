@@ -92,13 +92,13 @@ namespace QuataRo.Tariscope.Parser.Grandstream
                 switch (callX.Userfield)
                 {
                     case "Inbound":
-                        call.CallDirection = CallDirection.Inbound;
+                        call.CallDirection = CallDirection.Incoming;
                         call.CLID = callX.Src;
                         call.Originator = ParserCommon.FormatTrunkLeg(0);
                         call.Terminator = callX.Dst;
                         break;
                     case "Outbound":
-                        call.CallDirection = CallDirection.Outbound;
+                        call.CallDirection = CallDirection.Outgoing;
                         call.Originator = callX.Src;
                         call.Terminator = ParserCommon.FormatTrunkLeg(0);
                         call.Dialnumber = callX.Dst;
@@ -109,7 +109,7 @@ namespace QuataRo.Tariscope.Parser.Grandstream
                         call.Terminator = callX.Dst;
                         break;
                     case "External":
-                        call.CallDirection = CallDirection.External;
+                        call.CallDirection = CallDirection.Transit;
                         call.CLID = callX.Src;
                         call.Dialnumber = callX.Dst;
                         call.Originator = ParserCommon.FormatTrunkLeg(0);
@@ -190,7 +190,7 @@ namespace QuataRo.Tariscope.Parser.Grandstream
                 case RecordTypeGrandstream.CallForward:
                     return RecordTypeEnum.Transfer;
                 default:
-                    return RecordTypeEnum.Call;
+                    return RecordTypeEnum.Regular;
             }
         }
 
@@ -199,15 +199,15 @@ namespace QuataRo.Tariscope.Parser.Grandstream
             switch (terminateReason)
             {
                 case TerminateReasonGrandstream.NoAnswer:
-                    return EnumTerminateReason.NoReply;
+                    return EnumTerminateReason.NoAnswerUserAlterted;
                 case TerminateReasonGrandstream.Busy:
-                    return EnumTerminateReason.Busy;
+                    return EnumTerminateReason.UserBusy;
                 case TerminateReasonGrandstream.Failed:
                     // A failed call maps to NormalCallClearing, not to a failure reason.
                     return EnumTerminateReason.NormalCallClearing;
                 default:
                     // Answered and any unlisted disposition both land here.
-                    return EnumTerminateReason.NormalClearing;
+                    return EnumTerminateReason.NormalCallClearing;
             }
         }
     }

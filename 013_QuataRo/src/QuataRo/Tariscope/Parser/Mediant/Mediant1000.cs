@@ -70,21 +70,21 @@ namespace QuataRo.Tariscope.Parser.Mediant
                 // outbound, anything else inbound.
                 if(!ip.Contains(cdrData.Records[0]))
                 {
-                    return CallDirection.Inbound;
+                    return CallDirection.Incoming;
                 }
 
-                return CallDirection.Outbound;   
+                return CallDirection.Outgoing;   
             }
 
             foreach (var record in cdrData.Records)
             {
                 if (ip.Contains(record))
                 {
-                    return CallDirection.Outbound;   
+                    return CallDirection.Outgoing;   
                 }
             }
 
-            return CallDirection.Inbound;
+            return CallDirection.Incoming;
         }
 
         private DateTime GetDateTime(String str)

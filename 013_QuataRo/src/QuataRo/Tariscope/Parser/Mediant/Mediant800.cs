@@ -74,11 +74,11 @@ namespace QuataRo.Tariscope.Parser.Mediant
             }
             else if (sipSrc)
             {
-                Direction =  CallDirection.Outbound;
+                Direction =  CallDirection.Outgoing;
             }
             else
             {
-                Direction = CallDirection.Inbound;
+                Direction = CallDirection.Incoming;
             }
 
             TrmReason = GetTerminateReason(callRow.Substring(330, 40).Trim());

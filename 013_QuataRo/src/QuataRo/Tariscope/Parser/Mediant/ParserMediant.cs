@@ -129,22 +129,22 @@ namespace QuataRo.Tariscope.Parser.Mediant
                     case Mediant1000TerminateReason.GWAPP_NORMAL_CALL_CLEAR:
                         break;
                     case Mediant1000TerminateReason.GWAPP_NO_ROUTE_TO_DESTINATION:
-                        call.TerminateReason = EnumTerminateReason.NoRoute;
+                        call.TerminateReason = EnumTerminateReason.NoRouteToDestination;
                         break;
                     case Mediant1000TerminateReason.GWAPP_NO_ANSWER_FROM_USER_ALERTED:
-                        call.TerminateReason = EnumTerminateReason.NoAnswer;
+                        call.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted;
                         break;
                     case Mediant1000TerminateReason.GWAPP_USER_BUSY:
-                        call.TerminateReason = EnumTerminateReason.Busy;
+                        call.TerminateReason = EnumTerminateReason.UserBusy;
                         break;
                     case Mediant1000TerminateReason.RELEASE_BECAUSE_TRUNK_DISCONNECTED:
                         call.TerminateReason = EnumTerminateReason.CallRejected;
                         break;
                     case Mediant1000TerminateReason.GWAPP_UNASSIGNED_NUMBER:
-                        call.TerminateReason = EnumTerminateReason.UnknownDestination;
+                        call.TerminateReason = EnumTerminateReason.UnassignedNumber;
                         break;
                     case Mediant1000TerminateReason.GWAPP_NO_USER_RESPONDING:
-                        call.TerminateReason = EnumTerminateReason.NoReply;
+                        call.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted;
                         break;
                     case Mediant1000TerminateReason.GWAPP_NORMAL_UNSPECIFIED:
                         call.TerminateReason = EnumTerminateReason.Unknown;
@@ -157,13 +157,13 @@ namespace QuataRo.Tariscope.Parser.Mediant
                         call.Originator = ch.SrcNumber;
                         call.Terminator = ch.DstNumber;
                         break;
-                    case CallDirection.Inbound:
+                    case CallDirection.Incoming:
                         // "L000000" stands in for the trunk side of an inbound or outbound call.
                         call.Originator = "L000000";
                         call.Terminator = ch.DstNumber;
                         call.CLID = ch.SrcNumber;
                         break;
-                    case CallDirection.Outbound:
+                    case CallDirection.Outgoing:
                         call.Dialnumber = ch.DstNumber;
                         call.Originator = ch.SrcNumber;
                         call.Terminator = "L000000";
@@ -203,12 +203,12 @@ namespace QuataRo.Tariscope.Parser.Mediant
                         call.Originator = ch.SrcNumber;
                         call.Terminator = ch.DstNumber;
                         break;
-                    case CallDirection.Inbound:
+                    case CallDirection.Incoming:
                         call.Originator = "L000000";
                         call.Terminator = ch.DstNumber;
                         call.CLID = ch.SrcNumber;
                         break;
-                    case CallDirection.Outbound:
+                    case CallDirection.Outgoing:
                         call.Dialnumber = ch.DstNumber;
                         call.Originator = ch.SrcNumber;
                         call.Terminator = "L000000";

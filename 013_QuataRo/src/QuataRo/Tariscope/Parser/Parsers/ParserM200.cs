@@ -64,14 +64,14 @@ namespace QuataRo.Tariscope.Parser.Parsers
             // side and C on the other split in and out, C on both is transit, A on both is
             // internal.
             if ((incoming[0] == 'A') && (outgoing[0] == 'C'))
-                return CallDirection.Out;
+                return CallDirection.Outgoing;
             else if ((incoming[0] == 'C') && (outgoing[0] == 'A'))
-                return CallDirection.In;
+                return CallDirection.Incoming;
             else if ((incoming[0] == 'C') && (outgoing[0] == 'C'))
-                return CallDirection.InOut;
+                return CallDirection.Transit;
             else if ((incoming[0] == 'A') && (outgoing[0] == 'A'))
                 return CallDirection.Internal;
-            return CallDirection.Undefined;
+            return CallDirection.Unknown;
         }
 
         /// <summary>
@@ -107,19 +107,19 @@ namespace QuataRo.Tariscope.Parser.Parsers
             // Gateway legs use characters 1-6 of the field; Undefined rows keep no parties.
             switch (call.CallDirection)
             {
-                case Common.CallDirection.In:
-                    call.Originator = parts[0].Substring(1, 6).FormatGateway();
+                case Common.CallDirection.Incoming:
+                    call.Originator = ParserCommon.FormatGateway(parts[0].Substring(1, 6));
                     call.Terminator = parts[1];
                     call.CLID = parts[2];
                     break;
-                case Common.CallDirection.Out:
+                case Common.CallDirection.Outgoing:
                     call.Originator = parts[1];
-                    call.Terminator = parts[3].Substring(1, 6).FormatGateway();
+                    call.Terminator = ParserCommon.FormatGateway(parts[3].Substring(1, 6));
                     call.Dialnumber = parts[2];
                     break;
-                case Common.CallDirection.InOut:
-                    call.Originator = parts[0].Substring(1, 6).FormatGateway();
-                    call.Terminator = parts[3].Substring(1, 6).FormatGateway();
+                case Common.CallDirection.Transit:
+                    call.Originator = ParserCommon.FormatGateway(parts[0].Substring(1, 6));
+                    call.Terminator = ParserCommon.FormatGateway(parts[3].Substring(1, 6));
                     call.CLID = parts[1];
                     call.Dialnumber = parts[2];
                     break;
@@ -133,7 +133,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
             if (int.TryParse(parts[9], out int duration))
             {
                 call.CallDurationSeconds = duration;
-                call.RecordType = duration > 0 ? RecordTypeEnum.Call : RecordTypeEnum.Abandoned;
+                call.RecordType = duration > 0 ? RecordTypeEnum.Regular : RecordTypeEnum.NotAnswered;
             }
 
             if (int.TryParse(parts[8], out int ringTime))

@@ -485,14 +485,14 @@ namespace QuataRo.Tariscope.Parser.Parsers
                                             // Without DN plans the SBC's own origin value decides
                                             // the direction; any other value leaves the direction
                                             // as CreateCall set it.
-                                            if (attr.NETCallOrigin == 1) call.CallDirection = CallDirection.IncomingCall;
-                                            if (attr.NETCallOrigin == 2) call.CallDirection = CallDirection.OutgoingCall;
-                                            if (attr.NETCallOrigin == 0) call.CallDirection = CallDirection.IntranetCall;
+                                            if (attr.NETCallOrigin == 1) call.CallDirection = CallDirection.Incoming;
+                                            if (attr.NETCallOrigin == 2) call.CallDirection = CallDirection.Outgoing;
+                                            if (attr.NETCallOrigin == 0) call.CallDirection = CallDirection.Internal;
                                         }
 
                                         switch (call.CallDirection)
                                         {
-                                            case CallDirection.IncomingCall:
+                                            case CallDirection.Incoming:
                                                 call.Terminator = attr.NETCalledNumber;
                                                 call.CLID = attr.NETCallingNumber;
 
@@ -513,7 +513,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
 
                                                 break;
 
-                                            case CallDirection.OutgoingCall:
+                                            case CallDirection.Outgoing:
                                                 call.Originator = attr.NETCallingNumber;
                                                 call.Dialnumber = attr.NETCalledNumber;
 
@@ -534,7 +534,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
 
                                                 break;
 
-                                            case CallDirection.Forwarded:
+                                            case CallDirection.Transit:
                                                 if (attr.NETRedirectNumber != null)
                                                 {
                                                     LimitedCallInfo pr = new LimitedCallInfo();
@@ -559,7 +559,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
                                                     // keeps it forwarded with the parent's terminator.
                                                     if (pr.CallDirection == 2)
                                                     {
-                                                        call.CallDirection = CallDirection.IncomingCall;
+                                                        call.CallDirection = CallDirection.Incoming;
                                                         call.CLID = cutNum;
                                                         call.Originator = pr.Originator;
                                                         call.Terminator = attr.NETCalledNumber;
@@ -581,7 +581,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
 
                                                 break;
 
-                                            case CallDirection.IntranetCall:
+                                            case CallDirection.Internal:
                                                 call.CLID = attr.NETCallingNumber;
                                                 call.Dialnumber = attr.NETCalledNumber;
 

@@ -81,7 +81,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
             else
             {
                 // With no DN plans every row is stored as an intranet call.
-                call.CallDirection = CallDirection.IntranetCall;
+                call.CallDirection = CallDirection.Internal;
             }
 
            
@@ -93,23 +93,23 @@ namespace QuataRo.Tariscope.Parser.Parsers
             call.TerminateReason = (EnumTerminateReason) Convert.ToInt32(fields[14]);
             switch (call.CallDirection)
             {
-                case CallDirection.IncomingCall:
+                case CallDirection.Incoming:
                     call.CLID = ani;
                     call.Terminator = dnis;
                     // Line ids get the "L000" prefix, so line 7 is stored as "L0007".
                     call.Originator = "L000" + fields[10];
                     break;
-                case CallDirection.OutgoingCall:
+                case CallDirection.Outgoing:
                     call.Originator = ani;
                     call.Terminator = "L000" + fields[13];
                     call.Dialnumber = dnis;
                     break;
-                case CallDirection.Forwarded:
+                case CallDirection.Transit:
                     call.Originator = ani;
                     call.Terminator = dnis;
                     call.Dialnumber = dnis;
                     break;
-                case CallDirection.IntranetCall:
+                case CallDirection.Internal:
                     call.Originator = "L000" + fields[10];
                     call.Terminator = "L000" + fields[13];
                     call.CLID = ani;

@@ -251,7 +251,7 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
                 cpn = cpn[1..];
             }
 
-            call.CallDirection = CallDirection.Undefined;
+            call.CallDirection = CallDirection.Unknown;
             // In a pair, a trunk group of "---" on both rows marks an internal call; any other
             // pair is marked unanswered, and the held call is changed to match.
             if (previousRow != null && RelatedToOneCall())
@@ -263,8 +263,8 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
                 }
                 else
                 {
-                    call.CallDirection = CallDirection.Unanswered;
-                    previousCall.CallDirection = CallDirection.Unanswered;
+                    call.CallDirection = CallDirection.Transit;
+                    previousCall.CallDirection = CallDirection.Transit;
                 }
             }
             else
@@ -272,24 +272,24 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
                 // Out needs CPN to equal the station and IN to be other than "Y". In needs DIAL to
                 // equal the station and IN to be "Y".
                 if (cpn == currentRowFields[CoralFieldType.ST] && currentRowFields[CoralFieldType.IN] != "Y")
-                    call.CallDirection = CallDirection.Out;
+                    call.CallDirection = CallDirection.Outgoing;
                 else if (dial == currentRowFields[CoralFieldType.ST] && currentRowFields[CoralFieldType.IN] == "Y")
-                    call.CallDirection = CallDirection.In;
+                    call.CallDirection = CallDirection.Incoming;
                 else
-                    call.CallDirection = CallDirection.Unanswered;
+                    call.CallDirection = CallDirection.Transit;
             }
 
             string orig = ParserCommon.FormatTrunkLeg(currentRowFields[CoralFieldType.TKG], currentRowFields[CoralFieldType.TK]);
 
             switch (call.CallDirection)
             {
-                case CallDirection.In:
+                case CallDirection.Incoming:
                     call.Originator = orig;
                     call.Terminator = currentRowFields[CoralFieldType.ST];
                     call.CLID = cpn;
                     call.DNIS = dial;
                     break;
-                case CallDirection.Out:
+                case CallDirection.Outgoing:
                     call.Originator = currentRowFields[CoralFieldType.ST];
                     call.Terminator = orig;
                     call.Dialnumber = dial;
@@ -305,14 +305,14 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
                     previousCall.Dialnumber = dial;
                     previousCall.CLID = string.Empty;
                     break;
-                case CallDirection.Unanswered:
+                case CallDirection.Transit:
                     string term = ParserCommon.FormatTrunkLeg(currentRowFields[CoralFieldType.TKG], currentRowFields[CoralFieldType.ST]);
                     call.Originator = orig;
                     call.Terminator = term;
                     call.CLID = cpn;
                     call.Dialnumber = dial;
                     break;
-                case CallDirection.Undefined:
+                case CallDirection.Unknown:
                     term = ParserCommon.FormatTrunkLeg(currentRowFields[CoralFieldType.TKG], currentRowFields[CoralFieldType.ST]);
                     call.Originator = orig;
                     call.Terminator = term;

@@ -1,0 +1,134 @@
+Imports System.IO
+Imports System.Text
+Imports QuataRo.Tariscope.Common
+Imports QuataRo.Tariscope.DAL
+
+Public Class ParserTests
+
+    <Fact>
+    Public Sub AvayaDefinity_ReadsTheDefaultLayout_AndReportsAShortRow()
+        Dim p As New ParserAvayaDefinity()
+        Dim writer = Prepare(p)
+        Dim errs = Errors(p)
+        ' Call end 10:30 on 03/15/24, 2 min 5 tenths (150 s), extension 2001 out on trunk 1 channel 2.
+        Dim row = FixedRow(0, "1030", 4, "0025", 8, "A", 9, "9", 13, "0001", 17, "5551234", 35, "2001", 75, "002", 87, "031524")
+
+        Feed(p, row & vbCrLf & "AB" & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(New Date(2024, 3, 15, 10, 27, 30), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal(CallDirection.Outgoing, c.CallDirection)
+        Assert.Equal("2001", c.Originator)
+        Assert.Equal("L001002", c.Terminator)
+        Assert.Equal("5551234", c.Dialnumber)
+        Assert.Equal("AB", Assert.Single(errs).Block)
+    End Sub
+
+    <Fact>
+    Public Sub Hipath4000_IncomingRowTakesTheTrunkAsOriginator_AndReportsABadDate()
+        Dim p As New ParserHipath4000()
+        Dim writer = Prepare(p)
+        Dim errs = Errors(p)
+        Dim row = FixedRow(0, "15.03.24", 9, "10:00:00", 18, "00:02:30", 27, "I", 34, "5551234", 47, "2001", 68, "1", 73, "2")
+        Dim bad = FixedRow(0, "99.99.99", 9, "10:00:00", 18, "00:02:30", 27, "I", 34, "5551234", 47, "2001")
+
+        Feed(p, row & vbCrLf & bad & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(New Date(2024, 3, 15, 10, 0, 0), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal(CallDirection.Incoming, c.CallDirection)
+        Assert.Equal("L001002", c.Originator)
+        Assert.Equal("2001", c.Terminator)
+        Assert.Equal("5551234", c.CLID)
+        Assert.Single(errs)
+    End Sub
+
+    <Fact>
+    Public Sub OpenScape_V3RowGivesAnIncomingCallThatStartedBeforeThePrintedTime_AndReportsABadOrigin()
+        Dim p As New ParserOpenScape()
+        Dim writer = Prepare(p)
+        Dim errs = Errors(p)
+
+        Feed(p, "2024-03-15,10:05:00,5,2001,00:00:10,00:02:30,5551234,,1,,,," & vbCrLf &
+                "2024-03-15,10:05:00,5,2001,00:00:10,00:02:30,5551234,,x,,,," & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(New Date(2024, 3, 15, 10, 2, 30), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal(10, c.RingTimeSeconds)
+        Assert.Equal(CallDirection.Incoming, c.CallDirection)
+        Assert.Equal("L000005", c.Originator)
+        Assert.Equal("2001", c.Terminator)
+        Assert.Equal("5551234", c.CLID)
+        Assert.Single(errs)
+    End Sub
+
+    <Fact>
+    Public Sub CiscoIos_SyslogLegsOfOneConnectionMakeOneCall()
+        Dim p As New ParserCiscoIOS()
+        Dim writer As New RecordingCallsController(p)
+        p.DatabaseWriter = writer
+        ' The equipment setup reads the details table schema, so its state is set here directly.
+        SetField(p, "_equipmentId", 1)
+        SetField(p, "_internalBuffer", New StringBuilder())
+        SetField(p, "_cdrFormat", New CiscoIOSConfiguration With {.UseDnPlanes = True})
+        p.EquipmentNumberingPlan = New List(Of DNRange) From {New DNRange With {.FromDN = 100, .ToDN = 9999}}
+        Dim bufferType = GetType(ParserCiscoIOS).Assembly.GetType("QuataRo.Tariscope.Parser.SyslogBufferManager")
+        SetField(p, "_syslogBufferManager", Activator.CreateInstance(bufferType, Path.Combine(Path.GetTempPath(), "parser-tests"), "dump.cdr"))
+        Dim leg = "Mar 15 10:02:35: %VOIPAAA-5-VOIP_CALL_HISTORY: CallLegType {0}, ConnectionId 1A2B3C4D 11112222 33334444 55556666, " &
+                  "SetupTime 10:00:00.000 UTC Fri Mar 15 2024, PeerAddress {1}, PeerSubAddress , DisconnectCause 10  , " &
+                  "DisconnectText normal call clearing (16), ConnectTime 10:00:05.000 UTC Fri Mar 15 2024, " &
+                  "DisconnectTime 10:02:35.000 UTC Fri Mar 15 2024, CallOrigin {2}, ChargedUnits 0, InfoType 2"
+
+        Feed(p, String.Format(leg, 1, "5551234", 1) & vbCrLf)
+        Assert.Empty(writer.Saved)
+        Feed(p, String.Format(leg, 2, "2001", 2) & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(New Date(2024, 3, 15, 10, 0, 0, DateTimeKind.Utc).ToLocalTime(), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal(5, c.RingTimeSeconds)
+        Assert.Equal(CallDirection.Incoming, c.CallDirection)
+        Assert.Equal("5551234", c.Originator)
+        Assert.Equal("2001", c.Terminator)
+        Assert.Equal(EnumTerminateReason.NormalCallClearing, c.TerminateReason)
+    End Sub
+
+    <Fact>
+    Public Sub ParserAuto_KeepsTheCandidateThatRecognisesTheRecords()
+        Dim openScape As New ParserOpenScape()
+        Prepare(openScape)
+        Dim hipath As New ParserHipath4000()
+        Prepare(hipath)
+        Dim auto As New ParserAuto()
+        ' The candidates of a real equipment change would all read their settings from the
+        ' database; two prepared ones stand in for them, wired as OnEquipmentChanged wires them.
+        SetField(auto, "_parsers", New List(Of ParserBase) From {openScape, hipath})
+        Dim onNewCall = GetType(ParserAuto).GetMethod("Parser_NewCall", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each candidate As ParserBase In {openScape, hipath}
+            AddHandler candidate.NewCall, CType([Delegate].CreateDelegate(GetType(iPBXModule.NewCallEventHandler), auto, onNewCall), iPBXModule.NewCallEventHandler)
+        Next
+        Dim detected As ParserBase = Nothing
+        AddHandler auto.ParserDetected, Sub(s, e) detected = e.Parser
+        Dim forwarded As Integer
+        AddHandler auto.NewCall, Sub(s, e) forwarded += 1
+
+        Feed(auto, FixedRow(0, "15.03.24", 9, "10:00:00", 18, "00:02:30", 27, "S", 34, "2002", 47, "2001") & vbCrLf)
+
+        Assert.Same(hipath, detected)
+        Assert.Equal(1, forwarded)
+    End Sub
+
+    <Fact>
+    Public Sub ParsersFactory_LoadsThePlugInsBesideIt()
+        Dim names = ParsersFactory.GetParsers().Select(Function(x) x.PBXName).ToList()
+
+        Assert.Contains("Cisco IOS VoIP", names)   ' Visual Basic plug-in
+        Assert.Contains("Cisco PGW 2200", names)   ' C# plug-in
+        Assert.Contains(ParserAuto.PBX_NAME, names)
+        Assert.Equal(GetType(ParserHipath4000).FullName, ParsersFactory.GetParser("Siemens Hipath 4000").GetType().FullName)
+    End Sub
+
+End Class
