@@ -17,7 +17,7 @@ Public Class FlowCollectorLicenseController
     Public Sub Load(KeyLocation As String, LocalLocation As Boolean)
         If LocalLocation Then
             'Local key
-            ThisLicense.Load(File.ReadAllBytes(KeyLocation))
+            If Not ThisLicense.Load(File.ReadAllBytes(KeyLocation)) Then Throw New Exception("The activation key is not valid")
 
         Else
             'network key
@@ -46,7 +46,7 @@ Public Class FlowCollectorLicenseController
                              End Function
 
             Dim Filename As String = PersistVariables.ReadValue(REG_KEY_LICENSEPATH, IO.Path.Combine(PersistVariables.GetCommonFolder, TRIAL_FILENAME), True)
-            ThisLicense.Load(File.ReadAllBytes(Filename))
+            If Not ThisLicense.Load(File.ReadAllBytes(Filename)) Then Throw New Exception("The activation key is not valid")
 
         Catch ex As Exception
             Throw New Exception("Cannot connect to Flow Collector", ex)

@@ -2,6 +2,7 @@ using QuataRo.Fraud.Connector.Interfaces;
 using QuataRo.Fraud.Connector.Managers;
 using QuataRo.Fraud.Models;
 using System;
+using DataSource = QuataRo.Fraud.Models.Enums.SourceType;
 
 namespace QuataRo.Fraud.Connector
 {

@@ -108,7 +108,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
         /// </summary>
         private ITransformer Train(MLContext mlContext)
         {
-            IDataView dataView = mlContext.Data.LoadFromTextFile<PredictionInputData>(TrainData, hasHeader: true);
+            IDataView dataView = mlContext.Data.LoadFromTextFile<PredictionInputData>(TrainData, separatorChar: ',', hasHeader: true);
 
             // The schema is kept so SaveModel can store it with the model; LoadModel replaces it
             // from the file.
@@ -131,7 +131,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
         /// </summary>        
         private Microsoft.ML.Data.RegressionMetrics Evaluate(MLContext mlContext, ITransformer model)
         {
-            IDataView TestData = mlContext.Data.LoadFromTextFile<PredictionInputData>(this.TestData, hasHeader: true);
+            IDataView TestData = mlContext.Data.LoadFromTextFile<PredictionInputData>(this.TestData, separatorChar: ',', hasHeader: true);
             var predictions = model.Transform(TestData);
 
             var metrics = mlContext.Regression.Evaluate(predictions, "Label", "Score");

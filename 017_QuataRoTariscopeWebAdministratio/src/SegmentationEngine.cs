@@ -244,8 +244,9 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
                         new TextLoader.Column[]
                         {
                             new TextLoader.Column("Features", DataKind.Single, new[] { new TextLoader.Range(0, 5) }),
-                            new TextLoader.Column(nameof(ClusteringInputData.AbonentID), DataKind.Single, 6)
+                            new TextLoader.Column(nameof(GroupingInputData.AbonentID), DataKind.Single, 6)
                         },
+                        separatorChar: ',',
                         hasHeader: true
                     );
         }

@@ -1,5 +1,6 @@
 using Microsoft.Data.SqlClient;
 using QuataRo.Shared.Components;
+using QuataRo.Shared.Components.DAL;
 using QuataRo.Tariscope.Common;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.TCX.Models.TCX;

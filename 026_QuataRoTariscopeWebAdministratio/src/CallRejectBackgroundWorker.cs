@@ -1,6 +1,7 @@
 using Microsoft.Data.SqlClient;
 using QuataRo.Tariscope.Common;
 using QuataRo.Tariscope.DAL;
+using QuataRo.Tariscope.Parser;
 using QuataRo.Tariscope.WebAdministration.TCX.Interfaces;
 using System;
 using System.Collections.Generic;

@@ -2,6 +2,7 @@ using Microsoft.Data.SqlClient;
 using Newtonsoft.Json;
 using QuataRo.Shared.Extensions;
 using QuataRo.Tariscope.DAL;
+using QuataRo.Tariscope.Parser;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Tariscope.WebAdministration.TCX.Helpers;
 using QuataRo.Tariscope.WebAdministration.TCX.Models;

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports QuataRo.Shared.Licensing
 
-<ComClass(ClassId, InterfaceId, EventsId)> _
+<ComClass(HelperInfo.ClassId, HelperInfo.InterfaceId, HelperInfo.EventsId)> _
 <ComVisible(True)> Public Class HelperInfo
 
 

@@ -295,7 +295,7 @@ Public Class frmActivationWizard
                                         Select x.Key + ": " + x.Value).ToArray())
 
         ' Any result other than Complete shows the INVALID text.
-        If License.Validate() = EnumVerifyResult.Complete Then
+        If License.Validate() = EnumVerifyResult.OK Then
             lblKeyError.Text = String.Empty
         Else
             lblKeyError.Text = My.Resources.LicenseResources.INVALID

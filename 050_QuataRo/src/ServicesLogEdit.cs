@@ -134,7 +134,7 @@ internal class ServicesLogEdit : UserControl, IManagementApplet
 		{
 			// Keys that do not start with NETFLOWHISTORY leave LogFile unchanged, so it may still
 			// be null here.
-			LogFile = Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), "NetFlowCollector" + "\\" + string.Format(@"{0}.log", "standalone"));
+			LogFile = Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), "NetFlowCollector", string.Format(@"{0}.log", "standalone"));
 		}
 		// start file watcher
 		fsWatch.Path = Path.GetDirectoryName(LogFile);

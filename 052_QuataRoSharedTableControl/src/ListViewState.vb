@@ -336,6 +336,7 @@ Public Class ListViewState
                     ' escaped below, and widths are written with ".0", so 120 becomes "120.0".
                     s.Write(("" & "<?xml version=""1.0""?>" & vbCrLf & "<ClvExport>" & vbCrLf & "<TabName>{0}</TabName>" & vbCrLf), SheetName)
 
+                    s.Write("<Row>" & vbCrLf)
                     For Each clm As OLVColumn In ListView1.ColumnsInDisplayOrder
                         s.Write("<Column><Header>{0}</Header><Width>{1}</Width></Column>" & vbCrLf, System.Security.SecurityElement.Escape(clm.Text), clm.Width & ".0")
                     Next
@@ -445,42 +446,42 @@ Public Class ListViewState
         Try
 
             ' Create a MigraDoc document
-            Dim doc As New MigraDoc.DocumentObjectModel.Document()
-            Dim pdfRenderer As New MigraDoc.Rendering.PdfDocumentRenderer(True)
+            Dim doc As New MigraDocCore.DocumentObjectModel.Document()
+            Dim pdfRenderer As New MigraDocCore.Rendering.PdfDocumentRenderer(True)
 
             doc.Info.Subject = "Export"
             doc.Info.Author = String.Empty
 
             ' Add a section to the document
-            Dim sec As MigraDoc.DocumentObjectModel.Section = doc.AddSection()
+            Dim sec As MigraDocCore.DocumentObjectModel.Section = doc.AddSection()
             ' A unit string without a suffix is read by MigraDoc as points.
             sec.PageSetup.LeftMargin = "20"
             sec.PageSetup.RightMargin = "20"
             sec.PageSetup.TopMargin = "20"
 
-            sec.PageSetup.Orientation = MigraDoc.DocumentObjectModel.Orientation.Landscape
+            sec.PageSetup.Orientation = MigraDocCore.DocumentObjectModel.Orientation.Landscape
 
-            Dim table As MigraDoc.DocumentObjectModel.Tables.Table = sec.AddTable()
+            Dim table As MigraDocCore.DocumentObjectModel.Tables.Table = sec.AddTable()
             table.Rows.LeftIndent = 0
 
             For Each clm As OLVColumn In ListView1.ColumnsInDisplayOrder
                 ' The pixel width is used directly as points, so a 100 px column becomes 100
                 ' pt.
-                Dim tableColumn1 As MigraDoc.DocumentObjectModel.Tables.Column = table.AddColumn(MigraDoc.DocumentObjectModel.Unit.FromPoint(clm.Width))
+                Dim tableColumn1 As MigraDocCore.DocumentObjectModel.Tables.Column = table.AddColumn(MigraDocCore.DocumentObjectModel.Unit.FromPoint(clm.Width))
             Next
 
 
-            Dim row1 As MigraDoc.DocumentObjectModel.Tables.Row = table.AddRow()
+            Dim row1 As MigraDocCore.DocumentObjectModel.Tables.Row = table.AddRow()
             ' HeadingFormat repeats this row at the top of every page.
             row1.HeadingFormat = True
-            row1.Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Center
+            row1.Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Center
             row1.Format.Font.Bold = True
 
             Dim cellIndex As Integer = 0
             For Each clm As OLVColumn In ListView1.ColumnsInDisplayOrder
                 row1.Cells(cellIndex).AddParagraph(clm.Text)
                 row1.Cells(cellIndex).Borders.Width = 0.25
-                row1.Cells(cellIndex).VerticalAlignment = MigraDoc.DocumentObjectModel.Tables.VerticalAlignment.Center
+                row1.Cells(cellIndex).VerticalAlignment = MigraDocCore.DocumentObjectModel.Tables.VerticalAlignment.Center
 
                 cellIndex += 1
             Next
@@ -488,7 +489,7 @@ Public Class ListViewState
             For i As Integer = 0 To ListView1.Items.Count - 1
                 Dim oItem As OLVListItem = CType(ListView1.Items(i), OLVListItem)
                 cellIndex = 0
-                Dim row As MigraDoc.DocumentObjectModel.Tables.Row = table.AddRow()
+                Dim row As MigraDocCore.DocumentObjectModel.Tables.Row = table.AddRow()
                 For Each clm As OLVColumn In ListView1.ColumnsInDisplayOrder
                     ' The counter is increased before use, so the cell index is cellIndex - 1,
                     ' which is 0-based.

@@ -82,7 +82,24 @@ namespace QuataRo.Fraud.Models.Enums
         /// префиксы в кэшевом файле и перезагрузите сервис. Кэшевый файл
         /// находится в разделе Logs
         /// </summary>
-        UnknownDirection
+        UnknownDirection,
+
+        /// <summary>
+        /// Изменился характер вызовов абонента; записывается каждый раз
+        /// </summary>
+        ChangeOfCallingPattern,
+
+        /// <summary>
+        /// Вызов в направлении, которого нет в истории абонента
+        /// </summary>
+        CallToNewCountry,
+
+        BLACK_LIST,
+        DISTINCT_DID_NO,
+        DISTINCT_DID_CAPACITY,
+        DISTINCT_TELEPHONES_NO,
+        DISTINCT_TELEPHONES_CAPACITY,
+        AFTER_HOURS_CALLS
     }
 
 }

@@ -103,7 +103,7 @@ namespace QuataRo.Fraud.Connector.Managers
                         // The window end dt matches the next From, and SQL between includes both
                         // ends, so a call stamped exactly on a boundary is counted in both
                         // adjacent periods.
-                        var dt = period == AnalyzationPeriod.MonthPeriod ? From.AddMonths(1) : From.AddDays(7);
+                        var dt = period == AnalyzationPeriod.Month ? From.AddMonths(1) : From.AddDays(7);
                         try
                         {
                               using (SqlCommand cmd = MSSQL.NewQuery(cn, String.Format(LOAD_CALLS, AbonentId, From.ToString("yyyyMMdd HH:mm"), dt.ToString("yyyyMMdd HH:mm"))))
@@ -126,7 +126,7 @@ namespace QuataRo.Fraud.Connector.Managers
                         }
                         // Advancing the same way as dt keeps periods contiguous; month steps
                         // follow calendar lengths, e.g. Jan 31 plus one month gives Feb 28 or 29.
-                        From = period == AnalyzationPeriod.MonthPeriod ? From.AddMonths(1) : From.AddDays(7);
+                        From = period == AnalyzationPeriod.Month ? From.AddMonths(1) : From.AddDays(7);
                   }
 
                   // Order matters: periods are merged first, then the missing classes 0 to 9 are

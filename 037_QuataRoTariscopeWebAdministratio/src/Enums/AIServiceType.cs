@@ -7,6 +7,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Enums
     {
         Forecasting = 1,
         Watchdog,
-        Guardian
+        Guardian,
+        Engine
     }
 }

@@ -10,7 +10,7 @@ using QuataRo.Tariscope.WebAdministration.AI.Engine.Profiles;
 using QuataRo.Tariscope.WebAdministration.AI.Models;
 using QuataRo.Tariscope.WebAdministration.Server;
 using QuataRo.Tariscope.WebAdministration.Server.Hub;
-using QuataRo.Tariscope.WebAdministration.Server.Hub.Hub;
+using static QuataRo.Tariscope.WebAdministration.Server.Hub.Hub;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Tariscope.WebAdministration.Share;
 using System;
@@ -139,20 +139,20 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
         }
 
         /// <summary>
-        /// ServiceNotRegistered re-runs the full blocking registration loop, and that can happen
+        /// NotRegistered re-runs the full blocking registration loop, and that can happen
         /// from inside a ping. Other error values are only logged, or ignored when unlisted.
         /// </summary>
         private async Task ErrorHandler(ErrorType Error, string EntryPoint)
         {
             switch (Error)
             {
-                case ErrorType.MethodNotImplemented:
+                case ErrorType.NotImplemented:
                     Logger.Error($"Server method not implemented. Entry point: {EntryPoint}");
                     break;
-                case ErrorType.NotAvaibableLicense:
+                case ErrorType.InvalidLicense:
                     Logger.Error($"Invalid Tariscope license. Entry point: {EntryPoint}");
                     break;
-                case ErrorType.ServiceNotRegistered:
+                case ErrorType.NotRegistered:
                     Logger.Error($"Prediction not registered. Entry point: {EntryPoint}. Try to register again");
                     await RegisterOnServer();
                     break;                
@@ -255,7 +255,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                 
                 switch (Settings.Grouping)
                 {
-                    case GroupingType.Smart:
+                    case GroupingType.Auto:
                         try
                         {
                             var result = PredicitonAutoGrouping();
@@ -283,7 +283,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                             Logger.Exception(ex);
                         }                        
                         break;
-                    case GroupingType.None:
+                    case GroupingType.Nothing:
                         try
                         {
                             var result = PredicitonWithoutGrouping();
@@ -408,7 +408,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
 
             Logger.Status($"Data loading from {dateFrom} to {dateTo}");
             
-            engine.LoadData(DataType.ReadingsAndPayments, dateFrom, dateTo);
+            engine.LoadData(DataType.Train, dateFrom, dateTo);
 
             // If the engine wrote no training file, there is no data for the period. The method
             // then returns zero abnormals without clearing the earlier abnormal rows.
@@ -463,7 +463,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
 
                 // Only one hour of readings at the target moment is loaded for clustering. The
                 // model used is the stored one, not one trained here.
-                segmentationEngine.LoadData(DataType.Readings, 
+                segmentationEngine.LoadData(DataType.Predict, 
                     (Settings.Month != TargetMonth.Current) ? DateTime.Now.AddMonths(-1) : DateTime.Now, 
                     (Settings.Month != TargetMonth.Current) ? DateTime.Now.AddHours(1.0).AddMonths(-1) : DateTime.Now.AddHours(1.0));
 
@@ -496,7 +496,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                     
                     Logger.Status($"Data loading for group #{item.Key} from {DateFrom} to {DateTo}");
 
-                    recommendedPaymentEngine.LoadData(currentAbonents, DataType.ReadingsAndPayments, DateFrom, DateTo);
+                    recommendedPaymentEngine.LoadData(currentAbonents, DataType.Train, DateFrom, DateTo);
 
                     // A group with no training data is skipped entirely: none of its subscribers
                     // get a saved payment or an abnormal check.
@@ -538,10 +538,10 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
 
                 var Counter = 0;
 
-                segmentationEngine.LoadData(DataType.ReadingsAndPayments, DateFrom, DateTo);
+                segmentationEngine.LoadData(DataType.Train, DateFrom, DateTo);
                 segmentationEngine.TrainModel(GroupNumber);
 
-                segmentationEngine.LoadData(DataType.Readings, 
+                segmentationEngine.LoadData(DataType.Predict, 
                     (Settings.Month != TargetMonth.Current) ? DateTime.Now.AddMonths(-1) : DateTime.Now, 
                     (Settings.Month != TargetMonth.Current) ? DateTime.Now.AddHours(1.0).AddMonths(-1) : DateTime.Now.AddHours(1.0));
 
@@ -555,7 +555,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                     
                     Logger.Status($"Data loading for group #{item.Key} from {DateFrom} to {DateTo}");
                     
-                    recommendedPaymentEngine.LoadData(currentAbonents, DataType.ReadingsAndPayments, DateFrom, DateTo);
+                    recommendedPaymentEngine.LoadData(currentAbonents, DataType.Train, DateFrom, DateTo);
 
                     if (File.Exists(recommendedPaymentEngine.TrainData))
                     {
@@ -645,7 +645,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             var DateFrom = DateTime.Now.AddMonths(-Settings.PrevPeriodMonths - 1);
             var DateTo = DateTime.Now.AddMonths((Settings.Month == TargetMonth.Current) ? -1 : -2);
             
-            recommendedPaymentEngine.LoadData(DataType.ReadingsAndPayments, DateFrom, DateTo);
+            recommendedPaymentEngine.LoadData(DataType.Train, DateFrom, DateTo);
             recommendedPaymentEngine.TrainModel();
 
             using (var connection = MSSQL.GetConnection(Settings.DatabaseConnectionString))
@@ -691,10 +691,10 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             var DateFrom = DateTime.Now.AddMonths(-Settings.PrevPeriodMonths - 1);
             var DateTo = DateTime.Now.AddMonths((Settings.Month == TargetMonth.Current) ? -1 : -2);
 
-            segmentationEngine.LoadData(DataType.ReadingsAndPayments, DateFrom, DateTo);
+            segmentationEngine.LoadData(DataType.Train, DateFrom, DateTo);
             segmentationEngine.TrainModel(GroupNumber);
 
-            segmentationEngine.LoadData(DataType.Readings,
+            segmentationEngine.LoadData(DataType.Predict,
                 (Settings.Month != TargetMonth.Current) ? DateTime.Now.AddMonths(-1) : DateTime.Now,
                 (Settings.Month != TargetMonth.Current) ? DateTime.Now.AddHours(1.0).AddMonths(-1) : DateTime.Now.AddHours(1.0));
 
@@ -705,7 +705,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             {                
                 var currentAbonents = item.Select(j => Convert.ToInt32(j.AbonentID)).ToList();
 
-                recommendedPaymentEngine.LoadData(currentAbonents, DataType.ReadingsAndPayments, DateFrom, DateTo);
+                recommendedPaymentEngine.LoadData(currentAbonents, DataType.Train, DateFrom, DateTo);
                 recommendedPaymentEngine.TrainModel();
 
                 foreach (var j in currentAbonents)

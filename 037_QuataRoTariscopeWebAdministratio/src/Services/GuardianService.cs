@@ -142,7 +142,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                 case ErrorType.InvalidLicense:
                     Logger.Error("Invalid Tariscope license. Entry point: " + EntryPoint);
                     break;
-                case ErrorType.InstanceNotRegistered:
+                case ErrorType.NotRegistered:
                     Logger.Error($"Fraud not registered. Entry point: {EntryPoint}. Try to register again");
 
 
@@ -355,7 +355,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                 Logger.Status("The maintenance process had completed successfully.");
                 // The next rebuild is scheduled one month ahead for monthly analysis and one week
                 // ahead for any other period.
-                if (Settings.Period == AnalyzationPeriod.MONTHLY)
+                if (Settings.Period == AnalyzationPeriod.Month)
                 {
                     Settings.NextMaintenance = DateTime.Now.AddMonths(1);
                 }
@@ -419,11 +419,11 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                             item.CurrentCount++;
                             if (item.CurrentCount > item.Count)
                             {
-                                await AlertFraud(ID, call, CallIdentity, NotificationType.Count);
+                                await AlertFraud(ID, call, CallIdentity, NotificationType.FraudCount);
                             }
                             else if (call.DurationSeconds > item.MaxDuration)
                             {
-                                await AlertFraud(ID, call, CallIdentity, NotificationType.MaxDuration);
+                                await AlertFraud(ID, call, CallIdentity, NotificationType.FraudDuration);
                             }
                             else if (Settings.EnabledSecondLine)
                             {
@@ -453,9 +453,9 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                     Logger.Error($"Call (id: {ID}) not found in the Database");
                 }
             }
-            else if (Settings.NoAbonentAction == NoAbonentAction.Notificate)
+            else if (Settings.NoAbonentAction == NoAbonentAction.Alert)
             {
-                await AlertFraud(ID, NotificationType.CallFromUnknownExtension);
+                await AlertFraud(ID, NotificationType.CallWithoutAbonent);
             }
         }
 

@@ -137,20 +137,20 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             }
         }
         /// <summary>
-        /// Only UnregisteredService triggers recovery, by re-running the blocking registration
+        /// Only NotRegistered triggers recovery, by re-running the blocking registration
         /// loop; other error values are just logged or ignored.
         /// </summary>
         async Task ErrorHandler(ErrorType Error, string EntryPoint)
         {
             switch (Error)
             {
-                case ErrorType.ServerFeatureNotImplemented:
+                case ErrorType.NotImplemented:
                     Logger.Error("Server method not implemented. Entry point: " + EntryPoint);
                     break;
                 case ErrorType.InvalidLicense:
                     Logger.Error("Invalid Tariscope license. Entry point: " + EntryPoint);
                     break;
-                case ErrorType.UnregisteredService:
+                case ErrorType.NotRegistered:
                     Logger.Error("Watchdog not registered. Entry point: " + EntryPoint + ". Try to register again");
                     await RegisterOnServer();
                     break;
@@ -289,7 +289,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                         Logger.Status($"PBX: {pbx}");
 
                         Logger.Status($"Load data");
-                        Engine.LoadData(DataType.Data, maxDate, minDate, pbx);
+                        Engine.LoadData(DataType.Train, maxDate, minDate, pbx);
                         Logger.Status($"Analyze data");
                         Engine.TrainModel();
                         Logger.Status($"Save analization result");
@@ -311,7 +311,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                     Logger.Status($"Load data");
                     // -1 means all exchanges together, matching the -1 used when saving and
                     // reading predictions.
-                    Engine.LoadData(DataType.Data, maxDate, minDate, -1);
+                    Engine.LoadData(DataType.Train, maxDate, minDate, -1);
                     Logger.Status($"Analyze data");
                     Engine.TrainModel();
                     Logger.Status($"Save analization result");
@@ -341,8 +341,8 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                 if (Settings.EnableNotification)
                 {
                     if (
-                        (Settings.IsWorkTimeNow() && Settings.WorktimeNotification == NotificationType.Email) ||
-                        (!Settings.IsWorkTimeNow() && Settings.NonWorktimeNotification == NotificationType.Email)
+                        (Settings.IsWorkTimeNow() && Settings.WorktimeNotification == NotificationType.EveryAction) ||
+                        (!Settings.IsWorkTimeNow() && Settings.NonWorktimeNotification == NotificationType.EveryAction)
                        )
                     {
                         Logger.Status("Send an email with information about unresolved errors.");
@@ -484,7 +484,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
         {
             try
             {
-                engine.LoadData(DataType.Prediction, Begin, End, PBXID);
+                engine.LoadData(DataType.Predict, Begin, End, PBXID);
                 engine.LoadModel(PBXID);
                 foreach (var row in engine.GetTestRows())
                 {

@@ -48,7 +48,7 @@ namespace CollectorMC
 
     	// Drops the sample field names that InitializeComponent fills in.
     	lbParams.Items.Clear();
-    	if (type == StorageType.смФайл)
+    	if (type == StorageType.TextFile)
     	{
     		lCommandDescription.Text = "Формат строки сохранения в файл, например \"$SrcIp ; $SrcPort ; $DstIp ; $DstPort)\" :";
     	}

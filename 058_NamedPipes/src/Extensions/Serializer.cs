@@ -22,5 +22,14 @@ namespace QuataRo.Shared.Extensions
 
     /// <summary>A copy that shares no object with the original, made by an XML round trip.</summary>
     public static T DeepClone<T>(this T original) => SerializeExtensions.Serializer.FromXML(default(T), SerializeExtensions.Serializer.ToXML(original));
+
+    /// <summary>Cookies don't round-trip through XML: each one is copied by its fields.</summary>
+    public static System.Net.CookieCollection DeepClone(this System.Net.CookieCollection original)
+    {
+      var copy = new System.Net.CookieCollection();
+      foreach (System.Net.Cookie c in original)
+        copy.Add(new System.Net.Cookie(c.Name, c.Value, c.Path, c.Domain) { Expires = c.Expires, Secure = c.Secure, HttpOnly = c.HttpOnly });
+      return copy;
+    }
   }
 }

@@ -3,6 +3,7 @@ using FlowCollector.Aggregator.Standalone;
 using IPCollector;
 using System.IO;
 using QuataRo.Shared.Components;
+using QuataRo.Shared.Extensions;
 
 namespace FlowCollector.Applets
 {
@@ -13,7 +14,7 @@ namespace FlowCollector.Applets
         /// Resolved once per process; reading this also creates the common folder if it does not
         /// exist.
         /// </summary>
-        public static readonly string Filename = Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), string.Format(@"NetFlowCollector\{0}.xml", ConfigurationController.ApplicationName));
+        public static readonly string Filename = Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), "NetFlowCollector", string.Format("{0}.xml", ConfigurationController.ApplicationName));
 
         /// <summary>
         /// Any failure to read or parse the file yields a fresh config whose aggregator options

@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using Messages;
+using QuataRo.Shared.Extensions;
 using IPCollector;
 using System.IO;
 using System.Windows.Forms;

@@ -3,13 +3,14 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
-using QuataRo.FlowCollector.Applets;
+using global::FlowCollector.Applets;
 using BrightIdeasSoftware;
 using QuataRo.FlowCollector;
-using QuataRo.FlowCollector.Aggregator.Standalone;
+using global::FlowCollector.Aggregator.Standalone;
 using QuataRo.FlowCollector.Protocols;
 using QuataRo.Shared.Binary;
 using QuataRo.Shared.Dialogs;
+using QuataRo.Shared.Extensions;
 using QuataRo.Shared.TableControl;
 
 

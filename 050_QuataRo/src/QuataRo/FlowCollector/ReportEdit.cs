@@ -87,7 +87,7 @@ namespace QuataRo.FlowCollector
                     // Each entry is a full path, and that text is later passed to LoadReport. If
                     // the folder does not exist, the exception is swallowed and the list holds
                     // only the blank entry and Browse.
-                    string[] files = Directory.GetFiles(Path.Combine(GetCommonDocumentsFolder(), @"FlowCollector\Reports"), "*.rdl");
+                    string[] files = Directory.GetFiles(Path.Combine(GetCommonDocumentsFolder(), "FlowCollector", "Reports"), "*.rdl");
                     cmbReport.Items.AddRange(files);
                 }
                 catch { }
@@ -318,8 +318,7 @@ namespace QuataRo.FlowCollector
             }
             catch (Exception ex)
             {
-                QuataRo.Shared.Dialogs.VDialog ed = new QuataRo.Shared.Dialogs.VDialog { Content = String.Format(Applets.ApplicationError, ex.Message, ex.Source), WindowTitle = Application.ProductName, ExpandedInformation=ex.ToString(),ExpandFooterArea=true,ExpandedControlText=Applets.Hide,CollapsedControlText=Applets.ViewDetails,MainIcon = QuataRo.Shared.Dialogs.VDialogIcon.Error, Buttons = new[] { new QuataRo.Shared.Dialogs.VDialogButton(QuataRo.Shared.Dialogs.VDialogResult.OK) } };
-                ed.Show();
+                QuataRo.Shared.Dialogs.VDialog.Show(String.Format(Applets.ApplicationError, ex.Message, ex.Source), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
 

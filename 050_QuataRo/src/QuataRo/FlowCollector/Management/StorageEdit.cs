@@ -1,20 +1,18 @@
 namespace QuataRo.FlowCollector.Management
 {
     using BrightIdeasSoftware;
-    using FlowCollector;
-    using FlowCollector.Aggregator;
-    using FlowCollector.Aggregator.Standalone;
-    using FlowCollector.Applets;
+    using global::FlowCollector.Aggregator;
+    using global::FlowCollector.Aggregator.Standalone;
+    using global::FlowCollector.Applets;
+    using CollectorMC.Applets;
     using IPCollector;
     using MySql.Data.MySqlClient;
-    using QuataRo.Configuration;
     using QuataRo.FlowCollector.Configuration;
-    using QuataRo.FlowCollector.Log;
     using QuataRo.FlowCollector.Properties;
     using QuataRo.Shared.Binary;
     using QuataRo.Shared.Extensions;
     using QuataRo.Shared.TableControl;
-    using QuataRo.Shared.WinForms;
+    using QuataRo.Shared.Dialogs;
     using System;
     using System.Collections.Generic;
     using System.ComponentModel;
@@ -104,7 +102,7 @@ namespace QuataRo.FlowCollector.Management
             // time, so replacing that list followed by BuildList is enough to refresh every
             // checkbox.
             this.olvSavedFields.BooleanCheckStateGetter = rowObject => this._selectedFields.Contains(((AggregateTemplateItem) rowObject).FlowField);
-            this.colChecked.AspectGetter = rowObject => this._selectedFields.Contains(((AggregateTemplateItem) rowObject).FlowField) ? FlowCollector.Applets.Resources.ItemSelected : FlowCollector.Applets.Resources.ItemNotSelected;
+            this.colChecked.AspectGetter = rowObject => this._selectedFields.Contains(((AggregateTemplateItem) rowObject).FlowField) ? FlowCollector.Applets.ItemSelected : FlowCollector.Applets.ItemNotSelected;
 
             this.olvSavedFields.BooleanCheckStatePutter = delegate (object rowObject, bool newValue) {
                 // Any manual tick or untick switches the preset combo back to index 0, the entry
@@ -138,7 +136,7 @@ namespace QuataRo.FlowCollector.Management
         {
             // Offers to save unsaved edits before the applet is left; either way the toolbar
             // buttons added in Show are removed.
-            if (this._isDirty && (MessageBox.Show(FlowCollector.Applets.Resources.ConfigurationIsNotSavedDoYouWantToSave, Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes))
+            if (this._isDirty && (MessageBox.Show(FlowCollector.Applets.ConfigurationIsNotSavedDoYouWantToSave, Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes))
             {
                 this.Save();
             }
@@ -179,7 +177,7 @@ namespace QuataRo.FlowCollector.Management
             this.cbStorageType.SelectedIndex = (int) this._storageConfig.Type;
             switch (this._storageConfig.Type)
             {
-                case StorageType.Sql:
+                case StorageType.MsSql:
                 {
                     SqlConnectionStringBuilder builder = new SqlConnectionStringBuilder(this._storageConfig.ConnectionString);
                     this.txMsSqlServer.Text = builder.DataSource;
@@ -247,7 +245,7 @@ namespace QuataRo.FlowCollector.Management
             this._storageConfig.PresetType = this.cbFieldsSet.SelectedIndex;
             switch (this._storageConfig.Type)
             {
-                case StorageType.Sql:
+                case StorageType.MsSql:
                 {
                     SqlConnectionStringBuilder builder = new SqlConnectionStringBuilder();
                     // Starts from the stored connection string so that options not shown on this
@@ -326,7 +324,7 @@ namespace QuataRo.FlowCollector.Management
             try
             {
                 this._host.AddButton("SEP", string.Empty, ManagementButtonTypeEnum.Splitter);
-                this._host.AddButton("SAVE", FlowCollector.Applets.Resources.SaveSettings, ManagementButtonTypeEnum.ButtonText);
+                this._host.AddButton("SAVE", FlowCollector.Applets.SaveSettings, ManagementButtonTypeEnum.ButtonText);
                 // _allFields must be loaded before RefreshList, which binds it to the list and is
                 // used by the field lookups.
                 this._allFields = FlowFields.GetAllFields().ToList<AggregateTemplateItem>();
@@ -706,7 +704,7 @@ namespace QuataRo.FlowCollector.Management
             // Any index other than SQL Server or MySQL, including -1, shows the file settings.
             switch (((StorageType) this.cbStorageType.SelectedIndex))
             {
-                case StorageType.Sql:
+                case StorageType.MsSql:
                     this.pnlMsSql.Show();
                     break;
 
@@ -727,11 +725,11 @@ namespace QuataRo.FlowCollector.Management
             try
             {
                 this.TestConnection();
-                MessageBox.Show(FlowCollector.Applets.Resources.ConnectionSuccessfullyVerified, Application.ProductName);
+                MessageBox.Show(FlowCollector.Applets.ConnectionSuccessfullyVerified, Application.ProductName);
             }
             catch (Exception exception1)
             {
-                MessageBox.Show(string.Format(FlowCollector.Applets.Resources.CannotConnect, exception1.Message), Application.ProductName);
+                MessageBox.Show(string.Format(FlowCollector.Applets.CannotConnect, exception1.Message), Application.ProductName);
             }
             base.Cursor = Cursors.Default;
         }
@@ -744,7 +742,7 @@ namespace QuataRo.FlowCollector.Management
         {
             switch (((StorageType) this.cbStorageType.SelectedIndex))
             {
-                case StorageType.Sql:
+                case StorageType.MsSql:
                     this.TestMsSqlConnection();
                     return;
 
@@ -831,7 +829,7 @@ namespace QuataRo.FlowCollector.Management
             string str2 = ", ";
             switch (((StorageType) this.cbStorageType.SelectedIndex))
             {
-                case StorageType.Sql:
+                case StorageType.MsSql:
                     // The bulk option is read only for SQL Server; MySQL and text file storage
                     // always get a generated command even if the checkbox was left ticked.
                     if (!this.chkBulkInsert.Checked)
@@ -988,7 +986,7 @@ namespace QuataRo.FlowCollector.Management
                 this.TestConnection();
                 // The connection is tested first; any failure, including one inside the dialog,
                 // shows the same invalid connection message.
-                using (frmCreateTableDlg dlg = new frmCreateTableDlg(this.GetMSSqlConnectionString(this.txMsSqlDatabase.Text), StorageType.Sql, this._selectedFields, this._allFields))
+                using (frmCreateTableDlg dlg = new frmCreateTableDlg(this.GetMSSqlConnectionString(this.txMsSqlDatabase.Text), StorageType.MsSql, this._selectedFields, this._allFields))
                 {
                     dlg.TargetTable = this.txMsSqlTableName.Text;
                     // The table name and the command change only when the dialog is confirmed.
@@ -1002,7 +1000,7 @@ namespace QuataRo.FlowCollector.Management
             }
             catch
             {
-                MessageBox.Show(FlowCollector.Applets.Resources.CannotCreateTableInvalidConnection, Application.ProductName);
+                MessageBox.Show(FlowCollector.Applets.CannotCreateTableInvalidConnection, Application.ProductName);
                 return;
             }
         }
@@ -1010,7 +1008,7 @@ namespace QuataRo.FlowCollector.Management
         private void btMsSqlCreateDatabase_Click(object sender, EventArgs e)
         {
             Cursor.Current = Cursors.WaitCursor;
-            this.CreateDatabaseStorage(this.txMsSqlDatabase.Text, StorageType.Sql);
+            this.CreateDatabaseStorage(this.txMsSqlDatabase.Text, StorageType.MsSql);
         }
 
         private void CreateDatabaseStorage(string DatabaseName, StorageType Storage)
@@ -1023,7 +1021,7 @@ namespace QuataRo.FlowCollector.Management
                     DbConnection connection;
                     switch (Storage)
                     {
-                        case StorageType.Sql:
+                        case StorageType.MsSql:
                             connection = new SqlConnection(this.GetMSSqlConnectionString(string.Empty));
                             // The name is put inside brackets with any "]" doubled, so that a name
                             // with brackets stays one identifier. For example, a]b becomes [a]]b].
@@ -1047,22 +1045,22 @@ namespace QuataRo.FlowCollector.Management
                         connection.Open();
                         cmd.ExecuteNonQuery();
                     }
-                    MessageBox.Show(string.Format(FlowCollector.Applets.Resources.DatabaseCreatedSuccessfully, DatabaseName), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                    MessageBox.Show(string.Format(FlowCollector.Applets.DatabaseCreatedSuccessfully, DatabaseName), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
                 catch (DbException exception)
                 {
-                    MessageBox.Show(string.Format(FlowCollector.Applets.Resources.CannotCreateDatabase, exception.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    MessageBox.Show(string.Format(FlowCollector.Applets.CannotCreateDatabase, exception.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;
                 }
                 catch (Exception exception2)
                 {
-                    MessageBox.Show(string.Format(FlowCollector.Applets.Resources.CannotCreateDatabase, exception2.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    MessageBox.Show(string.Format(FlowCollector.Applets.CannotCreateDatabase, exception2.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;
                 }
             }
             else
             {
-                MessageBox.Show(FlowCollector.Applets.Resources.EnterDatabaseNameToCreate, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                MessageBox.Show(FlowCollector.Applets.EnterDatabaseNameToCreate, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
             }
         }
 
@@ -1091,7 +1089,7 @@ namespace QuataRo.FlowCollector.Management
             }
             catch
             {
-                MessageBox.Show(FlowCollector.Applets.Resources.CannotCreateTableInvalidConnection, Application.ProductName);
+                MessageBox.Show(FlowCollector.Applets.CannotCreateTableInvalidConnection, Application.ProductName);
                 return;
             }
         }

@@ -84,7 +84,7 @@ namespace QuataRo.FlowCollector.Management.Applets
     {
       _host = host;
       _cnString = Convert.ToString(_host.GetOption("CONNECTIONSTRINGNET"));
-      _host.AddTreeSubitem("NETFLOWCONFIG", Applets.AppletConfiguration, "NETFLOW");
+      _host.AddTreeSubitem("NETFLOWCONFIG", FlowCollector.Applets.AppletConfiguration, "NETFLOW");
     }
 
     public bool ItemClick(string Key)
@@ -149,7 +149,7 @@ namespace QuataRo.FlowCollector.Management.Applets
     public bool Show(string key)
     {
       _host.AddButton("SEP", string.Empty, ManagementButtonTypeEnum.Splitter);
-      _host.AddButton("SAVE", Applets.SaveItem, ManagementButtonTypeEnum.ButtonText);
+      _host.AddButton("SAVE", FlowCollector.Applets.SaveItem, ManagementButtonTypeEnum.ButtonText);
       RefreshList();
       return true;
     }
@@ -159,7 +159,7 @@ namespace QuataRo.FlowCollector.Management.Applets
       // Before the panel leaves, unsaved edits are offered for saving. Answering No discards them.
       if (_isDirty)
         if (
-          MessageBox.Show(Applets.ConfigurationNotSavedQuestion, null, MessageBoxButtons.YesNo,
+          MessageBox.Show(FlowCollector.Applets.ConfigurationNotSavedQuestion, null, MessageBoxButtons.YesNo,
                           MessageBoxIcon.Question) == DialogResult.Yes)
           Save();
 
@@ -170,7 +170,7 @@ namespace QuataRo.FlowCollector.Management.Applets
 
     private void RefreshList()
     {
-      FlowCollectorConfig config = Applets.ConfigurationController.ReadConfiguration();
+      FlowCollectorConfig config = global::FlowCollector.Applets.ConfigurationController.ReadConfiguration();
       FlowSources.SetObjects(config.FlowSources);
       txtPort.Text = config.Ports;
       txtLogsFolder.Text = config.TextLogPath;
@@ -215,11 +215,11 @@ namespace QuataRo.FlowCollector.Management.Applets
     {
       // The stored configuration is read again so that settings this panel does not edit keep
       // their saved values.
-      FlowCollectorConfig config = Applets.ConfigurationController.ReadConfiguration();
+      FlowCollectorConfig config = global::FlowCollector.Applets.ConfigurationController.ReadConfiguration();
       config.Ports = txtPort.Text;
       config.BinLogPath = txtLogsFolder.Text;
       config.TextLogPath = txtLogsFolder.Text;
-      config.AggregateType = AggregatorType.EveryHour;
+      config.AggregateType = AggregatorType.CustomDatabase;
       // Widening to long before multiplying keeps large sizes from overflowing int: 4096 MB gives
       // 4294967296 bytes. int.Parse throws if the box is empty or not a plain integer.
       config.MaxBinFileSize = Convert.ToInt64(int.Parse(txtMaxLogSize.Text))*MB;
@@ -230,9 +230,9 @@ namespace QuataRo.FlowCollector.Management.Applets
       config.NewLogPeriod = (NewLogPeriod) cmbNewLogPeriod.SelectedItem;
       config.RespectTimeZone = chkRespectTimeZone.Checked;
       config.FlowSources = _view.Objects.ToList();
-      Applets.ConfigurationController.SaveConfiguration(config);
+      global::FlowCollector.Applets.ConfigurationController.SaveConfiguration(config);
       // The signal follows the save so the service reads the file that was just written.
-      Applets.ConfigurationController.SendServiceSignal();
+      global::FlowCollector.Applets.ConfigurationController.SendServiceSignal();
       _isDirty = false;
     }
 
@@ -257,12 +257,12 @@ namespace QuataRo.FlowCollector.Management.Applets
           // The service is looked up under the name "FLOWCOLLECTOR.standalone".
           if (ServiceInstallerAPI.ServiceStatus(string.Format("FLOWCOLLECTOR.{0}", "standalone")) == ServiceControllerStatus.Running)
           {
-            LinkTextBuilder.SetLinkText(lblSvcTip, Applets.NetflowServiceRunningAdvice);
+            LinkTextBuilder.SetLinkText(lblSvcTip, FlowCollector.Applets.NetflowServiceRunningAdvice);
             picInfo2.Image = ActionIcons.info;
           }
           else
           {
-            LinkTextBuilder.SetLinkText(lblSvcTip, Applets.NetflowServiceNotRunningAdvice);
+            LinkTextBuilder.SetLinkText(lblSvcTip, FlowCollector.Applets.NetflowServiceNotRunningAdvice);
             picInfo2.Image = ActionIcons.SmallWarning;
           }
     }
