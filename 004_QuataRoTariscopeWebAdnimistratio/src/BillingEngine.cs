@@ -33,6 +33,12 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
         private readonly ITracer Tracer;
         private readonly bool HasInMemoryCache;
 
+        /// <summary>
+        /// Without a distributed cache; Trace picks the recording tracer over the silent one.
+        /// </summary>
+        public BillingEngine(IDataAccessFactory DataAccessFactory, bool Trace)
+            : this(null, DataAccessFactory, Trace ? new Tracers.SimpleTracer() : new Tracers.EmptyTracer()) { }
+
         public BillingEngine(IDistributedCache Cache, IDataAccessFactory DataAccessFactory, ITracer Tracer)
         {
             this.Cache = Cache;
@@ -413,7 +419,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                     // Limits are only reversed for answered calls that were already rated with a
                     // positive cost. The caller side takes precedence: if FromAbonentID is set,
                     // the called abonent is never touched.
-                    if (Call.TarifSettingID > 0 && Call.Cost > 0 && Call.RecType != RecordTypeEnum.UnansweredCall)
+                    if (Call.TarifSettingID > 0 && Call.Cost > 0 && Call.RecType != RecordTypeEnum.NotAnswered)
                     {
                         if (Call.FromAbonentID != null)
                         {
@@ -539,11 +545,11 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                     // Unanswered and imported records are checked before direction and use their
                     // own rating. They get no ProviderID even when the direction is incoming or
                     // outgoing.
-                    if (Call.RecType == RecordTypeEnum.UnansweredCall)
+                    if (Call.RecType == RecordTypeEnum.NotAnswered)
                     {
                         result = await kernel.RateNotAswered();
                     }
-                    else if (Call.RecType == RecordTypeEnum.ImportedCall)
+                    else if (Call.RecType == RecordTypeEnum.Imported)
                     {
                         result = await kernel.RateImported();
                     }
@@ -643,7 +649,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                     result.CategoryID = tel.CategoryID;
                     result.CallType = tel.CallType;
                 }
-                else if (CallData.PrevDirection == CallDirection.External)
+                else if (CallData.PrevDirection == CallDirection.Transit)
                 {
                     var tel1 = await GetTelephone(Settings, IncomingProviderID, PrefixesData.FinalCLID, PBX);
                     var tel2 = await GetTelephone(Settings, OutgoingProviderID, PrefixesData.FinalDialnumber, PBX);
@@ -871,7 +877,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                         result.FromAbonentPlanID = from.PlanID;
                     }
                 }
-                else if (CallData.PrevDirection == CallDirection.External)
+                else if (CallData.PrevDirection == CallDirection.Transit)
                 {
                     var from = await DataAccessFactory.Instance().GetLineSettingsAsync(PBX.ID, Destinations.Originator, true);
                     var to = await DataAccessFactory.Instance().GetLineSettingsAsync(PBX.ID, Destinations.Terminator, true);
@@ -1010,7 +1016,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                 // A party counts as a trunk (outbound) endpoint when its identifier starts with
                 // "L" or "G". The four combinations of the two flags pick the direction: neither
                 // means Internal, terminator only means Outgoing, originator only means Incoming,
-                // and both mean External (transit).
+                // and both mean Transit.
                 var IsOriginatorOut = IsOutbound(Destinations.Originator);
                 var IsTerminatorOut = IsOutbound(Destinations.Terminator);
 
@@ -1062,12 +1068,12 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                     if (Destinations.OriginalDialnumber.StartsWith(PBX.LongDistanceCode + PBX.InternationalCode) ||
                        (Destinations.OriginalDialnumber.StartsWith("+") && !Destinations.OriginalDialnumber.StartsWith("+" + PBX.CountryCode)))
                     {
-                        result.CallType = EnumCallType.Foreign;
+                        result.CallType = EnumCallType.International;
                     }
                     else if (Destinations.OriginalDialnumber.StartsWith(PBX.LongDistanceCode) ||
                        (Destinations.OriginalDialnumber.StartsWith(PBX.CountryCode) && !Destinations.OriginalDialnumber.StartsWith(PBX.CountryCode + PBX.CountryCode)))
                     {
-                        result.CallType = EnumCallType.Abroad;
+                        result.CallType = EnumCallType.National;
                     }
                     else
                     {
@@ -1093,12 +1099,12 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                     if (Destinations.OriginalCLID.StartsWith(PBX.LongDistanceCode + PBX.InternationalCode) ||
                        (Destinations.OriginalCLID.StartsWith("+") && !Destinations.OriginalCLID.StartsWith("+" + PBX.CountryCode)))
                     {
-                        result.CallType = EnumCallType.Foreign;
+                        result.CallType = EnumCallType.International;
                     }
                     else if (Destinations.OriginalCLID.StartsWith(PBX.LongDistanceCode) ||
                        (Destinations.OriginalCLID.StartsWith(PBX.CountryCode) && !Destinations.OriginalCLID.StartsWith(PBX.CountryCode + PBX.CountryCode)))
                     {
-                        result.CallType = EnumCallType.Abroad;
+                        result.CallType = EnumCallType.National;
                     }
                     else
                     {
@@ -1109,7 +1115,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                 if (IsOriginatorOut && IsTerminatorOut)
                 {
                     result.CallType = EnumCallType.Transit;
-                    result.Direction = CallDirection.External;
+                    result.Direction = CallDirection.Transit;
                 }
 
                 // PrevDirection keeps the trunk-derived direction before the linked-PBX check
@@ -1121,7 +1127,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                 // exists and the call is Incoming or Outgoing. In every other case CallTypeTemp is
                 // reset to Unknown and ignored. When several line lookups ran, the last one wins
                 // the LinkedPBXID and the call type.
-                if (result.LinkedPBXID > 0 && result.Direction != CallDirection.External && result.Direction != CallDirection.Internal)
+                if (result.LinkedPBXID > 0 && result.Direction != CallDirection.Transit && result.Direction != CallDirection.Internal)
                 {
                     string NumberToSearch;
 

@@ -1,6 +1,7 @@
 using Microsoft.Data.SqlClient;
 
 using QuataRo.Shared.Components;
+using QuataRo.Shared.Components.DAL;
 
 using System;
 

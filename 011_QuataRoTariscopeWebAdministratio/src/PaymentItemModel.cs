@@ -2,6 +2,8 @@ using QuataRo.Tariscope.DAL;
 
 using System;
 
+namespace QuataRo.Tariscope.WebAdministration.Models;
+
 /// <summary>
 /// Provides with the interface for the payment
 /// </summary>

@@ -94,13 +94,11 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Management
 
 				if (RuntimeInformation.IsOSPlatform(OSPlatform.Windows))
 				{
-					// Date parts are not zero-padded, so 2024-1-11 and 2024-11-1 both yield
-					// "2024111"; names taken in the same second overwrite or collide.
-					f = $"{Args.Path}\\{(Args.IsFullbackup ? "full_tariscope_" : "diff_tariscope_")}{DateTime.Now.Year}{DateTime.Now.Month}{DateTime.Now.Day}{DateTime.Now.Hour}{DateTime.Now.Minute}{DateTime.Now.Second}.bak";
+					f = $"{Args.Path}\\{(Args.IsFullbackup ? "full_tariscope_" : "diff_tariscope_")}{DateTime.Now:yyyyMMddHHmmss}.bak";
 				}
 				else
 				{
-					f = $"{Args.Path}/{(Args.IsFullbackup ? "full_tariscope_" : "diff_tariscope_")}{DateTime.Now.Year}{DateTime.Now.Month}{DateTime.Now.Day}{DateTime.Now.Hour}{DateTime.Now.Minute}{DateTime.Now.Second}.bak";
+					f = $"{Args.Path}/{(Args.IsFullbackup ? "full_tariscope_" : "diff_tariscope_")}{DateTime.Now:yyyyMMddHHmmss}.bak";
 				}
 
 				// Subscribed before the BACKUP runs so server info messages reach BackupInProgress

@@ -27,7 +27,25 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Management
 
 		public void StartMove(string DatabaseName, string NewDestination)
 		{
-			
+			this.DatabaseName = DatabaseName;
+			this.NewDestination = NewDestination;
+			if (string.IsNullOrWhiteSpace(NewDestination) || !Directory.Exists(NewDestination))
+			{
+				MoveWrongDestination?.Invoke(this, new MoveEventArg(false, NewDestination));
+				return;
+			}
+			try
+			{
+				cn = TariscopeSettings.Connection.GetMasterConnection();
+			}
+			catch (Exception ex)
+			{
+				MoveError?.Invoke(this, new MoveEventArg(false, ex.Message));
+				return;
+			}
+			cn.InfoMessage += CnInfoMessage;
+			cmd = new SqlCommand("", cn) { CommandTimeout = 0 };
+			new System.Threading.Thread(StartProcess).Start();
 		}
 		#region Helperfunctions
 

@@ -102,7 +102,7 @@ Public Class DestinationsImportEngine
                     End Try
 
                     If (CategoryCode.Length > 0) AndAlso Not CategoriesCodes.TryGetValue (CategoryCode, PrntCategoryID) Then
-                        PrntCategoryID = CategoriesManager.Add (CategoryCode, String.Empty, CategoryType.Destinations)
+                        PrntCategoryID = CategoriesManager.Add (CategoryCode, String.Empty, CategoryType.Custom)
                         CategoriesCodes.Add (CategoryCode, PrntCategoryID)
                     End If
 

@@ -4,6 +4,8 @@ Public Enum ImportStatusType
     AddedRates = 100
     ElementsAdded = 101
     ElementsUpdated = 102
+    AddedExtensions = 103
+    AddedAuxIDs = 104
     Filename = 1000
     [Error] = 2000
     Exception = 2001

@@ -215,14 +215,14 @@ Public Class SubscribersImportEngine
                                     Try
                                         If recordData(SrcFieldConnectDate) Is Nothing OrElse recordData(SrcFieldConnectDate) = "" Then
                                             dnsContext.Save(New DN(Nothing) With {
-                                                .DN = dnValue,
+                                                .fc = dnValue,
                                                 .AbonentID = foundedAbonent.Id,
                                                 .Description = recordData(SrcFieldDNDescription),
                                                 .PbxId = currentPbxId
                                             })
                                         Else
                                             DNs.Instance(dbConnection).Save1(New DN(Nothing) With {
-                                                .DN = dnValue,
+                                                .fc = dnValue,
                                                 .AbonentID = foundedAbonent.Id,
                                                 .Description = recordData(SrcFieldDNDescription),
                                                 .PbxId = currentPbxId,
@@ -268,7 +268,7 @@ Public Class SubscribersImportEngine
                                 Try
                                     auxIDContext.Save(
                                     New AuxID(Nothing) With {
-                                        .AuxID = recordData(pair.Key),
+                                        .fb = recordData(pair.Key),
                                         .TelephoneType = recordData(SrcFieldTelephoneType),
                                         .AbonentID = foundedAbonent.Id,
                                         .PBXID = currentPbxId
@@ -364,7 +364,7 @@ Public Class SubscribersImportEngine
 
                             Try
                                 Dim credService = New AbonentCredits(dbConnection)
-                                credService.Add(foundedAbonent.Id, Nothing, CType(pair.Value, Decimal), RestrictType.Limit, String.Empty)
+                                credService.Add(foundedAbonent.Id, Nothing, CType(pair.Value, Decimal), RestrictType.Money, String.Empty)
                                 Continue For
 
                             Catch ex As Exception

@@ -58,7 +58,7 @@ Public Class SyncronizeConfiguration
     Public Property LDAPPassword As String = ""
     Public Property RootEntries As New List(Of String)
     Public Property SQLConnectionString As String = ""
-    Public Property TariscopeConnectionString As String = "Data Source=(local);Integrated Security=True;User ID=;Password=;Asynchronous Processing=True"
+    Public Property TariscopeConnectionString As String = "Data Source=(local);Integrated Security=True;User ID=;Password="
     Public Property SQLRootDepartment As Integer = 0
     Public Property SQLPlaneID As Integer = 0
     Public Property SQLUseDNPlanes As Boolean = False

@@ -474,7 +474,7 @@ Public Class SyncronizeEngine
         Dim usedAuxIds As New List(Of String)
         For Each ldapAuxID In ldapAuxIds
             ' Aux IDs are compared as exact strings.
-            If auxList.Any(Function(x) x.AuxID = ldapAuxID) Then
+            If auxList.Any(Function(x) x.fb = ldapAuxID) Then
                 ' Number is still present.
                 usedAuxIds.Add(ldapAuxID)
             Else
@@ -488,7 +488,7 @@ Public Class SyncronizeEngine
         ' The directory is authoritative: stored aux IDs not found there are deleted, and an empty
         ' list deletes all of them.
         For Each auxId In auxList
-            If Not usedAuxIds.Contains(auxId.AuxID) Then
+            If Not usedAuxIds.Contains(auxId.fb) Then
                 Logger.Debug((($"Remove aux id: {auxId}")))
                 _auxIdContext.Delete(auxId.ID)
             End If
@@ -522,8 +522,8 @@ Public Class SyncronizeEngine
         Next
 
         For Each number In dnList
-            If Not number.DN.IsLike("#*.#*.#*.#*") AndAlso Not usedNumbers.Contains(number.DN) Then
-                Logger.Debug((($"Remove number: {number.DN}")))
+            If Not number.fc.IsLike("#*.#*.#*.#*") AndAlso Not usedNumbers.Contains(number.fc) Then
+                Logger.Debug((($"Remove number: {number.fc}")))
                 _dnContext.Delete(number.ID)
             End If
 

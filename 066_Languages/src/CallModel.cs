@@ -27,7 +27,7 @@ public class CallModel
     /// <summary>
     /// Records count as successful unless the script sets another type.
     /// </summary>
-    public RecordTypeEnum RecordType { get; set; } = RecordTypeEnum.Successful;
+    public RecordTypeEnum RecordType { get; set; } = RecordTypeEnum.Regular;
 
     /// <summary>
     /// Text fields start empty rather than null.

@@ -343,7 +343,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 				cmd.Parameters["@line"].Value = Line;
 				cmd.Parameters["@isoutgoing"].Value = IsOutgoing ? 1 : 0;
 				cmd.Parameters["@accesscode"].Value = "";
-				cmd.Parameters["@calltype"].Value = EnumCallType.CallType_Unknown;
+				cmd.Parameters["@calltype"].Value = EnumCallType.Unknown;
 				cmd.Parameters["@providerid"].Value = 1;
 				cmd.Parameters["@providerid2"].Value = DBNull.Value;
 				cmd.Parameters["@linkedpbx"].Value = DBNull.Value;

@@ -2,7 +2,6 @@ using System;
 using System.Data.Common;
 using Microsoft.Data.SqlClient;
 using QuataRo.Tariscope.Common;
-using QuataRo.Tariscope.WebAdministration.Services.Common;
 using QuataRo.Tariscope.WebAdnimistration.CallBilling.Enums;
 using QuataRo.Tariscope.WebAdnimistration.CallBilling.Extensions;
 using QuataRo.Tariscope.WebAdnimistration.CallBilling.Interfaces;

@@ -7,7 +7,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Models
     /// </summary>
     public class LineSettings
     {
-        public EnumCallType CallType = EnumCallType.None;
+        public EnumCallType CallType = EnumCallType.Unknown;
         public string AccessCode;
         public int? ProviderID;
         public int? ProviderID2;

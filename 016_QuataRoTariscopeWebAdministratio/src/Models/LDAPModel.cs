@@ -46,7 +46,7 @@ namespace QuataRo.Tariscope.WebAdministration.LDAP.Models
                     if (attr.Count > 0)
                         foreach (var a in attr)
                         {
-                            profile.Mapping.Add(new MappingItem(SyncDatabaseField.AdditionalInfo, a));
+                            profile.Mapping.Add(new MappingItem(SyncDatabaseField.Other, a));
                         }
                 }
             }            
@@ -61,32 +61,32 @@ namespace QuataRo.Tariscope.WebAdministration.LDAP.Models
         {
             var result = new List<MappingItem>()
             {
-                new MappingItem(SyncDatabaseField.Department, "container,organizationalUnit"),
+                new MappingItem(SyncDatabaseField.DepartmentToken, "container,organizationalUnit"),
                 new MappingItem(SyncDatabaseField.DepartmentName, "ou"),
-                new MappingItem(SyncDatabaseField.Name, "cn"),
-                new MappingItem(SyncDatabaseField.PostalCode, "postalCode"),
+                new MappingItem(SyncDatabaseField.AbonentName, "cn"),
+                new MappingItem(SyncDatabaseField.ZipCode, "postalCode"),
                 new MappingItem(SyncDatabaseField.City, "l"),
-                new MappingItem(SyncDatabaseField.Address, "streetAddress"),
-                new MappingItem(SyncDatabaseField.Office, "physicalDeliveryOfficeName"),
+                new MappingItem(SyncDatabaseField.Street, "streetAddress"),
+                new MappingItem(SyncDatabaseField.Flat, "physicalDeliveryOfficeName"),
                 new MappingItem(SyncDatabaseField.Email, "mail"),
-                new MappingItem(SyncDatabaseField.CreationDate, "whenCreated"),
-                new MappingItem(SyncDatabaseField.ExpirationDate, "accountExpires"),
+                new MappingItem(SyncDatabaseField.CreateDate, "whenCreated"),
+                new MappingItem(SyncDatabaseField.DisconnectDate, "accountExpires"),
                 new MappingItem(SyncDatabaseField.IPAddress, "networkAddress,msRADIUSFramedIPAddress"),
                 new MappingItem(SyncDatabaseField.Description, "description"),
                 new MappingItem(SyncDatabaseField.Info, "info"),
-                new MappingItem(SyncDatabaseField.Manager, "managedBy"),
-                new MappingItem(SyncDatabaseField.EmployeeNumber, "employeeNumber"),
-                new MappingItem(SyncDatabaseField.CustomField1, "extensionAttribute1"),
-                new MappingItem(SyncDatabaseField.CustomField2, "extensionAttribute2"),
-                new MappingItem(SyncDatabaseField.Phone, "telephoneNumber"),
-                new MappingItem(SyncDatabaseField.MobilePhone, "mobile"),
-                new MappingItem(SyncDatabaseField.HomePhone, "homePhone"),
-                new MappingItem(SyncDatabaseField.IPPhone, "ipPhone"),
-                new MappingItem(SyncDatabaseField.AllPhones, "*Phone,mobile,telephoneNumber"),
-                new MappingItem(SyncDatabaseField.AdditionalInfo, "givenName"),
-                new MappingItem(SyncDatabaseField.AdditionalInfo, "sn"),
-                new MappingItem(SyncDatabaseField.AdditionalInfo, "department"),
-                new MappingItem(SyncDatabaseField.AdditionalInfo, "Name"),
+                new MappingItem(SyncDatabaseField.ManagedBy, "managedBy"),
+                new MappingItem(SyncDatabaseField.employeeNumber, "employeeNumber"),
+                new MappingItem(SyncDatabaseField.AuxiliaryId, "extensionAttribute1"),
+                new MappingItem(SyncDatabaseField.AuxiliaryId, "extensionAttribute2"),
+                new MappingItem(SyncDatabaseField.TelephoneNumber, "telephoneNumber"),
+                new MappingItem(SyncDatabaseField.MobileNumber, "mobile"),
+                new MappingItem(SyncDatabaseField.HomeNumber, "homePhone"),
+                new MappingItem(SyncDatabaseField.IPNumber, "ipPhone"),
+                new MappingItem(SyncDatabaseField.OtherNumber, "*Phone,mobile,telephoneNumber"),
+                new MappingItem(SyncDatabaseField.Other, "givenName"),
+                new MappingItem(SyncDatabaseField.Other, "sn"),
+                new MappingItem(SyncDatabaseField.Other, "department"),
+                new MappingItem(SyncDatabaseField.Other, "Name"),
             };
 
             // The extra attributes come last, so the count compared in the constructor includes
@@ -96,7 +96,7 @@ namespace QuataRo.Tariscope.WebAdministration.LDAP.Models
             if (attr.Count > 0)
                 foreach (var a in attr)
                 {
-                    result.Add(new MappingItem(SyncDatabaseField.AdditionalInfo, a));
+                    result.Add(new MappingItem(SyncDatabaseField.Other, a));
                 }
             return result;
         }

@@ -1,4 +1,3 @@
-using QuataRo.Shared.View;
 
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Models.Providers;
 

@@ -1,5 +1,4 @@
 using Microsoft.Data.SqlClient;
-using QuataRo.Shared.View.Config;
 using QuataRo.Tariscope.Common;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Settings;

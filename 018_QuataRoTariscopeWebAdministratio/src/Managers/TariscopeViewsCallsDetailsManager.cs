@@ -26,7 +26,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
 				{
 					var pbx = ParsersFactory.GetParser(await GetPbxID(CallID, cn), TariscopeSettings.Connection.ConnectionString);
 
-					tableName = pbx.CustomCommand("GETDETAILSTABLENAME").ToString();
+					tableName = pbx.CustomCommand(new[] { "GETDETAILSTABLENAME" }).ToString();
 				}
 			}
 			catch { }

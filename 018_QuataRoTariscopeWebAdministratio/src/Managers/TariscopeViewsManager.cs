@@ -11,6 +11,7 @@ using Microsoft.AspNetCore.Http;
 using Microsoft.Data.SqlClient;
 using Newtonsoft.Json;
 using QuataRo.Shared.Components;
+using QuataRo.Shared.Components.DAL;
 using QuataRo.Shared.Extensions;
 using QuataRo.Shared.Logger;
 using QuataRo.Tariscope.Common;
@@ -843,7 +844,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                             if (listDevices.Count == 0 || listDevices.Contains(dn.PbxId))
                             {
                                 list.Add(new Tuple<int, string, string>(dn.ID, string.IsNullOrWhiteSpace(abonent.FullName) ?
-                                    string.Join(" ", abonent.FirstName, abonent.SecondName, abonent.LastName) : abonent.FullName, dn.DN));
+                                    string.Join(" ", abonent.FirstName, abonent.SecondName, abonent.LastName) : abonent.FullName, dn.fc));
                             }
                         }
                     }
@@ -972,7 +973,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                                     routing.Routes.Add(new RouteModel
                                     {
                                         ID = route.ID,
-                                        Route = route.Route,
+                                        Route = route.fd,
                                         Template = route.ItemTemplate,
                                         Trunks = new List<TrunkModel>(),
                                         Description = route.Name
@@ -982,7 +983,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                                     {
                                         try
                                         {
-                                            routing.Routes.First(x => x.Route == trunk.Route).Trunks.Add(new TrunkModel
+                                            routing.Routes.First(x => x.Route == trunk.fd).Trunks.Add(new TrunkModel
                                             {
                                                 ID = trunk.ID,
                                                 Trunk = trunk.Trunk,
@@ -1496,7 +1497,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                 }
                 catch (Exception)
                 {
-                    Properties.SetProperty(cn, WEB_VIEW_HISTORY_SIZE, "5");
+                    Properties.SetProperty(cn, WEB_VIEW_HISTORY_SIZE, "5", WEB_VIEW_HISTORY_SIZE);
                     return 5;
                 }
             }
@@ -1638,7 +1639,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                 Sorting = new List<ViewFieldModel>(),
                 Grouping = new List<ViewFieldModel>()
             };
-            bool hasAggregation = gw.Fields.Any(x => x.GetGroupFunction() == GroupFunction.COUNT);
+            bool hasAggregation = gw.Fields.Any(x => x.GetGroupFunction() == GroupFunction.Count);
             foreach (var field in gw.Fields)
             {
                 model.Fields.Add(field.FullName, new ViewFieldModel()
@@ -1664,7 +1665,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                 }
                 if (hasAggregation)
                 {
-                    if (field.GetGroupFunction() != GroupFunction.NONE)
+                    if (field.GetGroupFunction() != GroupFunction.Default)
                     {
                         if (field.Visible || field.AlwaysInclude)
                         {
@@ -1716,7 +1717,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                     if (field != null)
                     {
                         field.IsSortedBy = true;
-                        field.SortDirection = item.Value ? SortDirection.Up : SortDirection.Down;
+                        field.SortDirection = item.Value ? SortDirection.Asc : SortDirection.Desc;
                         gw.SortedFieldNames.Add(field.FullName);
                     }
                 }
@@ -1724,7 +1725,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
 
             if (Grouping != null)
             {
-                gw.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.NONE));
+                gw.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.Default));
 
                 foreach (var item in Grouping)
                 {
@@ -1774,13 +1775,13 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                 {
                     if (field.IsSortedBy)
                     {
-                        model.RowsSort.Add(field.FullName, field.SortDirection == SortDirection.Up);
+                        model.RowsSort.Add(field.FullName, field.SortDirection == SortDirection.Asc);
                     }
                 }
             }
 
             model.RowsGroup = new Dictionary<string, string>();
-            if (gw.Fields.Any(x => x.GroupFunction == GroupFunction.COUNT))
+            if (gw.Fields.Any(x => x.GroupFunction == GroupFunction.Count))
             {
                 foreach (var field in gw.Fields)
                 {
@@ -1829,7 +1830,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                     if (field != null)
                     {
                         field.IsSortedBy = true;
-                        field.SortDirection = item.Value ? SortDirection.Up : SortDirection.Down;
+                        field.SortDirection = item.Value ? SortDirection.Asc : SortDirection.Desc;
                         gw.SortedFieldNames.Add(field.FullName);
                     }
                 }
@@ -1837,7 +1838,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
 
             if (Grouping != null)
             {
-                gw.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.NONE));
+                gw.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.Default));
 
                 foreach (var item in Grouping)
                 {

@@ -1,10 +1,9 @@
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Models;
 using QuataRo.Shared.Logger;
 
-using QuataRo.Tariscope.WebAdministration.TariscopeViews.ExportToExcel;
-using QuataRo.Tariscope.WebAdministration.TariscopeViews.ExportToExcel.Models;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Resources;
 using QuataRo.Tariscope.WebAdministration.Models;
+using ViewTypeModel = QuataRo.Tariscope.WebAdministration.TariscopeViews.Models.ViewTypeModel;
 using System;
 using System.Collections.Generic;
 using System.Data;

@@ -16,15 +16,15 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Models
         public SortDirection SortedDirection { get; set; }
         public GroupFunction Grouping { get; set; }
         /// <summary>
-        /// Setting true does nothing; only false clears grouping, to NonGroup.
+        /// Setting true does nothing; only false clears grouping, to Default.
         /// </summary>
         public bool GroupedBy
         {
-            get => Grouping == GroupFunction.Group;
+            get => Grouping == GroupFunction.Grouped;
             set
             {
                 if (!value)
-                    Grouping = GroupFunction.NonGroup;
+                    Grouping = GroupFunction.Default;
             }
         }
         /// <summary>

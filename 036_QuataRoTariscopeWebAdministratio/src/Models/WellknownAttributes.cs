@@ -17,6 +17,10 @@ namespace QuataRo.Tariscope.WebAdministration.License.Models
 		public static string ComputerID = "ComputerID";
 		public static string Comment = "Comment";
 		public static string Edition = "edition";
+		/// <summary>The key element that holds the end of validity (ApplicationKey.ValidTo).</summary>
+		public static string ValidTo = "ValidTo";
+		/// <summary>Not a key element: the name under which the computed expiry date (trial end or ValidTo, whichever is earlier) is asked for.</summary>
+		public static string ExpireDate = "ExpireDate";
         public static string UploadAddress = "http://activation.example/activation/tariscope.php";
         public static string DownloadAddress = "http://activation.example/activation/ars/{0}.key";
 	}

@@ -192,12 +192,12 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                 if (int.TryParse(country.Value.Code[0].ToString(), out int _priority))
                 {
                     CountryID = controler.AddCode(
-                        parent: _priority,
-                        name: country.Value.Names["en-US"],
-                        code: country.Value.Code,
-                        from: country.Value.From,
-                        to: country.Value.To,
-                        mcc_cod: null
+                        ParentID: _priority,
+                        Name: country.Value.Names["en-US"],
+                        Code: country.Value.Code,
+                        FromDate: country.Value.From,
+                        ToDate: country.Value.To,
+                        Area: null
                     );
                     if (CountryID != 0)
                     {
@@ -228,12 +228,12 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                 // name.
                 string _cityName = this.Settings.IncludeCountryNamesInCode ? $"{_city.Names["en-US"]} ({country.Value.Names["en-US"]})" : _city.Names["en-US"];
                 int cityID = controler.AddCode(
-                   parent: _parentID,
-                   name: _cityName,
-                   code: _city.Code,
-                   from: _city.From,
-                   to: _city.To,
-                   mcc_cod: null
+                   ParentID: _parentID,
+                   Name: _cityName,
+                   Code: _city.Code,
+                   FromDate: _city.From,
+                   ToDate: _city.To,
+                   Area: null
                 );
                 // Language strings are written only when the code was created.
                 if (cityID > 0)
@@ -264,12 +264,12 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                         foreach (CodeModel _prov in _providerGroup)
                         {
                             int _providerCoreID = controler.AddCode(
-                                parent: _mobileOperatorGroup,
-                                name: this.Settings.IncludeCountryNamesInCode ? $"{_prov.Names["en-US"]} ({country.Value.Names["en-US"]})" : _prov.Names["en-US"],
-                                code: _prov.Code,
-                                from: country.Value.From,
-                                to: country.Value.To,
-                                mcc_cod: null
+                                ParentID: _mobileOperatorGroup,
+                                Name: this.Settings.IncludeCountryNamesInCode ? $"{_prov.Names["en-US"]} ({country.Value.Names["en-US"]})" : _prov.Names["en-US"],
+                                Code: _prov.Code,
+                                FromDate: country.Value.From,
+                                ToDate: country.Value.To,
+                                Area: null
                             );
                             if (_providerCoreID != 0)
                             {
@@ -299,17 +299,17 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
 
             if (ProviderHeadID == 0)
             {
-                // The first code digit is stored as mcc_cod for the head; a non-digit first
+                // The first code digit is stored as the Area of the head; a non-digit first
                 // character leaves no head created.
                 if (int.TryParse(country.Value.Code[0].ToString(), out int _priority))
                 {
                     ProviderHeadID = controler.AddCode(
-                        parent: CountryID,
-                        name: Resource.MobileProvidersEn,
-                        code: $"kp{DateTime.Now.Ticks}",
-                        from: country.Value.From,
-                        to: country.Value.To,
-                        mcc_cod: _priority
+                        ParentID: CountryID,
+                        Name: Resource.MobileProvidersEn,
+                        Code: $"kp{DateTime.Now.Ticks}",
+                        FromDate: country.Value.From,
+                        ToDate: country.Value.To,
+                        Area: _priority
                     );
                     if (ProviderHeadID != 0)
                     {
@@ -332,12 +332,12 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
 
                 // A new group head is added on every run, with no lookup for an existing one.
                 ProviderGroupID = controler.AddCode(
-                    parent: ProviderHeadID,
-                    name: this.Settings.IncludeCountryNamesInCode ? $"{HeadName} ({country.Value.Names["en-US"]})" : HeadName,
-                    code: $"kp{DateTime.Now.Ticks}",
-                    from: country.Value.From,
-                    to: country.Value.To,
-                    mcc_cod: _priority
+                    ParentID: ProviderHeadID,
+                    Name: this.Settings.IncludeCountryNamesInCode ? $"{HeadName} ({country.Value.Names["en-US"]})" : HeadName,
+                    Code: $"kp{DateTime.Now.Ticks}",
+                    FromDate: country.Value.From,
+                    ToDate: country.Value.To,
+                    Area: _priority
                 );
 
                 if (ProviderGroupID != 0)
@@ -352,9 +352,9 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
         private int ScalarQuery(SqlConnection cn, string Query, params string[] stringParams)
         {
             var _command = MSSQL.NewQuery(
-                connection: cn,
-                query: Query,
-                commandTimeout: 30
+                cn: cn,
+                Text: Query,
+                CommandTimeout: 30
             );
 
             for (int i = 0; i < stringParams.Length; i++)

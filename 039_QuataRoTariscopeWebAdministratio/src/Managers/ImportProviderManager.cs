@@ -8,6 +8,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading;
+using IPNetwork = QuataRo.Tariscope.WebAdministration.TelephoneCodes.Models.Wrappers.IPNetwork;
+using Tarif = QuataRo.Tariscope.WebAdministration.TelephoneCodes.Models.Wrappers.Tarif;
 
 namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
 {
@@ -161,7 +163,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             {
                 QuataRo.Tariscope.DAL.Category found = DALcategories.FirstOrDefault(x => { return x.Name == category.Body.Name && x.Description == category.Body.Description; });
 
-                IDsBuffer.Add(category.ID, found == null ? controler.Add(category.Body.Name, category.Body.Description, CategoryType.Telephone) : found.ID);
+                IDsBuffer.Add(category.ID, found == null ? controler.Add(category.Body.Name, category.Body.Description, CategoryType.Custom) : found.ID);
             }
         }
 

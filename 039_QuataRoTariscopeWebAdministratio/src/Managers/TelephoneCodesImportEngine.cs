@@ -183,7 +183,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                                     categoryId = categoriesList.FirstOrDefault(x => x.Value == code.Category).Key;
                                 else if (!string.IsNullOrWhiteSpace(code.Category))
                                 {
-                                    categoryId = categories.Add(code.Category);
+                                    categoryId = categories.Add(code.Category, string.Empty, CategoryType.Custom);
                                     categoriesList.Add(categoryId, code.Category);
                                     NewCategories++;
                                 }
@@ -299,7 +299,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                     }
                 }
 
-                Completed?.Invoke(new TelephoneCodesImportCompleteEventArgs(isSuccess: true, NewCodes, NewCategories, NewRates, ""));
+                Completed?.Invoke(new TelephoneCodesImportCompleteEventArgs(IsSuccess: true, NewCodes, NewCategories, NewRates, ""));
             }
             catch (Exception ex)
             {

@@ -50,28 +50,28 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             switch (type)
             {
                 case "xls":
-                    FileType = modImportHelpers.ImportFileType.XLS;
+                    FileType = modImportHelpers.ImportFileType.Excel;
                     break;
                 case "xlsx":
-                    FileType = modImportHelpers.ImportFileType.XLSX;
+                    FileType = modImportHelpers.ImportFileType.Excel2007;
                     break;
                 case "mdb":
-                    FileType = modImportHelpers.ImportFileType.MDB;
+                    FileType = modImportHelpers.ImportFileType.Access;
                     break;
                 case "accdb":
-                    FileType = modImportHelpers.ImportFileType.ACCDB;
+                    FileType = modImportHelpers.ImportFileType.Access2007;
                     break;
                 case "csv":
-                    FileType = modImportHelpers.ImportFileType.CSV;
+                    FileType = modImportHelpers.ImportFileType.CSVText;
                     break;
                 case "txt":
-                    FileType = modImportHelpers.ImportFileType.TXT;
+                    FileType = modImportHelpers.ImportFileType.TabText;
                     break;
                 case "dbf":
                     FileType = modImportHelpers.ImportFileType.DBF;
                     break;
                 default:
-                    FileType = modImportHelpers.ImportFileType.Invalid;
+                    FileType = modImportHelpers.ImportFileType.None;
                     break;
             }
         }
@@ -90,7 +90,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             Table = table;
             // Only the first 5 rows are loaded for the preview. Row 0 of the result holds the
             // headers.
-            return modImportHelpers.GetDataTable(FileType, FilePath, Table, maxrows: 5).DataTableToArray();
+            return modImportHelpers.GetDataTable(FileType, FilePath, Table, MaxRecords: 5).DataTableToArray();
         }
 
         /// <summary>
@@ -220,7 +220,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             engine.FilePath = FilePath;
             engine.ImportOnlyCodes = ImportOnlyCodes;
             engine.UpdateCodes = UpdateCodes;
-            engine.ImportTable = modImportHelpers.GetDataTable(FileType, FilePath, Table);
+            engine.ImportTable = modImportHelpers.GetDataTable(FileType, FilePath, Table, 0);
             engine.Processing += Engine_Processing;
             engine.Completed += Engine_Completed;
             engine.Start();

@@ -34,38 +34,38 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
 
             // Stays unrestricted when the item's type or the current status calls for no change,
             // and the script is still queued with that action type.
-            RestrictStatus action = RestrictStatus.RESTRICT_STATUS_UNRESTRICTED;
+            RestrictStatus action = RestrictStatus.NotRestricted;
 
             Logger.Debug("Need to restrict/unrestrict subscriber: {0}", AbonentItem.ID);
 
-            if (itm.RestrictType == RestrictQueueItemType.RESTRICT_ABONENT_DEBTOR_MONTH)
+            if (itm.RestrictType == RestrictQueueItemType.RestrictSubscriber)
             {
                 // Only an unrestricted subscriber is moved to waiting restriction, so a repeated
                 // month item leaves an already waiting or restricted record alone.
-                if (AbonentCreditItem.RestrictStatus == RestrictStatus.RESTRICT_STATUS_UNRESTRICTED)
+                if (AbonentCreditItem.RestrictStatus == RestrictStatus.NotRestricted)
                 {
                     Logger.Info($"Subscriber {AbonentItem.ID}:{AbonentItem.AbonentName} has reached limits.");
                     Limiting.Instance(cn).SetAbonentRestrictionStatus(
                                                         AbonentItem.ID,
                                                         AbonentCreditItem.CategoryID,
-                                                        RestrictStatus.RESTRICT_STATUS_WAITING_RESTRICTION);
+                                                        RestrictStatus.QueueRestrict);
 
-                    action = RestrictStatus.RESTRICT_STATUS_WAITING_RESTRICTION;
+                    action = RestrictStatus.QueueRestrict;
                 }
             }
-            else if (itm.RestrictType == RestrictQueueItemType.RESTRICT_ABONENT_DEBTOR_BALANCE)
+            else if (itm.RestrictType == RestrictQueueItemType.UnrestrictSubscriber)
             {
                 // Only a restricted subscriber is moved to waiting unrestriction; any other status
                 // leaves the action unrestricted.
-                if (AbonentCreditItem.RestrictStatus == RestrictStatus.RESTRICT_STATUS_RESTRICTED)
+                if (AbonentCreditItem.RestrictStatus == RestrictStatus.Restricted)
                 {
                     Logger.Info($"Subscriber {AbonentItem.ID}:{AbonentItem.AbonentName} queued to unrestrict.");
                     Limiting.Instance(cn).SetAbonentRestrictionStatus(
                                                         AbonentItem.ID,
                                                         AbonentCreditItem.CategoryID,
-                                                        RestrictStatus.RESTRICT_STATUS_WAITING_UNRESTRICTION);
+                                                        RestrictStatus.QueueUnrestrict);
 
-                    action = RestrictStatus.RESTRICT_STATUS_WAITING_UNRESTRICTION;
+                    action = RestrictStatus.QueueUnrestrict;
                 }
             }
 
@@ -88,25 +88,25 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
                 {
                     // Maps the script's outcome and the requested action to the status stored once
                     // the script has run; any other pairing stores unrestricted.
-                    RestrictStatus resultLimitStatus = RestrictStatus.RESTRICT_STATUS_UNRESTRICTED;
+                    RestrictStatus resultLimitStatus = RestrictStatus.NotRestricted;
 
-                    if (actionParameters.Result == MediationActionResult.EXEC_SUCCESSFUL &&
-                        actionParameters.ActionType == RestrictStatus.RESTRICT_STATUS_WAITING_RESTRICTION)
+                    if (actionParameters.Result == MediationActionResult.Success &&
+                        actionParameters.ActionType == RestrictStatus.QueueRestrict)
                     {
-                        resultLimitStatus = RestrictStatus.RESTRICT_STATUS_UNRESTRICTED;
+                        resultLimitStatus = RestrictStatus.NotRestricted;
                     }
-                    else if (actionParameters.Result == MediationActionResult.EXEC_SUCCESSFUL &&
-                            actionParameters.ActionType == RestrictStatus.RESTRICT_STATUS_WAITING_UNRESTRICTION)
+                    else if (actionParameters.Result == MediationActionResult.Success &&
+                            actionParameters.ActionType == RestrictStatus.QueueUnrestrict)
                     {
-                        resultLimitStatus = RestrictStatus.RESTRICT_STATUS_RESTRICTED;
+                        resultLimitStatus = RestrictStatus.Restricted;
                     }
-                    else if (actionParameters.ActionType == RestrictStatus.RESTRICT_STATUS_WAITING_RESTRICTION)
+                    else if (actionParameters.ActionType == RestrictStatus.QueueRestrict)
                     {
-                        resultLimitStatus = RestrictStatus.RESTRICT_STATUS_RESTRICTED;
+                        resultLimitStatus = RestrictStatus.Restricted;
                     }
-                    else if (actionParameters.ActionType == RestrictStatus.RESTRICT_STATUS_WAITING_UNRESTRICTION)
+                    else if (actionParameters.ActionType == RestrictStatus.QueueUnrestrict)
                     {
-                        resultLimitStatus = RestrictStatus.RESTRICT_STATUS_UNRESTRICTED;
+                        resultLimitStatus = RestrictStatus.NotRestricted;
                     }
 
                     // The callback opens its own connection because it runs after the script

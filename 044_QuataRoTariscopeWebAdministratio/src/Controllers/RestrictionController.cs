@@ -45,8 +45,8 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
                 {
                     switch (item.RestrictType)
                     {
-                        case RestrictQueueItemType.RESTRICT_LINE_THR_UNDER:
-                        case RestrictQueueItemType.RESTRICT_LINE_THR_OVER:
+                        case RestrictQueueItemType.UnrestrictLine:
+                        case RestrictQueueItemType.RestrictLine:
                             {
                                 var lineLimiting = new LineLimitingController(_configuration, _observer);
                                 using (SqlConnection cn = MSSQL.GetNewConnection(_observer.ConnectionString))
@@ -55,20 +55,20 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
                                 }
                                 break;
                             }
-                        case RestrictQueueItemType.RESTRICT_ABONENT_DEBTOR_MONTH:
-                        case RestrictQueueItemType.RESTRICT_ABONENT_DEBTOR_BALANCE:
+                        case RestrictQueueItemType.RestrictSubscriber:
+                        case RestrictQueueItemType.UnrestrictSubscriber:
                             {
-                                var abonentLimiting = new AbonentLimitingController(_configuration, _observer);
+                                var abonentLimiting = new LineLimitingController(_configuration, _observer);
 
                                 using (SqlConnection cn = MSSQL.GetNewConnection(_observer.ConnectionString))
                                 {
-                                    abonentLimiting.ProcessLimitingSubscriber(cn, item);
+                                    abonentLimiting.ProcessLimitingLine(cn, item);
                                 }
 
                                 break;
                             }
-                        case RestrictQueueItemType.RESTRICT_DEPARTMENT_DEBTOR_MONTH:
-                        case RestrictQueueItemType.RESTRICT_DEPARTMENT_DEBTOR_BALANCE:
+                        case RestrictQueueItemType.RestrictDepartment:
+                        case RestrictQueueItemType.UnrestrictDepartment:
                             {
                                 var groupLimiting = new GroupLimitingController(_configuration, _observer);
 
@@ -125,7 +125,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
                     {
                         // A balance-type item makes the subscriber controller move restricted
                         // subscribers to waiting unrestriction.
-                        limiting.AddQueue(_configuration.EquipmentId, actionSubscr.ID, RestrictQueueItemType.RESTRICT_ABONENT_DEBTOR_BALANCE);
+                        limiting.AddQueue(_configuration.EquipmentId, actionSubscr.ID, RestrictQueueItemType.UnrestrictSubscriber);
                     }
 
                     // load limited
@@ -133,7 +133,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
 
                     foreach (var action in restrictedGroups)
                     {
-                        limiting.AddQueue(_configuration.EquipmentId, action.ID, RestrictQueueItemType.RESTRICT_DEPARTMENT_DEBTOR_BALANCE);
+                        limiting.AddQueue(_configuration.EquipmentId, action.ID, RestrictQueueItemType.UnrestrictDepartment);
                     }
                 }
             }
@@ -153,16 +153,16 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
             while (DateToIncrement < DateTime.Now)
                 switch (IncrementPeriod)
                 {
-                    case AutoCreatePeriod.DAILY:
+                    case AutoCreatePeriod.EveryDay:
                         DateToIncrement = DateToIncrement.AddDays(1);
                         break;
-                    case AutoCreatePeriod.MONTHLY:
+                    case AutoCreatePeriod.EveryMonth:
                         DateToIncrement = DateToIncrement.AddMonths(1);
                         break;
-                    case AutoCreatePeriod.WEEKLY:
+                    case AutoCreatePeriod.EveryWeek:
                         DateToIncrement = DateToIncrement.AddDays(7);
                         break;
-                    case AutoCreatePeriod.YEARLY:
+                    case AutoCreatePeriod.EveryYear:
                         DateToIncrement = DateToIncrement.AddYears(1);
                         break;
                     default:

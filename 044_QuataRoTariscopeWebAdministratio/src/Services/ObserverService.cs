@@ -3,7 +3,6 @@ using Microsoft.Data.SqlClient;
 using Microsoft.Extensions.Hosting;
 using Newtonsoft.Json;
 using QuataRo.Shared.DataSources;
-using QuataRo.Shared.Extensions.Generic;
 using QuataRo.Shared.Logger;
 using QuataRo.Tariscope.Common;
 using QuataRo.Tariscope.DAL;
@@ -192,16 +191,16 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
         {
             switch (Configuration.NewFilePeriod)
             {
-                case AutoCreatePeriod.None:
+                case AutoCreatePeriod.DontCreate:
                     return string.Empty;
 
-                case AutoCreatePeriod.Day:
+                case AutoCreatePeriod.EveryDay:
                     return DateTime.Now.ToString("yyyyMMdd");
 
                 // The suffix is the four-digit year followed by a two-digit week number, with
                 // weeks starting on Monday and week 1 containing January 1. For example, 5 January
                 // 2024 gives "202401".
-                case AutoCreatePeriod.Week:
+                case AutoCreatePeriod.EveryWeek:
                     string year = DateTime.Now.ToString("yyyy");
                     int weekNumber = System.Globalization.DateTimeFormatInfo.CurrentInfo.Calendar.GetWeekOfYear(
                                                         DateTime.Now,
@@ -211,10 +210,10 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                     // late-December days can land in week 53 of the current year.
                     return year + weekNumber.ToString("00");
 
-                case AutoCreatePeriod.Month:
+                case AutoCreatePeriod.EveryMonth:
                     return DateTime.Now.ToString("yyyyMM");
 
-                case AutoCreatePeriod.Year:
+                case AutoCreatePeriod.EveryYear:
                     return DateTime.Now.ToString("yyyy");
 
                 default:
@@ -247,7 +246,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
         {
             switch (Error)
             {
-                case ErrorType.MethodNotFound:
+                case ErrorType.NotImplemented:
                     Logger.Error("Server method not implemented. Entry point: " + EntryPoint);
                     break;
 
@@ -255,7 +254,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                     Logger.Error("Invalid Tariscope license. Entry point: " + EntryPoint);
                     break;
 
-                case ErrorType.ObserverNotRegistered:
+                case ErrorType.NotRegistered:
                     Logger.Error("Observer not registered. Entry point: " + EntryPoint + ". Try to register again");
                     await RegisterOnServer();
                     if (IsRemote)
@@ -264,7 +263,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                     }
                     break;
 
-                case ErrorType.ObserverConfigNotFound:
+                case ErrorType.ConfigurationNotFound:
                     Logger.Error("Observer configuration not found on server. Entry point: " + EntryPoint);
                     break;
             }
@@ -404,7 +403,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                         await ErrorHandler(response.Error, "config");
                         return;
 
-                    case ConfigurationResponse.ResultOneofCase.Success:
+                    case ConfigurationResponse.ResultOneofCase.Config:
                         break;
 
                     default:
@@ -433,7 +432,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                 Logger.Info("Try to init a parser");
                 try
                 {
-                    using (var connection = MSSQL.GetConnection(ConnectionString))
+                    using (var connection = MSSQL.GetNewConnection(ConnectionString))
                     {
                         var pbx = PBXs.Instance(connection).Details(Configuration.EquipmentId);
                         Logger.Status(pbx == null ? "Equipment not found in database" : "Parser type: " + pbx.PBXType);
@@ -798,7 +797,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
             {
                 // NewFilePeriod None turns raw archiving off completely; it does not mean writing
                 // to a single file.
-                if (Configuration.NewFilePeriod != AutoCreatePeriod.None)
+                if (Configuration.NewFilePeriod != AutoCreatePeriod.DontCreate)
                 {
                     lock (LockWriteCdr)
                     {
@@ -862,7 +861,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
             try
             {
                 //simple connection check
-                using (var connection = MSSQL.GetConnection(this.ConnectionString))
+                using (var connection = MSSQL.GetNewConnection(this.ConnectionString))
                 {
                     //database connection ok
                     if (!this.IsDatabaseAvailable)
@@ -962,19 +961,19 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                 //calculate next autoconnect
                 switch (Configuration.SubscribersAutoConnectPeriod)
                 {
-                    case AutoCreatePeriod.Day:
+                    case AutoCreatePeriod.EveryDay:
                         Configuration.NextSubscribersAutoConnect = Configuration.NextSubscribersAutoConnect.AddDays(1);
                         break;
 
-                    case AutoCreatePeriod.Week:
+                    case AutoCreatePeriod.EveryWeek:
                         Configuration.NextSubscribersAutoConnect = Configuration.NextSubscribersAutoConnect.AddDays(7);
                         break;
 
-                    case AutoCreatePeriod.Month:
+                    case AutoCreatePeriod.EveryMonth:
                         Configuration.NextSubscribersAutoConnect = Configuration.NextSubscribersAutoConnect.AddMonths(1);
                         break;
 
-                    case AutoCreatePeriod.Year:
+                    case AutoCreatePeriod.EveryYear:
                         Configuration.NextSubscribersAutoConnect = Configuration.NextSubscribersAutoConnect.AddYears(1);
                         break;
                 }
@@ -1072,7 +1071,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                         this.QueueScript("ClosePortAction");
                         break;
 
-                    case DataSourceConnectionState.Open:
+                    case DataSourceConnectionState.Connected:
                         DatasourceReconnectTimer.Change(Timeout.Infinite, Timeout.Infinite);
                         await ReportServer("DatasourceConnect", ObserversClient.DatasourceConnectAsync(new Report
                         {
@@ -1154,7 +1153,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
         {
             switch (e.Event.Type)
             {
-                case EventType.Exit:
+                case EventType.StopService:
                     Logger.Status("Request to STOP from main server.");
                     // The service is stopped first, so that the configuration save and disconnect
                     // report happen before the process exits.
@@ -1162,7 +1161,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                     Program.Exit("Exit request from main server.");
                     break;
 
-                case EventType.Log:
+                case EventType.GetLog:
                     Logger.Status("Request to LOG from main server.");
                     await this.UploadLog();
                     break;

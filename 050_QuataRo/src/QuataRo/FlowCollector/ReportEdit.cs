@@ -318,7 +318,8 @@ namespace QuataRo.FlowCollector
             }
             catch (Exception ex)
             {
-                QuataRo.Shared.Dialogs.VDialog.Show(String.Format(Applets.ApplicationError, ex.Message, ex.Source), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                QuataRo.Shared.Dialogs.VDialog ed = new QuataRo.Shared.Dialogs.VDialog { Content = String.Format(Applets.ApplicationError, ex.Message, ex.Source), WindowTitle = Application.ProductName, ExpandedInformation=ex.ToString(),ExpandFooterArea=true,ExpandedControlText=Applets.Hide,CollapsedControlText=Applets.ViewDetails,MainIcon = QuataRo.Shared.Dialogs.VDialogIcon.Error, Buttons = new[] { new QuataRo.Shared.Dialogs.VDialogButton(QuataRo.Shared.Dialogs.VDialogResult.OK) } };
+                ed.Show();
             }
         }
 

@@ -2,8 +2,6 @@ using Microsoft.CodeAnalysis;
 using Microsoft.CodeAnalysis.CSharp;
 using Microsoft.Data.SqlClient;
 using QuataRo.Tariscope.Common;
-using QuataRo.Tariscope.DatabaseModel;
-using QuataRo.Tariscope.ScriptedImport.ObjectModel;
 using System;
 using System.Collections;
 using System.Collections.Generic;
