@@ -23,6 +23,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler
             .Build();
 
             MainUrl = _options["Main"];
+            // The NBU exchange-rate address of the currency update jobs comes from the settings.
+            QuataRo.Tariscope.WebAdministrator.Exchange.NBU.NBU_EXCHANGHE_URL = _options["NBU:ExchangeUrl"] ?? QuataRo.Tariscope.WebAdministrator.Exchange.NBU.NBU_EXCHANGHE_URL;
 
             Logger.Configure(TariscopeSettings.Logs.LogPath, TariscopeSettings.Logs.SchedulerLogFile, LogLevels.All);
             Logger.Status(new string('=', 25));

@@ -16,28 +16,28 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
             switch (task.Period)
             {
                 // ReSharper disable once RedundantCaseLabel
-                case DAL.JobPeriodEnum.Startup:
+                case DAL.JobPeriodEnum.OnServiceStart:
                 default:
                     return new DateTime?();
-                case DAL.JobPeriodEnum.MinMinute:
+                case DAL.JobPeriodEnum.EveryMinute:
                     // A PeriodEvery of zero or less never moves nextDate forward, so this loop
                     // never ends.
                     while (DateTime.Now > nextDate) { nextDate = nextDate.AddMinutes(task.PeriodEvery); }
                     break;
-                case DAL.JobPeriodEnum.Hour:
+                case DAL.JobPeriodEnum.EveryHour:
                     while (DateTime.Now > nextDate) { nextDate = nextDate.AddHours(task.PeriodEvery); }
                     break;
-                case DAL.JobPeriodEnum.Day:
+                case DAL.JobPeriodEnum.EveryDay:
                     while (DateTime.Now > nextDate) { nextDate = nextDate.AddDays(task.PeriodEvery); }
                     break;
-                case DAL.JobPeriodEnum.Week:
+                case DAL.JobPeriodEnum.EveryWeek:
                     // A week is counted as 7 days, so PeriodEvery 2 gives a 14-day step.
                     while (DateTime.Now > nextDate) { nextDate = nextDate.AddDays(7 * task.PeriodEvery); }
                     break;
-                case DAL.JobPeriodEnum.Month:
+                case DAL.JobPeriodEnum.EveryMonth:
                     while (DateTime.Now > nextDate) { nextDate = nextDate.AddMonths(task.PeriodEvery); }
                     break;
-                case DAL.JobPeriodEnum.Year:
+                case DAL.JobPeriodEnum.EveryYear:
                     while (DateTime.Now > nextDate) { nextDate = nextDate.AddYears(task.PeriodEvery); }
                     break;
             }

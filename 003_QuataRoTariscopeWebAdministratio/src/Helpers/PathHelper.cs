@@ -66,7 +66,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
             {
                 try
                 {
-                    using (var conn = MSSQL.GetConnection(ConnectionString))
+                    using (var conn = MSSQL.GetNewConnection(ConnectionString))
                     using (var cmd = MSSQL.NewQuery(conn, "select * from ab_mc_abonents where id=@id"))
                     {
                         cmd.Parameters.AddWithValue("@id", AbonentId);

@@ -244,7 +244,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
             {
                 try
                 {
-                    using (SqlConnection cn = MSSQL.GetConnection(CurrentTask.MainService.ConnectionString))
+                    using (SqlConnection cn = MSSQL.GetNewConnection(CurrentTask.MainService.ConnectionString))
                     {
                         var dal = AbonentDocuments.Instance(cn);
                         var type = dal.GetDefaultDocumentType();
@@ -283,7 +283,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
             {
                 try
                 {
-                    using (SqlConnection cn = MSSQL.GetConnection(CurrentTask.MainService.ConnectionString))
+                    using (SqlConnection cn = MSSQL.GetNewConnection(CurrentTask.MainService.ConnectionString))
                     {
                         var dal = QuataRo.Tariscope.DAL.Abonents.Instance(cn).Details(id);
 

@@ -248,7 +248,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
                             break;
                         case Hub.RegisterResponse.ResultOneofCase.Error:
                             // ErrorHandler can call RegisterOnServer again, so this retry nests
-                            // inside itself when the error is SchedulerNotRegistered.
+                            // inside itself when the error is NotRegistered.
                             await ErrorHandler(DmResponse.Error, "register");
                             Connected = false;
                             break;
@@ -279,7 +279,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
         }
 
         /// <summary>
-        /// Logs the hub error. SchedulerNotRegistered re-registers and blocks until that succeeds;
+        /// Logs the hub error. NotRegistered re-registers and blocks until that succeeds;
         /// other values are ignored.
         /// </summary>
         private async Task ErrorHandler(Server.ErrorType Error, string EntryPoint)
@@ -289,10 +289,10 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
                 case Server.ErrorType.NotImplemented:
                     Logger.Error("Server method not implemented. Entry point: " + EntryPoint);
                     break;
-                case Server.ErrorType.IvnalidLicense:
+                case Server.ErrorType.InvalidLicense:
                     Logger.Error("Invalid Tariscope license. Entry point: " + EntryPoint);
                     break;
-                case Server.ErrorType.SchedulerNotRegistered:
+                case Server.ErrorType.NotRegistered:
                     Logger.Error("Scheduler not registered. Entry point: " + EntryPoint + ". Try to register again");
                     await RegisterOnServer();
                     break;
@@ -307,7 +307,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
         {
             try
             {
-                using (var conn = MSSQL.GetConnection(ConnectionString)) { }
+                using (var conn = MSSQL.GetNewConnection(ConnectionString)) { }
 
                 if (!IsDatabaseAvailable)
                 {
@@ -374,15 +374,15 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
             {
                 try
                 {
-                    using (var Conn = MSSQL.GetConnection(this.ConnectionString))
+                    using (var Conn = MSSQL.GetNewConnection(this.ConnectionString))
                     {
                         var Manager = DAL.Jobs.Instance(Conn);
 
                         // On the first pass only Startup jobs run; on later passes every queued
                         // job except Startup runs.
                         var ToRun = Manager.GetQueuedJobs()
-                            .Where(x => (IsFirstIteration && x.Period == DAL.JobPeriodEnum.Startup)
-                                || (!IsFirstIteration && x.Period != DAL.JobPeriodEnum.Startup));
+                            .Where(x => (IsFirstIteration && x.Period == DAL.JobPeriodEnum.OnServiceStart)
+                                || (!IsFirstIteration && x.Period != DAL.JobPeriodEnum.OnServiceStart));
                         foreach (var d in ToRun)
                         {
                             // StartProcessing must succeed before a task is created; when it
@@ -447,7 +447,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
 
                     if (toStop.Count > 0)
                     {
-                        using (var Con = MSSQL.GetConnection(this.ConnectionString))
+                        using (var Con = MSSQL.GetNewConnection(this.ConnectionString))
                         {
                             var Manager = DAL.Jobs.Instance(Con);
 
@@ -504,10 +504,10 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
             {
                 if (this.IsDatabaseAvailable)
                 {
-                    using (var Conn = MSSQL.GetConnection(ConnectionString))
+                    using (var Conn = MSSQL.GetNewConnection(ConnectionString))
                     {
                         var Manager = DAL.Jobs.Instance(Conn);
-                        Manager.SetStatus(task.CurrentTask.ID, DAL.JobStatusEnum.Stop, DateTime.Now, string.Empty, e.IsSuccess, task.CurrentTask.NextDate.HasValue, task.CurrentTask.NextDate);
+                        Manager.SetStatus(task.CurrentTask.ID, DAL.JobStatusEnum.NotRunning, DateTime.Now, string.Empty, e.IsSuccess, task.CurrentTask.NextDate.HasValue, task.CurrentTask.NextDate);
                     }
                 }
                 else Logger.Error("Unable to update the task (" + task.CurrentTask.Name + ") status. Database is unavailable.");
@@ -519,9 +519,9 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
                 throw;
             }
 
-            // Successful OpenFile jobs send no mail; every failure and every other action type
+            // Successful Execute jobs send no mail; every failure and every other action type
             // does.
-            if (!e.IsSuccess || task.CurrentTask.Action != DAL.ActionTypeEnum.OpenFile) await SendMessageAsync(task.CurrentTask.Email, task.CurrentTask.SendMail, task.CurrentTask.Subject, e.GetEmailBody(task.CurrentTask.Name));
+            if (!e.IsSuccess || task.CurrentTask.Action != DAL.ActionTypeEnum.Execute) await SendMessageAsync(task.CurrentTask.Email, task.CurrentTask.SendMail, task.CurrentTask.Subject, e.GetEmailBody(task.CurrentTask.Name));
             Logger.Status(e.GetEmailBody(task.CurrentTask.Name));
         }
         #endregion // Private methods

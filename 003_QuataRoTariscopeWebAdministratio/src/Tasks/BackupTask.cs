@@ -91,7 +91,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
                 ct.ThrowIfCancellationRequested(); 
 
                 // Task code here
-                using SqlConnection cn = MSSQL.GetConnection(MainService.ConnectionString);
+                using SqlConnection cn = MSSQL.GetNewConnection(MainService.ConnectionString);
                 // The database to back up is the Initial Catalog of the service connection string.
                 SqlConnectionStringBuilder stringBuilder = new SqlConnectionStringBuilder(MainService.ConnectionString);
                 string InitialCatalog = stringBuilder.InitialCatalog;
@@ -113,7 +113,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
                 }
                 ct.ThrowIfCancellationRequested();
                 // Every action other than Full adds WITH DIFFERENTIAL.
-                using (SqlCommand cmd = new SqlCommand($"BACKUP DATABASE @database TO DISK=@path {(CurrentTask.Action == ActionTypeEnum.Full ? "" : "WITH DIFFERENTIAL")}", cn))
+                using (SqlCommand cmd = new SqlCommand($"BACKUP DATABASE @database TO DISK=@path {(CurrentTask.Action == ActionTypeEnum.FullBackup ? "" : "WITH DIFFERENTIAL")}", cn))
                 {                    
                     cmd.Parameters.AddWithValue("@database", InitialCatalog);
                     cmd.Parameters.AddWithValue("@path", FilePath);
@@ -125,7 +125,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
 
                 // Type is stored as 0 for full and 1 for differential. The record is written only
                 // after the backup command has finished.
-                Backups.Instance(cn).Add(DateTime.Now, CurrentTask.Action == ActionTypeEnum.Full ? 0 : 1, "Auto", FilePath, 0);
+                Backups.Instance(cn).Add(DateTime.Now, CurrentTask.Action == ActionTypeEnum.FullBackup ? 0 : 1, "Auto", FilePath, 0);
                 // LASTBACKUP holds local time as text, formatted in the current culture.
                 QuataRo.Tariscope.DAL.Properties.SetProperty(cn, "LASTBACKUP", DateTime.Now.ToString(), "LASTBACKUP");
                 OnCompleted?.Invoke(this, new TaskCompletedEventArgs(true));

@@ -89,13 +89,13 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
                 // Number of subscribers charged. It is reported in the final message.
                 int count = 0;                
 
-                using SqlConnection cn = MSSQL.GetConnection(MainService.ConnectionString);
+                using SqlConnection cn = MSSQL.GetNewConnection(MainService.ConnectionString);
                 Accounts accounts = new Accounts(cn);
                 AuditInfoController AuditController = new AuditInfoController(cn);
                 Abonents abonents = new Abonents(cn);
                 StringExtension.TryAction(()=>
                 {
-                    AuditController.Add(AuditEventTypeEnum.Invoice, String.Empty, $"Automatic charging services for date: {DateTime.Now.Date}");
+                    AuditController.Add(AuditEventTypeEnum.Other, String.Empty, $"Automatic charging services for date: {DateTime.Now.Date}");
                 });
 
                 // All IDs are read into a list and the reader is closed before any charging runs
@@ -127,7 +127,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
                 }
                 StringExtension.TryAction(() =>
                 {
-                    AuditController.Add(AuditEventTypeEnum.Invoice, String.Empty, $"Automatic charge services complete");
+                    AuditController.Add(AuditEventTypeEnum.Other, String.Empty, $"Automatic charge services complete");
                 });
                 OnMessage?.Invoke(this, new TaskMessageEventArgs($"Services charged for { count } subscribers"));              
                 OnCompleted?.Invoke(this, new TaskCompletedEventArgs(true));

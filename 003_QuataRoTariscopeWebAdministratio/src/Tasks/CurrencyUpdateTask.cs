@@ -10,6 +10,7 @@ using QuataRo.Tariscope.WebAdministration.Share;
 using QuataRo.Tariscope.WebAdministration.Scheduler.Interfaces;
 using QuataRo.Tariscope.WebAdministration.Scheduler.Enums;
 using QuataRo.Tariscope.WebAdministration.Scheduler.Events;
+using QuataRo.Tariscope.WebAdministration.Scheduler.Exchange;
 
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministrator.Exchange;
@@ -103,7 +104,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
 
                 // all good, talk again
                 int Loaded = 0;
-                using (SqlConnection cn = MSSQL.GetConnection(MainService.ConnectionString))
+                using (SqlConnection cn = MSSQL.GetNewConnection(MainService.ConnectionString))
                 {
                     Token.ThrowIfCancellationRequested();
 

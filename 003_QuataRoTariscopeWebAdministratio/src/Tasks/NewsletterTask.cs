@@ -129,7 +129,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
                 // stop the sending loop.
                 Token.ThrowIfCancellationRequested();
 
-                using (SqlConnection cn = MSSQL.GetConnection(MainService.ConnectionString))
+                using (SqlConnection cn = MSSQL.GetNewConnection(MainService.ConnectionString))
                 {
                     // AbonentsListSQL comes from the job configuration and is executed as is.
                     using (SqlCommand cmd = MSSQL.NewQuery(cn, CurrentTask.AbonentsListSQL))

@@ -187,7 +187,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
             var abonents = new List<Int32>();
             try
             {
-                using (var conn = MSSQL.GetConnection(MainService.ConnectionString))
+                using (var conn = MSSQL.GetNewConnection(MainService.ConnectionString))
                 using (var cmd = MSSQL.NewQuery(conn, Filter))
                 using (var r = cmd.ExecuteReader())
                     while (r.Read())

@@ -127,7 +127,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
         private bool RunIndependent(List<Int32> ids)
         {
             var connStr = MainService.ConnectionString;
-            using var conn = MSSQL.GetConnection(connStr);
+            using var conn = MSSQL.GetNewConnection(connStr);
 
             foreach (var i in ids)
             {
@@ -156,7 +156,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
             // Reset so an empty or immediately broken chain reports failure.
             Success = false;
             var connStr = MainService.ConnectionString;
-            using var conn = MSSQL.GetConnection(connStr);
+            using var conn = MSSQL.GetNewConnection(connStr);
             foreach (var i in ids)
             {
                 var jobs = Jobs.Instance(conn);
@@ -189,7 +189,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
         private bool RunIndependentWithFeedback(List<Int32> ids, int attempts)
         {
             var connStr = MainService.ConnectionString;
-            using var conn = MSSQL.GetConnection(connStr);
+            using var conn = MSSQL.GetNewConnection(connStr);
 
             foreach (var i in ids)
             {
@@ -220,7 +220,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
         {
             Success = false;
             var connStr = MainService.ConnectionString;
-            using var _conn = MSSQL.GetConnection(connStr);
+            using var _conn = MSSQL.GetNewConnection(connStr);
 
             foreach (var i in ids)
             {
@@ -257,7 +257,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
         {
             DictOfEndEvents = new Dictionary<string, ManualResetEvent>();
             var connStr = MainService.ConnectionString;
-            using var _conn = MSSQL.GetConnection(connStr);
+            using var _conn = MSSQL.GetNewConnection(connStr);
             foreach (var i in ids)
             {
                 var jobs = Jobs.Instance(_conn);

@@ -101,7 +101,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
         }
 
         /// <summary>
-        /// State moves InProgress, then Completed or Failed. Empty run data returns early and
+        /// State moves Processing, then Completed or Failed. Empty run data returns early and
         /// leaves the state unchanged.
         /// </summary>
         private void ProcessReport(object state)
@@ -121,7 +121,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
             ReporterClient.UpdateState(new UpdateStateRequest
             {
                 Id = reportId,
-                State = ReportStateType.InProgress
+                State = ReportStateType.Processing
             });
 
             // The report is built synchronously on the calling pool thread.
@@ -273,7 +273,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
 
             switch (errorType)
             {
-                case ErrorType.ServerMethodNotImplemented:
+                case ErrorType.NotImplemented:
                     Logger.Error("Server method not implemented. Entry point: " + EntryPoint);
                     break;
 
@@ -390,17 +390,17 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
         }
 
         /// <summary>
-        /// Only CreateReport is handled; its DetailJson is passed on as the report id for
+        /// Only GenerateReport is handled; its DetailJson is passed on as the report id for
         /// ProcessReport.
         /// </summary>
         private void SubscriberOnEvent(object sender, PostEnvetArgsHandler e)
         {
-            Event Event = e.Event;
+            Server.Streamer.Event Event = e.Event;
             EventType eventType = Event.Type;
 
             switch (eventType)
             {
-                case EventType.CreateReport:
+                case EventType.GenerateReport:
 
                     TryStartNewThread(Event.DetailJson);
 

@@ -1,0 +1,118 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Reflection;
+using System.Threading.Tasks;
+using Microsoft.AspNetCore.Builder;
+using Microsoft.AspNetCore.Hosting;
+using Microsoft.AspNetCore.Hosting.Server;
+using Microsoft.AspNetCore.Hosting.Server.Features;
+using Microsoft.AspNetCore.Server.Kestrel.Core;
+using Microsoft.Extensions.DependencyInjection;
+using QuataRo.Tariscope.WebAdministration.Reporting.Engines;
+using QuataRo.Tariscope.WebAdministration.Reporting.Managers;
+using QuataRo.Tariscope.WebAdministration.Reporting.Models;
+using QuataRo.Tariscope.WebAdministration.Server.Reporter;
+using QuataRo.Tariscope.WebAdministration.Server.Services;
+using QuataRo.Tariscope.WebAdministration.Server.Streamer;
+using Xunit;
+
+namespace QuataRo.Tariscope.WebAdministration.Reporter.Tests
+{
+    public class ReporterServiceTests
+    {
+        private const string Rdl =
+            "<Report xmlns=\"http://schemas.microsoft.com/sqlserver/reporting/2016/01/reportdefinition\">" +
+            "<ReportParameters><ReportParameter Name=\"Year\"><DataType>Integer</DataType></ReportParameter></ReportParameters>" +
+            "</Report>";
+
+        private static ReportRunData NewRunData(string folder, string reportFile)
+        {
+            var data = new ReportRunData(new ReportPageSettings(), reportFile, "{\"Year\":\"CurrentYearNumber\"}", "PDF", folder, "user@example.org");
+            data.SetOutputFileName("report");
+            return data;
+        }
+
+        private static string NewFolder()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), "reporter-tests", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            return folder;
+        }
+
+        /// <summary>
+        /// The main server (034's report queue and event stream on loopback, as the web server maps
+        /// them) posts GenerateReport; the reporter service builds the file and reports Completed.
+        /// Registration is behind the licence, so the service's clients and subscription are started
+        /// directly.
+        /// </summary>
+        [Fact]
+        public async Task GenerateReportEventFromMainServerProducesTheReportFile()
+        {
+            var builder = WebApplication.CreateBuilder();
+            builder.WebHost.ConfigureKestrel(k => k.Listen(IPAddress.Loopback, 0, o => o.Protocols = HttpProtocols.Http2));
+            builder.Services.AddGrpc();
+            builder.Services.AddSingleton<MainServer>();
+            await using var app = builder.Build();
+            app.MapGrpcService<Server.Reporter.ReporterService>();
+            app.MapGrpcService<StreamerService>();
+            await app.StartAsync();
+
+            var main = app.Services.GetRequiredService<MainServer>();
+            string address = app.Services.GetRequiredService<IServer>().Features.Get<IServerAddressesFeature>().Addresses.First();
+            typeof(Program).GetProperty(nameof(Program.MainUrl)).SetValue(null, address);
+
+            var reporter = new Services.ReporterService();
+            var flags = BindingFlags.Instance | BindingFlags.NonPublic;
+            typeof(Services.ReporterService).GetMethod("InitClients", flags).Invoke(reporter, null);
+            typeof(Services.ReporterService).GetMethod("InitSubscriber", flags).Invoke(reporter, null);
+            for (int i = 0; i < 100 && !main.SubscriberWritersMap.ContainsKey("TariscopeReporter"); i++)
+                await Task.Delay(50);
+
+            var folder = NewFolder();
+            var rdl = Path.Combine(folder, "Calls.rdl");
+            File.WriteAllText(rdl, Rdl);
+            var data = NewRunData(folder, rdl);
+
+            string id = main.ReportQueue(data);
+
+            ReportStateType state = ReportStateType.Queue;
+            for (int i = 0; i < 200 && state != ReportStateType.Completed && state != ReportStateType.Failed; i++)
+            {
+                await Task.Delay(50);
+                state = main.GetReportsState(id).State;
+            }
+
+            Assert.Equal(ReportStateType.Completed, state);
+            Assert.StartsWith("%PDF", File.ReadAllText(data.GetSavePath));
+
+            await reporter.StopAsync(default);
+            await app.StopAsync();
+        }
+
+        [Fact]
+        public void EngineFailsWithoutWritingWhenTheReportFileIsMissing()
+        {
+            var folder = NewFolder();
+            var data = NewRunData(folder, Path.Combine(folder, "missing.rdl"));
+
+            Assert.False(new ReportEngine().Start(new ConstantManager(), data, string.Empty));
+            Assert.False(File.Exists(data.GetSavePath));
+        }
+
+        [Fact]
+        public void EngineRejectsAnUnknownOutputFormat()
+        {
+            var folder = NewFolder();
+            var rdl = Path.Combine(folder, "Calls.rdl");
+            File.WriteAllText(rdl, Rdl);
+            var data = NewRunData(folder, rdl);
+            data.OutputFileFormat = "XYZ";
+            data.SetOutputFileName("report");
+
+            Assert.False(new ReportEngine().Start(new ConstantManager(), data, string.Empty));
+            Assert.False(File.Exists(data.GetSavePath));
+        }
+    }
+}
