@@ -7,6 +7,10 @@ namespace QuataRo.Tariscope.WebAdministration.Models
     /// </summary>
     public struct CallsTransferStatusModel
     {
+        /// <summary>
+        /// The ErrorType values: 0 when no parser serves the device, 1 when a file fails.
+        /// </summary>
+        public enum ErrorTypes { Internal, Scripting }
         public long LastID;
         public bool Wait;
         public bool InAction;

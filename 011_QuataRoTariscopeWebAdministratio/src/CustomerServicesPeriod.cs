@@ -11,6 +11,8 @@ namespace QuataRo.Tariscope.WebAdministration.Models
         EveryMonth = 3,
         EveryYear = 4,
         Application = 5,
-        Auto = -3
+        Hourly = 6,
+        Auto = -3,
+        Unknown = -1
     }
 }

@@ -101,6 +101,7 @@ Public Class ParserAvayaDefinity
             Case EnumRowDelimiter.LF : RecordDelimiter = ControlChars.Lf
             ' RecordDelimiter takes a single character, so CRLF records are split at the CR.
             Case EnumRowDelimiter.CRLF : RecordDelimiter = ControlChars.Cr
+            Case EnumRowDelimiter.LFCR : RecordDelimiter = ControlChars.Lf
             Case EnumRowDelimiter.NULL : RecordDelimiter = Convert.ToChar(0)
         End Select
 

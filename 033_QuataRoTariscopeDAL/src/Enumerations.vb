@@ -169,12 +169,14 @@ Public Enum ServicePeriodEnum
     ''' is 5.
     ''' </summary>
     Auto = -3
+    Unknown = -1
     Manual = 0
     EveryDay
     EveryWeek
     EveryMonth
     EveryYear
     Application
+    Hourly
 End Enum
 
 <System.Reflection.Obfuscation(Exclude:=True)>
@@ -232,6 +234,8 @@ Public Enum GlobalNotificationType As Byte
     TrialEnds
     Fraud
     ServicesCalendar
+    NewYearCongratulation
+    NewYearCalendar
 End Enum
 
 Public Enum AccountHistoryItemType

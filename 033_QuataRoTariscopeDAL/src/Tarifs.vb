@@ -318,4 +318,14 @@ Public Class TarifView
     Public Shared Narrowing Operator CType(ByVal c As TarifView) As Tarif
         Return New Tarif With {.ProviderID = c.ProviderID, .ID = c.ID, .Name = c.Name}
     End Operator
+
+    ''' <summary>
+    ''' Copies the fields a Tarif holds (ID, Name, ProviderID) onto an existing one, as CType does
+    ''' onto a new one.
+    ''' </summary>
+    Public Sub CopyTo(ByVal target As Tarif)
+        target.ID = ID
+        target.Name = Name
+        target.ProviderID = ProviderID
+    End Sub
 End Class

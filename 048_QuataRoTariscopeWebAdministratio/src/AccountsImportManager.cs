@@ -32,25 +32,25 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             switch (type)
             {
                 case "xls":
-                    FileType = modImportHelpers.ImportFileType.EXCEL_97_2003;
+                    FileType = modImportHelpers.ImportFileType.Excel;
                     break;
                 case "xlsx":
-                    FileType = modImportHelpers.ImportFileType.EXCEL_2007_2010;
+                    FileType = modImportHelpers.ImportFileType.Excel2007;
                     break;
                 case "mdb":
-                    FileType = modImportHelpers.ImportFileType.ACCESS_97;
+                    FileType = modImportHelpers.ImportFileType.Access;
                     break;
                 case "accdb":
-                    FileType = modImportHelpers.ImportFileType.ACCESS_2007_2010;
+                    FileType = modImportHelpers.ImportFileType.Access2007;
                     break;
                 case "csv":
-                    FileType = modImportHelpers.ImportFileType.DELIMITED_TEXT;
+                    FileType = modImportHelpers.ImportFileType.TabText;
                     break;
                 case "txt":
-                    FileType = modImportHelpers.ImportFileType.TEXT;
+                    FileType = modImportHelpers.ImportFileType.TabText;
                     break;
                 default:
-                    FileType = modImportHelpers.ImportFileType.UNKNOWN;
+                    FileType = modImportHelpers.ImportFileType.None;
                     break;
             }
         }

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using QuataRo.Tariscope.Database;
 using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Settings;
@@ -66,6 +65,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         /// The cookie name used by the base class to store this page's column choices.
         /// </summary>
         public AccountsSummaryManager() : base("AccountsSummary") { }
+
+        /// <summary>
+        /// The rows come ordered from the database queries, so the list is kept as it is.
+        /// </summary>
+        public override List<AccountSummaryAbonentModel> Sort(List<AccountSummaryAbonentModel> list) => list;
 
 
         public override void InitColumns()
@@ -138,7 +142,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         }
 
         /// <summary>
-        /// Only services with period None are offered here, since periodic services are charged by
+        /// Only services with period Manual are offered here, since periodic services are charged by
         /// ChargeMonth and WriteServices instead.
         /// </summary>
         public List<CustomerServiceModel> GetCustomServices()
@@ -147,7 +151,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             csm.LoadCustomerServices();
 
-            return csm.Services.Where(item => item.Period == CustomerServicesPeriod.None).ToList();
+            return csm.Services.Where(item => item.Period == CustomerServicesPeriod.Manual).ToList();
         }
 
         /// <summary>
@@ -158,7 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (var cn = TariscopeSettings.Connection.GetConnection())
             {
-                return DNs.Instance(cn).Load(ID).Select(item => new { Key = item.ID, Val = item.DN }).ToDictionary(x => x.Key, x => x.Val);
+                return DNs.Instance(cn).Load(ID).Select(item => new { Key = item.ID, Val = item.fc }).ToDictionary(x => x.Key, x => x.Val);
             }
         }
 
@@ -229,9 +233,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                    if (IsAdmin)
                    {
-                       using (var read = cn.NewQuery($"select * from Abonents where NodeID={ Node }").ExecuteReader())
+                       using (var read = MSSQL.NewQuery(cn, $"select * from Abonents where NodeID={ Node }").ExecuteReader())
                        {
-                           abonents_cl = read.GetList<Abonent>();
+                           abonents_cl = MSSQL.GetList<Abonent>(read);
                        }
                    }
                    else
@@ -297,9 +301,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                     if (IsAdmin)
                     {
-                        using (var read = cn.NewQuery($"select * from Abonents where NodeID={ Node }").ExecuteReader())
+                        using (var read = MSSQL.NewQuery(cn, $"select * from Abonents where NodeID={ Node }").ExecuteReader())
                         {
-                            abonents_cl = read.GetList<Abonent>();
+                            abonents_cl = MSSQL.GetList<Abonent>(read);
                         }
                     }
                     else
@@ -340,9 +344,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                     if (IsAdmin)
                     {
-                        using (var read = cn.NewQuery($"select * from Abonents where NodeID={ Node }").ExecuteReader())
+                        using (var read = MSSQL.NewQuery(cn, $"select * from Abonents where NodeID={ Node }").ExecuteReader())
                         {
-                            abonents_cl = read.GetList<Abonent>();
+                            abonents_cl = MSSQL.GetList<Abonent>(read);
                         }
                     }
                     else
@@ -701,13 +705,13 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     {
                         // The department filter and the active-only part each end with AND, so
                         // they chain in front of the final condition. Both can be empty.
-                        using (var reader = cn.NewQuery($"select * from Abonents where {GetDepartmentQueryString(IsAdmin, Departments)} {GetSearchQueryActivePart()} DepartmentID={ID} ORDER BY ID OFFSET { Skip } ROWS FETCH NEXT { Load } ROWS ONLY").ExecuteReader())
+                        using (var reader = MSSQL.NewQuery(cn, $"select * from Abonents where {GetDepartmentQueryString(IsAdmin, Departments)} {GetSearchQueryActivePart()} DepartmentID={ID} ORDER BY ID OFFSET { Skip } ROWS FETCH NEXT { Load } ROWS ONLY").ExecuteReader())
                         {
                             var dns = DNs.Instance(subscn);
                             var accounts = new Accounts(subscn);
                             var planes = Planes.Instance(subscn);
 
-                            foreach (var subs in reader.GetList<Abonent>())
+                            foreach (var subs in MSSQL.GetList<Abonent>(reader))
                             {
                                 var alldns = dns.Load(subs);
                                 // The first number marked primary is shown. A subscriber with no
@@ -730,7 +734,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                                     DateOff = subs.DisconnectDate,
                                     ContractDate = subs.ContractDate,
                                     DNsCount = alldns.Count,
-                                    NumberIP =  dn != null ? dn.DN : "",
+                                    NumberIP =  dn != null ? dn.fc : "",
                                     DNDesciption = dn != null ? dn.Description : "",
                                     PlaneName = planes.Details(subs.AbonentPlaneID).Name
                                 });
@@ -754,7 +758,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (var cn = TariscopeSettings.Connection.GetConnection())
             {
-                foreach (var node in Nodes.Instance(cn).Load())
+                foreach (var node in DAL.Nodes.Instance(cn).Load())
                     if (IsAdmin || (ANodes.ContainsKey(node.ID) && ANodes[node.ID]))
                         list.Add(node.ID, node.Name);
             }
@@ -775,13 +779,13 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 using (var subscn = TariscopeSettings.Connection.GetConnection())
                 {
-                    using (var reader = cn.NewQuery("select * from Abonents where " + GetDepartmentQueryString(IsAdmin, Departments) + " ID <> -1").ExecuteReader())
+                    using (var reader = MSSQL.NewQuery(cn, "select * from Abonents where " + GetDepartmentQueryString(IsAdmin, Departments) + " ID <> -1").ExecuteReader())
                     {
                         var dns = DNs.Instance(subscn);
                         var accounts = new Accounts(subscn);
                         var planes = Planes.Instance(subscn);
 
-                        foreach (var subs in reader.GetList<Abonent>())
+                        foreach (var subs in MSSQL.GetList<Abonent>(reader))
                         {
                             var alldns = dns.Load(subs);
                             var dn = alldns.FirstOrDefault(x => x.IsPrimary);
@@ -801,7 +805,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                                 DateOff = subs.DisconnectDate,
                                 ContractDate = subs.ContractDate,
                                 DNsCount = alldns.Count,
-                                NumberIP = dn != null ? dn.DN : "",
+                                NumberIP = dn != null ? dn.fc : "",
                                 DNDesciption = dn != null ? dn.Description : "",
                                 PlaneName = planes.Details(subs.AbonentPlaneID).Name
                             });
@@ -822,7 +826,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             int result;
             using (var cn = TariscopeSettings.Connection.GetConnection())
             {
-                var query = cn.NewQuery("select count(ID) from ab_mc_abonents where " + GetDepartmentQueryString(IsAdmin, Departments) + " " + GetSearchQueryActivePart() + " (" + GetSearchQueryPart() + ")");
+                var query = MSSQL.NewQuery(cn, "select count(ID) from ab_mc_abonents where " + GetDepartmentQueryString(IsAdmin, Departments) + " " + GetSearchQueryActivePart() + " (" + GetSearchQueryPart() + ")");
                 // The search term is a bound parameter wrapped in % so it matches anywhere in the
                 // text. Any % or _ typed by the user still works as a LIKE wildcard.
                 query.Parameters.AddWithValue("@search", "%" + search + "%");
@@ -845,7 +849,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     using (var accsubscn = TariscopeSettings.Connection.GetConnection())
                     {
-                        var query = cn.NewQuery($"select * from ab_mc_abonents where {GetDepartmentQueryString(IsAdmin, Departments)} {GetSearchQueryActivePart()} ({GetSearchQueryPart()}) ORDER BY ID OFFSET { Skip } ROWS FETCH NEXT { Load } ROWS ONLY");
+                        var query = MSSQL.NewQuery(cn, $"select * from ab_mc_abonents where {GetDepartmentQueryString(IsAdmin, Departments)} {GetSearchQueryActivePart()} ({GetSearchQueryPart()}) ORDER BY ID OFFSET { Skip } ROWS FETCH NEXT { Load } ROWS ONLY");
                         query.Parameters.AddWithValue("@search", "%" + Search + "%");
                         using (var reader = query.ExecuteReader())
                         {
@@ -853,7 +857,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                             var accounts = new Accounts(subscn);
                             var planes = Planes.Instance(subscn);
 
-                            foreach (var subs in reader.GetList<Abonent>())
+                            foreach (var subs in MSSQL.GetList<Abonent>(reader))
                             {
                                 var alldns = dns.Load(subs);
                                 var dn = alldns.FirstOrDefault(x => x.IsPrimary);
@@ -873,7 +877,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                                     DateOff = subs.DisconnectDate,
                                     ContractDate = subs.ContractDate,
                                     DNsCount = alldns.Count,
-                                    NumberIP = dn != null ? dn.DN : "",
+                                    NumberIP = dn != null ? dn.fc : "",
                                     DNDesciption = dn != null ? dn.Description : "",
                                     PlaneName = planes.Details(subs.AbonentPlaneID).Name
                                 });
@@ -943,7 +947,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         DateOff = subs.DisconnectDate,
                         ContractDate = subs.ContractDate,
                         DNsCount = dns.Count,
-                        NumberIP = dn != null ? dn.DN : "",
+                        NumberIP = dn != null ? dn.fc : "",
                         DNDesciption = dn != null ? dn.Description : "",
                         PlaneName = Planes.Instance(cn).Details(subs.AbonentPlaneID).Name
                     };
@@ -987,7 +991,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (var cn = TariscopeSettings.Connection.GetConnection())
             {
-                var b = cn.NewQuery($"select top 1 Charge from PredictedMonthlyCharge where Year = {Year} and Month = {Month} and AbonentId = {AbonentId}").ExecuteScalar();
+                var b = MSSQL.NewQuery(cn, $"select top 1 Charge from PredictedMonthlyCharge where Year = {Year} and Month = {Month} and AbonentId = {AbonentId}").ExecuteScalar();
                 // A NULL Charge column comes back as DBNull rather than null, and the cast would
                 // throw on it.
                 return b == null ? 0 : (decimal)b;
@@ -1097,7 +1101,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         public int GetColumnWidth(int column)
         {
-            if (Format != ExportTo.PDF)
+            if (Format != ExportTo.Pdf)
                 return 250;
 
             // For PDF, 800 units are shared among the visible columns. For example, 4 visible

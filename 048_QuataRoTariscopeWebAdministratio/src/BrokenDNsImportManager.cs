@@ -34,25 +34,25 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             switch (type)
             {
                 case "xls":
-                    FileType = modImportHelpers.ImportFileType.XLS;
+                    FileType = modImportHelpers.ImportFileType.Excel;
                     break;
                 case "xlsx":
-                    FileType = modImportHelpers.ImportFileType.XLSX;
+                    FileType = modImportHelpers.ImportFileType.Excel2007;
                     break;
                 case "mdb":
-                    FileType = modImportHelpers.ImportFileType.MDB;
+                    FileType = modImportHelpers.ImportFileType.Access;
                     break;
                 case "accdb":
-                    FileType = modImportHelpers.ImportFileType.ACCDB;
+                    FileType = modImportHelpers.ImportFileType.Access2007;
                     break;
                 case "csv":
-                    FileType = modImportHelpers.ImportFileType.CSV;
+                    FileType = modImportHelpers.ImportFileType.CSVText;
                     break;
                 case "txt":
-                    FileType = modImportHelpers.ImportFileType.TXT;
+                    FileType = modImportHelpers.ImportFileType.TabText;
                     break;
                 default:
-                    FileType = modImportHelpers.ImportFileType.NONE;
+                    FileType = modImportHelpers.ImportFileType.None;
                     break;
             }
         }

@@ -58,7 +58,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
            
                 using (var con = TariscopeSettings.Connection.GetConnection())
                 {
-                    foreach (var item in Nodes.Instance(con).Load())
+                    foreach (var item in DAL.Nodes.Instance(con).Load())
                     {
                         var node = new AllowedNodeModel() { ID = item.ID, NodeName = item.Name};
                         foreach (var pbx in PBXs.Instance(con).Load(item))
@@ -113,7 +113,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                     using (var con = TariscopeSettings.Connection.GetConnection())
                     {
-                        AuditInfoController.Instance(con).Add(AuditEventTypeEnum.CallsTransfer, string.Empty, string.Format("Started manual calls transfer from local CDR source PbxId={0}", PbxId));
+                        AuditInfoController.Instance(con).Add(AuditEventTypeEnum.Other, string.Empty, string.Format("Started manual calls transfer from local CDR source PbxId={0}", PbxId));
                         using (var Command = CallItems.Instance(con).GetCommand(string.Format("SELECT TOP 1 ID FROM dbo.viCalls WHERE PbxId={0} ORDER BY ID DESC", PbxId)))
                         {
                             using (var Reader = Command.ExecuteReader())
@@ -144,7 +144,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     // set.
                     try 
                     { 
-                        supportedYear = parser.IsSupported(PbxParserFeature.CustomCommandSetYear); 
+                        supportedYear = parser.IsSupported(PbxParserFeature.NoYear); 
                     }
                     catch 
                     { 
@@ -157,7 +157,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                     if (year != null)
                     {
-                        parser.CustomCommand("SETYEAR", year.Value.ToString());
+                        parser.CustomCommand(new[] { "SETYEAR", year.Value.ToString() });
                     }
 
                     // The files are listed again here, so files added after the user saw the list
@@ -242,7 +242,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 // with however many records were added.
                 using (var con = TariscopeSettings.Connection.GetConnection())
                 {
-                    AuditInfoController.Instance(con).Add(AuditEventTypeEnum.CallsTransfer, string.Empty, string.Format("Completed manual calls transfer from local CDR source PbxId={0}, Records added: {1}", PbxId, this.AddedRecords));
+                    AuditInfoController.Instance(con).Add(AuditEventTypeEnum.Other, string.Empty, string.Format("Completed manual calls transfer from local CDR source PbxId={0}, Records added: {1}", PbxId, this.AddedRecords));
                 }
                 // These final lines run after both catch blocks and set HasError back to false,
                 // overwriting any error flagged above.

@@ -159,7 +159,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 Category found = Categories.Instance(con).Details(ID);
                 // Only Group categories can be deleted. Fraud and other system types are refused
                 // and reported as false.
-                if (found == null || found.Type != CategoryType.Group) return false;
+                if (found == null || found.Type != CategoryType.Custom) return false;
                 return found.Delete(con);
             }
         }
@@ -171,7 +171,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 Category cat = new Category() { Name = Name, Description = Description };
                 // A ParentID of zero or less makes the new category a top-level one.
                 cat.ParentID = (ParentID <= 0) ? null : (int?)ParentID;
-                cat.Type = CategoryType.Group;
+                cat.Type = CategoryType.Custom;
                 return cat.Save(con);
             }
         }

@@ -11,6 +11,25 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 {
     public class CurrencyRatesManager : CookieBase<CurrencyRateModel>, IExport, ITariscopeExportTable
     {
+        /// <summary>
+        /// How a currency rate is updated: for each day of a period, for one day, or for now.
+        /// </summary>
+        public enum UpdateRateType
+        {
+            Period,
+            Day,
+            Now
+        }
+
+        /// <summary>
+        /// Result of SetupMainCurrency: the stored procedure's return value; 0 is a failure.
+        /// </summary>
+        public enum Setup
+        {
+            DBActionFailed = 0,
+            DBActionOK = 1
+        }
+
         public int MainCurrencyID { get; private set; }
         public string Search { get; set; }
 

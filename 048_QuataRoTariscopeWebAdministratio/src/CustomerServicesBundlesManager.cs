@@ -166,7 +166,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             var result = new List<ServiceInBundleFullModel>();
             using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
             {
-                var SVCS = Services.Instance(connection);
+                var SVCS = DAL.Services.Instance(connection);
                 foreach (var svcInBndl in Bundles.Instance(connection).LoadServices(BundleID))
                 {
                     result.Add(new ServiceInBundleFullModel()
@@ -196,7 +196,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 return new ServiceInBundleFullModel()
                 {
                     ID = SvcInBNDL.ID,
-                    Name = Services.Instance(connection).Details(SvcInBNDL.ServiceID).Name,
+                    Name = DAL.Services.Instance(connection).Details(SvcInBNDL.ServiceID).Name,
                     BundleID = SvcInBNDL.BundleID,
                     ServiceID = SvcInBNDL.ServiceID,
                     Amount = SvcInBNDL.Amount,
@@ -213,13 +213,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             var dic = new Dictionary<int, string>();
             using (SqlConnection con = TariscopeSettings.Connection.GetConnection())
             {
-                foreach (var svc in Services.Instance(con).Load(false))
+                foreach (var svc in DAL.Services.Instance(con).Load(false))
                 {
-                    // Services billed per call start, per answer or per group are excluded; only
-                    // the remaining periods can go into a bundle.
-                    if ((svc.Period != ServicePeriodEnum.CallStart) &&
-                        (svc.Period != ServicePeriodEnum.Answer) &&
-                        (svc.Period != ServicePeriodEnum.Group))
+                    // Services billed automatically (Auto) are excluded; only the remaining periods
+                    // can go into a bundle.
+                    if (svc.Period != ServicePeriodEnum.Auto)
                     {
                         // Add throws if Load returns two services with the same ID.
                         dic.Add(svc.ID, svc.Name);
@@ -234,7 +232,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
             {
-                var SVCS = Services.Instance(connection);
+                var SVCS = DAL.Services.Instance(connection);
                 model.Name = SVCS.Details(model.ServiceID).Name;
                 model.FeeAmount = SVCS.GetFeeAmount(model.ServiceID, new DateTime(0));
                 // The seed is ticks cast to int and then divided by 17, so calls made within the
@@ -321,7 +319,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 foreach (var DN in DNs.Instance(con).Load(AbonentID, false))
                 {
-                    dic.Add(DN.ID, DN.DN);
+                    dic.Add(DN.ID, DN.fc);
                 }
             }
             return dic;

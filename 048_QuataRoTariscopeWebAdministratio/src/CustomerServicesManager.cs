@@ -546,7 +546,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 CustomerServicesPeriod.EveryDay => PeriodHeaders[1],
                 CustomerServicesPeriod.EveryWeek => PeriodHeaders[2],
                 CustomerServicesPeriod.EveryMonth => PeriodHeaders[3],
-                CustomerServicesPeriod.Annual => PeriodHeaders[4],
+                CustomerServicesPeriod.EveryYear => PeriodHeaders[4],
                 CustomerServicesPeriod.Application => PeriodHeaders[5],
                 _ => string.Empty,
             },

@@ -18,18 +18,22 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             switch (spe)
             {
-                case ServicePeriodEnum.Once:
-                    return CustomerServicesPeriod.Once;
+                case ServicePeriodEnum.Manual:
+                    return CustomerServicesPeriod.Manual;
                 case ServicePeriodEnum.Hourly:
                     return CustomerServicesPeriod.Hourly;
-                case ServicePeriodEnum.Daily:
-                    return CustomerServicesPeriod.Daily;
-                case ServicePeriodEnum.Weekly:
-                    return CustomerServicesPeriod.Weekly;
-                case ServicePeriodEnum.Monthly:
-                    return CustomerServicesPeriod.Monthly;
-                case ServicePeriodEnum.Yearly:
-                    return CustomerServicesPeriod.Yearly;
+                case ServicePeriodEnum.EveryDay:
+                    return CustomerServicesPeriod.EveryDay;
+                case ServicePeriodEnum.EveryWeek:
+                    return CustomerServicesPeriod.EveryWeek;
+                case ServicePeriodEnum.EveryMonth:
+                    return CustomerServicesPeriod.EveryMonth;
+                case ServicePeriodEnum.EveryYear:
+                    return CustomerServicesPeriod.EveryYear;
+                case ServicePeriodEnum.Application:
+                    return CustomerServicesPeriod.Application;
+                case ServicePeriodEnum.Auto:
+                    return CustomerServicesPeriod.Auto;
                 default:
                     return CustomerServicesPeriod.Unknown;
             }
@@ -43,18 +47,22 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             switch (csp)
             {
-                case CustomerServicesPeriod.Once:
-                    return ServicePeriodEnum.Once;
+                case CustomerServicesPeriod.Manual:
+                    return ServicePeriodEnum.Manual;
                 case CustomerServicesPeriod.Hourly:
                     return ServicePeriodEnum.Hourly;
-                case CustomerServicesPeriod.Daily:
-                    return ServicePeriodEnum.Daily;
-                case CustomerServicesPeriod.Weekly:
-                    return ServicePeriodEnum.Weekly;
-                case CustomerServicesPeriod.Monthly:
-                    return ServicePeriodEnum.Monthly;
-                case CustomerServicesPeriod.Yearly:
-                    return ServicePeriodEnum.Yearly;
+                case CustomerServicesPeriod.EveryDay:
+                    return ServicePeriodEnum.EveryDay;
+                case CustomerServicesPeriod.EveryWeek:
+                    return ServicePeriodEnum.EveryWeek;
+                case CustomerServicesPeriod.EveryMonth:
+                    return ServicePeriodEnum.EveryMonth;
+                case CustomerServicesPeriod.EveryYear:
+                    return ServicePeriodEnum.EveryYear;
+                case CustomerServicesPeriod.Application:
+                    return ServicePeriodEnum.Application;
+                case CustomerServicesPeriod.Auto:
+                    return ServicePeriodEnum.Auto;
                 default:
                     return ServicePeriodEnum.Unknown;
             }

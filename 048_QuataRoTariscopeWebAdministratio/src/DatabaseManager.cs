@@ -433,7 +433,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 		/// <returns></returns>
 		public int GetColumnWidth(int column)
 		{
-			if (Format == ExportTo.PDF && !Mode)
+			if (Format == ExportTo.Pdf && !Mode)
 			{
 				// In a PDF of connections, 800 units are shared among the visible columns, for
 				// example 8 visible columns give 100 each.

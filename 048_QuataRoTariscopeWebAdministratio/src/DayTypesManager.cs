@@ -171,7 +171,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         public int GetColumnWidth(int column)
         {
             // Xlsx columns get 160 and every other format gets 200.
-            return this.Format != ExportTo.xlsx ? 200 : 160;
+            return this.Format != ExportTo.Excel ? 200 : 160;
         }
 
         public int GetColumnHeadersHeight()

@@ -231,7 +231,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 		public int GetColumnWidth(int column)
 		{
-			if (Format != ExportTo.PDF) return 200;
+			if (Format != ExportTo.Pdf) return 200;
 
 			return 160;
 		}

@@ -145,9 +145,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         public static void AddDC(int depid, DepartmentCreditsVM dvm)
         {
-            RestrictType rt = RestrictType.Restrict;
+            RestrictType rt = RestrictType.Money;
             // "0" maps to Restrict; any other string, including null, maps to Limit.
-            if (dvm.RestrictType == "0") { rt = RestrictType.Restrict; } else { rt = RestrictType.Limit; }
+            if (dvm.RestrictType == "0") { rt = RestrictType.Money; } else { rt = RestrictType.Seconds; }
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
                 // A failure in Add is swallowed and the caller gets no signal that nothing was

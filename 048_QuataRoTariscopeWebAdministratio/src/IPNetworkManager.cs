@@ -194,7 +194,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         public int GetColumnWidth(int column)
         {
             // Xlsx columns are narrower at 130 than the 200 used for other formats.
-            return this.Format != ExportTo.xlsx ? 200 : 130;
+            return this.Format != ExportTo.Excel ? 200 : 130;
         }
 
         public int GetColumnHeadersHeight()

@@ -10,6 +10,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using QuataRo.Tariscope.Common;
+using QuataRo.Tariscope.ScriptedImport.Languages;
 
 namespace QuataRo.Tariscope.WebAdministration.Managers
 {
@@ -54,7 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             List<AllowedNodeModel> r = new List<AllowedNodeModel>();
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                foreach (var n in Nodes.Instance(cn).Load())
+                foreach (var n in DAL.Nodes.Instance(cn).Load())
                 {
                     var node = new AllowedNodeModel { ID = n.ID, NodeName = n.Name };
                     foreach (var p in PBXs.Instance(cn).Load(n))
@@ -137,7 +138,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 // disposes a short-lived one.
                 using (SqlConnection cn = TariscopeSettings.Connection.GetConnection()) // restore connection
                 {
-                    AuditInfoController.Instance(cn).Add(AuditEventTypeEnum.Write, string.Empty,
+                    AuditInfoController.Instance(cn).Add(AuditEventTypeEnum.Insert, string.Empty,
                         $"Completed manual calls import from local source PbxId={_pbxId}, Records added: {AddedRecords}");
                 }
             }

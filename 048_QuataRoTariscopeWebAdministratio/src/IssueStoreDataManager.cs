@@ -1,6 +1,5 @@
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Export;
-using QuataRo.Tariscope.WebAdministration.Permision;
 using QuataRo.Tariscope.WebAdministration.Services;
 using System;
 using System.Collections.Generic;
@@ -12,7 +11,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
     /// Keeps the state and sort key of the issue list, filters it by subscriber number and supplies
     /// it row by row to the table export.
     /// </summary>
-    public class IssueStoreDataManager : CookieBase<Issue>, IExport, global::ITariscopeExportTable
+    public class IssueStoreDataManager : CookieBase<Issue>, IExport, QuataRo.Shared.Export.ITariscopeExportTable
     {
         public Lazy<ExportStyleWraper> Style { get; set; } = new Lazy<ExportStyleWraper>();
 
@@ -158,12 +157,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             }
         }
 
-        public global::ExportStyle GetTableStyle()
+        public QuataRo.Shared.Export.ExportStyle GetTableStyle()
         {
             return Style.Value.GetRegularStyle();
         }
 
-        public global::ExportStyle GetCellStyle(int row, int column)
+        public QuataRo.Shared.Export.ExportStyle GetCellStyle(int row, int column)
         {
             // Row -1 is the header row, which takes the head style. Every data row takes the
             // regular style.

@@ -1,6 +1,5 @@
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Export;
-using QuataRo.Tariscope.WebAdministration.Permision;
 using QuataRo.Tariscope.WebAdministration.Services;
 using System;
 using System.Collections.Generic;
@@ -12,7 +11,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
     /// Keeps the state and sort key of the issue type list and supplies it row by row to the table
     /// export. It has no search.
     /// </summary>
-    public class IssueTypeStoreDataManager : CookieBase<IssueType>, IExport, global::ITariscopeExportTable
+    public class IssueTypeStoreDataManager : CookieBase<IssueType>, IExport, QuataRo.Shared.Export.ITariscopeExportTable
     {
         public Lazy<ExportStyleWraper> Style { get; set; } = new Lazy<ExportStyleWraper>();
 
@@ -82,7 +81,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         public int RowsCount => ForExport.Count;
 
-        public global::ExportStyle GetCellStyle(int row, int column)
+        public QuataRo.Shared.Export.ExportStyle GetCellStyle(int row, int column)
         {
             if (row == -1)
                 return Style.Value.GetHeadStyle();
@@ -154,7 +153,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             return true;
         }
 
-        public global::ExportStyle GetTableStyle()
+        public QuataRo.Shared.Export.ExportStyle GetTableStyle()
         {
             return Style.Value.GetRegularStyle();
         }

@@ -130,14 +130,14 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			ProfileInfo.Ports = Ports;
 			ProfileInfo.BinLogPath = LogPath;
 			ProfileInfo.TextLogPath = LogPath;
-			ProfileInfo.AggregateType = AggregatorTypeEnum.Database;
+			ProfileInfo.AggregateType = AggregatorType.TariscopeDatabase;
 			// LogSize is in megabytes; 2.5 gives 2,621,440 bytes. The fraction of a byte is
 			// truncated.
 			ProfileInfo.MaxBinFileSize = (long)(LogSize * 1048576);
             AgregateOption.OnlineCharging = OnlineTariff;
 			// The aggregator options live as XML inside the profile, so they must be serialized
 			// back into AggregatorSpecialOptions before the file is saved.
-			AgregateOption.AggregateMode = AgrrFlow ? AggregateModeEnum.Lognest : AggregateModeEnum.First;
+			AgregateOption.AggregateMode = AgrrFlow ? AggregateModeEnum.Network : AggregateModeEnum.Address;
 			// The integer arguments are cast straight to enum values with no range check, so
 			// callers must pass valid enum numbers.
 			AgregateOption.AggregateTime = (AggregateTimeModeEnum)agregationTime;
@@ -145,8 +145,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			AgregateOption.AggregatePort = AgrrPorts;
 			ProfileInfo.ConnectionString = ConnectionString;
 			ProfileInfo.LogLevel = (LogLevels) LogLevel;
-			ProfileInfo.CompressionMode = (CompressionModeEnum)compressingType;
-			ProfileInfo.NewLogPeriod = (NewLogPeriodEnum)newFile;
+			ProfileInfo.CompressionMode = (CompressionMode)compressingType;
+			ProfileInfo.NewLogPeriod = (NewLogPeriod)newFile;
 			ProfileInfo.RespectTimeZone = UseTimeZone;
 			ProfileInfo.DatabaseFlushInterval = dbWriteInterval;
             ProfileInfo.AggregatorSpecialOptions = AgregateOption.ToXml();
@@ -174,8 +174,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			}
 
 			ProfileInfo.Ports = Ports;
-			ProfileInfo.AggregateType = AggregatorTypeEnum.Database;
-			AgregateOption.AggregateMode = AgrrFlow ? AggregateModeEnum.Lognest : AggregateModeEnum.First;
+			ProfileInfo.AggregateType = AggregatorType.TariscopeDatabase;
+			AgregateOption.AggregateMode = AgrrFlow ? AggregateModeEnum.Network : AggregateModeEnum.Address;
             ProfileInfo.AggregatorSpecialOptions = AgregateOption.ToXml();
             return ProfileInfo.ToXmlFile(ConfigurationFileName);
         }

@@ -10,7 +10,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (var conn = TariscopeSettings.Connection.GetConnection())
             {
-                Nodes nodeManager = new Nodes(conn);
+                DAL.Nodes nodeManager = new DAL.Nodes(conn);
                 // The node list is returned before the connection is disposed, so it must be fully
                 // loaded when Load returns.
                 return nodeManager.Load();
@@ -24,7 +24,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (var conn = TariscopeSettings.Connection.GetConnection())
             {
-                Nodes nodeManager = new Nodes(conn);
+                DAL.Nodes nodeManager = new DAL.Nodes(conn);
                 nodeManager.Add(nodeName, pbxName);
             }
         }
@@ -33,7 +33,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (var conn = TariscopeSettings.Connection.GetConnection())
             {
-                Nodes nodeManager = new Nodes(conn);
+                DAL.Nodes nodeManager = new DAL.Nodes(conn);
                 nodeManager.Save(nodeId, newName);
             }
         }
@@ -52,7 +52,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     if (nodesId <= 0)
                         continue;
 
-                    Nodes nodeManager = new Nodes(conn);
+                    DAL.Nodes nodeManager = new DAL.Nodes(conn);
                     nodeManager.Delete(nodesId);
                 }
             }

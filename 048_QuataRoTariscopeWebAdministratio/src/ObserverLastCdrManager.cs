@@ -17,7 +17,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 AutoCreatePeriod.EveryImport => "",
                 AutoCreatePeriod.FixedSizeChunk => "",
-                AutoCreatePeriod.EveryDays => System.DateTime.Now.ToString("yyyyMMdd"),
+                AutoCreatePeriod.EveryDay => System.DateTime.Now.ToString("yyyyMMdd"),
                 AutoCreatePeriod.EveryWeek => System.DateTime.Now.ToString("yyyy") + System.Globalization.DateTimeFormatInfo.CurrentInfo.Calendar.GetWeekOfYear(System.DateTime.Now, System.Globalization.CalendarWeekRule.FirstDay, System.DayOfWeek.Monday).ToString("00"),
                 AutoCreatePeriod.EveryMonth => System.DateTime.Now.ToString("yyyyMM"),
                 AutoCreatePeriod.EveryYear => System.DateTime.Now.ToString("yyyy"),

@@ -11,7 +11,7 @@ using QuataRo.Tariscope.WebAdministration.Export;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Shared.DataSources;
 using QuataRo.Tariscope.DataSource.Radius;
-using QuataRo.Tariscope.DataSources.Asterisk;
+using AsteriskAmiSourceSettings = QuataRo.Tariscope.WebAdministration.Models.CallExport.AsteriskAmiSourceSettings;
 using QuataRo.Tariscope.DataSource.WebServicesOXO;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
@@ -485,7 +485,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 switch (oneaction.Key)
                 {
-                    case (int)MediationActionType.Open_port:
+                    case (int)MediationActionType.ConnectDataSource:
                         #region Open_port
                         config.OpenPortAction = new List<MediationAction>()
                         {
@@ -498,7 +498,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         };
                         #endregion
                         break;
-                    case (int)MediationActionType.Close_port:
+                    case (int)MediationActionType.DisconnectDataSource:
                         #region Close_port
                         config.ClosePortAction = new List<MediationAction>()
                         {
@@ -511,7 +511,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         };
                         #endregion
                         break;
-                    case (int)MediationActionType.Set_subscriber_cos:
+                    case (int)MediationActionType.SubscriberCosChanged:
                         #region Set_subscriber_cos
                         config.SetSubscriberCosAction = new List<MediationAction>()
                         {
@@ -524,7 +524,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         };
                         #endregion
                         break;
-                    case (int)MediationActionType.Department_restriction_changed:
+                    case (int)MediationActionType.DepartmentCosChanged:
                         #region Department_restriction_changed
                         config.DepartmentRestrictionChangedAction = new List<MediationAction>()
                         {
@@ -537,7 +537,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         };
                         #endregion
                         break;
-                    case (int)MediationActionType.Periodic_action:
+                    case (int)MediationActionType.PeriodicAction:
                         #region Periodic_action
                         config.PeriodicAction = new List<MediationAction>()
                         {
@@ -550,7 +550,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         };
                         #endregion
                         break;
-                    case (int)MediationActionType.New_call:
+                    case (int)MediationActionType.NewCall:
                         #region New_call
                         config.NewCallAction = new List<MediationAction>()
                         {
@@ -563,7 +563,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         };
                         #endregion
                         break;
-                    case (int)MediationActionType.Database_unavailable:
+                    case (int)MediationActionType.DatabaseUnavailable:
                         #region Database_unavailable
                         config.DatabaseUnavailableAction = new List<MediationAction>()
                         {

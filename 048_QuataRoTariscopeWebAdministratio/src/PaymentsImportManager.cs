@@ -30,13 +30,13 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             switch (type)
             {
-                case "xls": FileType = modImportHelpers.ImportFileType.xls; break;
-                case "xlsx": FileType = modImportHelpers.ImportFileType.xlsx; break;
-                case "mdb": FileType = modImportHelpers.ImportFileType.mdb; break;
-                case "accdb": FileType = modImportHelpers.ImportFileType.accdb; break;
-                case "csv": FileType = modImportHelpers.ImportFileType.csv; break;
-                case "txt": FileType = modImportHelpers.ImportFileType.txt; break;
-                case "dbf": FileType = modImportHelpers.ImportFileType.dbf; break;
+                case "xls": FileType = modImportHelpers.ImportFileType.Excel; break;
+                case "xlsx": FileType = modImportHelpers.ImportFileType.Excel2007; break;
+                case "mdb": FileType = modImportHelpers.ImportFileType.Access; break;
+                case "accdb": FileType = modImportHelpers.ImportFileType.Access2007; break;
+                case "csv": FileType = modImportHelpers.ImportFileType.CSVText; break;
+                case "txt": FileType = modImportHelpers.ImportFileType.TabText; break;
+                case "dbf": FileType = modImportHelpers.ImportFileType.DBF; break;
                 default: FileType = (modImportHelpers.ImportFileType)(-1); break;
             }
         }

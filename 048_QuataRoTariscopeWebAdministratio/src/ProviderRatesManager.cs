@@ -254,7 +254,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 						// date or now.
 						if (!string.IsNullOrWhiteSpace(setting.AccountsDescription))
 						{
-							Services Servicestable = Services.Instance(conn);
+							DAL.Services Servicestable = DAL.Services.Instance(conn);
 							int scount = Servicestable.Load(true).Where(svc => svc.Name == setting.AccountsDescription).Count();
 							if (scount == 0)
 							{
@@ -265,7 +265,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 									var serviceHistory = ServiceHistory.Instance(conn);
 									serviceHistory.Add(sid, 0, setting.RecDate ?? DateTime.Now);
 									sObj.Active = true;
-									sObj.Period = ServicePeriodEnum.EveryTarif;
+									sObj.Period = ServicePeriodEnum.Auto;
 									Servicestable.Save(sObj);
 								}
 							}
@@ -327,7 +327,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 					currentProcessor.Add(new ProviderRateModifierModel() { ID = -9999, IsCommon = true, Rate = setting.Tarif, MinimumCost = setting.MinimumCost });
 					ModifiersPool.Add(setting.ID, currentProcessor);
 
-					TarifModifier[] modifiers = (new TarifModifiers(conn)).Load(setting.ID);
+					TarifModifier[] modifiers = (new TarifModifiers(conn)).Load(setting.ID).ToArray();
 					foreach (TarifModifier modifier in modifiers)
 					{
 						ModifiersPool[setting.ID].Add(new ProviderRateModifierModel()
@@ -342,7 +342,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 						});
 					}
 
-					TarifStage[] stages = (new TarifStages(conn)).Load(setting.ID);
+					TarifStage[] stages = (new TarifStages(conn)).Load(setting.ID).ToArray();
 
 					foreach (TarifStage stage in stages)
 					{
@@ -405,7 +405,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 					if (!string.IsNullOrWhiteSpace(settings.AccountsDescription))
 					{
-						Services Servicestable = Services.Instance(conn);
+						DAL.Services Servicestable = DAL.Services.Instance(conn);
 						int scount = Servicestable.Load(true).Where(svc => svc.Name == settings.AccountsDescription).Count();
 						if (scount == 0)
 						{
@@ -416,7 +416,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 								var serviceHistory = ServiceHistory.Instance(conn);
 								serviceHistory.Add(sid, 0, settings.RecDate ?? DateTime.Now);
 								sObj.Active = true;
-								sObj.Period = ServicePeriodEnum.EveryTarif;
+								sObj.Period = ServicePeriodEnum.Auto;
 								Servicestable.Save(sObj);
 							}
 						}
@@ -671,7 +671,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 			using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
 			{
-				CurrencyName[] currencies = CurrencyNames.Instance(conn).Load();
+				CurrencyName[] currencies = CurrencyNames.Instance(conn).Load().ToArray();
 				foreach (CurrencyName currency in currencies)
 				{
 					Currencies.Add(currency.ID, currency.Name + " - " + currency.Description);
@@ -774,7 +774,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 			using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
 			{
-				CallProvider[] providers = CallProviders.Instance(conn).Load();
+				CallProvider[] providers = CallProviders.Instance(conn).Load().ToArray();
 				foreach (CallProvider prov in providers)
 				{
 					// Providers with ID 1 or below are left out of the list.
@@ -950,7 +950,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 			using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
 			{
-				Plane[] planes = Planes.Instance(conn).Load();
+				Plane[] planes = Planes.Instance(conn).Load().ToArray();
 
 				foreach (Plane plane in planes)
 				{

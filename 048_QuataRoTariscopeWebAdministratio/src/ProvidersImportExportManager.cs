@@ -15,7 +15,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         public void Export(int CallProviderID, string FileName)
         {
-            var xmlds = new ProvidersManager().Export(Settings.TariscopeSettings.Connection.GetConnection(), CallProviderID);
+            var xmlds = new DAL.ProvidersManager().Export(Settings.TariscopeSettings.Connection.GetConnection(), CallProviderID);
             using (var sw = File.CreateText(FileName))
             {
                 xmlds.WriteXml(sw, XmlWriteMode.WriteSchema);
@@ -30,7 +30,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 ds.ReadXml(sw, XmlReadMode.ReadSchema);
             }
-            new ProvidersManager().Import(Settings.TariscopeSettings.Connection.GetConnection(), ds);
+            new DAL.ProvidersManager().Import(Settings.TariscopeSettings.Connection.GetConnection(), ds);
         }
 
         public void Import(Stream xmlstream)
@@ -38,7 +38,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             DataSet ds = new DataSet();
             xmlstream.Position = 0;
             ds.ReadXml(xmlstream, XmlReadMode.ReadSchema);
-            new ProvidersManager().Import(Settings.TariscopeSettings.Connection.GetConnection(), ds);
+            new DAL.ProvidersManager().Import(Settings.TariscopeSettings.Connection.GetConnection(), ds);
         }
 
         public void ImportURL(string URL)

@@ -12,7 +12,7 @@ using Newtonsoft.Json;
 
 namespace QuataRo.Tariscope.WebAdministration.Managers
 {
-    public class ProvidersManager : CookieBase<ProviderModel>, IExport, global::ITariscopeExportTable
+    public class ProvidersManager : CookieBase<ProviderModel>, IExport, QuataRo.Shared.Export.ITariscopeExportTable
     {
         public string[] ProviderColumnHeaders = new string[] { "ID", "Name", "Description", "Copy" };
 
@@ -69,9 +69,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             }
         }
 
-        public global::ExportStyle GetTableStyle() => Style.Value.GetRegularStyle();
+        public QuataRo.Shared.Export.ExportStyle GetTableStyle() => Style.Value.GetRegularStyle();
 
-        public global::ExportStyle GetCellStyle(int row, int column)
+        public QuataRo.Shared.Export.ExportStyle GetCellStyle(int row, int column)
         {
             // Row -1 is the header row; every other row gets the regular style.
             if (row == -1)
@@ -214,7 +214,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     // delete leaves the codes untouched.
                     if (flag)
                     {
-                        TelephoneCodes codes = TelephoneCodes.Instance(connection);
+                        DAL.TelephoneCodes codes = DAL.TelephoneCodes.Instance(connection);
                         codes.DeleteSettingsForCallProvider(Provider.IncomingProviderID);
                         codes.DeleteSettingsForCallProvider(Provider.OutgoingProviderID);
                     }

@@ -492,7 +492,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         public int GetColumnWidth(int column)
         {
-            if (Format != ExportTo.PDF)
+            if (Format != ExportTo.Pdf)
                 return 250;
 
             // PDF pages share 800 units among the visible columns. With the default three visible

@@ -1,6 +1,5 @@
 using QuataRo.Shared.Extensions;
 using QuataRo.Tariscope.DAL;
-using QuataRo.Tariscope.DatabaseModel;
 using QuataRo.Tariscope.WebAdministration.Export;
 using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.WebAdministration.Settings;
@@ -143,7 +142,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 var tstages = new TarifStages(connection);
 
                 // The tariff row must exist first, because each setting row is tied to its ID.
-                id = tarifs.Add(rate.Description);
+                id = tarifs.Add(rate.Description, null);
 
                 foreach (var item in store.SettingsPool)
                 {

@@ -87,28 +87,28 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             switch (type)
             {
                 case "xls":
-                    FileType = modImportHelpers.ImportFileType.FILE_EXCEL_XLS;
+                    FileType = modImportHelpers.ImportFileType.Excel;
                     break;
                 case "xlsx":
-                    FileType = modImportHelpers.ImportFileType.FILE_EXCEL_XLSX;
+                    FileType = modImportHelpers.ImportFileType.Excel2007;
                     break;
                 case "mdb":
-                    FileType = modImportHelpers.ImportFileType.FILE_ACCESS_MDB;
+                    FileType = modImportHelpers.ImportFileType.Access;
                     break;
                 case "accdb":
-                    FileType = modImportHelpers.ImportFileType.FILE_ACCESS_ACCDB;
+                    FileType = modImportHelpers.ImportFileType.Access2007;
                     break;
                 case "csv":
-                    FileType = modImportHelpers.ImportFileType.FILE_CSV;
+                    FileType = modImportHelpers.ImportFileType.CSVText;
                     break;
                 case "txt":
-                    FileType = modImportHelpers.ImportFileType.FILE_TXT;
+                    FileType = modImportHelpers.ImportFileType.TabText;
                     break;
                 case "dbf":
-                    FileType = modImportHelpers.ImportFileType.FILE_DBF;
+                    FileType = modImportHelpers.ImportFileType.DBF;
                     break;
                 default:
-                    FileType = modImportHelpers.ImportFileType.NOT_SUPPORTED;
+                    FileType = modImportHelpers.ImportFileType.None;
                     return;
             }
         }
@@ -188,17 +188,17 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             // and SetMatches; each entry's trailing number is its position.
             FieldMatchList = new List<FieldMatch>
             {
-                new FieldMatch { DestinationField = "Number" , DestinationDescription = ColumnHeaders[0], Synonym = ColumnHeaders[0], DestinationTable = FieldMatch.enumDestinationTable.TABLE_EXTENSIONS}, //0
-                new FieldMatch { DestinationField = "DNDescription", DestinationDescription = ColumnHeaders[1], Synonym = ColumnHeaders[1], DestinationTable = FieldMatch.enumDestinationTable.TABLE_EXTENSIONS}, //1
+                new FieldMatch { DestinationField = "Number" , DestinationDescription = ColumnHeaders[0], Synonym = ColumnHeaders[0], DestinationTable = FieldMatch.enumDestinationTable.DNs}, //0
+                new FieldMatch { DestinationField = "DNDescription", DestinationDescription = ColumnHeaders[1], Synonym = ColumnHeaders[1], DestinationTable = FieldMatch.enumDestinationTable.DNs}, //1
                 new FieldMatch { DestinationField = "LastName", DestinationDescription = "Surname", Synonym = ColumnHeaders[2] }, //2
                 new FieldMatch { DestinationField = "FirstName", Synonym = ColumnHeaders[3], DestinationDescription = ColumnHeaders[3] }, //3
                 new FieldMatch { DestinationField = "SecondName", Synonym = ColumnHeaders[4], DestinationDescription = ColumnHeaders[4] }, //4
                 new FieldMatch { DestinationField = "Fullname", Synonym = ColumnHeaders[5], DestinationDescription = ColumnHeaders[5] }, //5
-                new FieldMatch { DestinationField = "Department", DestinationDescription = ColumnHeaders[6], Synonym = ColumnHeaders[6], DestinationTable = FieldMatch.enumDestinationTable.TABLE_ABONENTS}, //6
-                new FieldMatch { DestinationField = "IsFirm", DestinationDescription = ColumnHeaders[7], Synonym = ColumnHeaders[7], DestinationTable = FieldMatch.enumDestinationTable.TABLE_ABONENTS}, //7
-                new FieldMatch { DestinationField = "AuxID", Synonym = ColumnHeaders[8], DestinationDescription = ColumnHeaders[8], DestinationTable = FieldMatch.enumDestinationTable.TABLE_AUXILIARY}, //8
-                new FieldMatch { DestinationField = "TelephoneType", DestinationDescription = ColumnHeaders[9], Synonym = ColumnHeaders[9], DestinationTable = FieldMatch.enumDestinationTable.TABLE_AUXILIARY}, //9
-                new FieldMatch { DestinationField = "EquipmentName", DestinationDescription = ColumnHeaders[10], Synonym = ColumnHeaders[10], DestinationTable = FieldMatch.enumDestinationTable.TABLE_ABONENTS}, //10
+                new FieldMatch { DestinationField = "Department", DestinationDescription = ColumnHeaders[6], Synonym = ColumnHeaders[6], DestinationTable = FieldMatch.enumDestinationTable.Abonents}, //6
+                new FieldMatch { DestinationField = "IsFirm", DestinationDescription = ColumnHeaders[7], Synonym = ColumnHeaders[7], DestinationTable = FieldMatch.enumDestinationTable.Abonents}, //7
+                new FieldMatch { DestinationField = "AuxID", Synonym = ColumnHeaders[8], DestinationDescription = ColumnHeaders[8], DestinationTable = FieldMatch.enumDestinationTable.TNs}, //8
+                new FieldMatch { DestinationField = "TelephoneType", DestinationDescription = ColumnHeaders[9], Synonym = ColumnHeaders[9], DestinationTable = FieldMatch.enumDestinationTable.TNs}, //9
+                new FieldMatch { DestinationField = "EquipmentName", DestinationDescription = ColumnHeaders[10], Synonym = ColumnHeaders[10], DestinationTable = FieldMatch.enumDestinationTable.Abonents}, //10
                 new FieldMatch { DestinationField = "Description", Synonym = ColumnHeaders[11], DestinationDescription = ColumnHeaders[11]}, //11
                 new FieldMatch { DestinationField = "Information", Synonym = ColumnHeaders[12], DestinationDescription = ColumnHeaders[12]}, //12
                 new FieldMatch { DestinationField = "FirmName", Synonym = ColumnHeaders[13], DestinationDescription = ColumnHeaders[13]}, //13
@@ -388,9 +388,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 // Counts are read through ToString and int.Parse, so each statistic must be
                 // present and print as a whole number or this handler throws.
-                ImportAbonentsAdd = int.Parse(e.StatisticInfo[ImportStatusType.TABLE_ABONENTS].ToString());
-                ImportAuxAdd = int.Parse(e.StatisticInfo[ImportStatusType.TABLE_AUXILIARY].ToString());
-                ImportExtensionsAdd = int.Parse(e.StatisticInfo[ImportStatusType.TABLE_EXTENSIONS].ToString());
+                ImportAbonentsAdd = int.Parse(e.StatisticInfo[ImportStatusType.ElementsAdded].ToString());
+                ImportAuxAdd = int.Parse(e.StatisticInfo[ImportStatusType.AddedAuxIDs].ToString());
+                ImportExtensionsAdd = int.Parse(e.StatisticInfo[ImportStatusType.AddedExtensions].ToString());
             }
             // The temporary file is removed whether or not the import succeeded.
             DeleteTempFile();

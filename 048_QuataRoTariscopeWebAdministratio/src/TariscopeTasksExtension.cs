@@ -83,7 +83,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 ADProfileName = item.ProfileName,
                 RerunAttempt = item.RerunAttempt,
                 Tasks = item.Tasks,
-                NewsletterSubject = item.Action == ActionTypeEnum.Newsletters ? item.Tasks : "",
+                NewsletterSubject = item.Action == ActionTypeEnum.Newsletter ? item.Tasks : "",
                 NewsletterText = item.NewsletterText,
                 ChainType = item.ChainType.ToTaskChainTypeEnum(),
                 AbonentListType = (int)item.AbonentListType,

@@ -185,7 +185,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     // This flips the state read in a separate connection above. For an unknown id,
                     // it flips the default model's flag, and that model's ID is used.
                     model.IsActive = !model.IsActive;
-                    return Jobs.Instance(conn: connection).SetActive(id: model.ID, activeVal: model.IsActive);
+                    return Jobs.Instance(cn: connection).SetActive(id: model.ID, IsActive: model.IsActive);
                 }
             }
             catch
@@ -202,7 +202,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     // The status is set to Queued with the current time. ServiceLastResultQ is
                     // stored as the last-result text that is shown in the list.
-                    return Jobs.Instance(conn: connection).SetStatus(id: id, newStatus: JobStatusEnum.Queued, newLastRunDate: DateTime.Now, newLastResult: ServiceLastResultQ);
+                    return Jobs.Instance(cn: connection).SetStatus(id: id, Status: JobStatusEnum.Queued, LastDate: DateTime.Now, LastResult: ServiceLastResultQ);
                 }
             }
             catch
@@ -219,7 +219,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     // Stopping resets the status to NotSet and records the time of the stop, not
                     // the time of a run.
-                    return Jobs.Instance(conn: connection).SetStatus(id: id, newStatus: JobStatusEnum.NotSet, newLastRunDate: DateTime.Now, newLastResult: ServiceLastResultS);
+                    return Jobs.Instance(cn: connection).SetStatus(id: id, Status: JobStatusEnum.NotRunning, LastDate: DateTime.Now, LastResult: ServiceLastResultS);
                 }
             }
             catch
@@ -393,7 +393,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 var listClass = Jobs.Instance(connection);
                 // With ID 0, a row is added by name first and then re-read, so every field below
                 // is written on a fresh record. The same pattern is used in each Save*Task method.
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -419,7 +419,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -429,7 +429,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -451,7 +451,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -461,7 +461,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -481,7 +481,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -491,7 +491,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -510,7 +510,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.AbonentsListAlternative = model.AbonentsListAlternative ?? "";
                 switch (job.AbonentListType)
                 {
-                    case AbonentListEnum.List:
+                    case AbonentListEnum.SQL:
                         job.AbonentsListSQL = String.IsNullOrWhiteSpace(model.SQLList) ? DefaultSQL : model.SQLList;
                         break;
 
@@ -520,7 +520,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         job.AbonentsListSQL = this.GetSQLForAbonents(Ids: model.AbonentsListAlternative, true);
                         break;
 
-                    case AbonentListEnum.Department:
+                    case AbonentListEnum.Groups:
                         job.AbonentsListSQL = this.GetSQLForDepartments(Ids: model.AbonentsListAlternative, true);
                         break;
                 }
@@ -532,7 +532,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -542,7 +542,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -559,7 +559,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.AbonentsListAlternative = model.AbonentsListAlternative ?? "";
                 switch (job.AbonentListType)
                 {
-                    case AbonentListEnum.List:
+                    case AbonentListEnum.SQL:
                         job.AbonentsListSQL = string.IsNullOrWhiteSpace(model.SQLList) ? DefaultSQL : model.SQLList;
                         break;
 
@@ -567,7 +567,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         job.AbonentsListSQL = this.GetSQLForAbonents(Ids: model.AbonentsListAlternative, false);
                         break;
 
-                    case AbonentListEnum.Department:
+                    case AbonentListEnum.Groups:
                         job.AbonentsListSQL = this.GetSQLForDepartments(Ids: model.AbonentsListAlternative, false);
                         break;
                 }
@@ -575,7 +575,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -585,7 +585,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -640,7 +640,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -650,7 +650,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -673,7 +673,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -683,7 +683,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -703,7 +703,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -713,7 +713,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var listClass = Jobs.Instance(connection);
-                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(name: model.Name)) : listClass.Details(id: model.ID);
+                var job = model.ID == 0 ? listClass.Details(id: listClass.Add(Name: model.Name)) : listClass.Details(id: model.ID);
 
                 job.Name = model.Name;
                 job.Description = model.Description ?? "";
@@ -729,7 +729,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.AbonentsListAlternative = model.AbonentsListAlternative ?? "";
                 switch (job.AbonentListType)
                 {
-                    case AbonentListEnum.List:
+                    case AbonentListEnum.SQL:
                         job.AbonentsListSQL = string.IsNullOrWhiteSpace(model.SQLList) ? DefaultSQL : model.SQLList;
                         break;
 
@@ -737,7 +737,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         job.AbonentsListSQL = this.GetSQLForAbonents(Ids: model.AbonentsListAlternative, false);
                         break;
 
-                    case AbonentListEnum.Department:
+                    case AbonentListEnum.Groups:
                         job.AbonentsListSQL = this.GetSQLForDepartments(Ids: model.AbonentsListAlternative, false);
                         break;
                 }
@@ -758,7 +758,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 job.Email = model.Email ?? "";
                 job.Subject = model.Subject ?? "";
 
-                var id = listClass.Save(entity: job);
+                var id = listClass.Save(itm: job);
                 return id > 0;
             }
         }
@@ -810,7 +810,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
-                return Jobs.Instance(conn: connection).Delete(id: id);
+                return Jobs.Instance(cn: connection).Delete(id: id);
             }
         }
 

@@ -35,7 +35,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                return TelephoneCodes.Instance(cn).LoadParent();
+                return DAL.TelephoneCodes.Instance(cn).LoadParent();
             }
         }
 
@@ -44,8 +44,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
                 return ProviderID == 0 ? 
-                    TelephoneCodes.Instance(cn).LoadChildCommon(ID).OrderByDescending(x => x.Name).ToList() :
-                    TelephoneCodes.Instance(cn).LoadChildProvider(ID, ProviderID).OrderByDescending(x => x.Name).ToList();
+                    DAL.TelephoneCodes.Instance(cn).LoadChildCommon(ID).OrderByDescending(x => x.Name).ToList() :
+                    DAL.TelephoneCodes.Instance(cn).LoadChildProvider(ID, ProviderID).OrderByDescending(x => x.Name).ToList();
             }
         }
 
@@ -55,7 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 // The provider variant is detected by looking for its join text in the SQL, so the
                 // query must come from BuildQuery for the flag to be right.
-                return TelephoneCodes.Instance(cn).LoadWithQuery(SQLQuery, (SQLQuery.Contains("TCS.CallProviderID")));
+                return DAL.TelephoneCodes.Instance(cn).LoadWithQuery(SQLQuery, (SQLQuery.Contains("TCS.CallProviderID")));
             }
         }
 
@@ -169,7 +169,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
                 foreach (var ID in LIST)
                 {
                     DAL.SaveTarif(ID, ProviderID, TariffID, CategoryID, CallType, ToAll);
@@ -183,7 +183,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                return TelephoneCodes.Instance(cn).GetTarifForCode(CodeID, ProviderID);
+                return DAL.TelephoneCodes.Instance(cn).GetTarifForCode(CodeID, ProviderID);
             }
         }
 
@@ -193,7 +193,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
 
                 foreach (var ID in LIST)
                 {
@@ -215,7 +215,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
 
                 var newID = 0;
                 // Local codes are stored with a "0" prefix and area LOCAL_CODE_AREA. Other codes
@@ -257,7 +257,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
 
                 foreach (var ID in LIST)
                 {
@@ -272,7 +272,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var code = TelephoneCodes.Instance(cn).GetCode(ID);
+                var code = DAL.TelephoneCodes.Instance(cn).GetCode(ID);
                 // An unknown ID yields an empty model rather than null.
                 if (code == null) return new ProviderTelephoneCodeModel();
                 var model = new ProviderTelephoneCodeModel
@@ -306,7 +306,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         {
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                return TelephoneCodes.Instance(cn).GetCode(ID);
+                return DAL.TelephoneCodes.Instance(cn).GetCode(ID);
             }
         }
 
@@ -319,7 +319,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
 
                 if (ForAll)
                 {
@@ -335,7 +335,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                 var code = DAL.GetCode(ID);
 
-                var result = TelephoneCodesUpdateResult.Error;
+                var result = TelephoneCodesUpdateResult.Failed;
 
                 // Changing between local and non-local alters the code prefix and the area, so the
                 // code is deleted and re-added under a new ID instead of being updated in place.
@@ -356,12 +356,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         ForAll,
                         IsLocal) > 0)
                     {
-                        result = TelephoneCodesUpdateResult.NeedAnotherListReload;                        
+                        result = TelephoneCodesUpdateResult.Recreated;                        
                     }
                 }
                 else if (DAL.Save(ID, Name,IsLocal ? $"0{Code}" : Code, From, To))
                 {
-                    result = TelephoneCodesUpdateResult.Ok;
+                    result = TelephoneCodesUpdateResult.Updated;
                 }
 
                 DAL.RebuildLenghtStorage();
@@ -375,7 +375,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
 
                 // Years before 1800 are read as "not given" and passed as null.
                 DateTime? fromDate = From.Year < 1800 ? null : (DateTime?)From;
@@ -426,7 +426,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
             using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
             {
-                var DAL = TelephoneCodes.Instance(cn);
+                var DAL = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
 
                 // Parent "-1" moves each code under the code named by its own AreaCode.
                 if (Parent == "-1")

@@ -215,8 +215,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 				{
 					return new ViewModel()
 					{
-						ViewType = ViewTypeModel.Folder,
-						OwnerType = ViewOwnerModel.Allways,
+						ViewType = ViewTypeModel.Calls,
+						OwnerType = ViewOwnerModel.QuataRo,
 						Name = pathElements[1]
 					};
 				}
@@ -224,8 +224,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 				{
 					return new ViewModel()
 					{
-						ViewType = ViewTypeModel.Folder,
-						OwnerType = ViewOwnerModel.Shared,
+						ViewType = ViewTypeModel.Calls,
+						OwnerType = ViewOwnerModel.Share,
 						Name = pathElements[1]
 					};
 				}
@@ -233,8 +233,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 				{
 					return new ViewModel()
 					{
-						ViewType = ViewTypeModel.Folder,
-						OwnerType = ViewOwnerModel.Owner,
+						ViewType = ViewTypeModel.Calls,
+						OwnerType = ViewOwnerModel.Your,
 						OwnerName = pathElements[0],
 						Name = pathElements[1]
 					};
@@ -244,8 +244,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			{
 				return new ViewModel()
 				{
-					ViewType = ViewTypeModel.Folder,
-					OwnerType = ViewOwnerModel.Owner,
+					ViewType = ViewTypeModel.Calls,
+					OwnerType = ViewOwnerModel.Your,
 					OwnerName = pathElements[0],
 					Group = pathElements[1],
 					Name = pathElements[2]

@@ -46,7 +46,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 // or EndWork is overwritten.
                 order.EndComment = Commentary;
                 order.EndWork = DateTime.Now;
-                order.State = OrderStateEnum.Complete;
+                order.State = OrderStateEnum.Completed;
 
                 var result = manager.Save(order);
 
@@ -85,7 +85,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     {
                         // Every abonent is charged the same ServiceID, Cost and Amount at the
                         // current local time. A null Description is passed as "".
-                        accounts.AddCustomService(item, DateTime.Now, scenario.ServiceID, scenario.Cost, scenario.Amount, scenario.Description ?? "");
+                        accounts.AddCustomService(item, DateTime.Now, scenario.ServiceID, scenario.Cost, scenario.Amount, scenario.Description ?? "", null);
                     }
                 }
                 catch (Exception ex)
@@ -432,7 +432,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 var workOrder = manager.Details(ID);
                 // Only New and Taken orders can be cancelled. For any other state nothing is saved
                 // and false is returned.
-                if (workOrder.State == OrderStateEnum.New || workOrder.State == OrderStateEnum.Taken)
+                if (workOrder.State == OrderStateEnum.NewOrder || workOrder.State == OrderStateEnum.InAction)
                 {
                     workOrder.State = OrderStateEnum.Canceled;
                     manager.Save(workOrder);
@@ -495,7 +495,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             // recipient Email.
             switch (workOrder.State)
             {
-                case OrderStateEnum.New:
+                case OrderStateEnum.NewOrder:
                     mailSubject = "You have a new order";
                     mailMessage = "Title: " + workOrder.Title + "\nDescription: " + workOrder.Description + ".\n\nLog into Tariscope to get more detailed information.";
                     isNotify = workOrder.NotifyResponsiblePerson;
@@ -505,12 +505,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     mailMessage = "Order (" + workOrder.Title + " - " + workOrder.Code + ") canceled.\n\nLog into Tariscope to get more detailed information.";
                     isNotify = workOrder.NotifyResponsiblePerson;
                     break;
-                case OrderStateEnum.Taken:
+                case OrderStateEnum.InAction:
                     mailSubject = "The order taken to work";
                     mailMessage = string.Format("Order ({0} - {1}) taken to work at {2}.\n\nLog into Tariscope to get more detailed information.", workOrder.Title, workOrder.Code, workOrder.StartWork);
                     isNotify = workOrder.NotifyIssuer;
                     break;
-                case OrderStateEnum.Complete:
+                case OrderStateEnum.Completed:
                     mailSubject = "The order completed";
                     mailMessage = string.Format("Order ({0} - {1})  tcompleted at {2}.\n\nLog into Tariscope to get more detailed information.", workOrder.Title, workOrder.Code, workOrder.EndWork);
                     isNotify = workOrder.NotifyIssuer;

@@ -221,6 +221,34 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Enums
         BeginLoadPrimaryTelephones,
 
         BeginLoadSecondaryTelephones,
+        // Steps the human trace table (019 Views_CallTracing_TracingTable) reads.
+        NumberDialedLengthCheck,
+        NumberDialedLengthCheckExtended,
+        CallDetectPBXIdByCalledNumber,
+        CallTypeDetect,
+        CallDirectionDetect,
+        DetectProviderTestA,
+        DetectProviderTestB,
+        DetectProviderTrunkA,
+        DetectProviderTrunkB,
+        AccessCodeProcessingStep,
+        LinkedPBXFound,
+        CheckPrefixes,
+        CheckProviderFromNumberOriginate,
+        CheckProviderFromNumberDestination,
+        CheckAbonentFromNumberOriginate,
+        CheckAbonentFromNumberDestination,
+        OriginateRatePlanDetection,
+        DestinationRatePlanDetection,
+        CodeDetectProcessA,
+        OriginatePhoneNumberResolveRate,
+        CodeDetectProcessB,
+        DestinationPhoneNumberResolveRate,
+        OverrideCallType,
+        OverrideCallCategory,
+        OverrideCallCategoryAbonent,
+        PrimaryTariffcationEnd,
+        SecondaryTariffcationEnd,
 
 
     }
@@ -246,6 +274,10 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Enums
         Error = 4,
 
         Disabled = 5,
+
+        ProviderDisabled = 6,
+
+        TracerRecordOnly = 7,
 
     }
 }

@@ -9,7 +9,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.PersonalArea
 
         public List<Department> BreadcrumbsPath { get; set; }
 
-        public List<Abonent> Abonents { get; set; }
+        public List<QuataRo.Tariscope.DAL.Abonent> Abonents { get; set; }
 
         public List<Department> Departments { get; set; }
 
@@ -20,7 +20,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.PersonalArea
         public AbonentsDirectoryModel()
         {
             BreadcrumbsPath = new List<Department>();
-            Abonents = new List<Abonent>();
+            Abonents = new List<QuataRo.Tariscope.DAL.Abonent>();
             Departments = new List<Department>();
         }
     }

@@ -83,7 +83,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 36 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                              Write(Html.AddSortMark("ConnectionIdentifier", ViewBag.SortColName, ViewBag.SortDir));
+                                                              Write(TariscopeSortHelper.AddSortMark(Html, "ConnectionIdentifier", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -99,7 +99,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 37 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                      Write(Html.AddSortMark("CallIdentifier", ViewBag.SortColName, ViewBag.SortDir));
+                                                      Write(TariscopeSortHelper.AddSortMark(Html, "CallIdentifier", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -115,7 +115,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 38 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                                  Write(Html.AddSortMark("Direction", ViewBag.SortColName, ViewBag.SortDir));
+                                                                  Write(TariscopeSortHelper.AddSortMark(Html, "Direction", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -131,7 +131,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 39 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                Write(Html.AddSortMark("Status", ViewBag.SortColName, ViewBag.SortDir));
+                                                Write(TariscopeSortHelper.AddSortMark(Html, "Status", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -147,7 +147,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 40 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                 Write(Html.AddSortMark("NumberA", ViewBag.SortColName, ViewBag.SortDir));
+                                                 Write(TariscopeSortHelper.AddSortMark(Html, "NumberA", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -163,7 +163,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 41 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                 Write(Html.AddSortMark("NumberB", ViewBag.SortColName, ViewBag.SortDir));
+                                                 Write(TariscopeSortHelper.AddSortMark(Html, "NumberB", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -179,7 +179,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 42 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                     Write(Html.AddSortMark("Duration", ViewBag.SortColName, ViewBag.SortDir));
+                                                     Write(TariscopeSortHelper.AddSortMark(Html, "Duration", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -195,7 +195,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 43 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                          Write(Html.AddSortMark("Cost", ViewBag.SortColName, ViewBag.SortDir));
+                                          Write(TariscopeSortHelper.AddSortMark(Html, "Cost", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -211,7 +211,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 44 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                       Write(Html.AddSortMark("FromAbonentID", ViewBag.SortColName, ViewBag.SortDir));
+                                                       Write(TariscopeSortHelper.AddSortMark(Html, "FromAbonentID", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden
@@ -227,7 +227,7 @@ namespace AspNetCoreGeneratedDocument
             WriteLiteral(" ");
 #nullable restore
 #line 45 "C:\TFS\NW\TariScope2021\Webadministration\DEV\WebAdministration\Views\ObserversActiveCalls\ActiveCallsTable.cshtml"
-                                                     Write(Html.AddSortMark("FromAbonentID", ViewBag.SortColName, ViewBag.SortDir));
+                                                     Write(TariscopeSortHelper.AddSortMark(Html, "FromAbonentID", ViewBag.SortColName, ViewBag.SortDir));
 
 #line default
 #line hidden

@@ -82,7 +82,6 @@ using QuataRo.FlowCollector.Configuration;
 #nullable disable
 #nullable restore
 #line 15 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.DatabaseModel;
 
 #line default
 #line hidden
@@ -96,7 +95,6 @@ using QuataRo.Shared.NewsFeed;
 #nullable disable
 #nullable restore
 #line 17 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.Common.SQL;
 
 #line default
 #line hidden

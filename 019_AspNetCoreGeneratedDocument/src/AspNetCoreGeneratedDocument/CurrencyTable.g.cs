@@ -4,7 +4,6 @@ namespace AspNetCoreGeneratedDocument
 {
     using System.Collections.Generic;
     #line 1 "/Users/builder/Documents/Projekty/tariscope_core3/QuataRo.Tariscope.WebAdministration/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.DatabaseModel;
 
     #line default
     #line hidden
@@ -14,7 +13,6 @@ namespace AspNetCoreGeneratedDocument
     #line default
     #line hidden
     #line 3 "/Users/builder/Documents/Projekty/tariscope_core3/QuataRo.Tariscope.WebAdministration/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Localization;
 
     #line default
     #line hidden

@@ -30,14 +30,12 @@ using QuataRo.Tariscope.WebAdministration.Models;
 #nullable disable
 #nullable restore
 #line 4 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.View;
 
 #line default
 #line hidden
 #nullable disable
 #nullable restore
 #line 5 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Helper;
 
 #line default
 #line hidden
@@ -72,14 +70,12 @@ using QuataRo.Tariscope.WebAdministration.Dashboard.Widgets;
 #nullable disable
 #nullable restore
 #line 7 "/Views/Dashboard/Widgets/CurrentTime.cshtml"
-using QuataRo.Tariscope.WebAdministration.Dashboard.Builders;
 
 #line default
 #line hidden
 #nullable disable
 #nullable restore
 #line 8 "/Views/Dashboard/Widgets/CurrentTime.cshtml"
-using QuataRo.Tariscope.WebAdministration.Dashboard.Utility;
 
 #line default
 #line hidden

@@ -20,10 +20,7 @@ namespace AspNetCoreGeneratedDocument
     using QuataRo.Tariscope.WebAdministration.Helpers;
     using QuataRo.Tariscope.WebAdministration.Managers;
     using QuataRo.Tariscope.WebAdministration.Models;
-    using QuataRo.Tariscope.WebAdministration.Models.ManageViewModels;
     using QuataRo.Tariscope.WebAdministration.Resources;
-    using QuataRo.Tariscope.WebAdministration.Ui;
-    using QuataRo.Tariscope.WebAdministration.Ui.Controls;
     #nullable restore
     #line 1 "/Views/Database/DatabaseConnectionsTable.cshtml"
     using QuataRo.Tariscope.WebAdministration.Models;

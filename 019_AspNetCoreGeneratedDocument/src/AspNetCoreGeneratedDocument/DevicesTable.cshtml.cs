@@ -33,8 +33,6 @@ namespace AspNetCoreGeneratedDocument
     using QuataRo.Tariscope.WebAdministration.SureTax;
     using QuataRo.Tariscope.WebAdministration.Mailer;
     using QuataRo.Tariscope.Common;
-    using QuataRo.Tariscope.DataSources.Asterisk;
-    using QuataRo.Shared.DataSources.Basic;
     using QuataRo.Tariscope.DataSource.Radius;
     using QuataRo.Tariscope.DataSource.WebServicesOXO;
     using QuataRo.Tariscope.WebAdministration.Settings;
@@ -45,10 +43,8 @@ namespace AspNetCoreGeneratedDocument
     using System.Text.Encodings.Web;
     using Microsoft.CSharp;
     using System.Security.Claims;
-    using Microsoft.Extensions.Identity.Stores;
     using System.IO.Ports;
     using QuataRo.Tariscope.ScriptedImport;
-    using QuataRo.Shared.View;
     
     #line 5 "/Views/TariscopeViews/DevicesTable.cshtml"
     

@@ -14,11 +14,8 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Mvc.ViewFeatures;
     using Microsoft.AspNetCore.Mvc.Localization;
     using QuataRo.Tariscope.WebAdministration;
-    using QuataRo.Tariscope.WebAdministration.Plugins;
     using QuataRo.Tariscope.WebAdministration.Models;
-    using QuataRo.Tariscope.WebAdministration.Models.Database;
     using QuataRo.Tariscope.WebAdministration.Models.Account;
-    using QuataRo.Tariscope.WebAdministration.Models.Settings;
     using QuataRo.Tariscope.WebAdministration.Resources;
     using Microsoft.Extensions.Localization;
 

@@ -2,6 +2,8 @@
 
 namespace AspNetCoreGeneratedDocument
 {
+    using Microsoft.AspNetCore.Mvc.Rendering;
+
     ///<summary>
     ///Edit
     ///</summary>

@@ -38,14 +38,12 @@ using QuataRo.Tariscope.DAL;
     #nullable disable
     #nullable restore
     #line 5 "C:\QuataRo\Tariscope\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.CallProcessing.Reports;
 
 #line default
 #line hidden
     #nullable disable
     #nullable restore
     #line 6 "C:\QuataRo\Tariscope\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.FlowCollector.CDR;
 
 #line default
 #line hidden
@@ -73,14 +71,12 @@ using QuataRo.Tariscope.WebAdministration.SureTax;
     #nullable disable
     #nullable restore
     #line 11 "C:\QuataRo\Tariscope\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.LicenseUtilities;
 
 #line default
 #line hidden
     #nullable disable
     #nullable restore
     #line 12 "C:\QuataRo\Tariscope\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Utilities;
 
 #line default
 #line hidden

@@ -11,7 +11,6 @@ namespace AspNetCoreGeneratedDocument
     using QuataRo.Tariscope.WebAdministration;
     using QuataRo.Tariscope.WebAdministration.Models;
     using QuataRo.Tariscope.WebAdministration.Resources;
-    using QuataRo.Tariscope.Parser.Model.IntegratedPBX;
     using QuataRo.Tariscope.Parser.Model.FixedText;
     
     [Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"a1a0288b8c3f0b95dec9fe1711403cac967fef95a9abad92cdf67fa607f92f7b", @"/Views/Devices/Configurations/FileFormat.cshtml")]

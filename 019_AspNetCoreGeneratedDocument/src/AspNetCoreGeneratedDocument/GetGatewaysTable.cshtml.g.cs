@@ -34,14 +34,12 @@ using Microsoft.AspNetCore.Identity;
 #nullable disable
 #nullable restore
 #line 4 "C:\CodeBase\source-master\Plugins\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.DatabaseModel;
 
 #line default
 #line hidden
 #nullable disable
 #nullable restore
 #line 5 "C:\CodeBase\source-master\Plugins\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.DatabaseModel.Entities;
 
 #line default
 #line hidden
@@ -181,14 +179,12 @@ using QuataRo.Tariscope.Common;
 #nullable disable
 #nullable restore
 #line 25 "C:\CodeBase\source-master\Plugins\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.DataSources.Asterisk;
 
 #line default
 #line hidden
 #nullable disable
 #nullable restore
 #line 26 "C:\CodeBase\source-master\Plugins\WebAdministration\Views\_ViewImports.cshtml"
-using QuataRo.Shared.DataSources.Basic;
 
 #line default
 #line hidden

@@ -4,6 +4,7 @@ namespace AspNetCoreGeneratedDocument
 {
     using System;
     using System.Threading.Tasks;
+    using Resources = QuataRo.Tariscope.WebAdministration.Resources;
     using Microsoft.AspNetCore.Mvc;
     using Microsoft.AspNetCore.Mvc.Rendering;
     using Microsoft.AspNetCore.Mvc.ViewFeatures;
@@ -25,7 +26,6 @@ namespace AspNetCoreGeneratedDocument
 #line default
 #line hidden
 #line 1 "/Views/ObserversLastCdr/LastCDR.cshtml"
-    using JQ = Microsoft.AspNetCore.Mvc.Rendering.JavaScriptStringEncodeMode;
 
 #line default
 #line hidden

@@ -18,12 +18,10 @@ namespace AspNetCoreGeneratedDocument
     #line default
     #line hidden
     #line 1 "/Users/devuser/Dev/QuataRo/Tariscope/QuataRo.Tariscope.WebAdministration.Views/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Views;
 
     #line default
     #line hidden
     #line 2 "/Users/devuser/Dev/QuataRo/Tariscope/QuataRo.Tariscope.WebAdministration.Views/Views/_ViewImports.cshtml"
-    using QuataRo.Shared.View.Menu.Interfaces;
 
     #line default
     #line hidden
@@ -33,7 +31,6 @@ namespace AspNetCoreGeneratedDocument
     #line default
     #line hidden
     #line 4 "/Users/devuser/Dev/QuataRo/Tariscope/QuataRo.Tariscope.WebAdministration.Views/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.WebAdmnistration.CallBilling.Filters;
 
     #line default
     #line hidden
@@ -53,12 +50,10 @@ namespace AspNetCoreGeneratedDocument
     #line default
     #line hidden
     #line 8 "/Users/devuser/Dev/QuataRo/Tariscope/QuataRo.Tariscope.WebAdministration.Views/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Helpers.Constants;
 
     #line default
     #line hidden
     #line 9 "/Users/devuser/Dev/QuataRo/Tariscope/QuataRo.Tariscope.WebAdministration.Views/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Helpers.Enums;
 
     #line default
     #line hidden

@@ -12,15 +12,11 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Razor;
     using Microsoft.AspNetCore.Razor.Runtime.TagHelpers;
     using QuataRo.Tariscope.DAL;
-    using QuataRo.Tariscope.Managers;
     using QuataRo.Tariscope.WebAdministration;
     using QuataRo.Tariscope.WebAdministration.Database.Context;
-    using QuataRo.Tariscope.WebAdministration.Extensions;
     using QuataRo.Tariscope.WebAdministration.Helpers;
     using QuataRo.Tariscope.WebAdministration.Models;
     using QuataRo.Tariscope.WebAdministration.Resources;
-    using QuataRo.Tariscope.WebAdministration.ViewModels;
-    using QuataRo.Tariscope.WebAdministration.Views;
 
     /// <summary>
     /// Views.WorkOrders.OrdersTable
@@ -156,7 +152,7 @@ namespace AspNetCoreGeneratedDocument
                          // the State cell empty but still renders the rest of the row.
                          switch (item.State)
                         {
-                            case OrderStateEnum.Вакансия:
+                            case OrderStateEnum.NewOrder:
 
 #line default
 #line hidden
@@ -165,7 +161,7 @@ namespace AspNetCoreGeneratedDocument
                 WriteLiteral("</span></div>\r\n");
 #line 36 "Views\WorkOrders\OrdersTable.cshtml"
                                     break;
-                            case OrderStateEnum.ВРаботе:
+                            case OrderStateEnum.InAction:
                                 // Only orders in work are checked for expiry; new, closed and
                                 // cancelled orders keep a single badge whatever their dates.
                                 if (item.IsExpired())
@@ -190,7 +186,7 @@ namespace AspNetCoreGeneratedDocument
                                 }
 
                                 break;
-                            case OrderStateEnum.Закрыта:
+                            case OrderStateEnum.Completed:
 
 #line default
 #line hidden
@@ -199,7 +195,7 @@ namespace AspNetCoreGeneratedDocument
                 WriteLiteral("</span></div>\r\n");
 #line 46 "Views\WorkOrders\OrdersTable.cshtml"
                                     break;
-                            case OrderStateEnum.Отменена:
+                            case OrderStateEnum.Canceled:
 
 #line default
 #line hidden

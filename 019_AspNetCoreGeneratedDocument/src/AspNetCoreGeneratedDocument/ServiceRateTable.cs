@@ -21,7 +21,6 @@ namespace AspNetCoreGeneratedDocument
 #line default
 #line hidden
 #line 2 "/Views/ServiceRate/ServiceRateTable.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Common;
 
 #line default
 #line hidden

@@ -16,7 +16,6 @@ namespace AspNetCoreGeneratedDocument {
     #line default
     #line hidden
     #line 2 "/Views/ServiceRate/ServiceRateTable.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Objects;
     
     #line default
     #line hidden

@@ -17,49 +17,18 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Mvc.Rendering;
     using Microsoft.AspNetCore.Mvc.ViewFeatures;
     using Microsoft.Data.SqlClient;
-    using QuataRo.Shared.View;
     using QuataRo.Tariscope.WebAdministration;
     using QuataRo.Tariscope.WebAdministration.AI.Engine;
-    using QuataRo.Tariscope.WebAdministration.AI.Engine.APIService;
     using QuataRo.Tariscope.WebAdministration.Helpers;
     using QuataRo.Tariscope.WebAdministration.LDAP;
-    using QuataRo.Tariscope.WebAdministration.LDAP.LdapProcesses;
-    using QuataRo.Tariscope.WebAdministration.LDAP.OperationAD.Response;
-    using QuataRo.Tariscope.WebAdministration.LDAP.OperationAD.Response.ResultData;
-    using QuataRo.Tariscope.WebAdministration.LDAP.Organization;
-    using QuataRo.Tariscope.WebAdministration.LDAP.SAMLAuthentication;
     using QuataRo.Tariscope.WebAdministration.License;
     using QuataRo.Tariscope.WebAdministration.Managers;
     using QuataRo.Tariscope.WebAdministration.Mailer;
     using QuataRo.Tariscope.WebAdministration.Models;
-    using QuataRo.Tariscope.WebAdministration.Models.AccountViewModels;
-    using QuataRo.Tariscope.WebAdministration.Models.CallBilling;
-    using QuataRo.Tariscope.WebAdministration.Models.Common;
-    using QuataRo.Tariscope.WebAdministration.Models.CustomerAlertsViewModels;
-    using QuataRo.Tariscope.WebAdministration.Models.EquipmentData2Models;
-    using QuataRo.Tariscope.WebAdministration.Models.EquipmentModels;
-    using QuataRo.Tariscope.WebAdministration.Models.Filters.AI;
-    using QuataRo.Tariscope.WebAdministration.Models.FraudModels;
-    using QuataRo.Tariscope.WebAdministration.Models.FraudModels.ChartModels;
-    using QuataRo.Tariscope.WebAdministration.Models.FraudServices.ViewModels;
-    using QuataRo.Tariscope.WebAdministration.Models.ListismModels;
-    using QuataRo.Tariscope.WebAdministration.Models.ManageViewModels;
-    using QuataRo.Tariscope.WebAdministration.Models.Mobile_RCP;
-    using QuataRo.Tariscope.WebAdministration.Models.ReportingViewModels;
-    using QuataRo.Tariscope.WebAdministration.Models.TickesViewModels;
-    using QuataRo.Tariscope.WebAdministration.OXO.OXOModels;
-    using QuataRo.Tariscope.WebAdministration.Queue;
-    using QuataRo.Tariscope.WebAdministration.Rating;
-    using QuataRo.Tariscope.WebAdministration.Renewal;
     using QuataRo.Tariscope.WebAdministration.Resources;
-    using QuataRo.Tariscope.WebAdministration.ScriptedImport;
     using QuataRo.Tariscope.WebAdministration.Services;
     using QuataRo.Tariscope.WebAdministration.Settings;
-    using QuataRo.Tariscope.WebAdministration.Settings.ViewModels;
-    using QuataRo.Tariscope.WebAdministration.Syncronization;
-    using QuataRo.Tariscope.WebAdministration.Syncronization.Cisco.AXL;
     using QuataRo.Tariscope.WebAdministration.TariscopeViews;
-    using QuataRo.Tariscope.WebAdministration.TariscopeViews.ViewModels.Views;
     using QuataRo.Tariscope.WebAdministration.TCX.Integration;
     
     #line default
@@ -323,7 +292,7 @@ Write(CustomerServicesManager.BoolToHidden(ViewBag.columnArray[8]));
                 // Both sides are cast to int, so the check matches on the period's numeric value.
                 // Automatic services get the italic class from the style block together with muted
                 // text. Every other row gets an empty class.
-                var pClass = (int)item.Period == (int)CustomerServicePeriods.AutomaticService ? "autoService text-muted" : string.Empty;
+                var pClass = (int)item.Period == (int)CustomerServicesPeriod.Auto ? "autoService text-muted" : string.Empty;
                 // The boolean is turned into localized Yes or No text.
                 var active = item.IsActive ? Resource.CustomerServicesActiveYes : Resource.CustomerServicesActiveNo;
                 // The fee is shown only for a fixed-price service with a real amount. A FeeAmount

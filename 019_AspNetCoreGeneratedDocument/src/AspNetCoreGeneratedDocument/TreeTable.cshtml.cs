@@ -73,7 +73,6 @@ using Microsoft.AspNetCore.Identity;
 #line default
 #line hidden
 #line 14 "/Views/_ViewImports.cshtml"
-using Microsoft.AspNetCore.Http.Authentication;
 
 #line default
 #line hidden
@@ -113,7 +112,6 @@ using Microsoft.AspNetCore.Mvc.TagHelpers;
 #line default
 #line hidden
 #line 22 "/Views/_ViewImports.cshtml"
-using Microsoft.AspNetCore.Mvc.FileProviders;
 
 #line default
 #line hidden
@@ -123,7 +121,6 @@ using Microsoft.AspNetCore.Mvc.Localization;
 #line default
 #line hidden
 #line 24 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.Syncronization.DBReplication;
 
 #line default
 #line hidden
@@ -143,47 +140,38 @@ using QuataRo.Tariscope.WebAdministration.Models;
 #line default
 #line hidden
 #line 28 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels;
 
 #line default
 #line hidden
 #line 29 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Services;
 
 #line default
 #line hidden
 #line 30 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Admins;
 
 #line default
 #line hidden
 #line 31 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Tables;
 
 #line default
 #line hidden
 #line 32 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.DomainModels;
 
 #line default
 #line hidden
 #line 33 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Settings.Models;
 
 #line default
 #line hidden
 #line 34 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Equipment;
 
 #line default
 #line hidden
 #line 35 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.DBBasemtentViewModels;
 
 #line default
 #line hidden
 #line 36 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Users;
 
 #line default
 #line hidden
@@ -203,12 +191,10 @@ using QuataRo.Tariscope.WebAdministration;
 #line default
 #line hidden
 #line 40 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.RespondModel;
 
 #line default
 #line hidden
 #line 41 "/Views/_ViewImports.cshtml"
-using QuataRo.Shared.Views;
 
 #line default
 #line hidden
@@ -223,7 +209,6 @@ using QuataRo.Fraud.Models;
 #line default
 #line hidden
 #line 44 "/Views/_ViewImports.cshtml"
-using Microsoft.AspNetCore.Mvc.Internal;
 
 #line default
 #line hidden
@@ -238,7 +223,6 @@ using QuataRo.Tariscope.WebAdministration.Managers;
 #line default
 #line hidden
 #line 47 "/Views/_ViewImports.cshtml"
-using Proc = Microsoft.Data.SqlClient.StoredProcedures;
 
 #line default
 #line hidden
@@ -268,27 +252,22 @@ using Microsoft.AspNetCore.Identity.UI.Services;
 #line default
 #line hidden
 #line 53 "/Views/_ViewImports.cshtml"
-using QuataRo.Shared.ControlPanel.Notifications;
 
 #line default
 #line hidden
 #line 54 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.Syncronization.Enums;
 
 #line default
 #line hidden
 #line 55 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Sockets;
 
 #line default
 #line hidden
 #line 56 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Clients;
 
 #line default
 #line hidden
 #line 57 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.WSModels;
 
 #line default
 #line hidden
@@ -298,7 +277,6 @@ using Newtonsoft.Json;
 #line default
 #line hidden
 #line 59 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Constants;
 
 #line default
 #line hidden
@@ -308,17 +286,14 @@ using QuataRo.Shared.NewsFeed;
 #line default
 #line hidden
 #line 61 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.DAL.Enums;
 
 #line default
 #line hidden
 #line 62 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Math;
 
 #line default
 #line hidden
 #line 63 "/Views/_ViewImports.cshtml"
-using QuataRo.Shared.Dashboard;
 
 #line default
 #line hidden
@@ -328,12 +303,10 @@ using QuataRo.Tariscope.WebAdministration.License;
 #line default
 #line hidden
 #line 65 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Consts;
 
 #line default
 #line hidden
 #line 66 "/Views/_ViewImports.cshtml"
-using QuataRo.Shared.Dashboard.Models;
 
 #line default
 #line hidden
@@ -348,12 +321,10 @@ using Newtonsoft.Json.Linq;
 #line default
 #line hidden
 #line 69 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.Settings;
 
 #line default
 #line hidden
 #line 70 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.Constants;
 
 #line default
 #line hidden
@@ -366,7 +337,6 @@ using QuataRo.Tariscope.Constants;
 #line default
 #line hidden
 #line 73 "/Views/_ViewImports.cshtml"
-using CsvHelper;
 
 #line default
 #line hidden
@@ -376,7 +346,6 @@ using QuataRo.Tariscope.WebAdministration.Helpers;
 #line default
 #line hidden
 #line 75 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.Syncronization.Models;
 
 #line default
 #line hidden
@@ -386,12 +355,10 @@ using System.IO.Ports;
 #line default
 #line hidden
 #line 77 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Tables.TablePagination;
 
 #line default
 #line hidden
 #line 78 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Models.ViewModels.Tables.TableActions;
 
 #line default
 #line hidden
@@ -416,7 +383,6 @@ using QuataRo.Tariscope.WebAdministration.TariscopeViews;
 #line default
 #line hidden
 #line 84 "/Views/_ViewImports.cshtml"
-using QuataRo.Tariscope.WebAdministration.Reporting.Models.Table;
 
 #line default
 #line hidden

@@ -6,6 +6,7 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Mvc.Rendering;
     using Microsoft.AspNetCore.Mvc.ViewFeatures;
     using QuataRo.Tariscope.WebAdministration;
+    using Resources = QuataRo.Tariscope.WebAdministration.Resources;
 
     /// <summary>
     /// The SHA-256 lets the runtime tell whether this class still matches the view file; the second
@@ -13,7 +14,7 @@ namespace AspNetCoreGeneratedDocument
     /// </summary>
     [global::Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"b54c79143d541303fec356839ed0506b115530fc4039857ea1c28cf3bfd6e67a", @"/Views/Devices/Configurations/CDRFormatASBCE.cshtml")]
     [global::Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"c7a6ccbeebe6ef60ebd454bb901d03d319311ee1776d5830c0194db930dec485", @"/Views/_ViewImports.cshtml")]
-    internal sealed class Views_Devices_Configurations_CDRFormatASBCE : global::Microsoft.AspNetCore.Mvc.Razor.RazorPage<CDRFormatASBCE>
+    internal sealed class Views_Devices_Configurations_CDRFormatASBCE : global::Microsoft.AspNetCore.Mvc.Razor.RazorPage<global::QuataRo.Tariscope.Parser.CDRFormatASBCE>
     {
         #pragma warning disable 1998
         /// <summary>
@@ -107,7 +108,7 @@ namespace AspNetCoreGeneratedDocument
         [global::Microsoft.AspNetCore.Mvc.Razor.Internal.RazorInjectAttribute]
         public global::Microsoft.AspNetCore.Mvc.Rendering.IJsonHelper Json { get; private set; }
         [global::Microsoft.AspNetCore.Mvc.Razor.Internal.RazorInjectAttribute]
-        public global::Microsoft.AspNetCore.Mvc.Rendering.IHtmlHelper<CDRFormatASBCE> Html { get; private set; }
+        public global::Microsoft.AspNetCore.Mvc.Rendering.IHtmlHelper<global::QuataRo.Tariscope.Parser.CDRFormatASBCE> Html { get; private set; }
     }
 }
 #pragma warning restore 1591

@@ -6,6 +6,7 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Mvc.Rendering;
     using Microsoft.AspNetCore.Mvc.ViewFeatures;
     using QuataRo.Tariscope.WebAdministration;
+    using Resources = QuataRo.Tariscope.WebAdministration.Resources;
 
     /// <summary>
     /// The SHA-256 lets the runtime tell whether this class still matches the view file; the

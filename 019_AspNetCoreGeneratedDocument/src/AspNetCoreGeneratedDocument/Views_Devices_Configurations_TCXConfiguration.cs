@@ -21,19 +21,14 @@ namespace AspNetCoreGeneratedDocument {
     #line 5 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
     
     #line 6 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Domain;
     
     #line 7 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Domain.Localizer;
     
     #line 8 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.DatabaseModel;
     
     #line 9 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.SqlConnector;
     
     #line 10 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.DatabaseModel.Models;
     
     #line 11 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
     using QuataRo.Tariscope.WebAdministration.Managers;
@@ -42,36 +37,26 @@ namespace AspNetCoreGeneratedDocument {
     using QuataRo.Tariscope.WebAdministration.License;
     
     #line 13 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.License.Features;
     
     #line 14 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
     
     #line 15 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.DatabaseModel.Models.Settings;
     
     #line 16 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.DatabaseModel.Common;
     
     #line 17 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.CdrParser;
     
     #line 18 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.Parser.Equipment.Equipments;
     
     #line 19 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Extensions;
     
     #line 20 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.SqlConnector.Data;
     
     #line 21 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Models.Settings;
     
     #line 22 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Models.Devices;
     
     #line 23 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-    using System.Web.Util;
     
     #line 24 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
     using QuataRo.Tariscope.WebAdministration.Settings;
@@ -92,7 +77,7 @@ namespace AspNetCoreGeneratedDocument {
     #line hidden
     [Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"a9d71930a3d4859df50afb09bcf4513585a63c7e82af8218e31832afa494ff9f", @"/Views/Devices/Configurations/TCXConfiguration.cshtml")]
     [Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"c7a6ccbeebe6ef60ebd454bb901d03d319311ee1776d5830c0194db930dec485", @"/Views/_ViewImports.cshtml")]
-    internal sealed class Views_Devices_Configurations_TCXConfiguration : global::Microsoft.AspNetCore.Mvc.Razor.RazorPage<TCXConfiguration>
+    internal sealed class Views_Devices_Configurations_TCXConfiguration : global::Microsoft.AspNetCore.Mvc.Razor.RazorPage<global::QuataRo.Tariscope.Parser.TCXConfiguration>
     {
         /// <summary>
         /// The rel="stylesheet" attribute is one shared static instance, added unchanged each time
@@ -1150,7 +1135,7 @@ AddHtmlAttributeValue("", 29675, DateTime.Now.Ticks, 29675, 19, false);
         [Microsoft.AspNetCore.Mvc.Razor.Internal.RazorInjectAttribute]
         public IJsonHelper Json { get; private set; }
         [Microsoft.AspNetCore.Mvc.Razor.Internal.RazorInjectAttribute]
-        public IHtmlHelper<TCXConfiguration> Html { get; private set; }
+        public IHtmlHelper<global::QuataRo.Tariscope.Parser.TCXConfiguration> Html { get; private set; }
     }
 }
 #pragma warning restore 1591

@@ -221,7 +221,7 @@ WriteAttributeValue("", 3187, ((EntityBase)Model.AllRoutes.HeadRoute).ID, 3187, 
             WriteLiteral(" ");
 #nullable restore
 #line 61 "/Views/Devices/Tables/RoutesGatewaysTable.cshtml"
-                                                     Write(node.Route.Route);
+                                                     Write(node.Route.fd);
 
 #line default
 #line hidden

@@ -33,7 +33,6 @@ using QuataRo.Tariscope.WebAdministration;
 #nullable disable
 #nullable restore
 #line (5,2)-(5,14) "..\..\Views\Subscribers\EditAbonent.cshtml"
-using QuataRo.Tariscope.DatabaseModel;
 
 #line default
 #line hidden

@@ -38,13 +38,13 @@ namespace AspNetCoreGeneratedDocument
             switch (name)
             {
                 case TaskPeriodEnum.Once: return Resource.JobPeriodOnce;
-                case TaskPeriodEnum.Hour: return Resource.JobPeriodHour;
-                case TaskPeriodEnum.Daily: return Resource.JobPeriodDaily;
-                case TaskPeriodEnum.Weekly: return Resource.JobPeriodWeekly;
-                case TaskPeriodEnum.Monthly: return Resource.JobPeriodMonthly;
-                case TaskPeriodEnum.Year: return Resource.JobPeriodYear;
-                case TaskPeriodEnum.Minute: return Resource.JobPeriodMinute;
-                case TaskPeriodEnum.OnStart: return Resource.JobPeriodOnStart;
+                case TaskPeriodEnum.EveryHour: return Resource.JobPeriodHour;
+                case TaskPeriodEnum.EveryDay: return Resource.JobPeriodDaily;
+                case TaskPeriodEnum.EveryWeek: return Resource.JobPeriodWeekly;
+                case TaskPeriodEnum.EveryMonth: return Resource.JobPeriodMonthly;
+                case TaskPeriodEnum.EveryYear: return Resource.JobPeriodYear;
+                case TaskPeriodEnum.EveryMinute: return Resource.JobPeriodMinute;
+                case TaskPeriodEnum.OnServiceStart: return Resource.JobPeriodOnStart;
                 // Unlisted values, including integers cast into the enum without a named member,
                 // give empty text so the table shows a blank cell instead of failing.
                 default: return "";
@@ -60,13 +60,13 @@ namespace AspNetCoreGeneratedDocument
             switch (action)
             {
                 case TaskActionEnum.Report: return Resource.JobActionReport;
-                case TaskActionEnum.FileBackup: return Resource.JobActionFBackup;
-                case TaskActionEnum.DBBackup: return Resource.JobActionDBackup;
-                case TaskActionEnum.Calls: return Resource.JobActionCalls;
-                case TaskActionEnum.Currency: return Resource.JobActionCurrency;
-                case TaskActionEnum.ActiveDirectory: return Resource.JobActionAD;
-                case TaskActionEnum.Charge: return Resource.JobActionCharge;
-                case TaskActionEnum.EXE: return Resource.JobActionEXE;
+                case TaskActionEnum.FullBackup: return Resource.JobActionFBackup;
+                case TaskActionEnum.DifferentialBackup: return Resource.JobActionDBackup;
+                case TaskActionEnum.BackupCalls: return Resource.JobActionCalls;
+                case TaskActionEnum.UpdateCurrency: return Resource.JobActionCurrency;
+                case TaskActionEnum.SynchronizeSubscribersAD: return Resource.JobActionAD;
+                case TaskActionEnum.ChargeServices: return Resource.JobActionCharge;
+                case TaskActionEnum.Execute: return Resource.JobActionEXE;
                 case TaskActionEnum.Group: return Resource.JobActionGroup;
                 case TaskActionEnum.Newsletter: return Resource.JobActionNewsletter;
                 default: return "";
@@ -80,8 +80,8 @@ namespace AspNetCoreGeneratedDocument
         {
             switch (status)
             {
-                case TaskStatusEnum.Stop: return Resource.JobStatusStop;
-                case TaskStatusEnum.Start: return Resource.JobStatusStart;
+                case TaskStatusEnum.NotRunning: return Resource.JobStatusStop;
+                case TaskStatusEnum.Running: return Resource.JobStatusStart;
                 case TaskStatusEnum.Queued: return Resource.JobStatusQueued;
                 default: return "";
             }

@@ -7,16 +7,13 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Mvc.Rendering;
     using Microsoft.AspNetCore.Mvc.ViewFeatures;
     using Microsoft.AspNetCore.Mvc.Localization;
-    using QuataRo.Shared.Web;
     #line 3 "/Views/TariscopeViews/ViewIndex.cshtml"
-    using QuataRo.Shared.View.Model;
 
     #line default
     #line hidden
     using Microsoft.AspNetCore.Html;
     
     #line 1 "/Views/TariscopeViews/ViewIndex.cshtml"
-    using QuataRo.Shared.View;
 
     #line default
     #line hidden
@@ -28,7 +25,6 @@ namespace AspNetCoreGeneratedDocument
     #line hidden
     
     #line 4 "/Views/TariscopeViews/ViewIndex.cshtml"
-    using QuataRo.Shared.View.Model.Web;
 
     #line default
     #line hidden
@@ -46,13 +42,11 @@ namespace AspNetCoreGeneratedDocument
     #line hidden
     
     #line 7 "/Views/TariscopeViews/ViewIndex.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Hubs;
 
     #line default
     #line hidden
     
     #line 8 "/Views/TariscopeViews/ViewIndex.cshtml"
-    using QuataRo.Shared.Language.Languages.English; 
 
     #line default
 #line hidden

@@ -2,7 +2,6 @@ namespace AspNetCoreGeneratedDocument
 {
     #line hidden
     using System.Threading.Tasks;
-    using QuataRo.Tariscope.DatabaseModel;
     using Microsoft.AspNetCore.Http;
     using Microsoft.AspNetCore.Mvc;
     using Microsoft.AspNetCore.Mvc.Rendering;

@@ -79,7 +79,6 @@ namespace AspNetCoreGeneratedDocument
 #line default
 #line hidden
 #line 14 "/Views/_ViewImports.cshtml"
-    using QuataRo.Tariscope.WebAdministration.Common;
 
 #line default
 #line hidden
@@ -87,7 +86,6 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.Extensions.Configuration;
     using Microsoft.Extensions.Logging;
     using Microsoft.AspNetCore.Hosting;
-    using QuataRo.Tariscope.WebAdministration.MediaServer;
 
     #line default
     #line hidden

@@ -9,14 +9,10 @@ namespace AspNetCoreGeneratedDocument
     using Microsoft.AspNetCore.Razor;
     using Microsoft.AspNetCore.Razor.Runtime.TagHelpers;
     using QuataRo.Tariscope.DAL;
-    using QuataRo.Tariscope.Managers;
     using QuataRo.Tariscope.WebAdministration;
     using QuataRo.Tariscope.WebAdministration.Database.Context;
-    using QuataRo.Tariscope.WebAdministration.Extensions;
     using QuataRo.Tariscope.WebAdministration.Helpers;
     using QuataRo.Tariscope.WebAdministration.Models;
     using QuataRo.Tariscope.WebAdministration.Resources;
-    using QuataRo.Tariscope.WebAdministration.ViewModels;
-    using QuataRo.Tariscope.WebAdministration.Views;
 }
 #pragma warning restore 1591

@@ -50,7 +50,6 @@ using QuataRo.Tariscope.DAL;
 
 #nullable restore
 #line 2 "C:\Users\builduser\Downloads\tariscope_web-master\Views\_ViewImports.cshtml"
-using QuataRo.Tariscope.DatabaseModel;
 
 #line default
 #line hidden
@@ -61,7 +60,7 @@ using QuataRo.Tariscope.DatabaseModel;
     /// </summary>
     [Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"85663edbaaf9620be09950fa2c06b1e7cf0cfd645dde928d4910faf59a29ac1a", @"/Views/Subscribers/Tables/RestrictedSubscribersTable.cshtml")]
     [Microsoft.AspNetCore.Razor.Hosting.RazorSourceChecksumAttribute(@"Sha256", @"c7a6ccbeebe6ef60ebd454bb901d03d319311ee1776d5830c0194db930dec485", @"/Views/_ViewImports.cshtml")]
-    internal sealed class Views_Subscribers_Tables_RestrictedSubscribersTable : global::Microsoft.AspNetCore.Mvc.Razor.RazorPage<System.Collections.Generic.List<QuataRo.Tariscope.DAL.RestrictedObject>>
+    internal sealed partial class Views_Subscribers_Tables_RestrictedSubscribersTable : global::Microsoft.AspNetCore.Mvc.Razor.RazorPage<System.Collections.Generic.List<QuataRo.Tariscope.DAL.RestrictedObject>>
     {
         #pragma warning disable 1998
         /// <summary>

@@ -56,7 +56,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Configurations
 
         public bool AllDirections { get; set; } = true;
 
-        public CallDirection Direction { get; set; } = CallDirection.Outcoming;
+        public CallDirection Direction { get; set; } = CallDirection.Outgoing;
 
         public bool ShowDate { get; set; }
 

@@ -14,7 +14,6 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Managers
     /// </summary>
     public static class WidgetFactory
     {
-        private const string SOURCE_LIB = "QuataRo.Tariscope.WebAdministration.Dashboard.dll";
         private static List<WidgetBase> CachedWidgets;
 
         public static WidgetBase GetWidgetData(string UID)
@@ -32,7 +31,8 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Managers
                 // Only concrete classes whose direct base type is named WidgetBase are picked up;
                 // deeper subclasses and ResourceUsageWidget are skipped. Each must have a public
                 // parameterless constructor or Activator throws.
-                var widgets = Assembly.LoadFrom(Path.Combine(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), SOURCE_LIB))
+                // The widgets are built into the server assembly, the one that holds WidgetBase.
+                var widgets = typeof(WidgetBase).Assembly
                 .GetExportedTypes().Where(x => !x.IsAbstract && x.IsClass && x.BaseType.Name == "WidgetBase" && x.Name != "ResourceUsageWidget")
                 .Select(x => Activator.CreateInstance(x))
                 .Select(x => (WidgetBase)x)

@@ -1,6 +1,7 @@
 using Microsoft.Data.SqlClient;
 
 using QuataRo.Shared.Components;
+using QuataRo.Tariscope.DAL;
 
 namespace QuataRo.Tariscope.WebAdministration.Dashboard.Models
 {

@@ -49,7 +49,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
 
             if (IsRuning)
             {
-                using (var query = this.MSSQL.NewQuery(TariscopeSettings.Connection.GetConnection(), DATA_SQL))
+                using (var query = MSSQL.NewQuery(TariscopeSettings.Connection.GetConnection(), DATA_SQL))
                 {
                     using (var reader = query.ExecuteReader())
                     {

@@ -57,7 +57,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
 
             using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
             {
-                using (var query = this.MSSQL.NewQuery(connection, MAIN_CURRENCY))
+                using (var query = MSSQL.NewQuery(connection, MAIN_CURRENCY))
                 {
                     using (var reader = query.ExecuteReader())
                     {
@@ -72,7 +72,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
 
             using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
             {
-                using (var query = this.MSSQL.NewQuery(connection, string.Format(TARGET_CURRENCY, configuration.TargetId)))
+                using (var query = MSSQL.NewQuery(connection, string.Format(TARGET_CURRENCY, configuration.TargetId)))
                 {
                     using (var reader = query.ExecuteReader())
                     {

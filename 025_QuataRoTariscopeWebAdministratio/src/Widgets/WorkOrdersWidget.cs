@@ -52,11 +52,11 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
                 // The connection is only held for the read; filtering runs after it is closed.
                 All = WorkOrders.Instance(Connection).Details();
             }
-            New.AddRange(All.Where(x => x.State == OrderStateEnum.New));
+            New.AddRange(All.Where(x => x.State == OrderStateEnum.NewOrder));
             // In-progress orders go to exactly one of the in-progress or expired lists, by
             // IsExpired.
-            InAction.AddRange(All.Where(x => x.State == OrderStateEnum.InActionState && !x.IsExpired()));
-            Expired.AddRange(All.Where(x => x.State == OrderStateEnum.InActionState && x.IsExpired()));
+            InAction.AddRange(All.Where(x => x.State == OrderStateEnum.InAction && !x.IsExpired()));
+            Expired.AddRange(All.Where(x => x.State == OrderStateEnum.InAction && x.IsExpired()));
         }
     }
 }

@@ -392,10 +392,10 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         // For "csv", the file gets an extra ".txt" extension and is written in
                         // text format.
                         ExportFilePath += ".txt";
-                        adHelpManager.Format = ExportTo.TXT;
+                        adHelpManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        adHelpManager.Format = ExportTo.PDF;
+                        adHelpManager.Format = ExportTo.Pdf;
                         break;
                     // Any other type falls back to Excel format.
                     default:

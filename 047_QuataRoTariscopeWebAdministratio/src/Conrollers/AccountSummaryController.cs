@@ -3,7 +3,6 @@ using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
-using QuataRo.Tariscope.WebAdministration.Database.Model;
 using QuataRo.Tariscope.WebAdministration.Export;
 using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Managers;
@@ -16,10 +15,8 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
-using QuataRo.Tariscope.WebAdministration.Extensions;
 using QuataRo.Tariscope.WebAdministration.Filters;
 using QuataRo.Tariscope.WebAdministration.Managers.Base;
-using QuataRo.Tariscope.DatabaseModel;
 using QuataRo.Shared.Export;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
 using Microsoft.AspNetCore.Identity;
@@ -585,14 +582,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         accountsSummaryManager.Format = ExportTo.Excel;
                         break;
                     case "html":
-                        accountsSummaryManager.Format = ExportTo.HTML;
+                        accountsSummaryManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        accountsSummaryManager.Format = ExportTo.TXT;
+                        accountsSummaryManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        accountsSummaryManager.Format = ExportTo.PDF;
+                        accountsSummaryManager.Format = ExportTo.Pdf;
                         break;
                 }
                 await manager.Save(accountsSummaryManager.Format, accountsSummaryManager, ExportFilePath);

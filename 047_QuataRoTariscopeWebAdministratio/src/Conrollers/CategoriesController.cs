@@ -145,7 +145,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "xlsx":
-                        categoriesManager.Format = ExportTo.Xlsx;
+                        categoriesManager.Format = ExportTo.Excel;
                         break;
                     case "html":
                         categoriesManager.Format = ExportTo.Html;
@@ -162,7 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     // Any unknown type falls back to Xlsx, though the temp name and download name
                     // keep the unknown extension.
                     default:
-                        categoriesManager.Format = ExportTo.Xlsx;
+                        categoriesManager.Format = ExportTo.Excel;
                         break;
                 }
 

@@ -11,7 +11,6 @@ using QuataRo.Tariscope.WebAdministration.License.Services;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
 using QuataRo.Tariscope.WebAdministration.Resources;
-using QuataRo.Tariscope.WebAdministration.Settings.ViewModels;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;

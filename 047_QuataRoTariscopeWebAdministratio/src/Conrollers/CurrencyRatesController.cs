@@ -282,21 +282,21 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        this.currencyRatesManager.Format = ExportTo.HTML;
+                        this.currencyRatesManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         // CSV output is written to a ".txt" path, while the download name uses the
                         // requested type as its extension.
                         ExportFilePath += ".txt";
-                        this.currencyRatesManager.Format = ExportTo.CSV;
+                        this.currencyRatesManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        this.currencyRatesManager.Format = ExportTo.PDF;
+                        this.currencyRatesManager.Format = ExportTo.Pdf;
                         break;
                     // Any unrecognised type falls through to XLSX.
                     case "xlsx":
                     default:
-                        this.currencyRatesManager.Format = ExportTo.XLSX;
+                        this.currencyRatesManager.Format = ExportTo.Excel;
                         break;
                 }
                 await tefm.Save(this.currencyRatesManager.Format, this.currencyRatesManager, ExportFilePath);

@@ -382,7 +382,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         break;
                     case "csv":
                         ExportFilePath = ExportFilePath + ".txt";
-                        customerServicesManager.Format = ExportTo.Txt;
+                        customerServicesManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
                         customerServicesManager.Format = ExportTo.Pdf;

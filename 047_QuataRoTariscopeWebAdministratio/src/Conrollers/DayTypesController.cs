@@ -162,7 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        dayTypesManager.Format = ExportTo.PREVIEW;
+                        dayTypesManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         {
@@ -170,16 +170,16 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                             // returned to the client differs from the one GetTempFileName produced
                             // for "csv".
                             ExportFilePath += ".txt";
-                            dayTypesManager.Format = ExportTo.CSV;
+                            dayTypesManager.Format = ExportTo.Csv;
                         }
                         break;
                     case "pdf":
-                        dayTypesManager.Format = ExportTo.PDF;
+                        dayTypesManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     // Any unrecognised type, including null, falls through to Excel.
                     default:
-                        dayTypesManager.Format = ExportTo.EXCEL;
+                        dayTypesManager.Format = ExportTo.Excel;
                         break;
                 }
                 await fl.Save(dayTypesManager.Format, dayTypesManager, ExportFilePath);

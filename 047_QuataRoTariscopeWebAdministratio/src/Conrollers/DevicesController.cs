@@ -10,7 +10,6 @@ using QuataRo.Tariscope.Parser;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Export;
-using QuataRo.Tariscope.WebAdministration.Export.Entities.Common;
 using QuataRo.Tariscope.WebAdministration.Filters;
 using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.HostedServices;
@@ -873,18 +872,18 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        devicesManager.Format = (ExportTo.HTML);
+                        devicesManager.Format = (ExportTo.Html);
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        devicesManager.Format = (ExportTo.CSV);
+                        devicesManager.Format = (ExportTo.Csv);
                         break;
                     case "pdf":
-                        devicesManager.Format = (ExportTo.PDF);
+                        devicesManager.Format = (ExportTo.Pdf);
                         break;
                     case "xlsx":
                     default:
-                        devicesManager.Format = (ExportTo.EXCEL);
+                        devicesManager.Format = (ExportTo.Excel);
                         break;
                 }
                 await exporter.Save(devicesManager.Format, devicesManager, ExportFilePath);

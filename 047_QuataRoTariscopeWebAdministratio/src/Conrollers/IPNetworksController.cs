@@ -149,14 +149,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         iPNetworkManager.Format = ExportTo.Excel;
                         break;
                     case "html":
-                        iPNetworkManager.Format = ExportTo.HTML;
+                        iPNetworkManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        iPNetworkManager.Format = ExportTo.CommaSeparatedValue;
+                        iPNetworkManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        iPNetworkManager.Format = ExportTo.PDF;
+                        iPNetworkManager.Format = ExportTo.Pdf;
                         break;
                 }
 

@@ -7,10 +7,8 @@ using QuataRo.Tariscope.WebAdministration.Export;
 using System;
 using System.Collections.Concurrent;
 using System.Threading.Tasks;
-using static QuataRo.Tariscope.WebAdministration.Managers.Managers;
+using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using System.IO;
-using QuataRo.Tariscope.WebAdministration.Controllers.Issues;
-using static QuataRo.Tariscope.WebAdministration.Managers.ProviderManager;
 using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Models;
 
@@ -110,9 +108,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     // file name is still built from the raw type.
                     case "xlsx": default: issueAllStoreDataManager.Format = ExportTo.Excel; break;
                     case "html": issueAllStoreDataManager.Format = ExportTo.Html; break;
-                    // The tab-separated format gets a ".txt" suffix on the temp path, and that
+                    // The delimited text format gets a ".txt" suffix on the temp path, and that
                     // longer path is what is registered and returned to the client.
-                    case "csv": ExportFilePath += ".txt"; issueAllStoreDataManager.Format = ExportTo.Tab; break;
+                    case "csv": ExportFilePath += ".txt"; issueAllStoreDataManager.Format = ExportTo.Csv; break;
                     case "pdf": issueAllStoreDataManager.Format = ExportTo.Pdf; break;
                 }
                 await manager.Save(issueAllStoreDataManager.Format, issueAllStoreDataManager, ExportFilePath);

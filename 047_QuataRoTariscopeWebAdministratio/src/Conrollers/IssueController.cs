@@ -215,18 +215,18 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch(type)
                 {
                     case "html":
-                        issueStoreDataManager.Format = ExportTo.HTML;
+                        issueStoreDataManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        issueStoreDataManager.Format = ExportTo.CSV;
+                        issueStoreDataManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        issueStoreDataManager.Format = ExportTo.PDF;
+                        issueStoreDataManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     default:
-                        issueStoreDataManager.Format = ExportTo.XLS;
+                        issueStoreDataManager.Format = ExportTo.Excel;
                         break;
                 }
 
@@ -280,18 +280,18 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch(type)
                 {
                     case "html":
-                        issueChatManager.Format = ExportTo.HTML;
+                        issueChatManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        issueChatManager.Format = ExportTo.CSV;
+                        issueChatManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        issueChatManager.Format = ExportTo.PDF;
+                        issueChatManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     default:
-                        issueChatManager.Format = ExportTo.XLS;
+                        issueChatManager.Format = ExportTo.Excel;
                         break;
                 }
 

@@ -236,7 +236,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                     case "html":
                         {
-                            exto = ExportTo.HTML;
+                            exto = ExportTo.Html;
                             break;
                         }
 
@@ -245,13 +245,13 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                             // CSV output gets a ".txt" suffix on disk; the download name still
                             // uses the requested type.
                             ExportFilePath += ".txt";
-                            exto = ExportTo.CSW;
+                            exto = ExportTo.Csv;
                             break;
                         }
 
                     case "pdf":
                         {
-                            exto = ExportTo.PDF;
+                            exto = ExportTo.Pdf;
                             break;
                         }
 

@@ -182,7 +182,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult RequestLog(string Name)
         {
-            mainServerStorage.PostServiceEvent<int>("Observer." + Name, Server.EventType.REQUEST_LOG);
+            mainServerStorage.PostServiceEvent<int>("Observer." + Name, Server.EventType.GetLog);
             LogHelper.WriteStatus(User, this, $"Request for LOG to remote observer ({Name}).");
             return Json(new { success = true});
         }
@@ -191,7 +191,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult RequestStop(string Name)
         {
-            mainServerStorage.PostServiceEvent<int>("Observer." + Name, Server.EventType.STOP);
+            mainServerStorage.PostServiceEvent<int>("Observer." + Name, Server.EventType.StopService);
             LogHelper.WriteStatus(User, this, $"Request for STOP to remote observer ({Name}).");
             return Json(new { success = true, message = Resource.RemoteObserverStopMessage });
         }
@@ -508,14 +508,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        observerServerManager.Format = ExportTo.HTML;
+                        observerServerManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        observerServerManager.Format = ExportTo.CSV;
+                        observerServerManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        observerServerManager.Format = ExportTo.PDF;
+                        observerServerManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     default:

@@ -161,7 +161,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         // Delimited output is saved with a .txt suffix, which is part of the path
                         // the client must send back to download.
                         ExportFilePath += ".txt";
-                        restrictedSubscribersManager.Format = ExportTo.Delimited;
+                        restrictedSubscribersManager.Format = ExportTo.Csv;
                         break;
 
                     case "pdf":
@@ -171,7 +171,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     case "xlsx":
                     // Any unrecognised type falls back to a spreadsheet file.
                     default:
-                        restrictedSubscribersManager.Format = ExportTo.OpenXml;
+                        restrictedSubscribersManager.Format = ExportTo.Excel;
                         break;
                 }
 

@@ -8,7 +8,6 @@ using Microsoft.EntityFrameworkCore;
 using Newtonsoft.Json;
 using QuataRo.Tariscope.Common;
 using QuataRo.Tariscope.WebAdministration.Resources;
-using QuataRo.Tariscope.DatabaseModel.Models;
 using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Shared.Export;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;

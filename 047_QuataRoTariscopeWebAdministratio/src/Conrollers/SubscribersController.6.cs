@@ -12,7 +12,6 @@ using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
 using QuataRo.Tariscope.WebAdministration.Resources;
-using QuataRo.Tariscope.WebAdministration.Views;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -38,7 +37,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             result = Int32.TryParse(Request.Form["plan"], out planId);
             if (result)
             {
-                subscribersManager.AddPlanToHistory(AbonentID, planId, from);
+                subscribersManager.AddPlanToHistory(AbonentID, planId, from, true);
                 LogHelper.WriteStatus(User, this, $"Added a new rate plan for the abonent: {AbonentID}");
             }
 
@@ -51,7 +50,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             foreach (int id in ids)
             {
-                subscribersManager.DeletePlan(id);
+                subscribersManager.DeletePlan(id, true);
                 LogHelper.WriteStatus(User, this, $"Abonent plan (id: {id}) deleted.");
             }
             return Json(new { success = true });
@@ -94,7 +93,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult GetAbonentPlan(int AbonentID, int ID)
         {
-            PlanHistoryItem history = subscribersManager.GetPlan(AbonentID, ID);
+            PlanHistoryItem history = subscribersManager.GetPlan(AbonentID, ID, true);
 
             if (history == null) { return NotFound(); }
             return Json(new { success = true, plan = history.PlanId, from = history.FromDate });
@@ -112,7 +111,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             result = Int32.TryParse(Request.Form["plan"], out planId);
             if (result)
             {
-                subscribersManager.UpdatePlanInHistory(ID, planId, from);
+                subscribersManager.UpdatePlanInHistory(ID, planId, from, true);
                 LogHelper.WriteStatus(User, this, $"Updated the rate plan in the abonent history {ID}");
             }
 
@@ -124,7 +123,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult GetRateName(int AbonentId)
         {
             var plans = subscribersManager.GetRatePlans();
-            int planId = subscribersManager.GetCurrentPlan(AbonentId);
+            int planId = subscribersManager.GetCurrentPlan(AbonentId, true);
              
             var planName = plans.ContainsKey(planId) ? plans[planId] : "-";
 
@@ -211,7 +210,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                             ToEnable,
                             DateTime.Parse(Request.Form["fromdt"]),
                             DateTime.Parse(Request.Form["todt"]),
-                            type: Type);
+                            Type: Type);
                     }
                     result = true;
                 }
@@ -234,7 +233,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         ToEnable,
                         DateTime.Parse(Request.Form["fromdt"]),
                         DateTime.Parse(Request.Form["todt"]),
-                        type: Type);
+                        Type: Type);
                     result = true;
                 }
                 result = true;
@@ -251,7 +250,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     ToEnable,
                     DateTime.Parse(Request.Form["fromdt"]),
                     DateTime.Parse(Request.Form["todt"]),
-                    type: Type);
+                    Type: Type);
                 if (result)
                 {
                     LogHelper.WriteStatus(User, this, $"Added new DN for the abonent (id: {AbonentID}).");
@@ -299,7 +298,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 ToEnable,
                 FromDate,
                 ToDate,
-                type: Type);
+                Type: Type);
 
             if (result)
             {

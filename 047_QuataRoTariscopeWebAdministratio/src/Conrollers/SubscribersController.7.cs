@@ -205,7 +205,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        subscribersManager.Format = ExportTo.CSV;
+                        subscribersManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
                         subscribersManager.Format = ExportTo.Pdf;

@@ -6,18 +6,15 @@ using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
 using QuataRo.Tariscope.WebAdministration.Database.Management;
 using QuataRo.Tariscope.WebAdministration.Export;
-using QuataRo.Tariscope.WebAdministration.Extensions;
 using QuataRo.Tariscope.WebAdministration.Filters;
 using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.License.Services;
 using QuataRo.Tariscope.WebAdministration.Managers;
-using QuataRo.Tariscope.WebAdministration.Managers.Attribute;
 using QuataRo.Tariscope.WebAdministration.Managers.Base;
 using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
 using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.WebAdministration.Resources;
 using QuataRo.Tariscope.WebAdministration.Settings;
-using QuataRo.Tariscope.WebAdministration.ViewRows;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -58,7 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             ViewBag.AllColumns = subscribersManager.GetTableColumns().All(x => x);
 
             ViewBag.Restrict = await licenseService.IsRestrict();
-            ViewBag.MultiSelect = subscribersManager.ReadCookie(Request, Response, MULTISELECT_KEY);
+            ViewBag.MultiSelect = subscribersManager.ReadCookie(Request, Response, MULTISELECT_KEY, "");
             PBXnodes pbxNodes = new PBXnodes();
             List<PBXnodes> pbxNodeLst = new List<PBXnodes>();
 

@@ -195,7 +195,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         // Text export gets a ".txt" suffix, but the download name uses the
                         // requested type, so the user receives a ".csv" file.
                         ExportFilePath = ExportFilePath + ".txt";
-                         systemVariablesManager.Format = ExportTo.Text;
+                         systemVariablesManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
                          systemVariablesManager.Format = ExportTo.Pdf;

@@ -250,8 +250,8 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         messages.Add(Resources.Resource.JobValidateReport_EmptyLinked);
                     break;
 
-                case TaskActionEnum.BackupTable:
-                case TaskActionEnum.BackupTableCompressed:
+                case TaskActionEnum.FullBackup:
+                case TaskActionEnum.DifferentialBackup:
                     if (string.IsNullOrWhiteSpace(fieldsDictionary["BackupName"]))
                         messages.Add(Resources.Resource.JobValidateReport_EmptyBackName);
 
@@ -259,7 +259,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         messages.Add(String.Format(Resources.Resource.JobValidateReport_PathNotExists, fieldsDictionary["BackupPath"]));
 
                     break;
-                case TaskActionEnum.MoveToArchive:
+                case TaskActionEnum.BackupCalls:
                     if (string.IsNullOrWhiteSpace(fieldsDictionary["ArchiveName"]))
                         messages.Add(Resources.Resource.JobValidateReport_EmptyArchiveName);
 
@@ -281,7 +281,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     }
                     break;
 
-                case TaskActionEnum.Executer:
+                case TaskActionEnum.Execute:
                     if (string.IsNullOrWhiteSpace(fieldsDictionary["EXEPath"]))
                     {
                         messages.Add(Resources.Resource.JobValidateReport_EmptyEXE);
@@ -300,7 +300,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     }
 
                     break;
-                case TaskActionEnum.ADSync:
+                case TaskActionEnum.SynchronizeSubscribersAD:
                     var profiles = SyncronizeConfiguration.GetProfiles();
                     var profile = fieldsDictionary["Profile"];
 
@@ -617,14 +617,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     tariscopeTasksManager.SaveReportTask(model);
                     break;
 
-                case TaskActionEnum.BackupTable:
-                case TaskActionEnum.BackupTableCompressed:
+                case TaskActionEnum.FullBackup:
+                case TaskActionEnum.DifferentialBackup:
                     model.FilterName = Request.Form["FilterName"][1].ToString();
                     model.FilePath = Request.Form["FilePath"][1].ToString();
                     model.FileMask = Request.Form["FileMask"][1].ToString();
                     tariscopeTasksManager.SaveBackupTask(model);
                     break;
-                case TaskActionEnum.MoveToArchive:
+                case TaskActionEnum.BackupCalls:
                     model.FilterName = Request.Form["FilterName"][1].ToString();
                     model.FilePath = Request.Form["FilePath"][2].ToString();
                     model.FileMask = Request.Form["FileMask"][2].ToString();
@@ -635,13 +635,13 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                     tariscopeTasksManager.SaveUpdCurrencyTask(model);
                     break;
 
-                case TaskActionEnum.ADSync:
+                case TaskActionEnum.SynchronizeSubscribersAD:
                     tariscopeTasksManager.SaveADSyncTask(model);
                     break;
-                case TaskActionEnum.Charger:
+                case TaskActionEnum.ChargeServices:
                     tariscopeTasksManager.SaveChargerTask(model);
                     break;
-                case TaskActionEnum.Executer:
+                case TaskActionEnum.Execute:
                     tariscopeTasksManager.SaveExecuterTask(model);
                     break;
                 case TaskActionEnum.Group:

@@ -6,7 +6,6 @@ using QuataRo.Shared.Extensions;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
-using QuataRo.Tariscope.WebAdministration.Extensions;
 using QuataRo.Tariscope.WebAdministration.Filters;
 using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Managers;
@@ -17,6 +16,7 @@ using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Helpers;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Models;
+using ViewTypeModel = QuataRo.Tariscope.WebAdministration.TariscopeViews.Models.ViewTypeModel;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -166,7 +166,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult GetFields(ViewTypeModel Type)
         {
             List<ViewFieldModel> viewFields = new List<ViewFieldModel>();
-            FilterGridView view = TariscopeViewCreator.CreateView(Type, string.Empty);
+            FilterGridView view = TariscopeViewCreator.CreateView(Type, string.Empty, 0);
             foreach (FilterViewField item in view.Fields)
             {
                 viewFields.Add(new ViewFieldModel()
@@ -247,7 +247,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 Group = "";
             }
             TariscopeUser user = await userManager.GetUserAsync(User);
-            if (OwnerType != ViewOwnerModel.Personal || OwnerName != user.Email)
+            if (OwnerType != ViewOwnerModel.Your || OwnerName != user.Email)
             {
                 LogHelper.WriteStatus(User, this, $"View '{Name}' cannot be ranamed.");
                 return Json(new
@@ -648,7 +648,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 {
                     view.SortedFieldNames.Add(item.FullName);
                     item.IsSortedBy = true;
-                    item.SortDirection = fs.Sorting[item.FullName] ? SortDirection.Ascending : SortDirection.Descending;
+                    item.SortDirection = fs.Sorting[item.FullName] ? SortDirection.Asc : SortDirection.Desc;
                 }
             }
             foreach (FilterViewField item in view.Fields)
@@ -719,7 +719,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 {
                     view.SortedFieldNames.Add(item.FullName);
                     item.IsSortedBy = true;
-                    item.SortDirection = fs.Sorting[item.FullName] ? SortDirection.Ascending : SortDirection.Descending;
+                    item.SortDirection = fs.Sorting[item.FullName] ? SortDirection.Asc : SortDirection.Desc;
                 }
             }
             foreach (FilterViewField item in view.Fields)
@@ -771,14 +771,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         tariscopeViewDataManager.Format = ExportTo.Excel;
                         break;
                     case "html":
-                        tariscopeViewDataManager.Format = ExportTo.HTML;
+                        tariscopeViewDataManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        tariscopeViewDataManager.Format = ExportTo.Text;
+                        tariscopeViewDataManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        tariscopeViewDataManager.Format = ExportTo.PDF;
+                        tariscopeViewDataManager.Format = ExportTo.Pdf;
                         break;
                     default:
                         tariscopeViewDataManager.Format = ExportTo.Excel;
@@ -1228,7 +1228,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 {
                     if (x.SortedBy)
                     {
-                        fs.Sorting.Add(x.Name, x.SortedDirection == SortDirection.Ascending);
+                        fs.Sorting.Add(x.Name, x.SortedDirection == SortDirection.Asc);
                     }
                 });
             }
@@ -1236,7 +1236,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             {
                 tariscopeViewsManager.GetFileds(vm).ForEach(x =>
                 {
-                    if (x.Grouping == GroupFunction.GroupBy)
+                    if (x.Grouping == GroupFunction.Grouped)
                     {
                         fs.Grouping.Add(x.Name, x.Grouping);
                     }

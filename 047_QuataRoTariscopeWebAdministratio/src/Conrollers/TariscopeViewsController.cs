@@ -239,7 +239,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             ViewBag.Categories = tariscopeViewsManager.GetCategories();
             tariscopeViewsManager.NoFilterString = Resource.JobNoFilter;
-            ViewBag.Filters = tariscopeViewsManager.LoadFilter(ViewTypeModel.CallsView, false);
+            ViewBag.Filters = tariscopeViewsManager.LoadFilter(ViewTypeModel.Calls, false);
             return View("AddCallsView", new EditCallsViewModel() { PeriodFromEnable = true, PeriodToEnable = true });
         }
 
@@ -263,7 +263,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 allowed_departments.AddRange(children);
             }
 
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.CallsView, tariscopeViewsManager.BuildSQLForCalls(model, IsAdmin, allowed_nodes, allowed_devices, allowed_departments), model.RowLimit);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, tariscopeViewsManager.BuildSQLForCalls(model, IsAdmin, allowed_nodes, allowed_devices, allowed_departments), model.RowLimit);
             view.Owner = user.Email;
 
             model.Name = tariscopeViewsManager.RemoveIllegalSymbols(model.Name);
@@ -288,7 +288,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
             TariscopeViewCreator.SaveView(user.Email, view.Name, view.ToXml(), path);
             LogHelper.WriteStatus(User, this, "It was added a new view for calls - '" + view.Name + "'");
-            return RedirectToAction("OpenView", "TariscopeViewData", new { name = view.Name, type = ViewTypeModel.CallsView, owner = ViewOwnerModel.User, ownername = user.Email, group = "" });
+            return RedirectToAction("OpenView", "TariscopeViewData", new { name = view.Name, type = ViewTypeModel.Calls, owner = ViewOwnerModel.Your, ownername = user.Email, group = "" });
         }
 
         #endregion
@@ -301,7 +301,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult AddServicesView()
         {
             tariscopeViewsManager.NoFilterString = Resource.JobNoFilter;
-            ViewBag.Filters = tariscopeViewsManager.LoadFilter(ViewTypeModel.ServicesView, false);
+            ViewBag.Filters = tariscopeViewsManager.LoadFilter(ViewTypeModel.Services, false);
             ViewBag.Services = tariscopeViewsManager.GetServices();
             return View("AddServicesView", new EditServicesViewModel() { PeriodFromEnable = true, PeriodToEnable = true });
         }
@@ -337,7 +337,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 }
             }
 
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.ServicesView, tariscopeViewsManager.BuildSQLForServices(model, allowed_abonents), model.RowLimit);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Services, tariscopeViewsManager.BuildSQLForServices(model, allowed_abonents), model.RowLimit);
             view.Owner = user.Email;
 
             model.Name = tariscopeViewsManager.RemoveIllegalSymbols(model.Name);
@@ -361,7 +361,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
             TariscopeViewCreator.SaveView(user.Email, view.Name, view.ToXml(), path);
             LogHelper.WriteStatus(User, this, "It was added a new view for services - '" + view.Name + "'");
-            return RedirectToAction("OpenView", "TariscopeViewData", new { name = view.Name, type = ViewTypeModel.ServicesView, owner = ViewOwnerModel.User, ownername = user.Email, group = "" });
+            return RedirectToAction("OpenView", "TariscopeViewData", new { name = view.Name, type = ViewTypeModel.Services, owner = ViewOwnerModel.Your, ownername = user.Email, group = "" });
         }
 
         #endregion
@@ -374,7 +374,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public async Task<IActionResult> SaveOnlySQLCallsView(string ViewName, int RowLimit, string SQL)
         {
             TariscopeUser user = await userManager.GetUserAsync(User);
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.CallsView, SQL ?? "", RowLimit);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, SQL ?? "", RowLimit);
             view.Owner = user.Email;
             if (string.IsNullOrWhiteSpace(ViewName)) { ViewName = Resource.View; }
 
@@ -387,7 +387,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             TariscopeViewCreator.SaveView(user.Email, view.Name, view.ToXml(), path);
             LogHelper.WriteStatus(User, this, "It was added a new view for calls - '" + view.Name + "'");
 
-            return RedirectToAction("OpenView", "TariscopeViewData", new { name = view.Name, type = ViewTypeModel.CallsView, owner = ViewOwnerModel.User, ownername = user.Email, group = "" });
+            return RedirectToAction("OpenView", "TariscopeViewData", new { name = view.Name, type = ViewTypeModel.Calls, owner = ViewOwnerModel.Your, ownername = user.Email, group = "" });
         }
 
         [Authorize(Roles = "admin")]
@@ -397,10 +397,10 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             Name = tariscopeViewsManager.RemoveIllegalSymbols(Name);
             string ViewName = $"{Resource.Calls}_{Name}_{Year}.{Month}_";
-            string sql = $"(FromAbonentID={ID} OR ToAbonentID={ID}) AND {CallsViewPeriod.Month3.ToSql_Calls(Year, Month)}";
+            string sql = $"(FromAbonentID={ID} OR ToAbonentID={ID}) AND {CallsViewPeriod.Month3.ToSql_Calls(Year, Month, null, null)}";
 
             TariscopeUser user = await userManager.GetUserAsync(User);
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.CallsView, sql, 1000);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, sql, 1000);
             view.Owner = user.Email;
             if (string.IsNullOrWhiteSpace(ViewName)) { ViewName = Resource.View; }
 
@@ -426,7 +426,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             string sql = $"ID = {ID}";
 
             TariscopeUser user = await userManager.GetUserAsync(User);
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.CallsView, sql, 1000);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, sql, 1000);
             view.Owner = user.Email;
             if (string.IsNullOrWhiteSpace(Name)) { Name = Resource.View; }
 
@@ -451,7 +451,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             string sql = $"PbxId={pbx} AND ID>{id}";
 
             TariscopeUser user = await userManager.GetUserAsync(User);
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.CallsView, sql, 1000);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, sql, 1000);
             view.Owner = user.Email;
             if (string.IsNullOrWhiteSpace(ViewName)) { ViewName = Resource.View; }
 
@@ -473,7 +473,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public async Task<IActionResult> SaveOnlySQLServicesView(string ViewName, int RowLimit, string SQL)
         {
             TariscopeUser user = await userManager.GetUserAsync(User);
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.ServicesView, SQL ?? "", RowLimit);
+            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Services, SQL ?? "", RowLimit);
             view.Owner = user.Email;
             if (string.IsNullOrWhiteSpace(ViewName)) { ViewName = Resource.View; }
 
@@ -486,7 +486,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             TariscopeViewCreator.SaveView(user.Email, view.Name, view.ToXml(), path);
             LogHelper.WriteStatus(User, this, "It was added a new view for services - '" + view.Name + "'");
 
-            return View("ViewIndex", new ViewModel() { Name = view.Name, OwnerName = user.Email, ViewType = ViewTypeModel.ServicesView, OwnerType = ViewOwnerModel.User });
+            return View("ViewIndex", new ViewModel() { Name = view.Name, OwnerName = user.Email, ViewType = ViewTypeModel.Services, OwnerType = ViewOwnerModel.Your });
         }
 
         #endregion
@@ -500,7 +500,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult DeleteView(string ViewName, string OwnerName, ViewOwnerModel OwnerType, ViewTypeModel ViewType, string Group)
         {
-            if (OwnerType == ViewOwnerModel.Standart)
+            if (OwnerType == ViewOwnerModel.QuataRo)
             {
                 return StatusCode(403);
             }
@@ -528,7 +528,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult ShareView(string ViewName, string OwnerName, ViewOwnerModel OwnerType, ViewTypeModel ViewType, string Group)
         {
-            if (OwnerType == ViewOwnerModel.Standart || OwnerType == ViewOwnerModel.Shared)
+            if (OwnerType == ViewOwnerModel.QuataRo || OwnerType == ViewOwnerModel.Share)
             {
                 return StatusCode(403);
             }
@@ -556,7 +556,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public async Task<IActionResult> CopyView(string ViewName, string NewName, string OwnerName, ViewTypeModel ViewType, ViewOwnerModel OwnerType)
         {
-            if (OwnerType != ViewOwnerModel.Shared)
+            if (OwnerType != ViewOwnerModel.Share)
             {
                 return StatusCode(403);
             }
@@ -584,7 +584,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public IActionResult EditView(string ViewName, string OwnerName, ViewOwnerModel OwnerType, string Group)
         {
-            if (OwnerType == ViewOwnerModel.Standart)
+            if (OwnerType == ViewOwnerModel.QuataRo)
             {
                 return StatusCode(403);
             }
@@ -763,7 +763,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
             Dictionary<int, string> devices = tariscopeViewsManager.GetAbonents();
             devices.AppendItem(0, Resource.JobNoFilter);
-            return Json(new { r = true, devices, nodes, filters = tariscopeViewsManager.LoadFilter(ViewTypeModel.CallsView, true).Select(item => new { name = item.Name, path = item.Path }) });
+            return Json(new { r = true, devices, nodes, filters = tariscopeViewsManager.LoadFilter(ViewTypeModel.Calls, true).Select(item => new { name = item.Name, path = item.Path }) });
         }
 
         [Authorize(Roles = "admin")]
@@ -812,18 +812,18 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        tariscopeViewsManager.Format = ExportTo.using_HTML;
+                        tariscopeViewsManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        tariscopeViewsManager.Format = ExportTo.using_CSV;
+                        tariscopeViewsManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        tariscopeViewsManager.Format = ExportTo.using_PDF;
+                        tariscopeViewsManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     default:
-                        tariscopeViewsManager.Format = ExportTo.using_OpenXml;
+                        tariscopeViewsManager.Format = ExportTo.Excel;
                         break;
                 }
 

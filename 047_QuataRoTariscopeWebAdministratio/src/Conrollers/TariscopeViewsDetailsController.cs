@@ -375,14 +375,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        tariscopeViewsCallsDetailsManager.Format = ExportTo.API;
+                        tariscopeViewsCallsDetailsManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        tariscopeViewsCallsDetailsManager.Format = ExportTo.CSV;
+                        tariscopeViewsCallsDetailsManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        tariscopeViewsCallsDetailsManager.Format = ExportTo.PDF;
+                        tariscopeViewsCallsDetailsManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     default:

@@ -143,21 +143,21 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 switch (type)
                 {
                     case "html":
-                        td.Format = ExportTo.HTML;
+                        td.Format = ExportTo.Html;
                         break;
                     case "csv":
                         // CSV output gets a .txt extension so the file opens as plain text.
                         ExportFilePath += ".txt";
-                        td.Format = ExportTo.CSV;
+                        td.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        td.Format = ExportTo.PDF;
+                        td.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     // Any unknown type falls back to XLSX, though the path keeps the requested
                     // type.
                     default:
-                        td.Format = ExportTo.XLSX;
+                        td.Format = ExportTo.Excel;
                         break;
                 }
 

@@ -158,7 +158,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
                 switch (state.State)
                 {
-                    case ReportStateType.InQueue:
+                    case ReportStateType.Queue:
                         btn.Icon = ICON_REPORT_QUEUE;
                         btn.Link = EMPTY_URL;
                         btn.Color = COLOR_BLUE;
@@ -172,7 +172,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                         btn.Completed = false;
                         btn.Title = string.Format(Resource.ReportTaskInProcessing, reportsManager.GetReportName(state.ReportFilePath));
                         break;
-                    case ReportStateType.Success:
+                    case ReportStateType.Completed:
                         btn.Icon = ICON_REPORT_SUCCESS;
                         btn.Link = "/Reporting/Show?RequestId=" + state.RequestId;
                         btn.Color = COLOR_GREEN;

@@ -87,20 +87,20 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 switch (type)
                 {
                     case "html":
-                        callsManager.Format = ExportTo.HTML;
+                        callsManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         // CSV output is saved with ".txt" appended to the temp name.
                         ExportFilePath += ".txt";
-                        callsManager.Format = ExportTo.CSV;
+                        callsManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        callsManager.Format = ExportTo.PDF;
+                        callsManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     // Any unrecognised type is exported as Excel 2007.
                     default:
-                        callsManager.Format = ExportTo.Excel2007;
+                        callsManager.Format = ExportTo.Excel;
                         break;
                 }
 

@@ -9,6 +9,7 @@ using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Export;
 using QuataRo.Tariscope.WebAdministration.Filters;
 using QuataRo.Tariscope.WebAdministration.Helpers;
+using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
 using QuataRo.Tariscope.WebAdministration.Resources;
@@ -161,7 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                         // to the client includes it, so DownloadExport must be given this exact
                         // path.
                         ExportFilePath += ".txt";
-                        damagedDaysManager.Format = ExportTo.CSV;
+                        damagedDaysManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
                         damagedDaysManager.Format = ExportTo.Pdf;

@@ -161,19 +161,19 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 switch (type)
                 {
                     case "html":
-                        dayTypesServicesManager.Format = ExportTo.HTML;
+                        dayTypesServicesManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        dayTypesServicesManager.Format = ExportTo.CSV;
+                        dayTypesServicesManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        dayTypesServicesManager.Format = ExportTo.PDF;
+                        dayTypesServicesManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     // Any unknown or missing type falls back to Excel 2007.
                     default:
-                        dayTypesServicesManager.Format = ExportTo.Excel2007;
+                        dayTypesServicesManager.Format = ExportTo.Excel;
                         break;
                 }
 

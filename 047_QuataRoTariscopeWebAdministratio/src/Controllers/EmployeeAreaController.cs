@@ -79,7 +79,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             List<OrderStateEnum> states = new List<OrderStateEnum>();
 
             if (New)
-                states.Add(OrderStateEnum.New);
+                states.Add(OrderStateEnum.NewOrder);
 
             if (InAction)
                 states.Add(OrderStateEnum.InAction);
@@ -88,7 +88,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 states.Add(OrderStateEnum.Canceled);
 
             if (Completed)
-                states.Add(OrderStateEnum.Complete);
+                states.Add(OrderStateEnum.Completed);
 
             List<WorkOrder> orders = workOrdersManager.Sort(workOrdersManager.Filter(workOrdersManager.Load(), "", FromEnabled ? startdate : null, ToEnabled ? enddate : null, states.ToArray()));
 
@@ -98,7 +98,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
             foreach (WorkOrder order in orders)
             {
-                List<string> orderpersons = workOrdersManager.GetOrderPersons(order.ID);
+                List<string> orderpersons = workOrdersManager.GetOrderPersons(order.ID, true);
                 
                 if(orderpersons.Contains(userId))
                     result.Add(order);
@@ -116,7 +116,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         [Route("EmployeeArea/Details/{ID:int}")]
         public async Task<IActionResult> Details(int ID)
         {
-            List<string> orderpersons = workOrdersManager.GetOrderPersons(ID);
+            List<string> orderpersons = workOrdersManager.GetOrderPersons(ID, true);
 
             string userId = userManager.GetUserId(User);
 
@@ -154,14 +154,14 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             WorkOrder order = workOrdersManager.GetWorkOrder(ID);
 
-            List<string> orderpersons = workOrdersManager.GetOrderPersons(ID);
+            List<string> orderpersons = workOrdersManager.GetOrderPersons(ID, true);
 
             string userId = userManager.GetUserId(User);
 
             if (!orderpersons.Contains(userId))
                 return Json(new Tuple<bool, string>(false, Resource.WrongWorkOrderPerformer));
 
-            if (order.State == OrderStateEnum.New)
+            if (order.State == OrderStateEnum.NewOrder)
             {
                 order.State = OrderStateEnum.InAction;
                 order.StartWork = DateTime.Now;
@@ -192,7 +192,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             WorkOrder order = workOrdersManager.GetWorkOrder(ID);
 
-            List<string> orderpersons = workOrdersManager.GetOrderPersons(ID);
+            List<string> orderpersons = workOrdersManager.GetOrderPersons(ID, true);
 
             string userId = userManager.GetUserId(User);
 

@@ -93,8 +93,8 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             // the other text fields.
             model.EmailBody = string.IsNullOrWhiteSpace(model.EmailBody) ? "{body}" : model.EmailBody;
             // Server and source are fixed here whatever the form posts.
-            model.Server = QuataRo.Fraud.Models.Enums.ServerType.SQLServer;
-            model.Source = QuataRo.Fraud.Models.Enums.SourceType.Database;
+            model.Server = QuataRo.Fraud.Models.Enums.ServerType.MSSQL;
+            model.Source = QuataRo.Fraud.Models.Enums.SourceType.Tariscope;
             model.AdditionalCodes = string.IsNullOrWhiteSpace(model.AdditionalCodes) ? "" : model.AdditionalCodes;
             ConfigurationLoader.Save(TariscopeSettings.Configurations.GuardianConfigPath, model);
             LogHelper.WriteStatus(User, this, "Updated QuataRo Guardian settings.");

@@ -184,18 +184,18 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                         case NotificationType.BLACK_LIST:
                             //do nothing
                             break;
-                        case NotificationType.DID_EXCEED:
+                        case NotificationType.FraudCount:
                             {
                                 if (data != null)
                                 {
-                                    // Resolving a DID_EXCEED alert adds 2 to the stored
+                                    // Resolving a FraudCount alert adds 2 to the stored
                                     // CurrentCount. For example, a count of 10 becomes 12.
                                     data.CurrentCount = data.CurrentCount + 2;
                                     globalNotificationsManager.UpdateFraudData(data);
                                 }
                             }
                             break;
-                        case NotificationType.DID_DURATION:
+                        case NotificationType.FraudDuration:
                             {
                                 if (data != null)
                                 {

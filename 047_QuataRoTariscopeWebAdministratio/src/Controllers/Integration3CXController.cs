@@ -1,3 +1,4 @@
+using System;
 using Microsoft.AspNetCore.Authorization;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
@@ -29,7 +30,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         }
 
         [Route("Integrations/TCX/Settings"), HttpPost]
-        public IActionResult TSettingsCX(Settings model, [FromForm] string Username, string Password)
+        public IActionResult TSettingsCX(TCX.Integration.Models.Settings model, [FromForm] string Username, string Password)
         {
             SettingsManager.Save(model);
             LogHelper.WriteStatus(User, this, "3CX integration settings updated.");
@@ -69,7 +70,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             // IsOn is saved before the service starts, so the persisted state says on even if
             // Start then fails.
-            Settings settings = SettingsManager.Load();
+            TCX.Integration.Models.Settings settings = SettingsManager.Load();
             settings.IsOn = true;
             SettingsManager.Save(settings);
 
@@ -82,7 +83,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             // The persisted flag is cleared before the service stops, matching the order used in
             // Run.
-            Settings settings = SettingsManager.Load();
+            TCX.Integration.Models.Settings settings = SettingsManager.Load();
             settings.IsOn = false;
             SettingsManager.Save(settings);
 

@@ -59,7 +59,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 {
                     var fileBytes = System.IO.File.ReadAllBytes(filePath);
                     // Logged only after the file was read successfully.
-                    WriteStatus(User, this, $"Download last cdr for {ProfileName} observer.");
+                    LogHelper.WriteStatus(User, this, $"Download last cdr for {ProfileName} observer.");
 
                     return File(fileBytes, "application/octet-stream", Path.GetFileName(filePath));
                 }

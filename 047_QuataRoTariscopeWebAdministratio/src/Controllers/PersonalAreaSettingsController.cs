@@ -70,10 +70,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         [NonAction]
         private void LoadSettingsData(PersonalAreaSettings model)
         {
-            ViewBag.Categories = categoriesManager.LoadAllCategories().Where(x => x.Type == TariscopeCategoryType.MobileCategory);
+            ViewBag.Categories = categoriesManager.LoadAllCategories().Where(x => x.Type == (int)CategoryType.Custom);
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
-                ViewBag.Services = Services.Instance(conn).Load(false).Where(x => x.Period == ServicePeriodEnum.Motnhly).ToDictionary(x => x.ID, y => y.Name);
+                ViewBag.Services = DAL.Services.Instance(conn).Load(false).Where(x => x.Period == ServicePeriodEnum.EveryMonth).ToDictionary(x => x.ID, y => y.Name);
                 var planList = Planes.Instance(conn).LoadDetails().OrderBy(x => x.ID);
                 var viewMap = new Dictionary<RatePlanSchemePart, List<RatePlanSchemePart>>();
                 foreach (var plan in planList)

@@ -40,7 +40,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             ViewBag.Name = Resources.Resource.View;
             ViewBag.OwnerName = User.Identity.Name;
-            ViewBag.OwnerType = (int)ViewOwnerModel.User;
+            ViewBag.OwnerType = (int)ViewOwnerModel.Your;
             ViewBag.Group = "";
             ViewBag.Providers = devicesManager.GetProviders(null);
             ViewBag.IsNew = true;
@@ -63,7 +63,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             {
                 Name = Name,
                 OwnerName = OwnerName ?? User.Identity.Name,
-                ViewType = ViewTypeModel.ProvidersSummary,
+                ViewType = ViewTypeModel.ProviderDetalization,
                 OwnerType = OwnerType,
                 Group = Group ?? ""
             };
@@ -97,7 +97,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                     {
                         Name = NewName,
                         OwnerName = OwnerName ?? User.Identity.Name,
-                        ViewType = ViewTypeModel.ProvidersSummary,
+                        ViewType = ViewTypeModel.ProviderDetalization,
                         OwnerType = OwnerType,
                         Group = Group ?? ""
                     };

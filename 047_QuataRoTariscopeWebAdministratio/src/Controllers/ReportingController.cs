@@ -354,7 +354,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
             var reportItem = new CompletedReportModel()
             {
-                IsSuccess = reportResponce.State == ReportStateType.Solved && System.IO.File.Exists(outputFileName),
+                IsSuccess = reportResponce.State == ReportStateType.Completed && System.IO.File.Exists(outputFileName),
                 Name = reportsManager.GetReportName(reportRunData.ReportFilePath),
                 OutputFileName = System.IO.Path.GetFileName(outputFileName)
             };

@@ -68,7 +68,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             sQLManager.ForExport = sQLManager.ConvertToExportData(data.HTMLTables.Single());
             var exportFilePath = TempPathManager.GetTempFileName("csv");
             exportFilePath = exportFilePath + ".txt";
-            await manager.Save(ExportTo.CSV, sQLManager, exportFilePath);
+            await manager.Save(ExportTo.Csv, sQLManager, exportFilePath);
             LogHelper.WriteStatus(User, this, "Export SQL query result to CSV.");
             return Json(new { Succeed = true, File = exportFilePath });
         }

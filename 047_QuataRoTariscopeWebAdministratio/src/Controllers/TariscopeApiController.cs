@@ -10,7 +10,6 @@ using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using QuataRo.Tariscope.WebAdministration.Models.Api;
 using QuataRo.Tariscope.WebAdministration.Resources;
-using QuataRo.Tariscope.WebAdministration.Server.Cookies;
 using QuataRo.Tariscope.WebAdministration.Services;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using System;
@@ -235,7 +234,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                     case "xlsx":
                     // Unknown or missing types fall through to xlsx.
                     default:
-                        apiUsersManager.Format = QuataRo.Tariscope.WebAdministration.Export.ExportTo.Xlsx;
+                        apiUsersManager.Format = QuataRo.Tariscope.WebAdministration.Export.ExportTo.Excel;
                         break;
                 }
 

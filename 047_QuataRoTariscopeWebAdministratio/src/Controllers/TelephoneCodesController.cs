@@ -33,7 +33,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         public const string IMPORTED_COUNTRIES = "ImportedCountriesKey";
         public TelephoneCodesController(
             TelephoneCodesManager telephoneCodesManager,
-            ProvidersManager providersManager,
+            Managers.ProvidersManager providersManager,
             ImportFromFileManager importFromFileManager,
             FileDownloaderManager fileDownloaderManager)
         {
@@ -44,7 +44,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         }
 
         private readonly TelephoneCodesManager telephoneCodesManager;
-        private readonly ProvidersManager providersManager;
+        private readonly Managers.ProvidersManager providersManager;
         private readonly ImportFromFileManager importFromFileManager;
         private readonly FileDownloaderManager fileDownloaderManager;
 
@@ -260,7 +260,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
             var result = telephoneCodesManager.UpdateCode(id, name, brackets, code, from, to, addall, isLocal);
 
-            bool hasChanges = result == TelephoneCodesUpdateResult.InnerAndSamePrefixCodesChanged || result == TelephoneCodesUpdateResult.SamePrefixCodeChanged;
+            bool hasChanges = result == TelephoneCodesUpdateResult.Recreated || result == TelephoneCodesUpdateResult.Updated;
             if (hasChanges)
             {
                 LogHelper.WriteStatus(User, this, string.Format("Code (id: {0}) updated.", id));

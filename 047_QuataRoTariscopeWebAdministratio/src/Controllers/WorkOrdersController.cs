@@ -128,7 +128,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             model.Code          = model.Code ?? string.Empty;
             // With no end action, any posted scenario text is cleared so a stale scenario is not
             // stored.
-            if (model.EndActionType == OrderEndActionEnum.None) model.EndActionScenario = string.Empty;
+            if (model.EndActionType == OrderEndActionEnum.Empty) model.EndActionScenario = string.Empty;
 
             var success = workOrdersManager.SaveOrder(model);
             // SaveOrder returns the new order id; a value of 0 or less means nothing was saved. In
@@ -210,7 +210,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             model.OrderIssuerId = userManager.GetUserId(User);
             model.Description   = model.Description ?? string.Empty;
             model.Code          = model.Code ?? string.Empty;
-            if (model.EndActionType == OrderEndActionEnum.None) model.EndActionScenario = string.Empty;
+            if (model.EndActionType == OrderEndActionEnum.Empty) model.EndActionScenario = string.Empty;
             
             // Unlike Create, the result of SaveOrder is not checked here. Linking and performer
             // updates run with whatever id it returns.
@@ -242,7 +242,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             // If no state box is checked, an empty array is passed to Filter, and Filter decides
             // what that means.
             var states = new List<OrderStateEnum>();
-            if (New) states.Add(OrderStateEnum.New);
+            if (New) states.Add(OrderStateEnum.NewOrder);
             if (InAction) states.Add(OrderStateEnum.InAction);
             if (Canceled) states.Add(OrderStateEnum.Canceled);
             if (Completed) states.Add(OrderStateEnum.Completed);
@@ -314,7 +314,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             var order  = workOrdersManager.GetWorkOrder(ID);
             // Orders that are New or InAction are never deleted. The && short-circuits, so
             // DeleteOrder is only called for other states.
-            var result = order.State != OrderStateEnum.InAction && order.State != OrderStateEnum.New && workOrdersManager.DeleteOrder(ID);
+            var result = order.State != OrderStateEnum.InAction && order.State != OrderStateEnum.NewOrder && workOrdersManager.DeleteOrder(ID);
 
             if (result)
                 LogHelper.WriteStatus(User, this, $"The work order (id: {ID}) deleted.");
@@ -368,7 +368,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 DateTime.TryParse(To, out var dateTo);
                 
                 var states = new List<OrderStateEnum>();
-                if (New) states.Add(OrderStateEnum.New);
+                if (New) states.Add(OrderStateEnum.NewOrder);
                 if (InAction) states.Add(OrderStateEnum.InAction);
                 if (Canceled) states.Add(OrderStateEnum.Canceled);
                 if (Completed) states.Add(OrderStateEnum.Completed);

@@ -24,13 +24,13 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
         {
             switch (type)
             {
-                case ViewTypeModel.BasicView:
+                case ViewTypeModel.Calls:
                     return Resource.ViewCallsType;
-                case ViewTypeModel.ServicesView:
+                case ViewTypeModel.Services:
                     return Resource.ViewServicesType;
-                case ViewTypeModel.IPView:
+                case ViewTypeModel.IPTraffic:
                     return Resource.ViewIPTrafficType;
-                case ViewTypeModel.ProviderView:
+                case ViewTypeModel.ProviderDetalization:
                     return Resource.ProviderDetalization;
             }
             return "";

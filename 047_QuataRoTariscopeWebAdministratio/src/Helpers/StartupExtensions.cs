@@ -1,5 +1,6 @@
 using Microsoft.AspNetCore.Builder;
 using Microsoft.AspNetCore.Hosting;
+using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Server.Kestrel.Core;
 using Microsoft.Data.SqlClient;
 using Microsoft.EntityFrameworkCore;
@@ -520,8 +521,7 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
 
         public static IApplicationBuilder UseExcelPackage(this IApplicationBuilder app)
         {
-            // EPPlus requires the licence context to be set before any ExcelPackage is used.
-            ExcelPackage.LicenseContext = LicenseContext.Commercial;
+            // EPPlus 4 (LGPL) has no licence context to set before an ExcelPackage is used.
             return app;
         }
 

@@ -10,6 +10,7 @@ using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Tariscope.WebAdministration.TCX;
 using QuataRo.Tariscope.WebAdministration.TCX.Interfaces;
+using QuataRo.Tariscope.Parser;
 
 namespace QuataRo.Tariscope.WebAdministration.HostedServices
 {

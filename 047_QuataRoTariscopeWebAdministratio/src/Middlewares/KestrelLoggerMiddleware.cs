@@ -58,14 +58,14 @@ namespace QuataRo.Tariscope.WebAdministration.Middlewares
 
             switch (TariscopeSettings.Server.KestrelLoggerPeriod)
             {
-                case KestrelLogPeriod.Daily:
+                case KestrelLogPeriod.Everyday:
                 // An unknown period setting falls back to daily files.
                 default:
                     {
                         path = Path.Combine(path, string.Format("Daily[Y{0}M{1}D{2}].log", DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day));
                         break;
                     }
-                case KestrelLogPeriod.Weekly:
+                case KestrelLogPeriod.Everyweek:
                     {
                         var start = StartOfWeek(DateTime.Now, DayOfWeek.Monday);
                         var end = start.AddDays(6);
@@ -74,7 +74,7 @@ namespace QuataRo.Tariscope.WebAdministration.Middlewares
                         path = Path.Combine(path, string.Format("Weekly[Y{0}M{1}D{2}-{3}].log", DateTime.Now.Year, DateTime.Now.Month, start.Date.Day, end.Date.Day));
                         break;
                     }
-                case KestrelLogPeriod.Monthly:
+                case KestrelLogPeriod.Everymonth:
                     {
                         path = Path.Combine(path, string.Format("Montly[Y{0}M{1}].log", DateTime.Now.Year, DateTime.Now.Month));
                         break;

@@ -16,8 +16,9 @@ using QuataRo.Tariscope.WebAdministration.Resources;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Shared.Components;
 using System.IdentityModel.Tokens.Jwt;
-using static QuataRo.Tariscope.WebAdministration.Settings.Enums.Settings;
+using QuataRo.Tariscope.WebAdministration.Settings.Enums;
 using QuataRo.Tariscope.Common;
+using Abonent = QuataRo.Tariscope.WebAdministration.Models.PersonalArea.Abonent;
 
 namespace QuataRo.Tariscope.WebAdministration.Services
 {
@@ -88,7 +89,7 @@ namespace QuataRo.Tariscope.WebAdministration.Services
             return result;
         }
 
-        public Abonent GetDatabaseAbonent(int ID)
+        public QuataRo.Tariscope.DAL.Abonent GetDatabaseAbonent(int ID)
         {
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
@@ -103,7 +104,7 @@ namespace QuataRo.Tariscope.WebAdministration.Services
         {
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
-                if (PASettings.Instance.Authentication == AuthType.ActiveDirectory)
+                if (PASettings.Instance.Authentication == AuthType.AD)
                 {
                     using (SqlCommand ADCmd = MSSQL.NewQuery(conn, "select Count(ID) from AuxIDs where TelephoneType=@email and AuxID='" + AD_AUTH_AUX_ID + "'"))
                     {
@@ -385,12 +386,12 @@ namespace QuataRo.Tariscope.WebAdministration.Services
         /// </summary>
         public async Task<AbonentAuthenticateResponse> Authenticate(UserLoginModel model, string IP)
         {
-            var result = new AbonentAuthenticateResponse() { IsAD = PASettings.Instance.Authentication == AuthType.ActiveDirectory };
+            var result = new AbonentAuthenticateResponse() { IsAD = PASettings.Instance.Authentication == AuthType.AD };
             Abonent user;
             if (result.IsAD)
             {
                 AccountAuthenticationResponse adAuthResponse = AD.ActiveDirectory.Authenticate(PASettings.Instance.ADDomain, model.Email, model.Password);
-                if (adAuthResponse == AccountAuthenticationResponse.Successful)
+                if (adAuthResponse == AccountAuthenticationResponse.Success)
                 {
                     result.IsADSuccess = true;
                     user = Get(model.Email, false, result.IsAD);
@@ -417,7 +418,7 @@ namespace QuataRo.Tariscope.WebAdministration.Services
                 else
                 {
                     result.IsSuccess = false;
-                    // The resource key is built from the enum name, for example ADCON_Successful.
+                    // The resource key is built from the enum name, for example ADCON_Success.
                     // A missing key gives null.
                     result.ADErrorMessage = Resource.ResourceManager.GetString(
                         string.Format("ADCON_{0}", adAuthResponse.ToString()));

@@ -51,10 +51,10 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.AI
 					worker.ReportProgress(20);
 					Message = Resource.AnalizationDataLoading;
 					worker.ReportProgress(40);
-					seg.LoadData(DataType.Analysis, Begin, End);
+					seg.LoadData(DataType.Predict, Begin, End);
 					Message = Resource.TestDataLoading;
 					worker.ReportProgress(70);
-					seg.LoadData(DataType.Testing, actual, actual);
+					seg.LoadData(DataType.Test, actual, actual);
 					Message = Resource.DataAnalysis;
 					worker.ReportProgress(80);
 					seg.TrainModel(MaxClusters);

@@ -66,7 +66,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
         public List<TelephoneCodeInfo> CountryCodes()
         {
             using (var con = TariscopeSettings.Connection.GetConnection())
-                return TelephoneCodes.Instance(con).LoadCountryCodes();
+                return DAL.TelephoneCodes.Instance(con).LoadCountryCodes();
         }
 
         public List<CodeInfo> RegionCodes(string Code)
@@ -83,7 +83,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
         public bool IsZeroNodes()
         {
             using (var con = TariscopeSettings.Connection.GetConnection())
-                return Nodes.Instance(con).Load().Count == 0;
+                return DAL.Nodes.Instance(con).Load().Count == 0;
         }
 
         public List<StreamDataSource> GetAllDataSources()
@@ -156,7 +156,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
             {
                 var pbx = PBXs.Instance(con).Details(DeviceID);
                 if (pbx == null) return 0;
-                var node = Nodes.Instance(con).Details(pbx.NodeID);
+                var node = DAL.Nodes.Instance(con).Details(pbx.NodeID);
                 if (node == null) return 0;
                 var depts = Departments.Instance(con).Load(node.ID, true);
                 if (depts == null || depts.Count == 0) return 0;

@@ -31,7 +31,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
                         var job = jobsmgr.Details(id);
                         job.Action = ActionTypeEnum.UpdateCurrency;
                         job.ProfileName = data.CurrencyProfile;
-                        job.Period = JobPeriodEnum.Monthly;
+                        job.Period = JobPeriodEnum.EveryMonth;
                         job.IsActive = true;
                         jobsmgr.Save(job);
                     }
@@ -39,7 +39,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
                     {
                         var id = jobsmgr.Add(Resource.BackupDatabase);
                         var job = jobsmgr.Details(id);
-                        job.Action = ActionTypeEnum.BackupDatabase;
+                        job.Action = ActionTypeEnum.FullBackup;
                         job.Period = (JobPeriodEnum)data.BackupPeriod;
                         job.IsActive = true;
                         job.FilePath = data.BackupPath;
@@ -52,8 +52,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
                     {
                         var id = jobsmgr.Add(Resource.Maintenance);
                         var job = jobsmgr.Details(id);
-                        job.Action = ActionTypeEnum.AbrTsdbOptimize;
-                        job.Period = JobPeriodEnum.EveryTreeMonths;
+                        job.Action = ActionTypeEnum.Report;
+                        job.Period = JobPeriodEnum.EveryMonth;
+                        job.PeriodEvery = 3;
                         job.IsActive = true;
                         job.ReportName = "$service\\tsdboptimize.abr";
                         jobsmgr.Save(job);
@@ -62,8 +63,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
                     {
                         var id = jobsmgr.Add(Resource.ArchiveOldData);
                         var job = jobsmgr.Details(id);
-                        job.Action = ActionTypeEnum.ArchiveData;
-                        job.Period = JobPeriodEnum.Monthly;
+                        job.Action = ActionTypeEnum.BackupCalls;
+                        job.Period = JobPeriodEnum.EveryMonth;
                         job.IsActive = true;
                         job.FilterName = Resource.CustomFilter;
                         // The filter text selects calls older than one year at run time.
@@ -166,7 +167,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.DeviceWizard
             if (data.AutoDNPlane)
             {
                 using (var con = TariscopeSettings.Connection.GetConnection())
-                    DNRanges.Instance(con).Add(data.DeviceID, Resource.Default, DNRangeTypeEnum.Telephone, "100", "9999");
+                    DNRanges.Instance(con).Add(data.DeviceID, Resource.Default, (int)DNRangeTypeEnum.Telephone, "100", "9999");
             }
         }
 

@@ -1,6 +1,5 @@
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Export;
-using QuataRo.Tariscope.WebAdministration.Managers.Documents;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using System;
 using System.Collections.Generic;

@@ -55,19 +55,19 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
             switch (type)
             {
                 case "xls":
-                    FileType = ImportFileType.XLS;
+                    FileType = ImportFileType.Excel;
                     break;
                 case "xlsx":
-                    FileType = ImportFileType.XLSX;
+                    FileType = ImportFileType.Excel2007;
                     break;
                 case "csv":
-                    FileType = ImportFileType.CSV;
+                    FileType = ImportFileType.CSVText;
                     break;
                 case "txt":
-                    FileType = ImportFileType.TXT;
+                    FileType = ImportFileType.TabText;
                     break;
                 default:
-                    FileType = ImportFileType.Nothing;
+                    FileType = ImportFileType.None;
                     break;
             }
         }

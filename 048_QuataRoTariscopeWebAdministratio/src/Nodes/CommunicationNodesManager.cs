@@ -77,17 +77,17 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                     // The cutoff is relative to the local clock at call time; each case returns
                     // the result of ClearTelephonesCache.
                     case 0: // Drop 1 months
-                        return TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddMonths(-1));
+                        return DAL.TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddMonths(-1));
                     case 1: // Drop 6 months
-                        return TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddMonths(-6));
+                        return DAL.TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddMonths(-6));
                     case 2: // Drop 1 year
-                        return TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddYears(-1));
+                        return DAL.TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddYears(-1));
                     // Type 3 calls the overload without a date.
                     case 3:
-                        return TelephoneCodes.Instance(c).ClearTelephonesCache();
+                        return DAL.TelephoneCodes.Instance(c).ClearTelephonesCache();
                     // Any unknown Type falls back to the one-month cutoff, the same as case 0.
                     default: // Drop 1 month
-                        return TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddMonths(-1));
+                        return DAL.TelephoneCodes.Instance(c).ClearTelephonesCache(DateTime.Now.AddMonths(-1));
                 }
             }
         }
@@ -95,7 +95,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         public Node Add(string NodeName, string PBXName)
         {
             using (SqlConnection c = TariscopeSettings.Connection.GetConnection()) {
-                Nodes nodes = Nodes.Instance(c);
+                DAL.Nodes nodes = DAL.Nodes.Instance(c);
                 int id = nodes.Add(NodeName, PBXName);
                 // A non-positive id from Nodes.Add means the node was not created; the caller gets
                 // null instead of a Node.
@@ -118,7 +118,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         {
             using (SqlConnection c = TariscopeSettings.Connection.GetConnection()) {
                 // Details is not checked for null here, so an unknown ID fails when n.ID is read.
-                Node n = Nodes.Instance(c).Details(ID);
+                Node n = DAL.Nodes.Instance(c).Details(ID);
                 PBXs pbx = PBXs.Instance(c);
                 NodeMenuModel model = new NodeMenuModel(){ ID = n.ID, Name = n.Name };
                 foreach(PBX p in pbx.Load(n)) {
@@ -131,7 +131,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         public void Rename(int ID, string Name)
         {
             using (SqlConnection c = TariscopeSettings.Connection.GetConnection()) {
-                Nodes nodes = Nodes.Instance(c);
+                DAL.Nodes nodes = DAL.Nodes.Instance(c);
                 Node node = nodes.Details(ID);
                 // Renaming an ID that does not exist is silently ignored.
                 if (node == null) {
@@ -145,7 +145,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         {
             bool done = false;
             using (SqlConnection c = TariscopeSettings.Connection.GetConnection()) {
-                done = Nodes.Instance(c).Delete(ID);
+                done = DAL.Nodes.Instance(c).Delete(ID);
             }
             return done;
         }
@@ -154,7 +154,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         {
             List<Node> list = new List<Node>();
             using (SqlConnection c = TariscopeSettings.Connection.GetConnection()) {
-                foreach (Node node in Nodes.Instance(c).Load()) {
+                foreach (Node node in DAL.Nodes.Instance(c).Load()) {
                     // Admins see every node; other users only nodes whose ID maps to true, so a
                     // missing key or false hides the node.
                     if (IsAdmin || (nodes.ContainsKey(node.ID) && nodes[node.ID])) {
@@ -175,7 +175,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             try {
                 using (SqlConnection c = TariscopeSettings.Connection.GetConnection()) {
                     PBXs pbx = PBXs.Instance(c);
-                    foreach (Node node in Nodes.Instance(c).Load()) {
+                    foreach (Node node in DAL.Nodes.Instance(c).Load()) {
                         if (IsAdmin || (nodes.ContainsKey(node.ID) && nodes[node.ID])) {
                             NodeMenuModel item = new NodeMenuModel() {
                                 ID = node.ID,

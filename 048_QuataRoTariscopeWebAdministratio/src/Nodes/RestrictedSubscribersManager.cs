@@ -1,5 +1,5 @@
 #nullable disable
-using ExportExportStyle = global::ExportStyle;
+using ExportExportStyle = QuataRo.Shared.Export.ExportStyle;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -27,7 +27,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                 // Unblocking is queued once per exchange loaded for the node, so the subscriber is
                 // resumed on every exchange of that node; a node with no exchanges queues nothing.
                 foreach (PBX pbx in PBXs.Instance (pc).Load (NodeID))
-                    instance.AddQueue (pbx.ID, ID, RestrictQueueItemType.CallResume);
+                    instance.AddQueue (pbx.ID, ID, RestrictQueueItemType.UnrestrictSubscriber);
             }
         }
 

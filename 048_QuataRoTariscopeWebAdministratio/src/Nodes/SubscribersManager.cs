@@ -444,18 +444,19 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                 if (IsDepartment)
                 {
                     var dept = DepartmentCredits.Instance(con).Details(ID);
-                    // A Silent or Quietly status queues a Silent item, and any other status queues
-                    // Set. One queue item is added for every PBX of the node.
-                    var newQueueType = dept.RestrictStatus == RestrictStatus.Silent || dept.RestrictStatus == RestrictStatus.Quietly ?
-                        RestrictQueueItemType.Silent :
-                        RestrictQueueItemType.Set;
+                    // A NotRestricted or QueueUnrestrict status queues a RestrictDepartment item, and
+                    // any other status queues UnrestrictDepartment. One queue item is added for every
+                    // PBX of the node.
+                    var newQueueType = dept.RestrictStatus == RestrictStatus.NotRestricted || dept.RestrictStatus == RestrictStatus.QueueUnrestrict ?
+                        RestrictQueueItemType.RestrictDepartment :
+                        RestrictQueueItemType.UnrestrictDepartment;
                     foreach (var pbx in PBXs.Instance(con).Load(NodeID))
                     {
                         controller.AddQueue(pbx.ID, ID, newQueueType);
                     }
 
-                    // The department debit is cleared only when the new queue type is Set.
-                    if (newQueueType == RestrictQueueItemType.Set)
+                    // The department debit is cleared only when the new queue type is UnrestrictDepartment.
+                    if (newQueueType == RestrictQueueItemType.UnrestrictDepartment)
                     {
                         controller.ClearDepartmentDebit(ID);
                     }
@@ -463,20 +464,20 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                 else
                 {
                     var abo = AbonentCredits.Instance(con).Details(ID);
-                    // For a subscriber, a Silent or Quietly status maps to OneToOne and any other
-                    // status maps to OneToOneReverce. Items are queued on the PBX of each of the
-                    // subscriber's extensions.
-                    var newQueueType = abo.RestrictStatus == RestrictStatus.Silent || abo.RestrictStatus == RestrictStatus.Quietly ?
-                        RestrictQueueItemType.OneToOne :
-                        RestrictQueueItemType.OneToOneReverce;
+                    // For a subscriber, a NotRestricted or QueueUnrestrict status maps to
+                    // RestrictSubscriber and any other status maps to UnrestrictSubscriber. Items are
+                    // queued on the PBX of each of the subscriber's extensions.
+                    var newQueueType = abo.RestrictStatus == RestrictStatus.NotRestricted || abo.RestrictStatus == RestrictStatus.QueueUnrestrict ?
+                        RestrictQueueItemType.RestrictSubscriber :
+                        RestrictQueueItemType.UnrestrictSubscriber;
 
                     foreach (var dn in DNs.Instance(con).Load(abo.AbonentID, true))
                     {
                         controller.AddQueue(dn.PbxId, ID, newQueueType);
                     }
 
-                    // The subscriber debit is cleared only on the OneToOneReverce branch.
-                    if (newQueueType == RestrictQueueItemType.OneToOneReverce)
+                    // The subscriber debit is cleared only on the UnrestrictSubscriber branch.
+                    if (newQueueType == RestrictQueueItemType.UnrestrictSubscriber)
                     {
                         controller.ClearAbonentDebit(ID);
                     }
@@ -924,7 +925,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             }
         }
 
-        public bool EditDN(int ID, int PBXID, string DN, string Description, bool FromEnable, bool ToEnable, DateTime From, DateTime To, int PlaneID, int Type)
+        public bool EditDN(int ID, int PBXID, string DN, string Description, bool FromEnable, bool ToEnable, DateTime From, DateTime To, int PlaneID = 0, int Type = 0)
         {
             using (var con = TariscopeSettings.Connection.GetConnection())
             {
@@ -944,7 +945,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                     item.AbonentPlaneID = PlaneID;
                 item.Description = Description;
                 item.PbxId = PBXID;
-                item.DN = DN;
+                item.fc = DN;
                 item.NumberType = Type;
                 return controller.Save(item);
             }
@@ -979,7 +980,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             }
         }
 
-        public bool AddNewDN(int PBXID, int AbonentID, string DN, string Description, bool FromEnable, bool ToEnable, DateTime? From, DateTime? To, int PlaneID, int Type)
+        public bool AddNewDN(int PBXID, int AbonentID, string DN, string Description, bool FromEnable, bool ToEnable, DateTime? From, DateTime? To, int PlaneID = 0, int Type = 0)
         {
             using (var con = TariscopeSettings.Connection.GetConnection())
             {
@@ -1007,7 +1008,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                 var RangesController = DNRanges.Instance(con);
                 var DNsController = DNs.Instance(con);
 
-                return DNsController.GetFreeDNs(RangesController.Details(ID), DateTime.Now).Select(item => item.DN).ToList();
+                return DNsController.GetFreeDNs(RangesController.Details(ID), DateTime.Now).Select(item => item.fc).ToList();
             }
         }
 
@@ -1048,7 +1049,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             {
                 var data = DNs.Instance(con).Load(ID, !ActiveOnly);
                 var addresses = Addresses.Instance(con);
-                var svcs = Services.Instance(con);
+                var svcs = DAL.Services.Instance(con);
 
                 foreach (var item in data)
                 {
@@ -1198,7 +1199,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                 if (item is null) return false;
 
                 item.PBXID = PBXID;
-                item.AuxID = AuxID;
+                item.fb = AuxID;
                 item.TelephoneType = Type;
                 item.Description = Description;
                 return controller.Save(item);
@@ -1449,7 +1450,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         {
             using (var con = TariscopeSettings.Connection.GetConnection())
             {
-                return DNs.Instance(con).Load(ID, true).ToDictionary(x => x.ID, y => y.DN);
+                return DNs.Instance(con).Load(ID, true).ToDictionary(x => x.ID, y => y.fc);
             }
         }
 
@@ -1510,19 +1511,19 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
 
             using (var con = TariscopeSettings.Connection.GetConnection())
             {
-                var svcs = Services.Instance(con);
+                var svcs = DAL.Services.Instance(con);
                 
                 foreach (var item in svcs.Load(true))
                 {
-                    // Only services that are neither Monthly nor DuringConnection can be charged
+                    // Only services that are neither Monthly nor Application can be charged
                     // here.
-                    if (item.Active && item.Period != ServicePeriodEnum.Monthly && item.Period != ServicePeriodEnum.DuringConnection)
+                    if (item.Active && item.Period != ServicePeriodEnum.EveryMonth && item.Period != ServicePeriodEnum.Application)
                     {
                         var cost = "-";
                         // The key joins the period with the localized column headers using "|", so
                         // services are grouped per period and every group carries its own headers.
                         var key = item.Period.ToString() + "|" + CodeColumnLocale + "|" + FixedRateColumnLocale + "|" + CostColumnLocale;
-                        if (item.Period != ServicePeriodEnum.Constant)
+                        if (item.Period != ServicePeriodEnum.Auto)
                         {
                             try
                             {
@@ -1754,7 +1755,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             using (var con = TariscopeSettings.Connection.GetConnection())
             {
                 // Returns at most the 100 most recent Total entries.
-                list = Accounts.Instance(con).GetLastAccountHistory(ID, 100, AccountHistoryItemType.Total);
+                list = Accounts.Instance(con).GetLastAccountHistory(ID, 100, AccountHistoryItemType.All);
             }
 
             return list;
@@ -1847,11 +1848,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             using (var con = TariscopeSettings.Connection.GetConnection())
             {
                 var ctr = ServicesCustomHistory.Instance(con);
-                var svcs = Services.Instance(con);
+                var svcs = DAL.Services.Instance(con);
                 var isActive = bool.Parse(DAL.Properties.GetProperty(con, "SHOWACTIVESERVICEONLY"));
                 foreach (var item in AbonentServices.Instance(con).Load(ID, !isActive, null, true))
                 {
-                    if (svcs.Details(item.ServiceID).Period == ServicePeriodEnum.Constant)
+                    if (svcs.Details(item.ServiceID).Period == ServicePeriodEnum.Auto)
                     {
                         item.CurrentFeeAmount = "-";
                         item.TotalFeeAmount = "-";
@@ -1895,7 +1896,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                 // The balance is the negated debt. A debt of 50 shows as −50.
                 balance = -controller.GetAccountSummary(ID, DateTime.Now).EndDebt;
 
-                var lst = controller.GetLastAccountHistory(ID, 1, AccountHistoryItemType.Payment);
+                var lst = controller.GetLastAccountHistory(ID, 1, AccountHistoryItemType.Payments);
                 // 1900-01-01 means no payment has been recorded.
                 last = lst.Count > 0 ? lst[0].RecDate : new DateTime(1900, 1, 1);
             }
@@ -2724,7 +2725,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
         {
             // For Excel, 800 is split evenly across the visible columns. For example, 4 visible
             // columns get 200 each.
-            return Format == ExportTo.EXCEL ? 800 / GetTableColumns().Count(x => x) : 250;
+            return Format == ExportTo.Excel ? 800 / GetTableColumns().Count(x => x) : 250;
         }
 
         public int GetColumnHeadersHeight()

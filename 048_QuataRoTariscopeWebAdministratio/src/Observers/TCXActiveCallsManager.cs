@@ -80,7 +80,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Observers
                 // longer holds it.
                 foreach (var connectionCache in ActiveCache.Except(result, new TelephonyConnectionComparer()))
                 {
-                    connectionCache.Status = ActiveConnectionStatus.Disconnect;
+                    connectionCache.Status = ActiveConnectionStatus.Closed;
 
                     ObserverActiveCallCacheModel item =
                            new ObserverActiveCallCacheModel()

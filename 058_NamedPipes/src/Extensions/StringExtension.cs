@@ -15,6 +15,8 @@ namespace QuataRo.Shared.Extensions
 
     public static bool IsNotEmpty(this string a) => !string.IsNullOrEmpty(a);
 
+    public static bool IsNotNull(this object a) => a != null;
+
     /// <summary>A null string counts as whitespace, as does the empty string.</summary>
     public static bool IsNullOrWhitespace(this string a)
     {

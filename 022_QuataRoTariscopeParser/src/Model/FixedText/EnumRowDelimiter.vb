@@ -1,11 +1,13 @@
 Namespace Model.FixedText
+''' <summary>
+''' Numbered as the devices page's row-delimiter list posts them (CR 0, LF 1, CRLF 2, LFCR 3).
+''' FileFormat sets CRLF as its default.
+''' </summary>
 Public Enum EnumRowDelimiter
-    ''' <summary>
-    ''' CRLF is zero, so an unset delimiter means CRLF.
-    ''' </summary>
-    CRLF = 0
-    CR = 1
-    LF = 2
-    NULL = 3
+    CR = 0
+    LF = 1
+    CRLF = 2
+    LFCR = 3
+    NULL = 4
 End Enum
 End Namespace

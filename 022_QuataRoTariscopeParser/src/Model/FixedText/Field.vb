@@ -11,5 +11,22 @@ Public Class Field
     Public Property Length As Integer
     Public Property DataType As TypeCode = TypeCode.String
     Public Property ParseFormat As String = String.Empty
+    ''' <summary>
+    ''' Pattern a value of this field is checked against on the devices page.
+    ''' </summary>
+    Public Property FieldMask As String = String.Empty
+    ''' <summary>
+    ''' A disabled field stays in the layout without a position; layouts that don't say are enabled.
+    ''' </summary>
+    Public Property IsEnabled As Boolean = True
+    Public Property IsOptional As Boolean
+    Public Property IsTrimSpaces As Boolean = True
+
+    ''' <summary>
+    ''' The position just past the field's last character (StartPos + Length).
+    ''' </summary>
+    Public Function EndPos() As Integer
+        Return StartPos + Length
+    End Function
 End Class
 End Namespace

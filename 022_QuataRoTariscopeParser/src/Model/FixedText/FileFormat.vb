@@ -6,6 +6,12 @@ Namespace Model.FixedText
 ''' </summary>
 <Serializable>
 Public Class FileFormat
+    Public Property Name As String = String.Empty
+    ''' <summary>
+    ''' File name extensions of the CDR files in this layout, as the devices page takes them.
+    ''' </summary>
+    Public Property FileExtensions As String = String.Empty
+    Public Property ColumnDelimiter As String = String.Empty
     Public Property FileType As EnumFileFormat = EnumFileFormat.Custom
     Public Property Encoding As EnumEncodingType = EnumEncodingType.ANSI
     Public Property RowDelimiter As EnumRowDelimiter = EnumRowDelimiter.CRLF
@@ -14,5 +20,11 @@ Public Class FileFormat
     Public Property SpecialData As String = String.Empty
     Public Property DontProc As Boolean
     Public Property DontProcExtension As String = String.Empty
+
+    Public ReadOnly Property FieldsCount As Integer
+        Get
+            Return Fields.Count
+        End Get
+    End Property
 End Class
 End Namespace

@@ -2,6 +2,7 @@ using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
+using QuataRo.Tariscope.WebAdministration.Models.Api;
 
 using System.Net;
 

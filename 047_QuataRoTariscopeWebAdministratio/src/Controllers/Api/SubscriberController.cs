@@ -71,7 +71,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         /// <response code="400">If an error occured during the request process</response>
         [Api("subscriber.get")]
         [HttpGet("get/{type}")]
-        public IActionResult Get(int id, string email, OutputType type = OutputType.JSON)
+        public IActionResult Get(int id, string email, OutputType type = OutputType.json)
         {
             if (id <= 0 && string.IsNullOrWhiteSpace(email))
                 return BadRequest("Unable to get subscriber, you must provide an id or email argument.");
@@ -82,7 +82,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             // default JSON result.
             switch (type)
             {
-                case OutputType.XML:
+                case OutputType.xml:
                     // The XML string is wrapped in Ok, so it goes out as a string value and not as
                     // the subscriber object.
                     return Ok(Serializer.ToXml(subscriber));
@@ -141,7 +141,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult Create(string fullname, int departmentid, int subscribertype,
             string connectiondate, string contractnumber, string contractdate, string accountnumber,
             string personalcode, string edrpou, string taxcode, string bankcode, string bankname, string bankaccount,
-            int rateplanid, OutputType type = OutputType.JSON)
+            int rateplanid, OutputType type = OutputType.json)
         {
             // An empty name is rejected, but a name of only spaces passes this check.
             if (fullname == null || fullname.Length == 0)
@@ -213,7 +213,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         /// <response code="400">A bad request has been submitted, check the input data (DN, SubscriberID) and try again.</response>
         [Api("subscriber.dnadd")]
         [HttpPost("dnadd")]
-        public IActionResult Dnadd(int SubscriberId, string DN, string description, string fromdate, int pbxid, OutputType type = OutputType.JSON)
+        public IActionResult Dnadd(int SubscriberId, string DN, string description, string fromdate, int pbxid, OutputType type = OutputType.json)
         {
             if (SubscriberId < 0 || !IsAbonentExist(SubscriberId))
                 return BadRequest($"Subscriber with ID = {SubscriberId} was not found");
@@ -289,7 +289,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         /// <response code="400">If an error occurred during the request process.</response>
         [Api("subscriber.list.department")]
         [HttpGet("list/department/{type}")]
-        public IActionResult ListDepartment(int id, int skip = 0, int take = 10, OutputType type = OutputType.JSON)
+        public IActionResult ListDepartment(int id, int skip = 0, int take = 10, OutputType type = OutputType.json)
         {
             if (id <= 0)
                 return BadRequest("Unable to get the subscribers, you must provide an id of department.");
@@ -297,7 +297,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             // Only XML differs, and every other value returns the list as JSON.
             switch (type)
             {
-                case OutputType.XML:
+                case OutputType.xml:
                     return Ok(Serializer.ToXml<List<Models.Api.Subscriber>>(list));
             }
             return Ok(list);
@@ -370,14 +370,14 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         /// <response code="400">If an error occurred during the request process.</response>
         [Api("subscriber.list.node")]
         [HttpGet("list/node/{type}")]
-        public IActionResult ListNode(int id, int skip = 0, int take = 10, OutputType type = OutputType.JSON)
+        public IActionResult ListNode(int id, int skip = 0, int take = 10, OutputType type = OutputType.json)
         {
             if (id <= 0)
                 return BadRequest("Unable to get the subscribers, you must provide an id of node.");
             List<Models.Api.Subscriber> list = GetAbonentListNode(id, skip, take);
             switch (type)
             {
-                case OutputType.XML:
+                case OutputType.xml:
                     return Ok(Serializer.ToXml<List<Models.Api.Subscriber>>(list));
             }
             return Ok(list);
@@ -457,7 +457,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         /// <response code="400">A bad request has been submitted, check the input data (model) and try again.</response>
         [Api("subscriber.update")]
         [HttpPost("update/{type}")]
-        public IActionResult Update([FromBody] UpdateAbonentModel model, OutputType type = OutputType.JSON)
+        public IActionResult Update([FromBody] UpdateAbonentModel model, OutputType type = OutputType.json)
         {
             if (model == null) return BadRequest("Request does not cointain the body.");
             if (!IsAbonentExist(model.subscriber_id))
@@ -468,7 +468,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             UpdateAbonent(model);
             switch (type)
             {
-                case OutputType.XML:
+                case OutputType.xml:
                     return Ok(Serializer.ToXml(new ResultModel { success = true }));
             }
             return Ok(new ResultModel { success = true });

@@ -11,6 +11,7 @@ using QuataRo.Tariscope.WebAdministration.License.Models;
 using QuataRo.Tariscope.WebAdministration.License.Services;
 using QuataRo.Tariscope.WebAdministration.Models.Api;
 using QuataRo.Tariscope.WebAdministration.Settings;
+using TariscopeVersion = QuataRo.Tariscope.WebAdministration.Models.Api.TariscopeVersion;
 
 namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 {
@@ -38,10 +39,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [Api("tariscope.version")]
         [HttpGet("version/{type}")]
-        public IActionResult Version(OutputType type = OutputType.Json)
+        public IActionResult Version(OutputType type = OutputType.json)
         {
             TariscopeVersion version = GetVersion();
-            if (type == OutputType.Xml)
+            if (type == OutputType.xml)
             {
                 return Ok(Serializer.ToXml(version));
             }
@@ -65,10 +66,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [Api("tariscope.database")]
         [HttpGet("database/{type}")]
-        public IActionResult Database(OutputType type = OutputType.Json)
+        public IActionResult Database(OutputType type = OutputType.json)
         {
             TariscopeVersion database = GetDatabase();
-            if (type == OutputType.Xml)
+            if (type == OutputType.xml)
             {
                 return Ok(Serializer.ToXml(database));
             }
@@ -95,10 +96,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [Api("tariscope.build")]
         [HttpGet("build/{type}")]
-        public IActionResult Build(OutputType type = OutputType.Json)
+        public IActionResult Build(OutputType type = OutputType.json)
         {
             TariscopeBuild build = GetBuild();
-            if (type == OutputType.Xml)
+            if (type == OutputType.xml)
             {
                 return Ok(Serializer.ToXml(build));
             }
@@ -127,10 +128,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [Api("tariscope.serial")]
         [HttpGet("serial/{type}")]
-        public async Task<IActionResult> Serial(OutputType type = OutputType.Json)
+        public async Task<IActionResult> Serial(OutputType type = OutputType.json)
         {
             TariscopeSerialNumber serial = await GetSerial();
-            if (type == OutputType.Xml)
+            if (type == OutputType.xml)
             {
                 return Ok(Serializer.ToXml(serial));
             }
@@ -155,10 +156,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [Api("tariscope.edition")]
         [HttpGet("edition/{type}")]
-        public async Task<IActionResult> Edition(OutputType type = OutputType.Json)
+        public async Task<IActionResult> Edition(OutputType type = OutputType.json)
         {
             TariscopeEdition edition = await GetEdition();
-            if (type == OutputType.Xml)
+            if (type == OutputType.xml)
             {
                 return Ok(Serializer.ToXml(edition));
             }
@@ -186,10 +187,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [Api("tariscope.summary")]
         [HttpGet("summary/{type}")]
-        public async Task<IActionResult> Summary(OutputType type = OutputType.Json)
+        public async Task<IActionResult> Summary(OutputType type = OutputType.json)
         {
             TariscopeSummary summary = await GetSummary();
-            if (type == OutputType.Xml)
+            if (type == OutputType.xml)
             {
                 return Ok(Serializer.ToXml(summary));
             }

@@ -7,6 +7,7 @@ using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Resources;
 using QuataRo.Tariscope.WebAdministration.Settings;
+using QuataRo.Tariscope.WebAdministration.SureTax.Models;
 using System;
 using System.Collections.Generic;
 using System.IO;

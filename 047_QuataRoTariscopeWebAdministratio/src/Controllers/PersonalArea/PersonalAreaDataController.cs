@@ -22,10 +22,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
   public class PersonalAreaDataController : BasePersonalAreaController
   {
     private readonly AbonentUsersManager abonentUsersManager;
-    private readonly Managers.SubscribersManager subscribersManager;
+    private readonly Managers.Nodes.SubscribersManager subscribersManager;
     private readonly Licenses.LicenseService licenseService;
 
-    public PersonalAreaDataController(AbonentUsersManager abonentUsersManager, Managers.SubscribersManager subscribersManager, Licenses.LicenseService licenseService, IHttpContextAccessor contextAccessor) : base(contextAccessor)
+    public PersonalAreaDataController(AbonentUsersManager abonentUsersManager, Managers.Nodes.SubscribersManager subscribersManager, Licenses.LicenseService licenseService, IHttpContextAccessor contextAccessor) : base(contextAccessor)
     {
       this.abonentUsersManager = abonentUsersManager;
       this.subscribersManager = subscribersManager;
@@ -151,7 +151,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
 
         try
         {
-          dt = planHistory.Load(User.ID).Max(x => x.FromDate);
+          dt = planHistory.Load(User.ID, true).Max(x => x.FromDate);
         }
         catch
         {
@@ -207,7 +207,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         }
         else
         {
-          UserPlanId = planHistory.GetPlanForDate(User.ID, DateTime.Now);
+          UserPlanId = planHistory.GetPlanForDate(User.ID, DateTime.Now, true);
 
           var nPlanes = planes.Load();
 
@@ -310,7 +310,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
           return NotFound();
         }
 
-        int userPlanId = planHistory.GetPlanForDate(User.ID, DateTime.Now);
+        int userPlanId = planHistory.GetPlanForDate(User.ID, DateTime.Now, true);
 
         if (model.NewRateID == userPlanId || !PASettings.Instance.RatePlanScheme.ContainsKey(userPlanId) || !PASettings.Instance.RatePlanScheme[userPlanId].Contains(model.NewRateID))
         {
@@ -321,7 +321,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
 
         switch (PASettings.Instance.RateUpdateActivation)
         {
-          case RateUpdate.Monday:
+          case RateUpdate.NextWeek:
 
             var calendar = ud.AddDays(7);
             int diff = (7 + ((int)calendar.DayOfWeek - 1)) % 7;
@@ -330,7 +330,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             ud = new DateTime(dtt1.Year, dtt1.Month, dtt1.Day);
 
             break;
-          case RateUpdate.FistDayOfMonth:
+          case RateUpdate.NextMonth:
 
             var dtt = ud.AddMonths(1);
             ud = new DateTime(dtt.Year, dtt.Month, 1);
@@ -352,7 +352,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
           var accounts = new Accounts(connection);
           var dbServices = QuataRo.Tariscope.DAL.Services.Instance(connection);
 
-          accounts.AddCustomService(User.ID, DateTime.Now, PASettings.Instance.UpdateRateServiceID, dbServices.GetFeeAmount(PASettings.Instance.UpdateRateServiceID, DateTime.Now), 1, Resource.RateChangePaidDescription);
+          accounts.AddCustomService(User.ID, DateTime.Now, PASettings.Instance.UpdateRateServiceID, dbServices.GetFeeAmount(PASettings.Instance.UpdateRateServiceID, DateTime.Now), 1, Resource.RateChangePaidDescription, null);
         }
 
         ViewBag.DT = $"{ud.ToShortDateString()} {ud.ToShortTimeString()}";

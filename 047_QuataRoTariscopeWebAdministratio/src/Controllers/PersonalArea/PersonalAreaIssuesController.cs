@@ -236,7 +236,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                     success = messages.Count > 0,
                     lastid = LastID,
                     data = string.Join("", str),
-                    close = bll.DetailsIssue(ID).Status != IssueStatusEnum.Opened
+                    close = bll.DetailsIssue(ID).Status != IssueStatusEnum.Open
                 });
             }
         }
@@ -371,7 +371,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                 {
                     return Json(new { success = false });
                 }
-                bll.CloseIssue(ID, IssueStatusEnum.Closed, Reason);
+                bll.CloseIssue(ID, IssueStatusEnum.ClosedByAbonent, Reason);
             }
             LogHelper.WriteStatus(User, this, $"Closed the issue (id: {ID}).");
             return Json(new { success = true });
@@ -390,7 +390,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                     return Json(new { success = false });
                 }
                 var issue = bll.DetailsIssue(ID);
-                return Json(new { success = issue.Status != IssueStatusEnum.Opened });
+                return Json(new { success = issue.Status != IssueStatusEnum.Open });
             }
         }
 
@@ -436,18 +436,18 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                 switch (type)
                 {
                     case "html":
-                        issueChatManager.Format = ExportTo.html;
+                        issueChatManager.Format = ExportTo.Html;
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        issueChatManager.Format = ExportTo.text;
+                        issueChatManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
-                        issueChatManager.Format = ExportTo.pdf;
+                        issueChatManager.Format = ExportTo.Pdf;
                         break;
                     case "xlsx":
                     default:
-                        issueChatManager.Format = ExportTo.excel;
+                        issueChatManager.Format = ExportTo.Excel;
                         break;
                 }
                 await e.Save(issueChatManager.Format, issueChatManager, ExportFilePath);

@@ -45,7 +45,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         {
             string str = CultureInfo.CurrentCulture.TwoLetterISOLanguageName.ToLower();
             int num = this.personalAreaPaymentsManager.PlaceOrderLiqPay(this.User.ID, Amount);
-            PASettings instance = PASettings.Instance;
+            var instance = PASettings.Instance;
             LiqPayPaymentModel liqPayModel = this.personalAreaPaymentsManager.GetLiqPayModel(instance.LiqPayPublicKey, Amount, instance.LiqPayCurrency, num, str, new UriBuilder(instance.TariscopePublicUrl)
             {
                 Path = "/PersonalArea/Payment/LiqPay/3"

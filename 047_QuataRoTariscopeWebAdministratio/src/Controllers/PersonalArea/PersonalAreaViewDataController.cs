@@ -9,7 +9,6 @@ using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea;
 using QuataRo.Tariscope.WebAdministration.Models;
-using QuataRo.Tariscope.WebAdministration.Models.Managers;
 using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
 using QuataRo.Tariscope.WebAdministration.Resources;
 using QuataRo.Tariscope.WebAdministration.Services;
@@ -17,6 +16,7 @@ using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers;
 using QuataRo.Tariscope.WebAdministration.TariscopeViews.Models;
+using ViewTypeModel = QuataRo.Tariscope.WebAdministration.TariscopeViews.Models.ViewTypeModel;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -77,7 +77,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             ViewBag.Categories = categoriesManager.LoadAllCategories()
                 .Where(x => x.Type == 1 && PASettings.Instance.AllowedCategories.Contains(x.ID)).Select(x => x);
             ViewBag.IsMy = true;
-            return View("Index", new ViewModel() { ViewType = ViewTypeModel.PersonalCallView, Name = "calls" });
+            return View("Index", new ViewModel() { ViewType = ViewTypeModel.Calls, Name = "calls" });
         }
 
         [Route("PersonalArea/Statistic/GroupCalls")]
@@ -100,7 +100,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             ViewBag.Categories = categoriesManager.LoadAllCategories()
                 .Where(x => x.Type == 1 && PASettings.Instance.AllowedCategories.Contains(x.ID)).Select(x => x);
             ViewBag.IsMy = false;
-            return View("Index", new ViewModel() { ViewType = ViewTypeModel.CallView, Name = "group_calls" });
+            return View("Index", new ViewModel() { ViewType = ViewTypeModel.Calls, Name = "group_calls" });
         }
 
         [Route("PersonalArea/Statistic/IPTraffic")]
@@ -198,7 +198,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                         break;
                     case "csv":
                         ExportFilePath += ".txt";
-                        personalAreaViewDataManager.Format = ExportTo.Text;
+                        personalAreaViewDataManager.Format = ExportTo.Csv;
                         break;
                     case "pdf":
                         personalAreaViewDataManager.Format = ExportTo.Pdf;
@@ -417,7 +417,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
 
             List<Tuple<int, string, string>> output = new List<Tuple<int, string, string>>();
 
-            IEnumerable<Abonent> all = sub
+            IEnumerable<QuataRo.Tariscope.DAL.Abonent> all = sub
                 .SelectMany(x => abonentsDirectoryManager.GetAllAbonentsForDepartment(x));
 
             foreach (var abonent in all)
@@ -634,7 +634,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             }
             if (LoadGrouping && fs.Grouping.Count == 0)
             {
-                personalAreaViewsManager.GetFileds(vm).ForEach(x => { if (x.Grouping == GroupFunction.Group) { fs.Grouping.Add(x.Name, x.Grouping); } });
+                personalAreaViewsManager.GetFileds(vm).ForEach(x => { if (x.Grouping == GroupFunction.Grouped) { fs.Grouping.Add(x.Name, x.Grouping); } });
             }
             HttpContext.Session.Set(FILTERS_STACK_KEY, fs);
             ViewBag.Current = fs.CurrentIndex;

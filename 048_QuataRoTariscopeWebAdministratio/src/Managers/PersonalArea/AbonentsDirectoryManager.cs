@@ -2,6 +2,7 @@ using QuataRo.Shared.Components;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
 using QuataRo.Tariscope.WebAdministration.Settings;
+using Abonent = QuataRo.Tariscope.DAL.Abonent;
 using System.Collections.Generic;
 using System.Linq;
 
@@ -24,7 +25,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
             using (var db = TariscopeSettings.Connection.GetConnection())
             {
                 var departments = new Departments(db);
-                var nodes = Nodes.Instance(db).Load();
+                var nodes = DAL.Nodes.Instance(db).Load();
                 var departmentsList = new List<Department>();
                 foreach (var node in nodes)
                     departmentsList.AddRange(departments.Load(node.ID, true));

@@ -18,8 +18,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
             var currentView = TariscopeViewLoader.EnumerateForPersonal(model.OwnerName).FirstOrDefault(x => x.Name == model.Name); ;
             switch (model.ViewType)
             {
-                case ViewTypeModel.GeneralPersonal:
-                case ViewTypeModel.AdministrativePersonal:
+                case ViewTypeModel.Calls:
                     return TariscopeViewLoader.Read(currentView).Fields.Select(field => new ViewFieldModel
                     {
                         Name = field.FullName,
@@ -30,7 +29,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
                         SortedDirection = field.SortDirection,
                         Grouping = field.GetGroupFunction(),
                     }).ToList();
-                case ViewTypeModel.VideoDisplayPersonal:
+                case ViewTypeModel.IPTraffic:
                     return TariscopeViewLoader.Read(currentView).Fields.Select(field => new ViewFieldModel
                     {
                         Name = field.FullName,
@@ -54,10 +53,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
         {
             switch (model.ViewType)
             {
-                case ViewTypeModel.GeneralPersonal:
-                case ViewTypeModel.AdministrativePersonal:
+                case ViewTypeModel.Calls:
                     return Read(TariscopeViewCreator.CreateView(model.ViewType, Filter, GetRowLimit(model)), Filter, Fields, Sorting, Grouping, Start, Stop, IsNoLimit);
-                case ViewTypeModel.VideoDisplayPersonal:
+                case ViewTypeModel.IPTraffic:
                     return Read(TariscopeViewCreator.CreateView(model.ViewType, Filter, GetRowLimit(model), userId), Filter, Fields, Sorting, Grouping, Start, Stop, IsNoLimit);
 
             }
@@ -73,8 +71,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
                 {
                     var view = TariscopeViewLoader.Read(item);
                     var constFilter = view.ConstantFilter;
-                    var display = Read(view, string.IsNullOrEmpty(view.ConstantFilter) ? Filter : Filter + " AND " + view.ConstantFilter, view.Fields.Where(x => x.Visible).Select(x => x.FullName).ToList(), view.SortedFieldNames.ToDictionary(x => x, y => view.Fields.First(z => z.FullName == y).SortDirection == SortDirection.Ascending),
-                        view.Fields.Where(x => x.GroupFunction != GroupFunction.Nothing).ToDictionary(x => x.FullName, y => y.GroupFunction), Start, Stop, IsNoLimit);
+                    var display = Read(view, string.IsNullOrEmpty(view.ConstantFilter) ? Filter : Filter + " AND " + view.ConstantFilter, view.Fields.Where(x => x.Visible).Select(x => x.FullName).ToList(), view.SortedFieldNames.ToDictionary(x => x, y => view.Fields.First(z => z.FullName == y).SortDirection == SortDirection.Asc),
+                        view.Fields.Where(x => x.GroupFunction != GroupFunction.Default).ToDictionary(x => x.FullName, y => y.GroupFunction), Start, Stop, IsNoLimit);
                     display.Filter = constFilter;
                     return display;
                 }
@@ -82,11 +80,10 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
             FilterGridView currentView;
             switch (model.ViewType)
             {
-                case ViewTypeModel.GeneralPersonal:
-                case ViewTypeModel.AdministrativePersonal:
+                case ViewTypeModel.Calls:
                     currentView = TariscopeViewCreator.CreateView(model.ViewType, string.Empty, GetRowLimit(model));
                     break;
-                case ViewTypeModel.VideoDisplayPersonal:
+                case ViewTypeModel.IPTraffic:
                     currentView = TariscopeViewCreator.CreateView(model.ViewType, string.Empty, GetRowLimit(model), userId);
                     break;
                 default: return null;
@@ -124,7 +121,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
                     if (field.IsNotNull())
                     {
                         field.IsSortedBy = true;
-                        field.SortDirection = item.Value ? SortDirection.Ascending : SortDirection.Descending;
+                        field.SortDirection = item.Value ? SortDirection.Asc : SortDirection.Desc;
                         view.SortedFieldNames.Add(field.FullName);
                     }
                 }
@@ -133,7 +130,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
             if (Grouping != null)
             {
 
-                view.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.Nothing));
+                view.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.Default));
 
                 foreach (var item in Grouping)
                 {
@@ -168,14 +165,14 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
                 {
                     if (field.IsSortedBy)
                     {
-                        model.RowsSort.Add(field.FullName, field.SortDirection == SortDirection.Ascending);
+                        model.RowsSort.Add(field.FullName, field.SortDirection == SortDirection.Asc);
                     }
                 }
             }
 
             model.RowsGroup = new Dictionary<string, string>();
 
-            if (view.Fields.Any(x => x.GroupFunction == GroupFunction.Group))
+            if (view.Fields.Any(x => x.GroupFunction == GroupFunction.Grouped))
             {
                 foreach (var field in view.Fields)
                 {
@@ -244,7 +241,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
                     if (field.IsNotNull())
                     {
                         field.IsSortedBy = true;
-                        field.SortDirection = item.Value ? SortDirection.Ascending : SortDirection.Descending;
+                        field.SortDirection = item.Value ? SortDirection.Asc : SortDirection.Desc;
                         currentView.SortedFieldNames.Add(field.FullName);
                     }
                 }
@@ -253,7 +250,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
             if (Grouping != null)
             {
 
-                currentView.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.Nothing));
+                currentView.Fields.ForEach(x => x.SetGroupFunction(GroupFunction.Default));
 
                 foreach (var item in Grouping)
                 {

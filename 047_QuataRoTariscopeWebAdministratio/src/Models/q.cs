@@ -1,0 +1,15 @@
+namespace QuataRo.Tariscope.WebAdministration.Models.Api
+{
+    /// <summary>
+    /// The body of a refused REST API request: the reason, as "message".
+    /// </summary>
+    public class q<T>
+    {
+        public T message { get; set; }
+
+        public q(T message)
+        {
+            this.message = message;
+        }
+    }
+}
