@@ -369,6 +369,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             {
                 EnumRowDelimiter.CR => "\r",
                 EnumRowDelimiter.LF => "\n",
+                EnumRowDelimiter.LFCR => "\n\r",
                 EnumRowDelimiter.NULL => "\0",
                 _ => "\r\n"
             };
