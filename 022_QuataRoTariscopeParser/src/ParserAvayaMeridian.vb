@@ -471,7 +471,7 @@ Public Class ParserAvayaMeridian
 			Else
 				value = row.Substring(9, 7).Trim()
 				If value.IsLike("DN*") Then
-					_currentCall.Originator = value.Substring(2, 5).Trim
+					_currentCall.Originator = value.Substring(2).Trim
 				ElseIf value.StartsWith("T") OrElse value.StartsWith("A") OrElse
 						value.IsLike("#*") OrElse value.StartsWith("ATTN") OrElse
 							value.StartsWith("TN") OrElse value.StartsWith("CF") Then
@@ -480,7 +480,7 @@ Public Class ParserAvayaMeridian
 
 				value = row.Substring(17, 7).Trim()
 				If value.IsLike("DN*") Then
-					_currentCall.Terminator = value.Substring(2, 5).Trim
+					_currentCall.Terminator = value.Substring(2).Trim
 				ElseIf value.StartsWith("T") OrElse value.StartsWith("A") OrElse
 						value.IsLike("#*") OrElse value.StartsWith("ATTN") OrElse
 						value.StartsWith("TN") OrElse value.StartsWith("CF") Then

@@ -88,12 +88,19 @@ Public Class ConnectorTests
 
     <Fact>
     Public Sub TcpServer_AsksLoginAndPasswordThenDeliversData()
-        Dim port = FreePort()
-        Dim source As New TCPServerSource With {
-            .Configuration = New TCPServerSourceSettings With {.Port = port, .Login = "pbx", .Password = "secret"}.ToString()
-        }
-        Dim received As New Receiver(source)
-        source.Open()
+        Dim port As Integer, source As TCPServerSource = Nothing, received As Receiver = Nothing
+        For attempt = 1 To 5 ' another test may take the free port before the source binds it
+            port = FreePort()
+            source = New TCPServerSource With {
+                .Configuration = New TCPServerSourceSettings With {.Port = port, .Login = "pbx", .Password = "secret"}.ToString()
+            }
+            received = New Receiver(source)
+            Try
+                source.Open()
+                Exit For
+            Catch ex As SocketException When attempt < 5
+            End Try
+        Next
         Try
             ' A wrong password closes the connection and nothing reaches the host.
             Using bad As New TcpClient("127.0.0.1", port)

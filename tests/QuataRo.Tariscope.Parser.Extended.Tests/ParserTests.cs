@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Data.Common;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Reflection;
 using System.Text;
 using Microsoft.Data.SqlClient;
@@ -41,6 +43,25 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             parser.ActivePbxId = 1;
             parser.ParseError += (s, e) => errors.Add(e);
             return writer;
+        }
+
+        private static string _standIn;
+
+        // The SQL Server stand-in (stubs/SqlServer) listening in this process; it answers every
+        // request with an empty result, so stored parser settings fall back to their defaults.
+        private static string StandInConnectionString()
+        {
+            if (_standIn == null)
+            {
+                var probe = new TcpListener(IPAddress.Loopback, 0);
+                probe.Start();
+                int port = ((IPEndPoint)probe.LocalEndpoint).Port;
+                probe.Stop();
+                Assembly.Load("SqlServer").GetType("SqlServer.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static)
+                    .Invoke(null, new object[] { new[] { port.ToString() } });
+                _standIn = $"Data Source=127.0.0.1,{port};User ID=sa;Password=x;Encrypt=False;Connect Timeout=10";
+            }
+            return _standIn;
         }
 
         private static byte[] Tlv(ushort tag, params byte[] value)
@@ -126,6 +147,72 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal("L000005", c.Terminator);
             Assert.Equal("5551234", c.Dialnumber);
             Assert.Equal(bad, Assert.Single(errors).Block);
+        }
+        [Fact]
+        public void AvayaSessionManager_XmlCallGivesAnOutgoingCall_AndACallMissingItsPartiesIsReported()
+        {
+            var p = new ParserAvayaSessionManager();
+            var errors = new List<ParserErrorEventArgs>();
+            var writer = Prepare(p, errors);
+            string call = "<call>\r\n"
+                + "<call_time>2024-03-15T10:00:00+00:00</call_time><duration>PT2M30.0S</duration><condition_code>9</condition_code>"
+                + "<feature_flag>0</feature_flag><bcc>0</bcc><ma_uui>0</ma_uui><resource_flag>0</resource_flag><bandwidth>0</bandwidth>"
+                + "<av_gsid>0</av_gsid><codec>G711</codec><parties><dialed_number>5551234</dialed_number><calling_number>2001</calling_number></parties>"
+                + "<sip_entities><terminating>sbc1</terminating><originating>sm1</originating></sip_entities>"
+                + "<ip_addresses><calling>10.0.0.1</calling><called>10.0.0.2</called></ip_addresses>"
+                + "<usage><voice>1</voice><video>0</video><fax>0</fax><text>0</text><other>0</other></usage>"
+                + "<tenant_ids><calling>1</calling><called>1</called></tenant_ids>\r\n</call>\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(call + "<call>\r\n<duration>PT1M0.0S</duration>\r\n</call>\r\n"));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(DateTimeOffset.Parse("2024-03-15T10:00:00+00:00").LocalDateTime, c.CallDateTime);
+            Assert.Equal(150, c.CallDurationSeconds);
+            Assert.Equal(CallDirection.Outgoing, c.CallDirection);
+            Assert.Equal("2001", c.Originator);
+            Assert.Equal("Gsbc1", c.Terminator);
+            Assert.Equal("5551234", c.Dialnumber);
+            Assert.Equal("</call>", Assert.Single(errors).Block);
+        }
+
+        [Fact]
+        public void Elcom_PipeSeparatedIncomingRowTakesTheTrunkAsOriginator()
+        {
+            var p = new ParserElcom();
+            var writer = Prepare(p, new List<ParserErrorEventArgs>());
+            string rows = "TML1 | TML2 | DATE | DUR | TYPE | A | B\r\n"
+                        + "001:002 | 000:000 | 15.03.2024 10:00:00 | 150 | 1 | 5551234 | 2001 |\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(new DateTime(2024, 3, 15, 10, 0, 0), c.CallDateTime);
+            Assert.Equal(150, c.CallDurationSeconds);
+            Assert.Equal(CallDirection.Incoming, c.CallDirection);
+            Assert.Equal("L001002", c.Originator);
+            Assert.Equal("2001", c.Terminator);
+            Assert.Equal("5551234", c.CLID);
+        }
+        [Fact]
+        public void SapBcm_DisconnectEventClosesTheIncomingCallOfTheSameId_AndARowWithoutATimestampIsReported()
+        {
+            var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };
+            var errors = new List<ParserErrorEventArgs>();
+            var writer = Prepare(p, errors);
+            string rows = "2024-03-15 10:00:00.000 SipBridge> CALL_COMING {A1};IP=10.0.0.9;CALLER=5551234;CALLED=2001;\r\n"
+                        + "SipBridge> CALL_COMING {A2};IP=10.0.0.9;CALLER=5551234;CALLED=2001;\r\n"
+                        + "2024-03-15 10:02:30.000 CALL_DISCONNECT {A1};CAUSE=16;\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(new DateTime(2024, 3, 15, 10, 0, 0, DateTimeKind.Utc).ToLocalTime(), c.CallDateTime);
+            Assert.Equal(150, c.CallDurationSeconds);
+            Assert.Equal(CallDirection.Incoming, c.CallDirection);
+            Assert.Equal("G10.0.0.9", c.Originator);
+            Assert.Equal("2001", c.Terminator);
+            Assert.Equal("5551234", c.CLID);
+            Assert.StartsWith("SipBridge>", Assert.Single(errors).Block);
         }
     }
 }

@@ -97,6 +97,65 @@ Public Class ParserTests
     End Sub
 
     <Fact>
+    Public Sub AlcatelOffice_XmlBlockGivesOneCall_AndARepeatedChecksumIsSkipped()
+        Dim p As New ParserAlcatelOffice()
+        Dim writer As New RecordingCallsController(p)
+        p.DatabaseWriter = writer
+        ' The equipment setup loads the numbering plan through a stored procedure; the XML path
+        ' needs only the text buffer.
+        SetField(p, "_internalBuffer", New StringBuilder())
+        Dim block = "<CallAccounting>" & vbCrLf &
+                    "<Checksum>1A2B</Checksum>" & vbCrLf &
+                    "<Date>2024-03-15</Date>" & vbCrLf &
+                    "<Time>10:00:00</Time>" & vbCrLf &
+                    "<CallDuration>00:02:30</CallDuration>" & vbCrLf &
+                    "<CommunicationType>Incoming</CommunicationType>" & vbCrLf &
+                    "<ChargedUserID>2001</ChargedUserID>" & vbCrLf &
+                    "<TrunkID>3</TrunkID>" & vbCrLf &
+                    "<DialledNumber>5551234</DialledNumber>" & vbCrLf &
+                    "<RingingDuration>00:00:10</RingingDuration>" & vbCrLf &
+                    "</CallAccounting>" & vbCrLf
+
+        Feed(p, "<?xml version=""1.0""?>" & vbCrLf & block & block)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(New Date(2024, 3, 15, 10, 0, 0), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal(10, c.RingTimeSeconds)
+        Assert.Equal(CallDirection.Incoming, c.CallDirection)
+        Assert.Equal("L000003", c.Originator)
+        Assert.Equal("2001", c.Terminator)
+        Assert.Equal("5551234", c.CLID)
+    End Sub
+
+    <Fact>
+    Public Sub AvayaMeridian_ThreeRowRecordGivesOneCallFromTheExtensionToTheTrunk()
+        Dim p As New ParserAvayaMeridian()
+        Dim writer As New RecordingCallsController(p)
+        p.DatabaseWriter = writer
+        ' The equipment setup reads the details table schema, so its state is set here directly.
+        SetField(p, "_internalBuffer", New StringBuilder())
+        SetField(p, "_cdrFormat", New MeridianConfiguration With {.SaveAllFields = False, .SkipDRecords = True})
+        For Each codes In {"Authorization", "ProjectCodes"}
+            SetField(p, codes, Activator.CreateInstance(GetType(ParserAvayaMeridian).GetField(codes, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).FieldType))
+        Next
+        p.CustomCommand({"SETYEAR", "2024"})
+
+        Feed(p, FixedRow(0, "N", 2, "001", 6, "00", 9, "DN2001", 17, "T001002", 25, "03/15", 31, "10:00", 37, "00:02:30", 46, "5551234") & vbCrLf)
+        Feed(p, "         00001 000000" & vbCrLf)
+        Assert.Empty(writer.Saved)
+        Feed(p, FixedRow(0, " & 0:10", 39, "000") & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(New Date(2024, 3, 15, 10, 0, 0), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal(10, c.RingTimeSeconds)
+        Assert.Equal("2001", c.Originator)
+        Assert.Equal("L001002", c.Terminator)
+        Assert.Equal("5551234", c.Dialnumber)
+    End Sub
+
+    <Fact>
     Public Sub ParserAuto_KeepsTheCandidateThatRecognisesTheRecords()
         Dim openScape As New ParserOpenScape()
         Prepare(openScape)

@@ -56,7 +56,7 @@ namespace QuataRo.Tariscope.WebAdministration.Middlewares
                 tokenHandler.ValidateToken(token, new TokenValidationParameters
                 {
                     ValidateIssuerSigningKey = true,
-                    IssuerSigningKey = new SymmetricSecurityKey(key),
+                    IssuerSigningKey = new SymmetricSecurityKey(key) { CryptoProviderFactory = Helpers.SerialKeyCryptoProviderFactory.Instance },
                     ValidateIssuer = true,
                     ValidIssuer = "Example Vendor Ltd",
                     ValidateAudience = true,

@@ -512,7 +512,7 @@ namespace QuataRo.Tariscope.WebAdministration.Services
                 Issuer = "Example Vendor",
                 Audience = "Personal Area",
                 SigningCredentials =
-                    new SigningCredentials(new SymmetricSecurityKey(key),
+                    new SigningCredentials(new SymmetricSecurityKey(key) { CryptoProviderFactory = Helpers.SerialKeyCryptoProviderFactory.Instance },
                         "http://www.w3.org/2001/04/xmldsig-more#hmac-sha256")
             };
             var token = tokenHandler.CreateToken(tokenDescriptor);

@@ -87,7 +87,7 @@ namespace QuataRo.Tariscope.WebAdministration.Services
                 // Issuer and audience are the ones JwtMiddleware validates.
                 Issuer = "Example Vendor Ltd",
                 Audience = "Tariscope",
-                SigningCredentials = new SigningCredentials(new SymmetricSecurityKey(key), SecurityAlgorithms.HmacSha256Signature)
+                SigningCredentials = new SigningCredentials(new SymmetricSecurityKey(key) { CryptoProviderFactory = Helpers.SerialKeyCryptoProviderFactory.Instance }, SecurityAlgorithms.HmacSha256Signature)
             };
             return tokenHandler.WriteToken(tokenHandler.CreateToken(tokenDescriptor));
         }

@@ -83,11 +83,11 @@ namespace QuataRo.Tariscope.Parser
             }
             else if (CallingNumber.Length <= 5)
             {
-                callDir = CallDirection.Incoming;
+                callDir = CallDirection.Outgoing;
             }
             else if (DialNumber.Length <= 5)
             {
-                callDir = CallDirection.Outgoing;
+                callDir = CallDirection.Incoming;
             }
             else if (DialNumber.Length >= 5 && CallingNumber.Length >= 5)
             {
