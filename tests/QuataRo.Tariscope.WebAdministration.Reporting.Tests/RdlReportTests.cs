@@ -93,5 +93,18 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Tests
             Assert.False(detailed.IsRequired);
             Assert.Equal("true", detailed.GetDefaultValue());
         }
+
+        [Fact]
+        public void DateConstantsEvaluateToTheirPeriodBounds()
+        {
+            var constants = new QuataRo.Tariscope.WebAdministration.Reporting.Managers.ConstantManager();
+            var monthEnd = DateTime.Parse(constants.GetValue("CurrentMonthEndDate"));
+            var monthBegin = DateTime.Parse(constants.GetValue("CurrentMonthBeginDate"));
+            Assert.Equal(1, monthBegin.Day);
+            Assert.Equal(monthBegin.AddMonths(1).AddSeconds(-1), monthEnd);
+            Assert.Equal(DateTime.Now.AddYears(-1).Year.ToString(), constants.GetValue("PrevYearNumber"));
+            Assert.Contains("PrevWeekEndDate", constants.GetConstants(QuataRo.Tariscope.WebAdministration.Reporting.Enums.ConstantType.Date).Keys);
+            Assert.Equal(string.Empty, constants.GetValue("NoSuchConstant"));
+        }
     }
 }
