@@ -64,26 +64,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
             // The status stored after the script follows the subscriber controller's mapping.
             _configuration.DepartmentRestrictionChangedAction.QueueScript((o) =>
                 {
-                    RestrictStatus resultLimitStatus = RestrictStatus.NotRestricted;
-
-                    if (actionParameters.Result == MediationActionResult.Success &&
-                        actionParameters.ActionType == RestrictStatus.QueueRestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.NotRestricted;
-                    }
-                    else if (actionParameters.Result == MediationActionResult.Success &&
-                            actionParameters.ActionType == RestrictStatus.QueueUnrestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.Restricted;
-                    }
-                    else if (actionParameters.ActionType == RestrictStatus.QueueRestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.Restricted;
-                    }
-                    else if (actionParameters.ActionType == RestrictStatus.QueueUnrestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.NotRestricted;
-                    }
+                    RestrictStatus resultLimitStatus = LineLimitingController.StatusAfterScript(actionParameters.Result, actionParameters.ActionType);
 
                     MSSQL.GetNewConnection(_observer.ConnectionString).Using(cn2 =>
                     {

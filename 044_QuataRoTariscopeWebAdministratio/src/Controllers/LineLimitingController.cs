@@ -86,28 +86,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
             // now exec set subscriber cos
             _configuration.SetSubscriberCosAction.QueueScript((o) =>
                 {
-                    // Maps the script's outcome and the requested action to the status stored once
-                    // the script has run; any other pairing stores unrestricted.
-                    RestrictStatus resultLimitStatus = RestrictStatus.NotRestricted;
-
-                    if (actionParameters.Result == MediationActionResult.Success &&
-                        actionParameters.ActionType == RestrictStatus.QueueRestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.NotRestricted;
-                    }
-                    else if (actionParameters.Result == MediationActionResult.Success &&
-                            actionParameters.ActionType == RestrictStatus.QueueUnrestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.Restricted;
-                    }
-                    else if (actionParameters.ActionType == RestrictStatus.QueueRestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.Restricted;
-                    }
-                    else if (actionParameters.ActionType == RestrictStatus.QueueUnrestrict)
-                    {
-                        resultLimitStatus = RestrictStatus.NotRestricted;
-                    }
+                    RestrictStatus resultLimitStatus = StatusAfterScript(actionParameters.Result, actionParameters.ActionType);
 
                     // The callback opens its own connection because it runs after the script
                     // finishes, when cn may already be disposed by the caller.
@@ -116,6 +95,35 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
                         Limiting.Instance(cn2).SetAbonentRestrictionStatus(AbonentItem.ID, AbonentCreditItem.CategoryID, resultLimitStatus);
                     });
                 }, actionParameters);
+        }
+
+        /// <summary>
+        /// Maps the script's outcome and the requested action to the status stored once the script
+        /// has run; any other pairing stores unrestricted.
+        /// </summary>
+        internal static RestrictStatus StatusAfterScript(MediationActionResult result, RestrictStatus action)
+        {
+            RestrictStatus resultLimitStatus = RestrictStatus.NotRestricted;
+
+            if (result == MediationActionResult.Success &&
+                action == RestrictStatus.QueueRestrict)
+            {
+                resultLimitStatus = RestrictStatus.NotRestricted;
+            }
+            else if (result == MediationActionResult.Success &&
+                    action == RestrictStatus.QueueUnrestrict)
+            {
+                resultLimitStatus = RestrictStatus.Restricted;
+            }
+            else if (action == RestrictStatus.QueueRestrict)
+            {
+                resultLimitStatus = RestrictStatus.Restricted;
+            }
+            else if (action == RestrictStatus.QueueUnrestrict)
+            {
+                resultLimitStatus = RestrictStatus.NotRestricted;
+            }
+            return resultLimitStatus;
         }
     }
 }
