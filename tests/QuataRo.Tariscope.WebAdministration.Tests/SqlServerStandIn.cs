@@ -1,9 +1,3 @@
-using System;
-using System.Diagnostics;
-using System.IO;
-using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using Xunit;
 
@@ -12,36 +6,17 @@ using Xunit;
 namespace QuataRo.Tariscope.WebAdministration.Tests
 {
     /// <summary>
-    /// Starts the SQL Server stand-in (stubs/SqlServer, empty answers) on a free port, points the
-    /// server's connection at it, and stops it after the tests of the collection.
+    /// The SQL Server stand-in for the tests of the collection, with the server's connection
+    /// pointed at it.
     /// </summary>
-    public sealed class SqlServerStandIn : IDisposable
+    public sealed class ServerStandIn : SqlServerStandIn
     {
-        private readonly Process process;
-
-        public SqlServerStandIn()
+        public ServerStandIn()
         {
-            var dir = new DirectoryInfo(AppContext.BaseDirectory);
-            while (dir != null && !Directory.Exists(Path.Combine(dir.FullName, "stubs", "SqlServer")))
-                dir = dir.Parent;
-            string dll = dir == null ? null : Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "SqlServer", "bin"), "SqlServer.dll", SearchOption.AllDirectories).FirstOrDefault();
-            if (dll == null) throw new FileNotFoundException("Build stubs/SqlServer first.");
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            process = Process.Start(new ProcessStartInfo("dotnet", $"\"{dll}\" {port}") { UseShellExecute = false, RedirectStandardOutput = true });
-            process.StandardOutput.ReadLine();
-            TariscopeSettings.Connection.ConnectionString = $"Data Source=127.0.0.1,{port};Initial Catalog=Tariscope;User ID=sa;Password=x;Encrypt=False;Connect Timeout=10";
-        }
-
-        public void Dispose()
-        {
-            if (!process.HasExited) process.Kill();
-            process.Dispose();
+            TariscopeSettings.Connection.ConnectionString = ConnectionString;
         }
     }
 
     [CollectionDefinition("SqlServer")]
-    public class SqlServerCollection : ICollectionFixture<SqlServerStandIn> { }
+    public class SqlServerCollection : ICollectionFixture<ServerStandIn> { }
 }
