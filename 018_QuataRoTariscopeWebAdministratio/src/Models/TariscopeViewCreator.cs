@@ -4,6 +4,7 @@ using System.IO;
 using System.Text;
 using System.Data;
 using QuataRo.Tariscope.DataViews.Resources;
+using CallRecord = QuataRo.Tariscope.WebAdministration.Models.DataViewCallModel;
 
 namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Models
 {
