@@ -9,7 +9,7 @@ namespace TSWebAdmin.MainApp
 {
     /// <summary>
     /// Starts one of the database tools (DatabaseAttach, tsDBRestore, tsMoveDatabase) that lie
-    /// beside this program and waits for it; the owner window is hidden while the tool runs.
+    /// beside this program; the owner window is hidden until the tool exits.
     /// </summary>
     public static class DatabaseUtility
     {
@@ -20,23 +20,28 @@ namespace TSWebAdmin.MainApp
         {
             try
             {
-                using (Process process = Process.Start(new ProcessStartInfo(GetPath(utility))
+                // The tool's exit is awaited by its Exited event, so the owner's message loop keeps
+                // running (and its menu closes) while the tool has the screen.
+                Process process = new Process
                 {
-                    UseShellExecute = false,
-                    WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory
-                }))
+                    StartInfo = new ProcessStartInfo(GetPath(utility))
+                    {
+                        UseShellExecute = false,
+                        WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory
+                    },
+                    EnableRaisingEvents = true
+                };
+                process.Exited += (sender, e) => owner.BeginInvoke((Action)(() =>
                 {
-                    owner.Hide();
-                    process.WaitForExit();
-                }
+                    process.Dispose();
+                    owner.Show();
+                }));
+                process.Start();
+                owner.Hide();
             }
             catch (Exception ex)
             {
                 MessageBox.Show(owner, ex.Message + "\n" + GetPath(utility), Resource.Error, MessageBoxButtons.OK, MessageBoxIcon.Error);
-            }
-            finally
-            {
-                owner.Show();
             }
         }
     }

@@ -345,6 +345,9 @@ namespace TSWebAdmin.MainApp
       if (this.NoExit == false)
       {
         ConnectionString.Clean();
+        // Application.Exit closes every open form, this one too; unhooked first, the handler is
+        // not entered again for that close.
+        this.FormClosing -= this.MainWindow_FormClosing;
         Application.Exit();
       }
       else

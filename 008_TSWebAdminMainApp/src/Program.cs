@@ -27,6 +27,8 @@ namespace TSWebAdmin.MainApp
             }
 
             Application.SetCompatibleTextRenderingDefault(false);
+            // An error of a click (Install's service calls, say) is shown and the window stays open.
+            Application.ThreadException += (sender, e) => MessageBox.Show(e.Exception.Message, Resource.Error, MessageBoxButtons.OK, MessageBoxIcon.Error);
             using (var configuration = new AppSettingsStream(MainWindow.ConfigPath))
             {
                 // When StartLang is missing or read as null, the current UI culture name is used.

@@ -13,6 +13,7 @@ namespace QuataRo.FlowCollector
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
             AppDomain.CurrentDomain.UnhandledException += GlobalErrorHandler.Global_ExceptionHandler;
+            Application.ThreadException += (sender, e) => GlobalErrorHandler.ShowExceptionMessage(e.Exception);
             Application.Run(new ManagementHost(ManagementHost.ReadOptions(), ManagementHost.CreateApplets()));
         }
     }

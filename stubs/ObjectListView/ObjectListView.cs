@@ -339,22 +339,29 @@ namespace BrightIdeasSoftware
             _building = true;
             try
             {
-                item.SubItems.Clear();
-                List<OLVColumn> columns = Columns.OfType<OLVColumn>().OrderBy(c => c.Index).ToList();
-                for (int i = 0; i < columns.Count; i++)
-                {
-                    string text = columns[i].GetStringValue(item.RowObject);
-                    if (i == 0)
-                        item.Text = text;
-                    else
-                        item.SubItems.Add(text);
-                }
+                FillTexts(item);
                 if (CheckBoxes)
                     item.Checked = GetChecked(item.RowObject);
             }
             finally
             {
                 _building = wasBuilding;
+            }
+        }
+
+        /// <summary>One cell a shown column, each set in place from that column's aspect.</summary>
+        private void FillTexts(OLVListItem item)
+        {
+            List<OLVColumn> columns = Columns.OfType<OLVColumn>().OrderBy(c => c.Index).ToList();
+            while (item.SubItems.Count > Math.Max(columns.Count, 1))
+                item.SubItems.RemoveAt(item.SubItems.Count - 1);
+            for (int i = 0; i < columns.Count; i++)
+            {
+                string text = columns[i].GetStringValue(item.RowObject);
+                if (i < item.SubItems.Count)
+                    item.SubItems[i].Text = text;
+                else
+                    item.SubItems.Add(text);
             }
         }
 
@@ -390,6 +397,8 @@ namespace BrightIdeasSoftware
                 if (pi != null && pi.CanWrite)
                     pi.SetValue(item.RowObject, newValue, null);
             }
+            // A cell whose aspect follows the check state reads the new state.
+            FillTexts(item);
         }
     }
 
