@@ -1,5 +1,5 @@
 // Plain stand-in for the SQL Server host: reads the parts of a TDS RPC request that its
-// empty answer needs (procedure, which parameters are output and their types). No data of its own.
+// answer needs (procedure, parameters with their types and values, which are output).
 using System;
 using System.Collections.Generic;
 using System.Text;
@@ -12,6 +12,8 @@ namespace SqlServer
         public bool Output;
         public byte[] TypeInfo;
         public byte[] NullValue;
+        public Type Type;      // the value's .NET type, from the parameter's TDS type; null for a type not read
+        public object Value;   // null for NULL or a type not read
     }
 
     internal sealed class RpcRequest
@@ -107,12 +109,13 @@ namespace SqlServer
                     parameter.TypeInfo = Slice(typeStart, _at);
                     if (max == 0xFFFF)
                     {
-                        SkipPlp();
+                        Decode(parameter, SkipPlp());
                         parameter.NullValue = PlpNull();
                     }
                     else
                     {
                         int length = UShort();
+                        Decode(parameter, length == 0xFFFF ? null : Slice(_at, _at + length));
                         if (length != 0xFFFF) _at += length;
                         parameter.NullValue = new byte[] { 0xFF, 0xFF };
                     }
@@ -154,6 +157,7 @@ namespace SqlServer
         {
             parameter.TypeInfo = Slice(typeStart, _at);
             parameter.NullValue = new byte[size];
+            Decode(parameter, size == 0 ? null : Slice(_at, _at + size));
             _at += size;
             return parameter;
         }
@@ -162,25 +166,90 @@ namespace SqlServer
         {
             parameter.TypeInfo = Slice(typeStart, _at);
             int length = _p[_at++];
+            Decode(parameter, length == 0 || length == 0xFF ? null : Slice(_at, _at + length));
             if (length != 0xFF) _at += length;
             parameter.NullValue = new byte[] { 0 };
             return parameter;
         }
 
-        private void SkipPlp()
+        // Skips a PLP value and hands back its bytes (null for NULL).
+        private byte[] SkipPlp()
         {
             ulong total = BitConverter.ToUInt64(_p, _at);
             _at += 8;
             if (total == ulong.MaxValue)
-                return;
+                return null;
+            var value = new List<byte>();
             while (true)
             {
                 int chunk = (int)BitConverter.ToUInt32(_p, _at);
                 _at += 4;
                 if (chunk == 0)
-                    return;
+                    return value.ToArray();
+                value.AddRange(Slice(_at, _at + chunk));
                 _at += chunk;
             }
+        }
+
+        // The value of the types that rows are kept in: integers, bit, uniqueidentifier, date,
+        // datetime2, datetimeoffset and character strings; other types are left null.
+        private static void Decode(RpcParameter parameter, byte[] v)
+        {
+            byte type = parameter.TypeInfo[0];
+            switch (type)
+            {
+                case 0x30: case 0x34: case 0x38: case 0x7F: case 0x26:
+                    int size = type == 0x26 ? parameter.TypeInfo[1] : type == 0x30 ? 1 : type == 0x34 ? 2 : type == 0x38 ? 4 : 8;
+                    parameter.Type = size == 1 ? typeof(byte) : size == 2 ? typeof(short) : size == 4 ? typeof(int) : typeof(long);
+                    if (v != null)
+                        parameter.Value = size == 1 ? v[0] : size == 2 ? BitConverter.ToInt16(v) : size == 4 ? BitConverter.ToInt32(v) : (object)BitConverter.ToInt64(v);
+                    break;
+                case 0x32: case 0x68:
+                    parameter.Type = typeof(bool);
+                    if (v != null) parameter.Value = v[0] != 0;
+                    break;
+                case 0x24:
+                    parameter.Type = typeof(Guid);
+                    if (v != null) parameter.Value = new Guid(v);
+                    break;
+                case 0x28:
+                    parameter.Type = typeof(DateTime);
+                    if (v != null) parameter.Value = new DateTime(Days(v, 0) * TimeSpan.TicksPerDay);
+                    break;
+                case 0x2A:
+                    parameter.Type = typeof(DateTime);
+                    if (v != null) parameter.Value = DateTime2(v, parameter.TypeInfo[1], v.Length - 3);
+                    break;
+                case 0x2B:
+                    parameter.Type = typeof(DateTimeOffset);
+                    if (v != null)
+                    {
+                        var offset = TimeSpan.FromMinutes(BitConverter.ToInt16(v, v.Length - 2));
+                        parameter.Value = new DateTimeOffset(DateTime2(v, parameter.TypeInfo[1], v.Length - 5).Ticks + offset.Ticks, offset);
+                    }
+                    break;
+                case 0xE7: case 0xEF:
+                    parameter.Type = typeof(string);
+                    if (v != null) parameter.Value = Encoding.Unicode.GetString(v);
+                    break;
+                case 0xA7: case 0xAF:
+                    parameter.Type = typeof(string);
+                    if (v != null) parameter.Value = Encoding.Latin1.GetString(v);
+                    break;
+            }
+        }
+
+        private static long Days(byte[] v, int at) => v[at] | (v[at + 1] << 8) | (v[at + 2] << 16);
+
+        // time (in units of 10^-scale seconds) followed by the date
+        private static DateTime DateTime2(byte[] v, int scale, int timeLength)
+        {
+            long time = 0;
+            for (int i = timeLength - 1; i >= 0; i--)
+                time = (time << 8) | v[i];
+            for (int i = scale; i < 7; i++)
+                time *= 10;
+            return new DateTime(Days(v, timeLength) * TimeSpan.TicksPerDay + time);
         }
 
         private static byte[] PlpNull() => new byte[] { 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF };

@@ -1,8 +1,10 @@
 // Plain stand-in for the SQL Server host: one client connection speaking TDS 7.4.
-// PRELOGIN, LOGIN7, SQL batch, RPC, attention and transaction manager requests are
-// answered with an empty result (DONE with a row count of 0). No data of its own.
+// PRELOGIN, LOGIN7, attention and transaction manager requests are answered; SQL batches and
+// sp_executesql run on the kept rows (Database); every other RPC gets an empty result
+// (DONE with a row count of 0).
 using System;
 using System.IO;
+using System.Linq;
 using System.Net.Sockets;
 using System.Text;
 
@@ -21,10 +23,11 @@ namespace SqlServer
         private const ushort DoneFinal = 0x00, DoneMore = 0x01, DoneCount = 0x10, DoneAttn = 0x20;
 
         // SQL_Latin1_General_CP1_CI_AS
-        private static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
+        internal static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
 
         private readonly TcpClient _client;
         private readonly ushort _spid;
+        private readonly Database _database;
         private Stream _stream;
         private int _packetSize = 4096;
         private int _loginPacketSize;
@@ -33,10 +36,11 @@ namespace SqlServer
         private byte[] _transaction;   // descriptor of the open transaction, null when none
         private int _nextHandle;
 
-        public TdsSession(TcpClient client, ushort spid)
+        public TdsSession(TcpClient client, ushort spid, Database database)
         {
             _client = client;
             _spid = spid;
+            _database = database;
         }
 
         public void Run()
@@ -64,7 +68,8 @@ namespace SqlServer
                                 AnswerLogin(payload, w);
                                 break;
                             case SqlBatch:
-                                w.Done(0xFD, DoneCount | DoneFinal, 0, 0);
+                                int text = (int)BitConverter.ToUInt32(payload, 0); // after ALL_HEADERS
+                                _database.Execute(Encoding.Unicode.GetString(payload, text, payload.Length - text), Array.Empty<RpcParameter>(), w, 0xFD);
                                 break;
                             case Rpc:
                                 AnswerRpc(payload, w);
@@ -180,7 +185,12 @@ namespace SqlServer
             while (true)
             {
                 RpcRequest request = r.ReadRequest();
-                w.Done(0xFF, (ushort)(DoneCount | DoneMore), 0, 0);
+                // sp_executesql: the statement, the parameters' declarations, then their values
+                if ((request.ProcId == 10 || string.Equals(request.ProcName, "sp_executesql", StringComparison.OrdinalIgnoreCase))
+                    && request.Parameters.Count > 0 && request.Parameters[0].Value is string statement)
+                    _database.Execute(statement, request.Parameters.Skip(2), w, 0xFF);
+                else
+                    w.Done(0xFF, (ushort)(DoneCount | DoneMore), 0, 0);
                 w.ReturnStatus(0);
                 int ordinal = 0;
                 foreach (RpcParameter parameter in request.Parameters)

@@ -1,5 +1,5 @@
-// Plain stand-in for the SQL Server host: writes the TDS tokens of its empty answers
-// (ENVCHANGE, INFO, LOGINACK, RETURNSTATUS, RETURNVALUE with NULL values, DONE). No data of its own.
+// Plain stand-in for the SQL Server host: writes the TDS tokens of its answers (ENVCHANGE, INFO,
+// LOGINACK, COLMETADATA and ROW of the kept rows, RETURNSTATUS, RETURNVALUE with NULL values, DONE).
 using System;
 using System.IO;
 using System.Text;
@@ -83,6 +83,75 @@ namespace SqlServer
             }
             Bytes(parameter.TypeInfo);
             Bytes(parameter.NullValue);
+        }
+
+        // Columns typed from their values: nvarchar(max), tinyint/smallint/int/bigint, bit,
+        // uniqueidentifier, datetime2(7) and datetimeoffset(7), all nullable.
+        public void ColMetadata(string[] names, Type[] types)
+        {
+            Byte(0x81);
+            UShort(names.Length);
+            for (int i = 0; i < names.Length; i++)
+            {
+                Int(0);         // user type
+                UShort(0x0001); // nullable
+                Type t = types[i];
+                if (t == typeof(string))
+                {
+                    Bytes(new byte[] { 0xE7, 0xFF, 0xFF });
+                    Bytes(TdsSession.Collation);
+                }
+                else if (t == typeof(bool)) Bytes(new byte[] { 0x68, 1 });
+                else if (t == typeof(Guid)) Bytes(new byte[] { 0x24, 16 });
+                else if (t == typeof(DateTime)) Bytes(new byte[] { 0x2A, 7 });
+                else if (t == typeof(DateTimeOffset)) Bytes(new byte[] { 0x2B, 7 });
+                else Bytes(new byte[] { 0x26, (byte)IntSize(t) });
+                Byte(names[i].Length); Bytes(Encoding.Unicode.GetBytes(names[i]));
+            }
+        }
+
+        // One row; each value already of its column's type, or null.
+        public void Row(Type[] types, object[] values)
+        {
+            Byte(0xD1);
+            for (int i = 0; i < values.Length; i++)
+            {
+                object v = values[i];
+                Type t = types[i];
+                if (t == typeof(string))
+                {
+                    if (v == null) { Bytes(BitConverter.GetBytes(ulong.MaxValue)); continue; }
+                    byte[] text = Encoding.Unicode.GetBytes((string)v);
+                    Bytes(BitConverter.GetBytes((ulong)text.Length));
+                    if (text.Length > 0) { Int(text.Length); Bytes(text); }
+                    Int(0);
+                }
+                else if (v == null) Byte(0);
+                else if (v is bool b) { Byte(1); Byte(b ? 1 : 0); }
+                else if (v is Guid g) { Byte(16); Bytes(g.ToByteArray()); }
+                else if (v is DateTime d) { Byte(8); DateTime2(d); }
+                else if (v is DateTimeOffset o)
+                {
+                    Byte(10);
+                    DateTime2(o.UtcDateTime);
+                    Bytes(BitConverter.GetBytes((short)o.Offset.TotalMinutes));
+                }
+                else
+                {
+                    int size = IntSize(t);
+                    Byte(size);
+                    Bytes(BitConverter.GetBytes(Convert.ToInt64(v)).AsSpan(0, size).ToArray());
+                }
+            }
+        }
+
+        private static int IntSize(Type t) => t == typeof(byte) ? 1 : t == typeof(short) ? 2 : t == typeof(long) ? 8 : 4;
+
+        // time of day in 100 ns units (5 bytes), then days since 0001-01-01 (3 bytes)
+        private void DateTime2(DateTime d)
+        {
+            Bytes(BitConverter.GetBytes(d.TimeOfDay.Ticks).AsSpan(0, 5).ToArray());
+            Bytes(BitConverter.GetBytes(d.Date.Ticks / TimeSpan.TicksPerDay).AsSpan(0, 3).ToArray());
         }
 
         public void Done(byte token, ushort status, ushort command, long rows)

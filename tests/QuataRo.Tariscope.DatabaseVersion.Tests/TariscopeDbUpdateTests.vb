@@ -1,4 +1,6 @@
+Imports System.IO
 Imports System.Reflection
+Imports Microsoft.Data.SqlClient
 Imports QuataRo.Tariscope.DatabaseVersion
 
 Public Class TariscopeDbUpdateTests
@@ -22,5 +24,34 @@ Public Class TariscopeDbUpdateTests
             Assert.Equal(steps(i - 1)(2), steps(i)(1))
         Next
         Assert.Equal(237, steps.Count)
+    End Sub
+
+    ''' <summary>
+    ''' As the web server's start calls it. The stand-in holds no procedures, so reading the
+    ''' version fails: Start logs why and raises neither event.
+    ''' </summary>
+    <Fact>
+    Public Sub StartLogsTheErrorAndRaisesNoEventWhenTheVersionCannotBeRead()
+        Dim log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "tsdbupgrade.log")
+        Dim before = If(File.Exists(log), New FileInfo(log).Length, 0L)
+        Dim events As New List(Of String)
+        Using server As New SqlServerStandIn(), cn As New SqlConnection(server.ConnectionString)
+            cn.Open()
+            Dim update As New TariscopeDbUpdate()
+            AddHandler update.UpgradeProgress, Sub(f, t) events.Add($"progress {f} {t}")
+            AddHandler update.UpgradeComplete, Sub(failed) events.Add($"complete {failed}")
+            update.InitCN(cn, server.ConnectionString)
+
+            update.Start()
+        End Using
+
+        Assert.Empty(events)
+        Dim added As String
+        Using stream As New FileStream(log, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            stream.Position = before
+            added = New StreamReader(stream).ReadToEnd()
+        End Using
+        Assert.StartsWith("---Upgrade error ", added)
+        Assert.Contains("ab_getproperty", added)
     End Sub
 End Class

@@ -42,6 +42,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Tests
     /// The main server's address is a closed loopback port, so the status reports fail and are
     /// logged, as they are when the main server is away.
     /// </summary>
+    [Collection("Observer")]
     public sealed class ObserverServiceTests : IDisposable
     {
         private const BindingFlags Private = BindingFlags.NonPublic | BindingFlags.Instance;

@@ -129,7 +129,7 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             var controller = new AccountController(
                 scope.ServiceProvider.GetRequiredService<SignInManager<TariscopeUser>>(),
                 scope.ServiceProvider.GetRequiredService<UserManager<TariscopeUser>>(),
-                new AbonentUsersManager(NewLicenseService()))
+                new AbonentUsersManager(NewLicenseService()), null)
             {
                 ControllerContext = new ControllerContext { HttpContext = httpContext }
             };

@@ -99,18 +99,18 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
 
         /// <summary>
         /// Maps the script's outcome and the requested action to the status stored once the script
-        /// has run; any other pairing stores unrestricted.
+        /// has run: a failed script leaves the previous status; any other pairing stores unrestricted.
         /// </summary>
         internal static RestrictStatus StatusAfterScript(MediationActionResult result, RestrictStatus action)
         {
             RestrictStatus resultLimitStatus = RestrictStatus.NotRestricted;
 
-            if (result == MediationActionResult.Success &&
+            if (result != MediationActionResult.Success &&
                 action == RestrictStatus.QueueRestrict)
             {
                 resultLimitStatus = RestrictStatus.NotRestricted;
             }
-            else if (result == MediationActionResult.Success &&
+            else if (result != MediationActionResult.Success &&
                     action == RestrictStatus.QueueUnrestrict)
             {
                 resultLimitStatus = RestrictStatus.Restricted;

@@ -106,7 +106,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             return (IActionResult)this.Json((object)new
             {
                 IsSuccess = data.IsSuccess,
-                OrderId = data.Order.Id,
+                OrderId = data.Order?.Id,
                 ExceptionTitle = Resource.Information,
                 ExceptionMessage = data?.Exception?.Message ?? ""
             });

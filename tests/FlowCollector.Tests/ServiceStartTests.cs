@@ -1,0 +1,55 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using IPCollector;
+using QuataRo.Shared.Extensions;
+using Xunit;
+
+namespace FlowCollector.Tests
+{
+    public class ServiceStartTests
+    {
+        [Fact]
+        public void StartWithoutALicenceKeyStopsTheServiceAndLogsWhy()
+        {
+            int port;
+            using (var probe = new UdpClient(new IPEndPoint(IPAddress.Any, 0)))
+                port = ((IPEndPoint)probe.Client.LocalEndPoint).Port;
+            string profile = "test" + Guid.NewGuid().ToString("N");
+            string configFile = FlowCollectorConfig.GetConfigurationFileName(profile);
+            PathHelpers.EnsurePathExists(FlowCollectorConfig.LogPath);
+            // The aggregator options as the service writes them for a new profile.
+            var options = new FlowCollector.Aggregator.Standalone.StandaloneAggregatorConfiguration { Storage = new QuataRo.FlowCollector.Storage.StorageProperties() };
+            new FlowCollectorConfig { Ports = port.ToString(), AggregatorSpecialOptions = options.ToXml() }.ToXmlFile(configFile);
+
+            var events = new List<KeyValuePair<LogLevels, string>>();
+            Logger.EventAddedHandler handler = (level, text) => { lock (events) events.Add(new KeyValuePair<LogLevels, string>(level, text)); };
+            Logger.Instance.EventAdded += handler;
+            var service = new tsCollector(profile);
+            try
+            {
+                // As Program.Main starts the "debug" profile.
+                service.Start();
+
+                Assert.True(service.FlowsStorageInstance.IsCollectorTerminated);
+                lock (events)
+                {
+                    int started = events.FindIndex(e => e.Value == Messages.CollectorStarted);
+                    int refused = events.FindIndex(e => e.Key == LogLevels.Error && e.Value.StartsWith("LOCATION: Service start") && e.Value.Contains("FlowCollectorLicenseController"));
+                    Assert.InRange(started, 0, refused - 1);
+                    Assert.Contains(events.GetRange(refused, events.Count - refused), e => e.Value == Messages.ServiceStopped);
+                }
+                // The collector's port was given back when the service stopped.
+                using (new UdpClient(new IPEndPoint(IPAddress.Any, port))) { }
+            }
+            finally
+            {
+                Logger.Instance.EventAdded -= handler;
+                File.Delete(configFile);
+                File.Delete(Path.Combine(FlowCollectorConfig.LogPath, profile + ".log"));
+            }
+        }
+    }
+}

@@ -1,0 +1,163 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading.Tasks;
+using Microsoft.AspNetCore.Builder;
+using Microsoft.AspNetCore.Hosting;
+using Microsoft.AspNetCore.Http;
+using Microsoft.AspNetCore.Mvc;
+using Microsoft.AspNetCore.Mvc.Abstractions;
+using Microsoft.AspNetCore.Mvc.ModelBinding;
+using Microsoft.AspNetCore.Mvc.Rendering;
+using Microsoft.AspNetCore.Mvc.ViewEngines;
+using Microsoft.AspNetCore.Mvc.ViewFeatures;
+using Microsoft.AspNetCore.Routing;
+using Microsoft.Extensions.DependencyInjection;
+using Microsoft.Extensions.FileProviders;
+using QuataRo.Shared.DataSources;
+using QuataRo.Tariscope.Parser;
+using QuataRo.Tariscope.WebAdministration.Dashboard.Managers;
+using QuataRo.Tariscope.WebAdministration.Managers;
+using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
+using Xunit;
+
+namespace QuataRo.Tariscope.WebAdministration.Tests
+{
+    /// <summary>
+    /// The views whose names the controllers build at run time, looked up and rendered through the
+    /// server's own view engine (its MVC services with the server assembly as application part), for
+    /// every name the code's own lists give.
+    /// </summary>
+    public class RunTimeViewsTests
+    {
+        private static readonly ServiceProvider Services = BuildServices();
+
+        private static ServiceProvider BuildServices()
+        {
+            var services = new ServiceCollection();
+            var environment = new Environment { ContentRootPath = AppContext.BaseDirectory, WebRootPath = AppContext.BaseDirectory };
+            services.AddSingleton<IWebHostEnvironment>(environment);
+            services.AddSingleton(new DiagnosticListener("RunTimeViewsTests"));
+            services.AddSingleton<DiagnosticSource>(x => x.GetRequiredService<DiagnosticListener>());
+            services.AddLogging();
+            services.AddControllersWithViews().AddApplicationPart(typeof(Startup).Assembly);
+            // The server's controller routes, for the URLs the views build.
+            services.AddSingleton<EndpointDataSource>(x =>
+            {
+                var routes = new Routes { ServiceProvider = x };
+                routes.MapControllers();
+                return new CompositeEndpointDataSource(routes.DataSources);
+            });
+            return services.BuildServiceProvider();
+        }
+
+        /// <summary>
+        /// Finds the view at the path as the controllers do (GetView with no executing file), fails
+        /// when it is missing, and renders it as their PartialView does.
+        /// </summary>
+        private static async Task<string> Render(string controller, object routeValues, string path, object model, Action<ViewDataDictionary> viewBag = null)
+        {
+            using var scope = Services.CreateScope();
+            var httpContext = new DefaultHttpContext { RequestServices = scope.ServiceProvider };
+            httpContext.SetEndpoint(new Endpoint(null, null, controller));
+            var routeData = new RouteData(new RouteValueDictionary(routeValues) { ["controller"] = controller });
+            var actionContext = new ActionContext(httpContext, routeData, new ActionDescriptor());
+            var engine = scope.ServiceProvider.GetRequiredService<ICompositeViewEngine>();
+            var found = engine.GetView("", path, false);
+            Assert.True(found.Success, path + " is not found");
+            var viewData = new ViewDataDictionary(scope.ServiceProvider.GetRequiredService<IModelMetadataProvider>(), new ModelStateDictionary()) { Model = model };
+            viewBag?.Invoke(viewData);
+            var tempData = scope.ServiceProvider.GetRequiredService<ITempDataDictionaryFactory>().GetTempData(httpContext);
+            using var writer = new StringWriter();
+            await found.View.RenderAsync(new ViewContext(actionContext, found.View, viewData, tempData, writer, new HtmlHelperOptions()));
+            return writer.ToString();
+        }
+
+        [Fact]
+        public async Task EveryDashboardWidgetAndItsSettings_HaveAView()
+        {
+            var manager = new WidgetsManager();
+            foreach (var widget in WidgetFactory.LoadWidgets())
+            {
+                var html = await Render("Dashboard", new { ID = 5, UID = widget.GetUID() }, $"~/Views/Dashboard/Widgets/{widget.GetType().Name}.cshtml", widget);
+                Assert.False(string.IsNullOrWhiteSpace(html), widget.GetType().Name);
+                if (widget.HasConfiguration)
+                {
+                    var config = Activator.CreateInstance(manager.GetTypeOfWidgetConfig(widget.GetUID()));
+                    await Render("Dashboard", new { ID = 5, UID = widget.GetUID() }, $"~/Views/Dashboard/WidgetsConfigs/{config.GetType().Name}.cshtml", config);
+                }
+            }
+        }
+
+        [Fact]
+        public async Task EveryParserConfiguration_HasAViewThatPostsItsFields()
+        {
+            var names = ParsersFactory.GetParsers(false).Select(x => x.PBXName).ToList();
+            Assert.Contains("Cisco CallManager", names);
+            foreach (var name in names)
+            {
+                var type = DevicesManager.GET_PBX_CONFIG_TYPE(name);
+                if (type == typeof(DevicesManager))
+                    continue;
+                var html = await Render("Devices", new { ID = 3 }, "~/Views/Devices/Configurations/" + type.Name + ".cshtml", Activator.CreateInstance(type), x => x["ParserName"] = name);
+                if (type == typeof(CUCMConfiguration))
+                {
+                    Assert.Contains("action=\"/Devices/SaveConfiguration/3?Name=Cisco%20CallManager\"", html);
+                    Assert.Contains("data-field=\"PrefixAsAuthCode\"", html);
+                    Assert.Contains("name=\"model\"", html);
+                }
+            }
+        }
+
+        /// <summary>
+        /// The data sources the observer page offers, with those whose plug-ins are named among the
+        /// stored data source types.
+        /// </summary>
+        [Fact]
+        public async Task EveryObserverDataSource_HasASettingsView()
+        {
+            var names = DataSourceFactory.GetAll().Select(x => x.InterfaceName)
+                .Concat(typeof(DataSourceTypes).GetFields(BindingFlags.Public | BindingFlags.Static).Select(x => (string)x.GetValue(null)))
+                .Distinct().ToList();
+            Assert.Contains("Radius", names);
+            foreach (var name in names)
+            {
+                var type = ObserverServerManager.GET_OBSERVER_CONFIG_TYPE(name);
+                Assert.NotEqual(typeof(ObserverServerManager), type);
+                await Render("Observers", new { TypeName = name, ProfileName = "main" }, $"~/Views/Observers/Configurations/{type.Name}.cshtml", Activator.CreateInstance(type));
+            }
+        }
+
+        [Fact]
+        public async Task PersonalAreaPhonesSearch_ShowsTheSubscribersFound()
+        {
+            using var scope = Services.CreateScope();
+            var actionContext = new ActionContext(new DefaultHttpContext { RequestServices = scope.ServiceProvider },
+                new RouteData(new RouteValueDictionary { ["controller"] = "PersonalAreaPhones", ["action"] = "Search" }), new ActionDescriptor());
+            Assert.True(scope.ServiceProvider.GetRequiredService<ICompositeViewEngine>().FindView(actionContext, "Search", false).Success);
+
+            var model = new AbonentsDirectoryModel { Abonents = { new QuataRo.Tariscope.DAL.Abonent { FullName = "Ann Smith" } } };
+            Assert.Contains("Ann Smith", await Render("PersonalAreaPhones", null, "/Views/PersonalAreaPhones/Search.cshtml", model));
+        }
+
+        private class Routes : IEndpointRouteBuilder
+        {
+            public IServiceProvider ServiceProvider { get; set; }
+            public ICollection<EndpointDataSource> DataSources { get; } = new List<EndpointDataSource>();
+            public IApplicationBuilder CreateApplicationBuilder() => new ApplicationBuilder(ServiceProvider);
+        }
+
+        private class Environment : IWebHostEnvironment
+        {
+            public string WebRootPath { get; set; }
+            public IFileProvider WebRootFileProvider { get; set; } = new NullFileProvider();
+            public string ApplicationName { get; set; } = typeof(Startup).Assembly.GetName().Name;
+            public IFileProvider ContentRootFileProvider { get; set; } = new NullFileProvider();
+            public string ContentRootPath { get; set; }
+            public string EnvironmentName { get; set; } = "Production";
+        }
+    }
+}

@@ -1,0 +1,116 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading.Tasks;
+using Microsoft.AspNetCore.Http;
+using Microsoft.AspNetCore.Mvc;
+using Microsoft.Extensions.Primitives;
+using Microsoft.AspNetCore.Mvc.Filters;
+using QuataRo.Tariscope.WebAdministration.Conrollers;
+using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.WebAdministration.Controllers.Base;
+using QuataRo.Tariscope.WebAdministration.License.Models;
+using Xunit;
+
+namespace QuataRo.Tariscope.WebAdministration.Tests
+{
+    /// <summary>
+    /// The web server's administration jobs (licence, logs, SQL panel, backups, directory sync,
+    /// hotel systems, 3CX, tax service, imports and exports), each through its controller as MVC
+    /// makes it from the services Startup registers.
+    /// </summary>
+    [Collection("SqlServer")]
+    public class WebAdminJobsTests
+    {
+        private readonly ServerStandIn standIn;
+        public WebAdminJobsTests(ServerStandIn standIn) => this.standIn = standIn;
+
+        [Fact]
+        public async Task Licence_WithNoKey_GatedPagesGoToTheBadKeyPage()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var subscribers = web.Controller<SubscribersController>();
+            var gate = (IAsyncAuthorizationFilter)typeof(BaseManagementController).GetCustomAttribute<TypeFilterAttribute>().CreateInstance(web.Services);
+            var context = new AuthorizationFilterContext(subscribers.ControllerContext, new List<IFilterMetadata>());
+
+            await gate.OnAuthorizationAsync(context);
+
+            Assert.Equal("http://localhost/License/BadKey", Assert.IsType<RedirectResult>(context.Result).Url);
+            var licence = web.Controller<LicenseController>("BadKey");
+            web.View(licence, licence.BadKey(), "BadKey");
+            licence = web.Controller<LicenseController>("CurrentKey");
+            var info = Assert.IsType<TariscopeInfo>(web.View(licence, await licence.CurrentKey(), "CurrentKey").Model);
+            Assert.False(info.IsValid);
+            Assert.Equal(Resources.Resource.BadKey, info.ValidToMessage);
+        }
+    
+        [Fact]
+        public async Task SqlPanel_RunsEachQueryOfTheScript()
+        {
+            using var web = new WebServer(standIn, "admin");
+            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues> { ["sql"] = "SELECT 1\nGO\nSELECT name FROM sys.tables" });
+            var panel = web.Controller<SQLPanelController>("Run");
+
+            var json = WebServer.Json(await panel.Run());
+
+            Assert.Equal("{\"Succeed\":true,\"result\":\"{\\\"Messages\\\":[],\\\"HTMLTables\\\":[],\\\"IsCanceledByUser\\\":false}\"}", json);
+            Assert.Equal(new[] { "SELECT 1", "SELECT name FROM sys.tables" }, web.Sql.Select(x => x.Text.Trim()));
+        }
+
+        [Fact]
+        public void Integration3CX_SettingsPage_ShowsTheStoredSettings()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var tcx = web.Controller<Integration3CXController>("TSettingsCX");
+
+            var view = web.View(tcx, tcx.TSettingsCX(), "~/Views/Integrations/List/Additional/TCXSettings.cshtml");
+
+            var settings = Assert.IsType<TCX.Integration.Models.Settings>(view.Model);
+            Assert.Equal(("localhost", 21, "database_single"), (settings.Host, settings.Port, settings.DatabaseName));
+        }
+
+        [Fact]
+        public void TaxService_Page_PreparesItsExemptionTables()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var sureTax = web.Controller<Controllers.Integrations.SureTaxController>("SureTax");
+
+            // The stand-in has no service list procedure, so the page stops after its own tables.
+            var e = Assert.Throws<InvalidOperationException>(() => sureTax.SureTax());
+
+            Assert.Contains("'ab_mc_servicelist'", e.Message);
+            foreach (string table in new[] { "SureTaxExemptions", "SureTaxExemptionsLink", "SureTaxServices", "SureTaxLink", "SureTaxCredentials" })
+                Assert.Contains(web.Sql, x => x.Text == "IF OBJECT_ID(@name, 'U') IS NULL EXEC(@create)" && x.Parameters[0] == "name=" + table);
+            web.Sent("SELECT BUnit, Client, Validation, Hlink FROM dbo.SureTaxCredentials");
+        }
+
+        [Fact]
+        public void DirectorySync_Page_AsksForNoImport()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var ad = web.Controller<ADSyncController>();
+
+            var view = web.View(ad, ad.Index(), "Index");
+
+            Assert.Equal(0, view.ViewData["NeedImport"]);
+        }
+
+        [Fact]
+        public async Task ObserversExport_WritesTheListAsCsvForDownload()
+        {
+            using var web = new WebServer(standIn, "admin");
+            web.Controller<ObserversController>("Load").Load(null);
+            var observers = web.Controller<ObserversController>("Export");
+
+            var json = Newtonsoft.Json.Linq.JObject.Parse(WebServer.Json(await observers.Export("csv")));
+            var file = Assert.IsType<FileContentResult>(web.Controller<ObserversController>("DownloadExport").DownloadExport((string)json["pathtofile"], "csv"));
+
+            Assert.True((bool)json["success"]);
+            Assert.StartsWith("\uFEFF" + Resources.Resource.ProfileName + ";" + Resources.Resource.ServiceStatus + ";", System.Text.Encoding.UTF8.GetString(file.FileContents));
+            Assert.Matches(@"^Export_observers_\d+\.csv$", file.FileDownloadName);
+            Assert.False(File.Exists((string)json["pathtofile"]));
+        }
+    }
+}

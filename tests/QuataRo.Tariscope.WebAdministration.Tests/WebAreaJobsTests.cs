@@ -1,0 +1,84 @@
+using System;
+using System.Collections.Generic;
+using System.Threading.Tasks;
+using Microsoft.AspNetCore.Mvc;
+using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
+using QuataRo.Tariscope.WebAdministration.Conrollers;
+using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea;
+using Xunit;
+
+namespace QuataRo.Tariscope.WebAdministration.Tests
+{
+    /// <summary>
+    /// The web server's user-facing jobs (personal area and payments; issues and work orders;
+    /// reports; dashboard; AI and fraud pages), each through its controller as MVC makes it from
+    /// the services Startup registers, against the SQL Server stand-in.
+    /// </summary>
+    [Collection("SqlServer")]
+    public class WebAreaJobsTests
+    {
+        private readonly ServerStandIn standIn;
+        public WebAreaJobsTests(ServerStandIn standIn) => this.standIn = standIn;
+
+        [Fact]
+        public async Task PersonalAreaPayment_PayPalOrder_IsReportedUnpaid()
+        {
+            using var web = new WebServer(standIn);
+            web.HttpContext.Items["User"] = new Abonent { ID = 12 };
+            var payments = web.Controller<PersonalAreaPaymentsController>("PayPalCreateOrder");
+
+            var json = WebServer.Json(await payments.PayPalCreateOrder(25m));
+
+            Assert.Equal("{\"IsSuccess\":false,\"OrderId\":null,\"ExceptionTitle\":\"" + Resources.Resource.Information + "\",\"ExceptionMessage\":\""
+                + "Wrong status code: PaymentRequired\"}", json);
+        }
+
+        [Fact]
+        public void Issues_YourIssues_ShowsActiveOnesFirst()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var issues = web.Controller<IssueController>("YourIssues");
+
+            var view = web.View(issues, issues.YourIssues(), "YourIssues");
+
+            Assert.Equal("checked", view.ViewData["ActiveOnly"]);
+        }
+
+        [Fact]
+        public void Reports_PageFormat_ComesFromTheSavedSettings()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var reporting = web.Controller<ReportingController>("GetPageFormat");
+
+            Assert.Equal("{\"success\":true,\"ori\":\"0\",\"ml\":\"25\",\"mr\":\"25\",\"mt\":\"25\",\"mb\":\"25\",\"fr\":\"4\"}", WebServer.Json(reporting.GetPageFormat()));
+        }
+
+        [Fact]
+        public void Dashboard_OffersTheAdminEveryWidget()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var dashboard = web.Controller<DashboardController>();
+
+            var view = web.View(dashboard, dashboard.Index(), "Index");
+
+            Assert.Equal(true, view.ViewData["IsAdmin"]);
+            var widgets = Assert.IsAssignableFrom<System.Collections.IDictionary>(view.ViewData["Widgets"]);
+            Assert.Equal(21, widgets.Count);
+            Assert.Equal("Work orders", widgets["{EAAFC1B0-F79A-47ED-B1E3-745CB56F0CAE}"]);
+        }
+
+        [Fact]
+        public void Fraud_SettingsPage_ShowsTheFraudProfile()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var fraud = web.Controller<FraudController>("Settings");
+
+            var view = web.View(fraud, fraud.Settings(), "Settings");
+
+            var profile = Assert.IsType<QuataRo.Fraud.Models.FraudProfile>(view.Model);
+            Assert.Equal(34523, profile.TCPPort);
+            Assert.Equal(true, view.ViewData["Editable"]);
+        }
+    }
+}

@@ -1,0 +1,51 @@
+using System;
+using System.Collections.Generic;
+using System.Threading.Tasks;
+using Microsoft.AspNetCore.Mvc;
+using QuataRo.Tariscope.WebAdministration.Conrollers;
+using QuataRo.Tariscope.WebAdministration.Controllers;
+using Xunit;
+
+namespace QuataRo.Tariscope.WebAdministration.Tests
+{
+    /// <summary>
+    /// The web server's catalogue jobs (subscribers, departments and numbers; rate plans,
+    /// services, taxes, currencies and telephone codes), each through its controller as MVC
+    /// makes it from the services Startup registers, against the SQL Server stand-in (which
+    /// holds none of the product's tables or procedures).
+    /// </summary>
+    [Collection("SqlServer")]
+    public class WebCatalogJobsTests
+    {
+        private readonly ServerStandIn standIn;
+        public WebCatalogJobsTests(ServerStandIn standIn) => this.standIn = standIn;
+
+        [Fact]
+        public async Task Subscribers_OpeningANode_KeepsItForTheTableAndReadsItsDevicesAndPlans()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var subscribers = web.Controller<SubscribersController>();
+
+            var view = web.View(subscribers, await subscribers.Index(5), "Index");
+
+            Assert.Equal(5, view.ViewData["NodeID"]);
+            Assert.Equal(5, QuataRo.Tariscope.WebAdministration.Helpers.SessionExtensions.GetInt(web.HttpContext.Session, "NodeIDKey"));
+            Assert.IsType<Dictionary<int, string>>(view.ViewData["Plans"]);
+            web.Sent("SELECT P.ID, (P.NAME + '-' + N.Name) AS FullName FROM PBXs AS P JOIN Nodes AS N ON N.ID = P.NodeID");
+            web.Sent("ab_mc_planedetails");
+        }
+
+        [Fact]
+        public void TelephoneCodes_Page_KeepsTheUsersTableChoices()
+        {
+            using var web = new WebServer(standIn, "admin");
+            web.HttpContext.Request.Headers["Cookie"] = "TelephoneCodes_" + TelephoneCodesController.MULTISELECT_KEY + "=d";
+            var codes = web.Controller<TelephoneCodesController>();
+
+            var view = web.View(codes, codes.Index(), "Index");
+
+            Assert.Equal("d", view.ViewData["MultiState"]);
+            Assert.Equal("e", view.ViewData["DisTree"]);
+        }
+    }
+}
