@@ -17,7 +17,7 @@ using Xunit;
 namespace QuataRo.Tariscope.WebAdministration.Tests
 {
     /// <summary>
-    /// The web server's administration jobs (licence, logs, SQL panel, backups, directory sync,
+    /// The web server's administration jobs (licence, SQL panel, directory sync,
     /// hotel systems, 3CX, tax service, imports and exports), each through its controller as MVC
     /// makes it from the services Startup registers.
     /// </summary>

@@ -11,8 +11,7 @@ using Xunit;
 namespace QuataRo.Tariscope.WebAdministration.Tests
 {
     /// <summary>
-    /// The web server's call jobs (call views and re-rating; devices, observers and the device
-    /// wizard; active and last calls), each through its controller as MVC makes it from the
+    /// The web server's call jobs (call views and re-rating; observers; active and last calls), each through its controller as MVC makes it from the
     /// services Startup registers, against the SQL Server stand-in.
     /// </summary>
     [Collection("SqlServer")]
