@@ -4,6 +4,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Builder;
 using Microsoft.AspNetCore.Hosting;
@@ -141,6 +142,41 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             var model = new AbonentsDirectoryModel { Abonents = { new QuataRo.Tariscope.DAL.Abonent { FullName = "Ann Smith" } } };
             Assert.Contains("Ann Smith", await Render("PersonalAreaPhones", null, "/Views/PersonalAreaPhones/Search.cshtml", model));
+        }
+
+        /// <summary>
+        /// Every view that a controller of the server returns by a fixed name, taken from the controllers'
+        /// source, is found as MVC finds it: a path as it stands, a name under the controller's folder or Shared.
+        /// </summary>
+        [Fact]
+        public void EveryFixedViewNameOfTheControllers_IsFound()
+        {
+            string root = AppContext.BaseDirectory;
+            while (!File.Exists(Path.Combine(root, "QuataRo.slnx"))) root = Path.GetDirectoryName(root);
+            var call = new Regex(@"\b(Partial)?View\(\s*""([^""]+)""\s*[,)]");
+            var missing = new List<string>();
+            int count = 0;
+            using var scope = Services.CreateScope();
+            var engine = scope.ServiceProvider.GetRequiredService<ICompositeViewEngine>();
+            foreach (var file in Directory.EnumerateFiles(Path.Combine(root, "047_QuataRoTariscopeWebAdministratio", "src"), "*.cs", SearchOption.AllDirectories))
+            {
+                string source = File.ReadAllText(file);
+                var controller = Regex.Match(source, @"\bclass\s+(\w+)Controller\b");
+                if (file.Contains("/obj/") || file.Contains("/bin/") || !controller.Success)
+                    continue;
+                var actionContext = new ActionContext(new DefaultHttpContext { RequestServices = scope.ServiceProvider },
+                    new RouteData(new RouteValueDictionary { ["controller"] = controller.Groups[1].Value }), new ActionDescriptor());
+                foreach (Match m in call.Matches(source))
+                {
+                    count++;
+                    string name = m.Groups[2].Value;
+                    bool main = !m.Groups[1].Success;
+                    if (!engine.GetView(null, name, main).Success && !engine.FindView(actionContext, name, main).Success)
+                        missing.Add(controller.Groups[1].Value + ": " + name);
+                }
+            }
+            Assert.True(count > 200, count.ToString());
+            Assert.Empty(missing);
         }
 
         private class Routes : IEndpointRouteBuilder
