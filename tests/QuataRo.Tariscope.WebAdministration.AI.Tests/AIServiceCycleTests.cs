@@ -61,14 +61,6 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Tests
             service.GetType().GetMethod(init, Private).Invoke(service, null);
         }
 
-        private SendEmailReuest Mail()
-        {
-            var call = hub.Received.Wait<SendEmailReuest>("SendEmail", 30000);
-            Assert.NotNull(call);
-            Assert.Equal(ErrorType.InvalidLicense, ((SendEmailResponse)call.Value.Response).Error);
-            return call.Value.Request;
-        }
-
         [Fact]
         public void ForecastingCycle_MailsTheResultAndMovesTheNextRunOnAMonth()
         {
@@ -85,7 +77,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Tests
 
             StartBehindRegistration(service, "InitPrediction");
 
-            var mail = Mail();
+            var mail = hub.Mail(30000);
             Assert.Equal("finance@example.com", mail.Address);
             Assert.Equal("Forecast", mail.Subject);
             Assert.Equal("Abnormal: No abnormal abonents", mail.Body);
@@ -154,7 +146,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Tests
                 await client.GetStream().WriteAsync(BitConverter.GetBytes(4711L));
             }
 
-            var mail = Mail();
+            var mail = hub.Mail(30000);
             Assert.Equal("security@example.com", mail.Address);
             Assert.Equal("Fraud is likely detected: Type - CallWithoutAbonent, Call ID - 4711", mail.Body);
             await service.StopAsync(default);

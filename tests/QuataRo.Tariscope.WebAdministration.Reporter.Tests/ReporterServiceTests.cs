@@ -1,21 +1,13 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Reflection;
 using System.Threading.Tasks;
-using Microsoft.AspNetCore.Builder;
-using Microsoft.AspNetCore.Hosting;
-using Microsoft.AspNetCore.Hosting.Server;
-using Microsoft.AspNetCore.Hosting.Server.Features;
-using Microsoft.AspNetCore.Server.Kestrel.Core;
-using Microsoft.Extensions.DependencyInjection;
 using QuataRo.Tariscope.WebAdministration.Reporting.Engines;
 using QuataRo.Tariscope.WebAdministration.Reporting.Managers;
 using QuataRo.Tariscope.WebAdministration.Reporting.Models;
 using QuataRo.Tariscope.WebAdministration.Server.Reporter;
 using QuataRo.Tariscope.WebAdministration.Server.Services;
-using QuataRo.Tariscope.WebAdministration.Server.Streamer;
 using Xunit;
 
 namespace QuataRo.Tariscope.WebAdministration.Reporter.Tests
@@ -50,18 +42,9 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Tests
         [Fact]
         public async Task GenerateReportEventFromMainServerProducesTheReportFile()
         {
-            var builder = WebApplication.CreateBuilder();
-            builder.WebHost.ConfigureKestrel(k => k.Listen(IPAddress.Loopback, 0, o => o.Protocols = HttpProtocols.Http2));
-            builder.Services.AddGrpc();
-            builder.Services.AddSingleton<MainServer>();
-            await using var app = builder.Build();
-            app.MapGrpcService<Server.Reporter.ReporterService>();
-            app.MapGrpcService<StreamerService>();
-            await app.StartAsync();
-
-            var main = app.Services.GetRequiredService<MainServer>();
-            string address = app.Services.GetRequiredService<IServer>().Features.Get<IServerAddressesFeature>().Addresses.First();
-            typeof(Program).GetProperty(nameof(Program.MainUrl)).SetValue(null, address);
+            await using var hub = await HubHost.StartAsync();
+            var main = hub.MainServer;
+            typeof(Program).GetProperty(nameof(Program.MainUrl)).SetValue(null, hub.Url);
 
             var reporter = new Services.ReporterService();
             var flags = BindingFlags.Instance | BindingFlags.NonPublic;
@@ -88,7 +71,6 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Tests
             Assert.StartsWith("%PDF", File.ReadAllText(data.GetSavePath));
 
             await reporter.StopAsync(default);
-            await app.StopAsync();
         }
 
         [Fact]

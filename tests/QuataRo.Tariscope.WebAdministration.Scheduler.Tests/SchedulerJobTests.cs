@@ -73,19 +73,10 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
             return done.Task.WaitAsync(TimeSpan.FromSeconds(30));
         }
 
-        /// <summary>The mail the service sent to the hub, and the hub's answer.</summary>
-        private SendEmailReuest Mail()
-        {
-            var call = hub.Received.Wait<SendEmailReuest>("SendEmail");
-            Assert.NotNull(call);
-            Assert.Equal(ErrorType.InvalidLicense, ((SendEmailResponse)call.Value.Response).Error);
-            return call.Value.Request;
-        }
-
         /// <summary>Every mail the hub got, in order, once the completion mail is in.</summary>
         private List<SendEmailReuest> Mails()
         {
-            Mail();
+            hub.Mail();
             for (int i = 0; i < 20 && !hub.Received.Calls.Any(x => x.Method == "SendEmail" && ((SendEmailReuest)x.Request).Body.StartsWith("Task ")); i++)
                 System.Threading.Thread.Sleep(100);
             return hub.Received.Calls.Where(x => x.Method == "SendEmail").Select(x => (SendEmailReuest)x.Request).ToList();
@@ -150,7 +141,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
                     names.Add(Path.GetFileName(entry.Name));
             Assert.Contains("calls.csv", names);
             Assert.Contains("IPv4Traffic.csv", names);
-            Assert.Equal("Task 'Archive' completed successfully", Mail().Body);
+            Assert.Equal("Task 'Archive' completed successfully", hub.Mail().Body);
         }
 
         /// <summary>
@@ -162,7 +153,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
         {
             var e = await Run(job, out _);
             Assert.False(e.IsSuccess);
-            string body = Mail().Body;
+            string body = hub.Mail().Body;
             Assert.StartsWith($"Task '{job.Name}' completed unsuccessfully: ", body);
             return body;
         }

@@ -1,18 +1,9 @@
 using System;
 using System.Linq;
-using System.Net;
 using System.Threading;
 using System.Threading.Tasks;
 using Google.Protobuf.WellKnownTypes;
 using Grpc.Net.Client;
-using Microsoft.AspNetCore.Builder;
-using Microsoft.AspNetCore.Hosting;
-using Microsoft.AspNetCore.Hosting.Server;
-using Microsoft.AspNetCore.Hosting.Server.Features;
-using Microsoft.AspNetCore.Server.Kestrel.Core;
-using Microsoft.Extensions.DependencyInjection;
-using QuataRo.Tariscope.WebAdministration.License.Services;
-using QuataRo.Tariscope.WebAdministration.Observer.Managers;
 using QuataRo.Tariscope.WebAdministration.Server.Hub;
 using QuataRo.Tariscope.WebAdministration.Server.Services;
 using QuataRo.Tariscope.WebAdministration.Server.Streamer;
@@ -25,35 +16,20 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Tests
     /// </summary>
     public sealed class ServerFixture : IAsyncLifetime
     {
-        public WebApplication App { get; private set; }
+        private HubHost hub;
         public GrpcChannel Channel { get; private set; }
-        public MainServer MainServer => App.Services.GetRequiredService<MainServer>();
+        public MainServer MainServer => hub.MainServer;
 
         public async Task InitializeAsync()
         {
-            var builder = WebApplication.CreateBuilder();
-            builder.WebHost.ConfigureKestrel(k => k.Listen(IPAddress.Loopback, 0, o => o.Protocols = HttpProtocols.Http2));
-            builder.Services.AddGrpc();
-            builder.Services.AddDistributedMemoryCache();
-            builder.Services.AddSingleton<HardwareIdentityService>();
-            builder.Services.AddSingleton<LicenseService>();
-            builder.Services.AddSingleton<ObserverManager>();
-            builder.Services.AddSingleton<MainServer>();
-
-            App = builder.Build();
-            App.MapGrpcService<HubService>();
-            App.MapGrpcService<StreamerService>();
-            await App.StartAsync();
-
-            string address = App.Services.GetRequiredService<IServer>().Features.Get<IServerAddressesFeature>().Addresses.First();
-            Channel = GrpcChannel.ForAddress(address);
+            hub = await HubHost.StartAsync();
+            Channel = GrpcChannel.ForAddress(hub.Url);
         }
 
         public async Task DisposeAsync()
         {
             Channel.Dispose();
-            await App.StopAsync();
-            await App.DisposeAsync();
+            await hub.DisposeAsync();
         }
     }
 

@@ -83,6 +83,15 @@ public sealed class HubHost : IAsyncDisposable
         return new HubHost(app, url);
     }
 
+    /// <summary>The first mail a service sent to the hub, which with no licence key refuses it.</summary>
+    public SendEmailReuest Mail(int milliseconds = 15000)
+    {
+        var call = Received.Wait<SendEmailReuest>("SendEmail", milliseconds);
+        Xunit.Assert.NotNull(call);
+        Xunit.Assert.Equal(QuataRo.Tariscope.WebAdministration.Server.ErrorType.InvalidLicense, ((SendEmailResponse)call.Value.Response).Error);
+        return call.Value.Request;
+    }
+
     public async ValueTask DisposeAsync()
     {
         await app.StopAsync();
