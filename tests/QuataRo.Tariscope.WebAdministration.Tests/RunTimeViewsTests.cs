@@ -34,48 +34,10 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
     /// </summary>
     public class RunTimeViewsTests
     {
-        private static readonly ServiceProvider Services = BuildServices();
+        private static ServiceProvider Services => WebPages.Services;
 
-        private static ServiceProvider BuildServices()
-        {
-            var services = new ServiceCollection();
-            var environment = new Environment { ContentRootPath = AppContext.BaseDirectory, WebRootPath = AppContext.BaseDirectory };
-            services.AddSingleton<IWebHostEnvironment>(environment);
-            services.AddSingleton(new DiagnosticListener("RunTimeViewsTests"));
-            services.AddSingleton<DiagnosticSource>(x => x.GetRequiredService<DiagnosticListener>());
-            services.AddLogging();
-            services.AddControllersWithViews().AddApplicationPart(typeof(Startup).Assembly);
-            // The server's controller routes, for the URLs the views build.
-            services.AddSingleton<EndpointDataSource>(x =>
-            {
-                var routes = new Routes { ServiceProvider = x };
-                routes.MapControllers();
-                return new CompositeEndpointDataSource(routes.DataSources);
-            });
-            return services.BuildServiceProvider();
-        }
-
-        /// <summary>
-        /// Finds the view at the path as the controllers do (GetView with no executing file), fails
-        /// when it is missing, and renders it as their PartialView does.
-        /// </summary>
-        private static async Task<string> Render(string controller, object routeValues, string path, object model, Action<ViewDataDictionary> viewBag = null)
-        {
-            using var scope = Services.CreateScope();
-            var httpContext = new DefaultHttpContext { RequestServices = scope.ServiceProvider };
-            httpContext.SetEndpoint(new Endpoint(null, null, controller));
-            var routeData = new RouteData(new RouteValueDictionary(routeValues) { ["controller"] = controller });
-            var actionContext = new ActionContext(httpContext, routeData, new ActionDescriptor());
-            var engine = scope.ServiceProvider.GetRequiredService<ICompositeViewEngine>();
-            var found = engine.GetView("", path, false);
-            Assert.True(found.Success, path + " is not found");
-            var viewData = new ViewDataDictionary(scope.ServiceProvider.GetRequiredService<IModelMetadataProvider>(), new ModelStateDictionary()) { Model = model };
-            viewBag?.Invoke(viewData);
-            var tempData = scope.ServiceProvider.GetRequiredService<ITempDataDictionaryFactory>().GetTempData(httpContext);
-            using var writer = new StringWriter();
-            await found.View.RenderAsync(new ViewContext(actionContext, found.View, viewData, tempData, writer, new HtmlHelperOptions()));
-            return writer.ToString();
-        }
+        private static Task<string> Render(string controller, object routeValues, string path, object model, Action<ViewDataDictionary> viewBag = null)
+            => WebPages.Render(controller, path, model, viewBag, routeValues);
 
         [Fact]
         public async Task EveryDashboardWidgetAndItsSettings_HaveAView()
@@ -177,23 +139,6 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             }
             Assert.True(count > 200, count.ToString());
             Assert.Empty(missing);
-        }
-
-        private class Routes : IEndpointRouteBuilder
-        {
-            public IServiceProvider ServiceProvider { get; set; }
-            public ICollection<EndpointDataSource> DataSources { get; } = new List<EndpointDataSource>();
-            public IApplicationBuilder CreateApplicationBuilder() => new ApplicationBuilder(ServiceProvider);
-        }
-
-        private class Environment : IWebHostEnvironment
-        {
-            public string WebRootPath { get; set; }
-            public IFileProvider WebRootFileProvider { get; set; } = new NullFileProvider();
-            public string ApplicationName { get; set; } = typeof(Startup).Assembly.GetName().Name;
-            public IFileProvider ContentRootFileProvider { get; set; } = new NullFileProvider();
-            public string ContentRootPath { get; set; }
-            public string EnvironmentName { get; set; } = "Production";
         }
     }
 }

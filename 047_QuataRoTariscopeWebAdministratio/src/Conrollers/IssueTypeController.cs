@@ -132,8 +132,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 LogHelper.WriteStatus(User, this, "Cannot add new Issue Type (name: " + issueType.Name + ").");
             }
 
-            // The redirect goes to the Issue controller's Settings action, not to this controller.
-            return RedirectToAction("Settings", "Issue");
+            return RedirectToAction("Settings", "IssueType");
         }
 
         #endregion Add IssueType
@@ -182,7 +181,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 LogHelper.WriteStatus(User, this, string.Format("Cannot edit Issue Type (id: {0}).", issueType.ID));
             }
 
-            return RedirectToAction("Settings", "Issue");
+            return RedirectToAction("Settings", "IssueType");
         }
 
         #endregion Edit IssueType

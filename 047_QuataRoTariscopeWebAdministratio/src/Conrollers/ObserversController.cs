@@ -159,6 +159,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         }
 
         [Route("Observers/Edit/{ProfileName}")]
+        [Route("Observers/Setup/{ProfileName}")]
         [HttpGet]
         public IActionResult Edit(string ProfileName)
         {

@@ -104,7 +104,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 if (result.Succeeded)
                 {
                     model.Email.WriteStatus(this, "Sign In.");
-                    return LocalRedirect(Url.IsLocalUrl(ReturnUrl) ? ReturnUrl : "/Home/Index");
+                    return LocalRedirect(Url.IsLocalUrl(ReturnUrl) ? ReturnUrl : "/Home");
                 }
             }
             else

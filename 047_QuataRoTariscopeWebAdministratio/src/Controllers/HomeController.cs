@@ -55,7 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers {
 
             // Si no tiene permisos para ver la página del dashboard, redirigir a Home/News
             if (this.User.IsInRole("admin") || this.User.IsInRole("dashboardowner")) {
-                return this.RedirectToAction("Screen", "Dashboard");
+                return this.RedirectToAction("Index", "Dashboard");
             }
             
             return this.RedirectToAction("News", "Home");

@@ -1,9 +1,31 @@
 // Fills every element that has a data-load attribute with the HTML that its URL returns (through
-// jQuery, so the scripts of the loaded view run).
-document.querySelectorAll("[data-load]").forEach(function (el) {
-    fetch(el.getAttribute("data-load"), { credentials: "same-origin" })
-        .then(function (r) { return r.text(); })
-        .then(function (html) { $(el).html(html); });
+// jQuery, so the scripts of the loaded view run), and then the data-load elements of that HTML.
+function reloadData(root) {
+    $(root || document).find("[data-load]").each(function () {
+        var el = this;
+        if ($(el).parentsUntil(root || document).filter("[data-load]").length) return;
+        fetch(el.getAttribute("data-load"), { credentials: "same-origin" })
+            .then(function (r) { return r.text(); })
+            .then(function (html) { $(el).html(html); reloadData(el); });
+    });
+}
+reloadData();
+
+// A form with the data-ajax attribute is sent in the background; its answer (JSON as text, HTML as
+// HTML) is shown in the form's [data-result] element, or in an <output> after the form, and the
+// page's data-load containers are loaded again.
+$(document).on("submit", "form[data-ajax]", function (e) {
+    e.preventDefault();
+    var form = this, data = new FormData(form), get = (form.getAttribute("method") || "get").toLowerCase() === "get";
+    var url = get ? form.action + (form.action.indexOf("?") < 0 ? "?" : "&") + new URLSearchParams(data) : form.action;
+    fetch(url, { method: get ? "GET" : "POST", body: get ? undefined : data, credentials: "same-origin" })
+        .then(function (r) { return r.text().then(function (text) { return { type: r.headers.get("Content-Type") || "", text: text }; }); })
+        .then(function (answer) {
+            var box = $(form).find("[data-result]").first();
+            if (!box.length) { box = $(form).next("output"); if (!box.length) box = $("<output>").insertAfter(form); }
+            if (answer.type.indexOf("json") >= 0) box.text(JSON.stringify(JSON.parse(answer.text), null, 2)); else box.html(answer.text);
+            reloadData();
+        });
 });
 
 // Settings views (parser configurations, widget settings) save through SendConfiguration: the
