@@ -41,11 +41,12 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             services.AddSingleton<DiagnosticSource>(x => x.GetRequiredService<DiagnosticListener>());
             services.AddLogging();
             services.AddControllersWithViews().AddApplicationPart(typeof(Startup).Assembly);
-            // The server's controller routes, for the URLs the views build.
+            // The server's controller routes (as Startup maps them), for the URLs the views build.
             services.AddSingleton<EndpointDataSource>(x =>
             {
                 var routes = new Routes { ServiceProvider = x };
                 routes.MapControllers();
+                routes.MapControllerRoute(name: "default", pattern: "{controller=Account}/{action=Login}/{id?}");
                 return new CompositeEndpointDataSource(routes.DataSources);
             });
             return services.BuildServiceProvider();
