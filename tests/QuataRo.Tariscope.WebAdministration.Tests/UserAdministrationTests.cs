@@ -2,18 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Security.Claims;
 using System.Threading.Tasks;
-using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
-using Microsoft.AspNetCore.Mvc.Controllers;
-using Microsoft.AspNetCore.Routing;
-using Microsoft.EntityFrameworkCore;
 using Microsoft.Extensions.DependencyInjection;
 using QuataRo.Tariscope.WebAdministration.Controllers;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
-using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using QuataRo.Tariscope.WebAdministration.Models.Account;
 using QuataRo.Tariscope.WebAdministration.Services;
@@ -22,44 +16,28 @@ using Xunit;
 namespace QuataRo.Tariscope.WebAdministration.Tests
 {
     /// <summary>
-    /// The administrators' user administration in AccountController, over Identity in memory
-    /// (the devices and departments of the edit page come from the SQL Server stand-in).
+    /// The administrators' user administration in AccountController, as the server's Startup
+    /// makes it: Identity with the server's password rules, its users kept in the SQL Server
+    /// stand-in (as are the devices and departments of the edit page).
     /// </summary>
     [Collection("SqlServer")]
     public class UserAdministrationTests : IDisposable
     {
-        private readonly ServiceProvider provider;
-        private readonly IServiceScope scope;
+        private readonly WebServer web;
         private readonly UserManager<TariscopeUser> users;
         private readonly AccountController controller;
 
         public UserAdministrationTests(ServerStandIn standIn)
         {
-            var services = new ServiceCollection();
-            services.AddLogging();
-            services.AddControllersWithViews();
-            services.AddDbContext<TariscopeDatabaseContext>(x => x.UseInMemoryDatabase(Guid.NewGuid().ToString()));
-            services.AddIdentity<TariscopeUser, IdentityRole>().AddEntityFrameworkStores<TariscopeDatabaseContext>().AddDefaultTokenProviders();
-            provider = services.BuildServiceProvider();
-            scope = provider.CreateScope();
-            var roles = scope.ServiceProvider.GetRequiredService<RoleManager<IdentityRole>>();
+            web = new WebServer(standIn, "admin");
+            var roles = web.Services.GetRequiredService<RoleManager<IdentityRole>>();
             foreach (var role in new[] { TariscopeDatabaseInitializer.ADMIN_ROLE, TariscopeDatabaseInitializer.SIMPLE_USER_ROLE, TariscopeDatabaseInitializer.DB_USER_ROLE })
-                roles.CreateAsync(new IdentityRole(role)).Wait();
-            users = scope.ServiceProvider.GetRequiredService<UserManager<TariscopeUser>>();
-            controller = new AccountController(scope.ServiceProvider.GetRequiredService<SignInManager<TariscopeUser>>(), users, new AbonentUsersManager(null), new UsersManager())
-            {
-                ControllerContext = new ControllerContext(new ActionContext(
-                    new DefaultHttpContext { RequestServices = scope.ServiceProvider, User = new ClaimsPrincipal(new ClaimsIdentity(new[] { new Claim(ClaimTypes.Name, "admin@example.com") }, "Identity.Application")) },
-                    new RouteData(new RouteValueDictionary { ["controller"] = "Account" }),
-                    new ControllerActionDescriptor()))
-            };
+                if (!roles.RoleExistsAsync(role).Result) roles.CreateAsync(new IdentityRole(role)).Wait();
+            users = web.Services.GetRequiredService<UserManager<TariscopeUser>>();
+            controller = web.Controller<AccountController>("Create");
         }
 
-        public void Dispose()
-        {
-            scope.Dispose();
-            provider.Dispose();
-        }
+        public void Dispose() => web.Dispose();
 
         [Fact]
         public async Task Administrator_CreatesEditsListsExportsAndDeletesAUser()
@@ -68,8 +46,8 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             {
                 Name = "Operator",
                 Mail = "operator@example.com",
-                NewPassword = "Secret-1",
-                NewPasswordCompare = "Secret-1",
+                NewPassword = "secret",
+                NewPasswordCompare = "secret",
                 Role_SimpleUser = true,
                 AllowedDevices = new Dictionary<int, bool> { [3] = true },
                 DenyMenuItems = new Dictionary<string, bool> { ["deny_Sql"] = true }
@@ -77,7 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             Assert.Equal(nameof(AccountController.Users), Assert.IsType<RedirectToActionResult>(created).ActionName);
             var user = await users.FindByEmailAsync("operator@example.com");
-            Assert.True(await users.CheckPasswordAsync(user, "Secret-1"));
+            Assert.True(await users.CheckPasswordAsync(user, "secret"));
             Assert.Equal("{\"deny_Sql\":true}", user.DenyMenuItems);
             Assert.Equal("{}", user.AllowedNodes);
 
@@ -90,9 +68,9 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.IsType<RedirectToActionResult>(await controller.Edit(edit));
             Assert.Equal(new[] { TariscopeDatabaseInitializer.ADMIN_ROLE, TariscopeDatabaseInitializer.DB_USER_ROLE },
                 (await users.GetRolesAsync(user)).OrderBy(x => x));
-            Assert.True(await users.CheckPasswordAsync(user, "Secret-1"));
+            Assert.True(await users.CheckPasswordAsync(user, "secret"));
 
-            var listed = Assert.Single(Assert.IsType<List<UserModel>>(Assert.IsType<PartialViewResult>(await controller.Load()).Model));
+            var listed = Assert.Single(Assert.IsType<List<UserModel>>(Assert.IsType<PartialViewResult>(await controller.Load()).Model), x => x.Mail == "operator@example.com");
             Assert.Equal("operator@example.com", listed.Mail);
             Assert.True(listed.IsAdmin);
 
@@ -104,7 +82,7 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             File.Delete(file);
 
             Assert.IsType<RedirectToActionResult>(await controller.Delete(user.Id));
-            Assert.Empty(users.Users);
+            Assert.Null(await users.FindByEmailAsync("operator@example.com"));
         }
 
         /// <summary>
@@ -122,20 +100,23 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
                 return view;
             }
 
-            await Refused(new EditUserModel { Mail = "a@example.com", NewPassword = "Secret-1", NewPasswordCompare = "Secret-1" });
+            int count = users.Users.ToList().Count;
+            await Refused(new EditUserModel { Mail = "a@example.com", NewPassword = "secret", NewPasswordCompare = "secret" });
             Assert.Contains(Resources.Resource.UserMastHaveRole, controller.ModelState[""].Errors.Select(x => x.ErrorMessage));
-            await Refused(new EditUserModel { Mail = "a@example.com", NewPassword = "Secret-1", NewPasswordCompare = "Secret-1", Role_Admin = true, Role_SimpleUser = true });
+            await Refused(new EditUserModel { Mail = "a@example.com", NewPassword = "secret", NewPasswordCompare = "secret", Role_Admin = true, Role_SimpleUser = true });
             Assert.Contains(Resources.Resource.UserTwoRolesAtSameTime, controller.ModelState[""].Errors.Select(x => x.ErrorMessage));
-            await Refused(new EditUserModel { Mail = "a@example.com", NewPassword = "Secret-1", NewPasswordCompare = "Secret-2", Role_Admin = true });
+            await Refused(new EditUserModel { Mail = "a@example.com", NewPassword = "secret", NewPasswordCompare = "secret2", Role_Admin = true });
             await Refused(new EditUserModel { Mail = "a@example.com", Role_Admin = true });
-            await Refused(new EditUserModel { Mail = "not an address", NewPassword = "Secret-1", NewPasswordCompare = "Secret-1", Role_Admin = true });
-            Assert.Empty(users.Users);
+            await Refused(new EditUserModel { Mail = "not an address", NewPassword = "secret", NewPasswordCompare = "secret", Role_Admin = true });
+            Assert.Equal(count, users.Users.ToList().Count);
 
             controller.ModelState.Clear();
-            await controller.Create(new EditUserModel { Mail = "a@example.com", NewPassword = "Secret-1", NewPasswordCompare = "Secret-1", Role_Admin = true });
+            await controller.Create(new EditUserModel { Mail = "a@example.com", NewPassword = "secret", NewPasswordCompare = "secret", Role_Admin = true });
             var user = await users.FindByEmailAsync("a@example.com");
             Assert.IsType<RedirectToActionResult>(await controller.Edit(new EditUserModel { Id = user.Id, Mail = "b@example.com", Role_Admin = true }));
-            Assert.True(await users.CheckPasswordAsync(await users.FindByEmailAsync("b@example.com"), "Secret-1"));
+            var edited = await users.FindByEmailAsync("b@example.com");
+            Assert.True(await users.CheckPasswordAsync(edited, "secret"));
+            await users.DeleteAsync(edited);
         }
     }
 }

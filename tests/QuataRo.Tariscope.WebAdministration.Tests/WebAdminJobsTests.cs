@@ -87,14 +87,26 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         }
 
         [Fact]
-        public void DirectorySync_Page_AsksForNoImport()
+        public void DirectorySync_ProfilesList_ShowsTheSavedProfilesThatMatchTheSearch()
         {
-            using var web = new WebServer(standIn, "admin");
-            var ad = web.Controller<ADSyncController>();
+            string[] names = { "WebAdminJobs North", "WebAdminJobs South" };
+            Directory.CreateDirectory(Syncronization.SyncronizeConfiguration.ConfigurationFolder);
+            foreach (string name in names)
+                new Syncronization.SyncronizeConfiguration().SaveProfile(name);
+            try
+            {
+                using var web = new WebServer(standIn, "admin");
+                var ad = web.Controller<ADSyncController>("GetProfiles");
 
-            var view = web.View(ad, ad.Index(), "Index");
+                var view = web.Partial(ad, ad.GetProfiles("jobs SOUTH"), "ProfilesTables");
 
-            Assert.Equal(0, view.ViewData["NeedImport"]);
+                Assert.Equal(new[] { "WebAdminJobs South" }, view.Model);
+            }
+            finally
+            {
+                foreach (string name in names)
+                    File.Delete(Syncronization.SyncronizeConfiguration.GetProfilePath(name));
+            }
         }
 
         [Fact]

@@ -1,7 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
+using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
+using Microsoft.Extensions.DependencyInjection;
+using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
@@ -34,15 +37,23 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
                 + "Wrong status code: PaymentRequired\"}", json);
         }
 
+        /// <summary>
+        /// The list is the signed-in user's issues, read (with the active-only choice) by a stored
+        /// procedure the stand-in lacks, so the list stops there.
+        /// </summary>
         [Fact]
-        public void Issues_YourIssues_ShowsActiveOnesFirst()
+        public async Task Issues_List_AsksForTheSignedInUsersIssues()
         {
             using var web = new WebServer(standIn, "admin");
-            var issues = web.Controller<IssueController>("YourIssues");
+            var users = web.Services.GetRequiredService<UserManager<TariscopeUser>>();
+            var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "issues@example.com", Email = "issues@example.com" };
+            Assert.True((await users.CreateAsync(user)).Succeeded);
+            var issues = web.Controller<IssueController>("SearchIssues");
 
-            var view = web.View(issues, issues.YourIssues(), "YourIssues");
+            var e = await Assert.ThrowsAsync<InvalidOperationException>(() => issues.SearchIssues("12"));
 
-            Assert.Equal("checked", view.ViewData["ActiveOnly"]);
+            Assert.Contains("'ab_mc_issueloadforuser'", e.Message);
+            await users.DeleteAsync(user);
         }
 
         [Fact]
