@@ -8,8 +8,6 @@ using System.Threading.Tasks;
 using Newtonsoft.Json;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Reporting.Models;
-using QuataRo.Tariscope.WebAdministration.Scheduler.Events;
-using QuataRo.Tariscope.WebAdministration.Scheduler.Helpers;
 using QuataRo.Tariscope.WebAdministration.Scheduler.Interfaces;
 using QuataRo.Tariscope.WebAdministration.Scheduler.Services;
 using QuataRo.Tariscope.WebAdministration.Server;
@@ -20,8 +18,9 @@ using Xunit;
 namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
 {
     /// <summary>
-    /// Each job as SchedulerService runs a queued one: the factory's task, the service set as its
-    /// main service and the service's own message and completion handlers attached, then Start.
+    /// Each job as SchedulerService runs a queued one once the job is marked processing (the queue
+    /// and the mark are stored procedures, which the stand-in lacks): the service's own StartTask,
+    /// its outcome as the service logs it.
     /// Registration with the hub needs a valid licence, so the service starts behind it: its gRPC
     /// clients point at a local hub (034's services, no licence key) and its connection string at
     /// the SQL Server stand-in. The hub keeps every call it gets, so the mail the service sends
@@ -37,10 +36,15 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
         private HubHost hub;
         private SchedulerService scheduler;
         private readonly System.Collections.Concurrent.ConcurrentQueue<string> messages = new();
+        private readonly Logger.EventAddedHandler log;
+
+        public SchedulerJobTests() => log = (level, text) => messages.Enqueue(text);
 
         public async Task InitializeAsync()
         {
             Directory.CreateDirectory(folder);
+            Logger.Configure(folder, "scheduler", LogLevels.Status);
+            Logger.Instance.EventAdded += log;
             hub = await HubHost.StartAsync();
             typeof(Program).GetProperty(nameof(Program.MainUrl)).SetValue(null, hub.Url);
             scheduler = new SchedulerService { ConnectionString = sql.ConnectionString };
@@ -50,6 +54,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
 
         public async Task DisposeAsync()
         {
+            Logger.Instance.EventAdded -= log;
             scheduler.Dispose();
             await hub.DisposeAsync();
             sql.Dispose();
@@ -57,20 +62,15 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
         }
 
         /// <summary>
-        /// Starts the job's task as TasksToRunTimerElapsed does; completes with its outcome.
+        /// Starts the job through the service; completes with the outcome the service logs.
         /// </summary>
-        private Task<TaskCompletedEventArgs> Run(Job job, out ITariscopeTask task)
+        private async Task<string> Run(Job job)
         {
-            var done = new TaskCompletionSource<TaskCompletedEventArgs>();
-            task = TariscopeTaskFactory.Create(job);
-            task.SetMainService(scheduler);
-            task.OnMessage += (TaskMessageEventHandler)Delegate.CreateDelegate(typeof(TaskMessageEventHandler), scheduler, "TsTaskOnMessage");
-            task.OnCompleted += (TaskCompletedEventHandler)Delegate.CreateDelegate(typeof(TaskCompletedEventHandler), scheduler, "TsTaskOnCompleted");
-            task.OnCompleted += (s, e) => done.TrySetResult(e);
-            task.OnMessage += (s, e) => messages.Enqueue(e.Message);
-            ((List<ITariscopeTask>)typeof(SchedulerService).GetProperty("ActiveTasks", Private).GetValue(scheduler)).Add(task);
-            task.Start();
-            return done.Task.WaitAsync(TimeSpan.FromSeconds(30));
+            typeof(SchedulerService).GetMethod("StartTask", Private).Invoke(scheduler, new object[] { job });
+            for (int i = 0; i < 300; i++, await Task.Delay(100))
+                if (messages.FirstOrDefault(x => x.StartsWith($"Task '{job.Name}' completed")) is string outcome)
+                    return outcome;
+            throw new TimeoutException(job.Name);
         }
 
         /// <summary>Every mail the hub got, in order, once the completion mail is in.</summary>
@@ -97,7 +97,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
                 Tasks = "1|4|10|10|10|10",
             };
 
-            _ = Run(job, out var task);
+            _ = Run(job);
+            var task = Assert.Single((List<ITariscopeTask>)typeof(SchedulerService).GetProperty("ActiveTasks", Private).GetValue(scheduler));
 
             var posted = hub.Received.Wait<ReportRunDataMessage>("PostReport");
             Assert.NotNull(posted);
@@ -131,9 +132,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
                 FilterText = "CallDateTime < '2020-01-01'",
             };
 
-            var e = await Run(job, out _);
-
-            Assert.True(e.IsSuccess, e.Message);
+            Assert.Equal("Task 'Archive' completed successfully", await Run(job));
             string file = Path.Combine(folder, "archive-" + DateTime.Now.Year, "calls.tar");
             var names = new List<string>();
             using (var reader = new TarReader(File.OpenRead(file)))
@@ -151,9 +150,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
         /// </summary>
         private async Task<string> RunToFirstProcedure(Job job)
         {
-            var e = await Run(job, out _);
-            Assert.False(e.IsSuccess);
-            string body = hub.Mail().Body;
+            string body = await Run(job);
+            Assert.Equal(body, hub.Mail().Body);
             Assert.StartsWith($"Task '{job.Name}' completed unsuccessfully: ", body);
             return body;
         }
@@ -164,7 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
             var job = new Job { Action = ActionTypeEnum.Group, Name = "Night group", Tasks = "5,x,9", ChainType = ChainTypeEnum.Dependent };
 
             Assert.EndsWith("Error executing a group of tasks: The stored procedure 'ab_mc_jobdetails' doesn't exist.", await RunToFirstProcedure(job));
-            Assert.Contains("Tasks to run: 5, 9", messages);
+            Assert.Contains("Message from task (Night group): Tasks to run: 5, 9", messages);
         }
 
         [Fact]
@@ -202,9 +200,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
             string output = Path.Combine(folder, "out.txt");
             var job = new Job { Action = ActionTypeEnum.Execute, Name = "Script", FilePath = "/bin", Filename = "sh", FilterText = $"-c \"echo scheduled > '{output}'\"" };
 
-            var e = await Run(job, out _);
-
-            Assert.True(e.IsSuccess, e.Message);
+            Assert.Equal("Task 'Script' completed successfully", await Run(job));
             Assert.Equal("scheduled\n", File.ReadAllText(output));
         }
 
@@ -233,9 +229,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
                 NewsletterText = "Dear {name}, your bill is ready",
             };
 
-            var e = await Run(job, out _);
-
-            Assert.True(e.IsSuccess, e.Message);
+            Assert.Equal("Task 'News' completed successfully", await Run(job));
             var mails = Mails();
             Assert.Equal("Task 'News' completed successfully", mails.Last().Body);
             Assert.Equal(new[] { "ann@example.com|Bill for Ann|Dear Ann, your bill is ready", "bob@example.com|Bill for Bob|Dear Bob, your bill is ready" },

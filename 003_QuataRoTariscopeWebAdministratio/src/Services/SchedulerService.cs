@@ -388,30 +388,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
                             // StartProcessing must succeed before a task is created; when it
                             // returns false the job is skipped this pass.
                             if (Manager.StartProcessing(d.ID))
-                            {
-                                Logger.Info("Start task: " + d.Name);
-
-                                var iTask = Helpers.TariscopeTaskFactory.Create(d);
-                                // The factory can return null; such a job stays marked as
-                                // processing but no task is started.
-                                if (iTask != null)
-                                {
-                                    iTask.SetMainService(this);
-
-                                    iTask.OnMessage += TsTaskOnMessage;
-                                    iTask.OnCompleted += TsTaskOnCompleted;
-
-                                    lock (ActiveTasks)
-                                    {
-                                        ActiveTasks.Add(iTask);
-                                    }
-
-                                    // Started after it is added to ActiveTasks and its handlers
-                                    // are attached, so a fast completion still finds it in the
-                                    // list to remove.
-                                    iTask.Start();
-                                }
-                            }
+                                StartTask(d);
                         }
                     }
                 }
@@ -427,6 +404,32 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
             // database is down on the first pass.
             IsFirstIteration = false;
             this.TasksToRunTimer.Change(TASKS_FETCH_INTERVAL, Timeout.Infinite);
+        }
+
+        private void StartTask(DAL.Job d)
+        {
+            Logger.Info("Start task: " + d.Name);
+
+            var iTask = Helpers.TariscopeTaskFactory.Create(d);
+            // The factory can return null; such a job stays marked as
+            // processing but no task is started.
+            if (iTask != null)
+            {
+                iTask.SetMainService(this);
+
+                iTask.OnMessage += TsTaskOnMessage;
+                iTask.OnCompleted += TsTaskOnCompleted;
+
+                lock (ActiveTasks)
+                {
+                    ActiveTasks.Add(iTask);
+                }
+
+                // Started after it is added to ActiveTasks and its handlers
+                // are attached, so a fast completion still finds it in the
+                // list to remove.
+                iTask.Start();
+            }
         }
 
         private void TasksToStopTimerElapsed(object state)
