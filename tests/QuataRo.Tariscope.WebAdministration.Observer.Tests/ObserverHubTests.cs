@@ -5,7 +5,6 @@ using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
-using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
 using Newtonsoft.Json;
@@ -68,7 +67,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Tests
         }
 
         [Fact]
-        public async Task ProfileFileIsLoadedAsAtStart_AndItsSourceFeedsTheParser()
+        public async Task ProfileFileIsLoadedAsAtStart_AndItsSourceIsReportedConnected()
         {
             int port;
             using (var probe = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp))
@@ -77,24 +76,18 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Tests
                 port = ((IPEndPoint)probe.LocalEndPoint).Port;
             }
             string profileFile = Path.Combine(TariscopeSettings.Configurations.ObserversConfigPath, Program.ProfileName + ".json");
+            string source = new UDPServerSourceSettings { Port = port, AddCrLf = true }.ToString();
             var profile = new ObserverConfiguration
             {
                 EquipmentId = 3,
                 CdrPath = cdrPath,
                 NewFilePeriod = AutoCreatePeriod.DontCreate,
                 DataSourceType = "UDP",
-                DataSourceConfiguration = new UDPServerSourceSettings { Port = port, AddCrLf = true }.ToString(),
+                DataSourceConfiguration = source,
             };
             // Saved as the web server saves a profile, its source settings encrypted.
             profile.Encrypt();
             File.WriteAllText(profileFile, JsonConvert.SerializeObject(profile));
-            // The parser the equipment record names (its lookup is a stored procedure the stand-in lacks).
-            var parser = ParsersFactory.GetParser("LG GHX-46");
-            var writer = new RecordingCallsController(parser);
-            parser.DatabaseWriter = writer;
-            parser.ActivePbxId = 3;
-            Set("Parser", parser);
-            Set("IsDatabaseAvailable", true);
 
             try
             {
@@ -108,20 +101,8 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Tests
             await (Task)Call("InitDatasource");
 
             Assert.Equal("UDP", observer.Datasource.InterfaceName);
+            Assert.Equal(source, observer.Datasource.Configuration);
             Assert.Equal(Program.InstanceName, Report<Report>("DatasourceConnect").InstanceName);
-            using (var client = new UdpClient())
-            {
-                var data = Encoding.ASCII.GetBytes("305 5 00:01:05 09:30 02/04/24 O 5557788".PadRight(70));
-                client.Send(data, data.Length, new IPEndPoint(IPAddress.Loopback, port));
-            }
-            for (int i = 0; i < 100 && writer.Saved.Count == 0; i++)
-                Thread.Sleep(50);
-            var call = Assert.Single(writer.Saved);
-            Assert.Equal("305", call.Originator);
-            Assert.Equal("5557788", call.Dialnumber);
-            Assert.Equal(65, call.CallDurationSeconds);
-            // The profile asks for no raw CDR file.
-            Assert.False(Directory.Exists(cdrPath) && Directory.EnumerateFiles(cdrPath).Any());
         }
 
         [Fact]

@@ -99,7 +99,8 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Controllers
 
         /// <summary>
         /// Maps the script's outcome and the requested action to the status stored once the script
-        /// has run: a failed script leaves the previous status; any other pairing stores unrestricted.
+        /// has run: a successful script stores the status it was queued for, a failed one the status
+        /// before it; an action other than a queued one stores unrestricted.
         /// </summary>
         internal static RestrictStatus StatusAfterScript(MediationActionResult result, RestrictStatus action)
         {
