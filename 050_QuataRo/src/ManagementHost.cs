@@ -96,6 +96,7 @@ namespace QuataRo.FlowCollector
         {
             base.OnLoad(e);
             split.SplitterDistance = 240;
+            toolbar.PerformLayout();
         }
 
         #region IManagementHost
