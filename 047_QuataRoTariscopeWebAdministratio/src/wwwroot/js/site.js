@@ -1,9 +1,11 @@
 // Fills every element that has a data-load attribute with the HTML that its URL returns (through
-// jQuery, so the scripts of the loaded view run), and then the data-load elements of that HTML.
-function reloadData(root) {
-    $(root || document).find("[data-load]").each(function () {
+// jQuery, so the scripts of the loaded view run), and then the data-load elements of that HTML;
+// the containers in "keep" stay as they are.
+function reloadData(root, keep) {
+    keep = keep || $();
+    $(root || document).find("[data-load]").not(keep).each(function () {
         var el = this;
-        if ($(el).parentsUntil(root || document).filter("[data-load]").length) return;
+        if ($(el).parentsUntil(root || document).filter("[data-load]").not(keep).length) return;
         fetch(el.getAttribute("data-load"), { credentials: "same-origin" })
             .then(function (r) { return r.text(); })
             .then(function (html) { $(el).html(html); reloadData(el); });
@@ -13,7 +15,7 @@ reloadData();
 
 // A form with the data-ajax attribute is sent in the background; its answer (JSON as text, HTML as
 // HTML) is shown in the form's [data-result] element, or in an <output> after the form, and the
-// page's data-load containers are loaded again.
+// page's data-load containers are loaded again, but for those that hold the form and its answer.
 $(document).on("submit", "form[data-ajax]", function (e) {
     e.preventDefault();
     var form = this, data = new FormData(form), get = (form.getAttribute("method") || "get").toLowerCase() === "get";
@@ -24,7 +26,7 @@ $(document).on("submit", "form[data-ajax]", function (e) {
             var box = $(form).find("[data-result]").first();
             if (!box.length) { box = $(form).next("output"); if (!box.length) box = $("<output>").insertAfter(form); }
             if (answer.type.indexOf("json") >= 0) box.text(JSON.stringify(JSON.parse(answer.text), null, 2)); else box.html(answer.text);
-            reloadData();
+            reloadData(document, $(form).parents("[data-load]"));
         });
 });
 
