@@ -49,7 +49,13 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         /// </summary>
         public string ReadCookie(HttpRequest Request, HttpResponse Response, string key, string defaultValue)
         {
-            string val = Request.Cookies[string.Format("{0}_{1}", ManagerName, key)];
+            string name = string.Format("{0}_{1}", ManagerName, key);
+            string val = Request.Cookies[name];
+
+            // The request's cookie collection leaves out a cookie whose value is empty (an option
+            // turned off), so that one is found in the header itself.
+            if (val == null && Request.Headers.Cookie.ToString().Split(';').Any(c => c.Trim() == name + "="))
+                val = "";
 
             if (val == null)
             {

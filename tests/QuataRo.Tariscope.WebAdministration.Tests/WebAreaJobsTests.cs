@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
@@ -54,6 +55,22 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             Assert.Contains("'ab_mc_issueloadforuser'", e.Message);
             await users.DeleteAsync(user);
+        }
+
+        [Fact]
+        public void Issues_ActiveOnlyTurnedOff_StaysOffOnTheNextRequest()
+        {
+            using var web = new WebServer(standIn, "admin");
+            web.Controller<IssueController>("SetActive").SetActive(false);
+            string cookie = web.HttpContext.Response.Headers.SetCookie.Select(c => c.Split(';')[0]).Last(c => c.StartsWith("IssueStoreData_ActiveOnly"));
+
+            using var next = new WebServer(standIn, "admin");
+            next.HttpContext.Request.Headers.Cookie = cookie;
+            var issues = next.Controller<IssueController>("YourIssues");
+            var view = next.View(issues, issues.YourIssues(), "YourIssues");
+
+            Assert.Equal("IssueStoreData_ActiveOnly=", cookie);
+            Assert.Equal("", view.ViewData["ActiveOnly"]);
         }
 
         [Fact]
