@@ -97,14 +97,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         private string GetCookie(HttpRequest Request, HttpResponse Response, string key, string defaultValue)
         {
-            string val = Request.Cookies[string.Format("{0}_{1}", ManagerName, key)];
-
-            if (val == null)
-            {
-                val = SetCookie(Response, string.Format("{0}_{1}", ManagerName, key), defaultValue);
-            }
-
-            return val;
+            return ReadCookie(Request, Response, key, defaultValue);
         }
 
         private string SetCookie(HttpResponse Response, string key, string value, DateTimeOffset? expires = null)
