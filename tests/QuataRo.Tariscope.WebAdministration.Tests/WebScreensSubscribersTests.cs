@@ -35,8 +35,12 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         public async Task DamagedDaysAndCategoriesPagesReachTheirActions()
         {
             Assert.Empty(WebPages.Unreached("DamagedDays", new[] { await WebPages.Render("DamagedDays", "~/Views/DamagedDays/Index.cshtml") }, "Index"));
-            var categories = new[] { await WebPages.Render("Categories", "~/Views/Categories/Index.cshtml"), await WebPages.Render("Categories", "~/Views/Categories/CategoriesTreeTable.cshtml", Rows) };
+            var root = new QuataRo.Tariscope.DAL.Category { ID = 1, Name = "Root" };
+            root.Categories.Add(new QuataRo.Tariscope.DAL.Category { ID = 7, Name = "Sub", ParentID = 1 });
+            var categories = new[] { await WebPages.Render("Categories", "~/Views/Categories/Index.cshtml"), await WebPages.Render("Categories", "~/Views/Categories/CategoriesTreeTable.cshtml", new List<QuataRo.Tariscope.DAL.Category> { root }) };
             Assert.Empty(WebPages.Unreached("Categories", categories, "Index"));
+            // The sub-category is listed with its own row's Get and Delete.
+            Assert.Contains("action=\"/Categories/Delete/7\"", categories[1]);
         }
     }
 }

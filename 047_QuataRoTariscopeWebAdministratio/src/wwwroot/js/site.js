@@ -26,7 +26,7 @@ $(document).on("submit", "form[data-ajax]", function (e) {
             var box = $(form).find("[data-result]").first();
             if (!box.length) { box = $(form).next("output"); if (!box.length) box = $("<output>").insertAfter(form); }
             if (answer.type.indexOf("json") >= 0) box.text(JSON.stringify(JSON.parse(answer.text), null, 2)); else box.html(answer.text);
-            reloadData(document, $(form).parents("[data-load]"));
+            reloadData(document, $(form).parents("[data-load]").add(box));
         });
 });
 
