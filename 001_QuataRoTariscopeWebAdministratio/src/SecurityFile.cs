@@ -44,8 +44,12 @@ namespace QuataRo.Tariscope.WebAdministration.SimpleEncryption
         var info = state as State;
         if (!File.Exists(info.FilePath))
         {
-          using (var f = File.Create(info.FilePath))
-            f.Close();
+          try
+          {
+            using (var f = File.Create(info.FilePath))
+              f.Close();
+          }
+          catch { /* Ignored*/ }
         }
 
         try
