@@ -10,9 +10,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
     {
         internal static DateTime? Get(DAL.Job task)
         {
-            // With no stored date the loop starts at DateTime.MinValue, so it steps from year 1;
-            // with small periods that can take a very long time.
-            var nextDate = task.NextDate ?? new DateTime();
+            // With no stored date the loop starts at midnight today, so it steps from today.
+            var nextDate = task.NextDate ?? DateTime.Today;
             switch (task.Period)
             {
                 // ReSharper disable once RedundantCaseLabel
