@@ -200,12 +200,12 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
 
                 if (CurrentTask.CurrentTask.SendMail)
                 {
-                    //Если 1 - формируем один общий для почтового ящика
-                    if (ToRemove.Count() == 1)
+                    //Если 0 - формируем один общий для почтового ящика
+                    if (ids.Contains(0))
                     {
                         // This reads the run data stored under abonent id 0 and sends it to the
-                        // task's single Email address. That happens only when exactly one request
-                        // finished in this tick.
+                        // task's single Email address. That happens only when the request
+                        // includes abonent id 0.
                         await SendDocument(Datas[0]);
                     }
                     else
