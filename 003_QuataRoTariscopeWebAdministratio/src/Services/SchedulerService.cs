@@ -164,11 +164,12 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
                     Body = Body,
                 };
 
-                Content.Attachments.Add(new Hub.MailAttachments()
-                {
-                    Extension = Path.GetExtension(AttachmentFile),
-                    Content = await Google.Protobuf.ByteString.FromStreamAsync(File.OpenRead(AttachmentFile))
-                });
+                using (var AttachmentStream = File.OpenRead(AttachmentFile))
+                    Content.Attachments.Add(new Hub.MailAttachments()
+                    {
+                        Extension = Path.GetExtension(AttachmentFile),
+                        Content = await Google.Protobuf.ByteString.FromStreamAsync(AttachmentStream)
+                    });
 
                 var DmResponse = await HubClient.SendEmailWithAttachmentsAsync(Content);
 
@@ -484,8 +485,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
         }
 
         /// <summary>
-        /// async void handler: the exception rethrown below is not returned to the task; it goes to
-        /// the synchronization context or thread pool.
+        /// async void handler: an exception from the status update is logged below and not returned
+        /// to the task.
         /// </summary>
         private async void TsTaskOnCompleted(object sender, TaskCompletedEventArgs e)
         {
@@ -519,7 +520,6 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
             {
                 Logger.Error("Tasks update status error:");
                 Logger.Exception(ex);
-                throw;
             }
 
             // Successful Execute jobs send no mail; every failure and every other action type
