@@ -101,6 +101,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
             // second completion is raised.
             if (TaskProcess != null)
             {
+                TaskProcess.Exited -= TaskProcessExited;
                 TaskProcess.Kill();
                 TaskProcess = null;
                 OnCompleted?.Invoke(this, new TaskCompletedEventArgs(false, "cancel"));
