@@ -80,7 +80,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
         private async Task SendEmail(IEnumerable<string> Columns, SqlDataReader rs)
         {
             // leggo il campo email...
-            string email = rs.GetString("email");
+            string email = rs.IsDBNull(rs.GetOrdinal("email")) ? null : rs.GetString("email");
 
             // Rows with a blank email are skipped silently, and a send failure is only reported as
             // a message, so the loop continues and the job still completes as successful.
@@ -125,8 +125,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
             {
                 // check for cancellation
                 CancellationToken Token = (CancellationToken)state;
-                // The token is checked only here, so cancelling after the query starts does not
-                // stop the sending loop.
+                // The token is checked here and before each send in the loop.
                 Token.ThrowIfCancellationRequested();
 
                 using (SqlConnection cn = MSSQL.GetNewConnection(MainService.ConnectionString))
@@ -152,6 +151,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
                                 // ciclo x l invio
                                 while (rs.Read())
                                 {
+                                    Token.ThrowIfCancellationRequested();
                                     // Sends are awaited one at a time on the same open reader,
                                     // keeping rows in order.
                                     await SendEmail(cols, rs);
