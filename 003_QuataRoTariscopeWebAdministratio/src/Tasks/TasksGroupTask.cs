@@ -311,11 +311,12 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tasks
         {
             // Must be created before the launch, so a task that completes quickly still finds a
             // handle to signal.
-            EndEvent = new ManualResetEvent(false);
+            var endEvent = new ManualResetEvent(false);
+            EndEvent = endEvent;
             RunInternalJob(item);
 
             var waitHandles = new List<WaitHandle>(){
-                    EndEvent
+                    endEvent
                 };
             // Blocks the group thread with no timeout until the nested task reports completion.
             WaitHandle.WaitAll(waitHandles.ToArray());
