@@ -417,11 +417,11 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
                 if (Settings.Limiting > 0)
                 {
                     // Limits are only reversed for answered calls that were already rated with a
-                    // positive cost. The caller side takes precedence: if FromAbonentID is set,
-                    // the called abonent is never touched.
+                    // positive cost. Except on incoming calls, the caller side takes precedence: if
+                    // FromAbonentID is set, the called abonent is never touched.
                     if (Call.TarifSettingID > 0 && Call.Cost > 0 && Call.RecType != RecordTypeEnum.NotAnswered)
                     {
-                        if (Call.FromAbonentID != null)
+                        if (Call.FromAbonentID != null && Call.Direction != CallDirection.Incoming)
                         {
                             await DataAccessFactory.Instance().RemoveLimitingAsync(Call.PBXID, Call.FromAbonentID.Value, Call.CategoryID, Destinations.Terminator, Call.Cost.GetValueOrDefault(), Call.CallSeconds, Settings.Limiting);
                         }
@@ -868,10 +868,10 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
 
                     // The caller of an incoming call is resolved as an abonent only when a linked
                     // PBX exists. The lookup uses the CLID rather than the trunk originator and is
-                    // still made on this PBX's id.
+                    // made on the linked PBX's id.
                     if (CallData.LinkedPBXID > 0)
                     {
-                        var from = await DataAccessFactory.Instance().GetAbonentAsync(PBX.ID, Destinations.OriginalCLID, Destinations.OriginatorAux, Call.CallDateTime, Call.AuthCode);
+                        var from = await DataAccessFactory.Instance().GetAbonentAsync(CallData.LinkedPBXID.Value, Destinations.OriginalCLID, Destinations.OriginatorAux, Call.CallDateTime, Call.AuthCode);
 
                         result.FromAbonentID = from.ID;
                         result.FromAbonentPlanID = from.PlanID;
@@ -1096,13 +1096,13 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling
 
                     result.Direction = CallDirection.Incoming;
 
-                    if (Destinations.OriginalCLID.StartsWith(PBX.LongDistanceCode + PBX.InternationalCode) ||
-                       (Destinations.OriginalCLID.StartsWith("+") && !Destinations.OriginalCLID.StartsWith("+" + PBX.CountryCode)))
+                    if (Destinations.OriginalCLID != null && (Destinations.OriginalCLID.StartsWith(PBX.LongDistanceCode + PBX.InternationalCode) ||
+                       (Destinations.OriginalCLID.StartsWith("+") && !Destinations.OriginalCLID.StartsWith("+" + PBX.CountryCode))))
                     {
                         result.CallType = EnumCallType.International;
                     }
-                    else if (Destinations.OriginalCLID.StartsWith(PBX.LongDistanceCode) ||
-                       (Destinations.OriginalCLID.StartsWith(PBX.CountryCode) && !Destinations.OriginalCLID.StartsWith(PBX.CountryCode + PBX.CountryCode)))
+                    else if (Destinations.OriginalCLID != null && (Destinations.OriginalCLID.StartsWith(PBX.LongDistanceCode) ||
+                       (Destinations.OriginalCLID.StartsWith(PBX.CountryCode) && !Destinations.OriginalCLID.StartsWith(PBX.CountryCode + PBX.CountryCode))))
                     {
                         result.CallType = EnumCallType.National;
                     }
