@@ -81,7 +81,8 @@ public class BillingEngineTests
         Assert.Equal(10, data.Updated.FromAbonentID);
         Assert.Equal(5, data.Updated.ProviderID);
         Assert.Equal(new[] { "074951234567", "74951234567" }, data.Searched);
-        Assert.Equal((0, 120, 2.40M), data.Booked.Single());
+        // Neither account updates nor accounts are on, so nothing is booked.
+        Assert.Empty(data.Booked);
         Assert.Contains(result.TraceData, x => x.Step == BillingStepsEnum.PrimaryCallRate && x.Result == StepResultsEnum.Found);
     }
 

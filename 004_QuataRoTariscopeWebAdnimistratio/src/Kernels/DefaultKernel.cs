@@ -35,7 +35,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Kernels
             var ServiceName = "Import";
             // For incoming calls the factor comes from the called subscriber, and for every other
             // direction from the calling one.
-            var factor = await DataAccess.GetFactorForServiceAsync(Direction == CallDirection.Incoming ? _FromAbonentID : _ToAbonentID,
+            var factor = await DataAccess.GetFactorForServiceAsync(Direction == CallDirection.Incoming ? _ToAbonentID : _FromAbonentID,
                                                           ServiceName);
             if (factor.HasValue)
             {
@@ -274,9 +274,8 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Kernels
                     var stage = await DataAccess.GetRateStageSettingAsync(Settings.RateSettingsID, AccountHistory.Usage);
                     if (stage.MaxAmount == null)
                     {
-                        // This sets the total, so any cost gathered from earlier stages is
-                        // dropped.
-                        tempCost = Settings.RateValue / 60M * tempCallSeconds;
+                        // This adds the rest to the cost gathered from earlier stages.
+                        tempCost += Settings.RateValue / 60M * tempCallSeconds;
                         break;
                     }
                     else
@@ -320,10 +319,10 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Kernels
 
             //Write Cost
 
-            await DataAccess.AddCostToAccountAsync(AccountHistory.ID, _CallSeconds, Cost);
+            if (this.UpdateAccounts && Settings.UseAccounts)
+                await DataAccess.AddCostToAccountAsync(AccountHistory.ID, _CallSeconds, Cost);
 
-            // The record is written even when accounts are not used. In that case AccountHistory
-            // keeps the ID of a default-constructed record.
+            // The record is written only when accounts are updated and used.
             return new RateResult() { Cost = Cost, TarifValue = Settings.RateValue, RateSettingsID = Settings.RateSettingsID, ProviderID = ProviderID };
         }
 
