@@ -26,18 +26,18 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 
 		#region Procedures
 
-		public Task AddCostToAccountAsync(int AccountHistoryID, int Usage, decimal Cost)
+		public async Task AddCostToAccountAsync(int AccountHistoryID, int Usage, decimal Cost)
 		{
 			using (var cmd = MSSQL.NewCommand(cn, "ab_engine_addcosttoaccount", true))
 			{
 				cmd.Parameters["@id"].Value = AccountHistoryID;
 				cmd.Parameters["@charge"].Value = Cost;
 				cmd.Parameters["@serviceusedamount"].Value = Usage;
-				return cmd.ExecuteNonQueryAsync();
+				await cmd.ExecuteNonQueryAsync();
 			}
 		}
 
-		public Task AddLimitingAsync(int PBXID, int AbonentID, int CategoryID, string Trunk, decimal Cost, int CallSeconds, int LimitingType)
+		public async Task AddLimitingAsync(int PBXID, int AbonentID, int CategoryID, string Trunk, decimal Cost, int CallSeconds, int LimitingType)
 		{
 			using (var cmd = MSSQL.NewCommand(cn, "ab_engine_limiting_add", true))
 			{
@@ -48,7 +48,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 				cmd.Parameters["@cost"].Value = Cost;
 				cmd.Parameters["@durationseconds"].Value = CallSeconds;
 				cmd.Parameters["@updatetype"].Value = LimitingType;
-				return cmd.ExecuteNonQueryAsync();
+				await cmd.ExecuteNonQueryAsync();
 			}
 		}
 
@@ -56,7 +56,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 		/// OriginDate is taken from the local clock of the machine running the engine. No check for
 		/// an existing entry is made before the insert.
 		/// </summary>
-		public Task AddTelephoneToCacheAsync(string Telephone, int ProviderID, int TelephoneID)
+		public async Task AddTelephoneToCacheAsync(string Telephone, int ProviderID, int TelephoneID)
 		{
 			using (var cmd = MSSQL.NewQuery(cn, "INSERT INTO [dbo].[TelephoneCodesCache] (Telephone, CodeID, ProviderID, OriginDate) values(@telephone, @telephoneID, @providerID, @dt)"))
 			{
@@ -64,7 +64,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 				cmd.Parameters.AddWithValue("@telephoneID", TelephoneID);
 				cmd.Parameters.AddWithValue("@providerID", ProviderID);
 				cmd.Parameters.AddWithValue("@dt", DateTime.Now);
-				return cmd.ExecuteNonQueryAsync();
+				await cmd.ExecuteNonQueryAsync();
 			}
 		}
 
@@ -136,7 +136,8 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 			{
 				cmd.Parameters.AddWithValue("@id", AbonentID);
 				cmd.Parameters.AddWithValue("@dt", CallDateTime);
-				return Convert.ToInt32(await cmd.ExecuteScalarAsync());
+				var rz = await cmd.ExecuteScalarAsync();
+				return rz == null || rz is DBNull ? 0 : Convert.ToInt32(rz);
 			}
 		}
 
@@ -471,7 +472,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 		/// <summary>
 		/// The tariff setting ID may be null and is passed as it is.
 		/// </summary>
-		public Task RemoveCostAsync(int AbonentID, DateTime CallDateTime, decimal Cost, int CallSeconds, int? TarifSettingID, string DN, int PBXID)
+		public async Task RemoveCostAsync(int AbonentID, DateTime CallDateTime, decimal Cost, int CallSeconds, int? TarifSettingID, string DN, int PBXID)
 		{
 			using (var cmd = MSSQL.NewCommand(cn, "ab_engine_removecost", true))
 			{
@@ -482,11 +483,11 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 				cmd.Parameters["@tariffsettingid"].Value = TarifSettingID;
 				cmd.Parameters["@dn"].Value = DN;
 				cmd.Parameters["@pbxid"].Value = PBXID;
-				return cmd.ExecuteNonQueryAsync();
+				await cmd.ExecuteNonQueryAsync();
 			}
 		}
 
-		public Task RemoveLimitingAsync(int PBXID, int AbonentID, int CategoryID, string Trunk, decimal Cost, int CallSeconds, int LimitingType)
+		public async Task RemoveLimitingAsync(int PBXID, int AbonentID, int CategoryID, string Trunk, decimal Cost, int CallSeconds, int LimitingType)
 		{
 			using (var cmd = MSSQL.NewCommand(cn, "ab_engine_limiting_remove", true))
 			{
@@ -497,7 +498,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 				cmd.Parameters["@cost"].Value = Cost;
 				cmd.Parameters["@durationseconds"].Value = CallSeconds;
 				cmd.Parameters["@updatedebits"].Value = LimitingType;
-				return cmd.ExecuteNonQueryAsync();
+				await cmd.ExecuteNonQueryAsync();
 			}
 		}
 		#endregion
@@ -523,7 +524,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 		/// back to 1 inside the SQL through ISNULL. Destination IDs come from the DestinationsData
 		/// argument, and the other fields come from UpdatedFields.
 		/// </summary>
-		public Task UpdateCallAsync(UpdatedCallData UpdatedFields, DestinationsData Destinations)
+		public async Task UpdateCallAsync(UpdatedCallData UpdatedFields, DestinationsData Destinations)
 		{
 			using (var cmd = MSSQL.NewQuery(cn,
 					@"UPDATE Calls
@@ -570,7 +571,7 @@ namespace QuataRo.Tariscope.WebAdnimistration.CallBilling.Legacy
 				cmd.Parameters.Add("@provider", SqlDbType.Int); if (UpdatedFields.ProviderID.HasValue) { cmd.Parameters["@provider"].Value = UpdatedFields.ProviderID; } else { cmd.Parameters["@provider"].Value = DBNull.Value; }
 				cmd.Parameters.Add("@provider2", SqlDbType.Int); if (UpdatedFields.ProviderID2.HasValue) { cmd.Parameters["@provider2"].Value = UpdatedFields.ProviderID2; } else { cmd.Parameters["@provider2"].Value = DBNull.Value; }
 				cmd.Parameters.Add("@id", SqlDbType.BigInt); cmd.Parameters["@id"].Value = UpdatedFields.CallID;
-				return cmd.ExecuteNonQueryAsync();
+				await cmd.ExecuteNonQueryAsync();
 			}
 		}
 		#endregion
