@@ -78,8 +78,8 @@ namespace TSWebAdmin.MainApp.Core
                 var converted = new ConcurrentBag<CodeModel>();
                 int percent = 0;
                 var threads = new List<Thread>(TASKS_COUNT * 3 + 2);
-                // With fewer than TASKS_COUNT ids threadSize is 0, so every slice is empty and
-                // nothing is converted although ids.Count is above zero.
+                // With fewer than TASKS_COUNT ids threadSize is 0, so the first slices are empty
+                // and the last worker takes every id.
                 int threadSize = ids.Count / TASKS_COUNT;
                 // Five workers are started (j runs 0..TASKS_COUNT), each taking threadSize ids;
                 // the fifth picks up the remainder left by integer division, e.g. 10 ids give
@@ -110,7 +110,7 @@ namespace TSWebAdmin.MainApp.Core
                         }
                         Processing?.Invoke(new MigrateCodesEngineProcessEventArg(string.Format(Resource.ThreadConverted, (data as List<int>).Count), Resource.ConvertCodes, percent));
                     });
-                    thread.Start(ids.Skip(threadSize * j).Take(threadSize).ToList());
+                    thread.Start(ids.Skip(threadSize * j).Take(j == TASKS_COUNT ? int.MaxValue : threadSize).ToList());
                     threads.Add(thread);
                 }
 
@@ -225,7 +225,7 @@ namespace TSWebAdmin.MainApp.Core
                         }
                         Processing?.Invoke(new MigrateCodesEngineProcessEventArg(string.Format(Resource.ThreadRating, (data as List<CodeModel>).Count), Resource.ApplyRatings, percent));
                     });
-                    thread.Start(converted.Skip(threadSize * j).Take(threadSize).ToList());
+                    thread.Start(converted.Skip(threadSize * j).Take(j == TASKS_COUNT ? int.MaxValue : threadSize).ToList());
                     threads.Add(thread);
                 }
 
