@@ -281,7 +281,10 @@ namespace TSWebAdmin.MainApp
         // The port lists are filled from the config at load so that GetURL and the empty-port
         // check work before any HTTPS setup is done in this session.
         this.HTTPPorts.AddRange(this.tbPort.Text.Split(new[] { MainWindow.PORT_SEPARATOR }, StringSplitOptions.RemoveEmptyEntries));
-        this.HTTPSPorts.AddRange((appSetting.Read<string>("Startup", "Https", "") ?? "").Split(new[] { MainWindow.PORT_SEPARATOR }, StringSplitOptions.RemoveEmptyEntries));
+        if (appSetting.Read<bool>("Startup", "HttpsEnabled", false))
+        {
+          this.HTTPSPorts.AddRange((appSetting.Read<string>("Startup", "Https", "") ?? "").Split(new[] { MainWindow.PORT_SEPARATOR }, StringSplitOptions.RemoveEmptyEntries));
+        }
       }
     }
 

@@ -78,7 +78,7 @@ namespace TSWebAdmin.MainApp.Tests
                 Assert.Equal("db1", window.SQLServerNameTxt.Text);
                 Assert.Equal(user ?? Resource.WindwosUser, window.UserNameTxt.Text);
                 Assert.Equal("8085,8086", window.tbPort.Text);
-                Assert.Equal("https://localhost:8443/Home", Call(window, "GetURL"));
+                Assert.Equal("http://localhost:8085/Home", Call(window, "GetURL"));
             }
         }
 
