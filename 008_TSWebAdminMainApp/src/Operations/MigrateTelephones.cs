@@ -85,8 +85,8 @@ namespace TSWebAdmin.MainApp.Operations
             this.lblLongInter.Text = this.tbLongDistance.Text + this.tbInternationCode.Text + this.tbCountryCode.Text + this.tbRegionCode.Text;
             this.lblInside.Text = this.tbLongDistance.Text + this.tbRegionCode.Text;
 
-            // Long-distance alone enables nothing: the international-only format needs the
-            // international code, and the combined format needs both codes.
+            // Long-distance alone enables the format built from it, and the combined format
+            // needs both codes.
             bool v = !string.IsNullOrWhiteSpace(this.tbLongDistance.Text);
             bool i = !string.IsNullOrWhiteSpace(this.tbInternationCode.Text);
             if (v && i)
@@ -98,7 +98,7 @@ namespace TSWebAdmin.MainApp.Operations
             }
             else
             {
-                if (!v && i)
+                if (v && !i)
                 {
                     this.flpLongInter.Enabled = false;
                     this.flpInternational.Enabled = true;
