@@ -52,7 +52,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
         /// <summary>
         /// Integer division: 8 processors allow 4 concurrent reports, 6 allow 3.
         /// </summary>
-        private readonly int MaxThreadsCount = Environment.ProcessorCount / 2;
+        private readonly int MaxThreadsCount = Math.Max(1, Environment.ProcessorCount / 2);
         private int ActiveThreadsCount { get; set; }
 
         /// <summary>
@@ -297,7 +297,12 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
 
             foreach (var reportId in response.Reports)
             {
-                ThreadPool.QueueUserWorkItem(new WaitCallback(ProcessReport), reportId);
+                ThreadPool.QueueUserWorkItem(new WaitCallback(ReporterThreadMethod), reportId);
+
+                lock (threadLocker)
+                {
+                    ActiveThreadsCount++;
+                }
             }
         }
 
@@ -434,10 +439,32 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
         {
             // Report building runs at lowest priority.
             Thread.CurrentThread.Priority = ThreadPriority.Lowest;
-            ProcessReport(state);
-            lock (threadLocker)
+            try
             {
-                ActiveThreadsCount--;
+                ProcessReport(state);
+            }
+            catch (Exception ex)
+            {
+                Logger.Exception(ex);
+                try
+                {
+                    ReporterClient.UpdateState(new UpdateStateRequest
+                    {
+                        Id = (string)state,
+                        State = ReportStateType.Failed
+                    });
+                }
+                catch (Exception updateEx)
+                {
+                    Logger.Exception(updateEx);
+                }
+            }
+            finally
+            {
+                lock (threadLocker)
+                {
+                    ActiveThreadsCount--;
+                }
             }
         }
 
