@@ -48,7 +48,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
         /// A zero id or pbxid skips that filter. A null id or pbxid is not zero, so the filter is
         /// added and the parameter is bound to 0, which matches no rows unless 0 exists. A
         /// direction other than "in" or "out" returns every direction. Any database error is logged
-        /// and the rows read so far are returned.
+        /// and rethrown.
         /// </summary>
         public List<Calls> GetCallsInfo(int? id, string direction, DateTime? fromdate, DateTime? todate, int? pbxid)
         {
@@ -92,8 +92,8 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
                         {
                             // The casts must match the column types exactly, because an unboxing
                             // cast does not convert. CallDirection is read as byte and CallType as
-                            // short, and any mismatch throws. The loop then stops and only the
-                            // earlier rows are returned.
+                            // short, and any mismatch throws. The error is then logged and
+                            // rethrown.
                             calls.id = (long)reader["ID"];
                             switch ((byte)reader["CallDirection"])
                             {
@@ -165,6 +165,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             catch (Exception ex)
             {
                 Logger.Error("The next error occurred when receiving call information: " + ex);
+                throw;
             }
             return calls_list;
         }
