@@ -1,3 +1,4 @@
+using System;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using Microsoft.Data.SqlClient;
 
@@ -36,7 +37,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
                 using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
                 {
                     // DisconnectDate is fixed at 3000-01-01 as an open end. The appended SELECT
-                    // SCOPE_IDENTITY() result is discarded by ExecuteNonQuery.
+                    // SCOPE_IDENTITY() result gives the ID of this insert.
                     SqlCommand CreateQuery = new SqlCommand("INSERT INTO Abonents (FullName, DepartmentID, AbonentType, ConnectDate, ContractID, ContractDate, AccountId, PersonalCode, Code, TaxCode, BankMFO, BankName, BankAccount, AbonentPlaneID, DisconnectDate, NodeID) VALUES (@fullname, @departmentid, @subscribertype, @connectiondate, @contractnumber, @contractdate, @accountnumber, @personalcode, @edrpou, @taxcode, @bankcode, @bankname, @bankaccount, @rateplanid, '3000-01-01', @nodeid)SELECT SCOPE_IDENTITY()", connection);
                     CreateQuery.Parameters.AddWithValue("@fullname", fullname);
                     CreateQuery.Parameters.AddWithValue("@departmentid", departmentid);
@@ -53,14 +54,12 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
                     CreateQuery.Parameters.AddWithValue("@bankaccount", bankaccount);
                     CreateQuery.Parameters.AddWithValue("@rateplanid", rateplanid);
                     CreateQuery.Parameters.AddWithValue("nodeid", nodeid);
-                    CreateQuery.ExecuteNonQuery();
-                    // Takes the highest ID rather than this insert's identity. With a concurrent
-                    // insert, the plan history below can go to the wrong subscriber.
-                    using (SqlDataReader reader = new SqlCommand("SELECT TOP(1) ID FROM Abonents ORDER BY ID DESC", connection).ExecuteReader())
+                    // Reads this insert's identity from the appended SELECT SCOPE_IDENTITY().
+                    using (SqlDataReader reader = CreateQuery.ExecuteReader())
                     {
                         while (reader.Read())
                         {
-                            Abonent.id = (int)reader["ID"];
+                            Abonent.id = Convert.ToInt32(reader[0]);
                         }
                     }
                     // The plan history starts on the contract date, not the connection date.
