@@ -56,11 +56,11 @@ namespace QuataRo.Tariscope.WebAdministration.Models
         }
 
         /// <summary>
-        /// Takes the string hash code
+        /// Takes the ID hash code
         /// </summary>
         /// <returns>
-        /// String hash code
+        /// ID hash code
         /// </returns>
-        public override int GetHashCode() => string.Format("{0}_{1}_{2}", ID, Name, Description).GetHashCode();
+        public override int GetHashCode() => ID.GetHashCode();
     }
 }
