@@ -288,6 +288,12 @@ public class ParserMsLync : ParserTextStream
             return false;
         }
 
+        // A row with fewer columns than the header is a broken record.
+        if (fields.Count < this._recordHeaders.Count)
+        {
+            return false;
+        }
+
         DateTime dateTime;
         if (!DateTime.TryParse(fields[this._recordHeaders[MsLyncField.SessionIdTime]], CultureInfo.InvariantCulture, DateTimeStyles.None, out dateTime))
         {
