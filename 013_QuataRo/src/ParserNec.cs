@@ -151,7 +151,14 @@ public class ParserNec : ParserBase
                         rows = _internalBuffer.ToString().Replace('\r', ' ').Split('\n');
                         for (var i = 0; i < rows.Length - 1; i++)
                         {
-                            ParseRowSV8100(rows[i]);
+                            try
+                            {
+                                ParseRowSV8100(rows[i]);
+                            }
+                            catch (Exception ex)
+                            {
+                                Logger.Error("An error occured: ", ex);
+                            }
                         }
                         break;
                     }
@@ -171,7 +178,14 @@ public class ParserNec : ParserBase
                             .Replace("\r", "").Replace("\n", "").Split('\u0003');
                         for (var i = 0; i < rows.Length - 1; i++)
                         {
-                            ParseRowExtendedNEAX2400(rows[i]);
+                            try
+                            {
+                                ParseRowExtendedNEAX2400(rows[i]);
+                            }
+                            catch (Exception ex)
+                            {
+                                Logger.Error("An error occured: ", ex);
+                            }
                         }
                         break;
                     }
@@ -201,8 +215,8 @@ public class ParserNec : ParserBase
         CallItem newCall = DatabaseWriter.CreateCall();
 
         // The two-digit year at column 113 is taken as 20xx. When it is blank, the current year is
-        // used.
-        var year = row.Substring(113, 2).IsNullOrWhitespace() ? DateTime.Now.Year : int.Parse(row.Substring(113, 2)) + 2000;
+        // used, or the previous one for a month still ahead.
+        var year = row.Substring(113, 2).IsNullOrWhitespace() ? DateTime.Now.Year - (int.Parse(row.Substring(17, 2)) > DateTime.Now.Month ? 1 : 0) : int.Parse(row.Substring(113, 2)) + 2000;
         var startTime = new DateTime(
             year,
             int.Parse(row.Substring(17, 2)), // Month
@@ -342,7 +356,7 @@ public class ParserNec : ParserBase
                         newCall.ParentCallID = subParentCallId;
                     }
 
-                    newCall.Dialnumber = row.Substring(46, 15).Trim();
+                    newCall.Dialnumber = row.Substring(46, Math.Min(15, row.Length - 46)).Trim();
 
                     if (row.Substring(17, 1) == "/")
                     {
@@ -362,7 +376,7 @@ public class ParserNec : ParserBase
                     break;
 
                 case CallDirection.Incoming:
-                    if (row.Length > 70 && row.Substring(70, 10).Trim() == "NO ANSWER")
+                    if (row.Length > 70 && row.Substring(70, Math.Min(10, row.Length - 70)).Trim() == "NO ANSWER")
                     {
                         newCall.TerminateReason = EnumTerminateReason.NoAnswerUserAlterted;
                         newCall.CallDurationSeconds = 0;
@@ -417,8 +431,8 @@ public class ParserNec : ParserBase
                     }
 
                     newCall.Originator = row.Substring(35, 6).Trim();
-                    newCall.Terminator = row.Substring(46, 15).Trim();
-                    newCall.Dialnumber = row.Substring(46, 15).Trim();
+                    newCall.Terminator = row.Substring(46, Math.Min(15, row.Length - 46)).Trim();
+                    newCall.Dialnumber = row.Substring(46, Math.Min(15, row.Length - 46)).Trim();
                     newCall.CallDurationSeconds = Convert.ToInt16(row.Substring(26, 2)) * 3600 +
                                                   Convert.ToInt16(row.Substring(29, 2)) * 60 +
                                                   Convert.ToInt16(row.Substring(32, 2));
