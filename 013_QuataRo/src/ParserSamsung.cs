@@ -99,8 +99,8 @@ public class ParserSamsung:ParserTextStream{
         }
         call.Dialnumber = shuffleDigits.Replace("#", string.Empty).Replace("*", string.Empty).Trim();
 
-        // Throws if the row is shorter than 87 characters, since IsRowValid only requires 50.
-        string clid = row.Substring(87);
+        // Rows shorter than 87 characters carry no CLID, since IsRowValid only requires 50.
+        string clid = row.Length > 87 ? row.Substring(87) : string.Empty;
         if (clid.Length > 15)
         {
             clid = clid.Substring(0, 15);
