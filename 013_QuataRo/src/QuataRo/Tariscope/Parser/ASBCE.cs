@@ -133,10 +133,10 @@ namespace QuataRo.Tariscope.Parser
             Term = (newCall.Terminator.Contains("G"));
             newCall.DetectCallDirection(Orig, Term);
             // Runs before the time and duration checks, so rows that return early below still have
-            // their raw fields and call saved here.
-            if (_cdrFormat.CrateTable)
+            // their raw fields stored here.
+            if (_cdrFormat.CrateTable && _fieldIndexes != null)
             {
-                SaveCallAndExtendedInfo(newCall, fields);
+                ExecuteSP(fields);
             }
 
             // GetItem returns "" for a missing column or an unparsable time, so such rows stop
