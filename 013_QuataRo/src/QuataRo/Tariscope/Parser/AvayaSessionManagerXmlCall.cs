@@ -199,7 +199,7 @@ namespace QuataRo.Tariscope.Parser
             StringBuilder sb = new StringBuilder();
             for (int i = 0; i < str.Length; i++)
             {
-                if (str[i] != 'P' && str[i] != 'T' && str[i] != 'S')
+                if (str[i] != 'P' && str[i] != 'T')
                 {
                     if (str[i] == 'H')
                     {
@@ -213,8 +213,8 @@ namespace QuataRo.Tariscope.Parser
                         sb.Length = 0;
                         continue;
                     }
-                    // Seconds are only set when a dot follows them; "PT45S" leaves sec at 0.
-                    if (str[i] == '.')
+                    // Seconds are set when a dot or S follows them; any fraction is dropped.
+                    if (str[i] == '.' || str[i] == 'S')
                     {
                         sec = Convert.ToInt32(sb.ToString());
                         break;
