@@ -113,7 +113,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
             // stays null.
             if(cdrRow.Length>=138)
             {
-                fields[13] = cdrRow.Substring(115, 24).Trim();//DNIS
+                fields[13] = cdrRow.Substring(115, Math.Min(24, cdrRow.Length - 115)).Trim();//DNIS
             }
             
             return fields;
@@ -223,7 +223,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
                         // Builds the incoming originator as "L" followed by the attendant
                         // zero-padded to three digits, then the CO number zero-padded to three
                         // digits. Example: attendant "5" and CO "12" give "L005012". A CO of
-                        // length 0 or 3 adds nothing.
+                        // length 0 adds nothing.
                         if (Fields[12].Length==2)
                             newCall.Originator = "L0" + Fields[12];
                         if (Fields[12].Length == 1)
@@ -234,6 +234,8 @@ namespace QuataRo.Tariscope.Parser.Equipment
                             newCall.Originator = newCall.Originator + "0" + Fields[2];
                         if (Fields[2].Length == 1)
                             newCall.Originator = newCall.Originator + "00" + Fields[2];
+                        if (Fields[2].Length == 3)
+                            newCall.Originator = newCall.Originator + Fields[2];
                      
                         newCall.Terminator = Fields[3];//trunk 
                         newCall.CLID = Fields[6];//number 
