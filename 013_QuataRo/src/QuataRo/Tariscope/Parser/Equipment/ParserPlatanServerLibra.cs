@@ -117,7 +117,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
                 case 2: //MT-mTF/CO
                     call.CallDirection = CallDirection.Incoming;
-                    call.Originator = ParserCommon.FormatTrunkLeg(int.Parse(fields[FieldName.CO]));
+                    call.Originator = ParserCommon.FormatTrunkLeg(int.Parse(fields[FieldName.CO].Replace('-', '0')));
                     call.Terminator = fields[FieldName.Ext];
                     call.CLID = fields[FieldName.DialNumber];
                     break;
