@@ -124,14 +124,14 @@ namespace QuataRo.Tariscope.Parser.Equipment
             {
                 newCall.Originator = "G0.0.0.0";
                 newCall.Terminator = GetItem(fields, VoicehostFields.called);
-                newCall.CLID = GetItem(fields, VoicehostFields.called);  
+                newCall.CLID = GetItem(fields, VoicehostFields.calling);  
             }
 
             // Dialnumber is set from the called number for every direction, overwriting the value
             // set in the outgoing branch.
             newCall.Dialnumber = GetItem(fields, VoicehostFields.called);
             var callDate = GetItem(fields, VoicehostFields.callDate);
-            newCall.CallDateTime = DateTime.ParseExact(callDate + " " + GetItem(fields, VoicehostFields.callTime), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.CurrentCulture);
+            newCall.CallDateTime = DateTime.ParseExact(callDate + " " + GetItem(fields, VoicehostFields.callTime), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
             newCall.CallDurationSeconds = (int)TimeSpan.Parse(GetItem(fields, VoicehostFields.duration)).TotalSeconds;
 
             DatabaseWriter.Save(newCall);
