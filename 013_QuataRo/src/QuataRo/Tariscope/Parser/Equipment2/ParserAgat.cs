@@ -79,11 +79,11 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
 				// A single number means only one party was printed; a blank first character marks
 				// it as the caller, otherwise it is the callee.
-				if (char.IsWhiteSpace(row[0]) && splitRow.Length == 1)
+				if (char.IsWhiteSpace(rest[0]) && splitRow.Length == 1)
 				{
 					originator = splitRow[0].SubstringUntil("[");
 				}
-				else if (!char.IsWhiteSpace(row[0]) && splitRow.Length == 1)
+				else if (!char.IsWhiteSpace(rest[0]) && splitRow.Length == 1)
 				{
 					terminator = splitRow[0].SubstringUntil("[");
 				}
