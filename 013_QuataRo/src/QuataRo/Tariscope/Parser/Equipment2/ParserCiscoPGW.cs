@@ -272,8 +272,11 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
             // Ring time runs from the ACM sent time (falling back to the IAM received time) up to
             // the chosen start. For example, ACM at 10:00:02 and answer at 10:00:12 give 10
-            // seconds. If neither stamp is present, the subtraction is from DateTime.MinValue.
-            UpdateRingTime(newCall, startTimepoint, initTimepointAbs);
+            // seconds. If neither stamp is present, ring time is left unset.
+            if (initTimepointAbs != DateTime.MinValue)
+            {
+                UpdateRingTime(newCall, startTimepoint, initTimepointAbs);
+            }
 
             if (answerTimePoint != DateTime.MinValue)
             {
