@@ -62,8 +62,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
         #endregion
 
         /// <summary>
-        /// These dictionaries live as long as the parser instance and are never cleared. A key that
-        /// arrives twice as on-hook makes Add throw.
+        /// These dictionaries live as long as the parser instance. An on-hook entry is removed once
+        /// its hook-flash leg uses it, and a repeated on-hook key replaces the stored call.
         /// </summary>
         private Dictionary<string, CallItem> callsOnHook = new Dictionary<string, CallItem>();
         private Dictionary<string, CallItem> callsConference = new Dictionary<string, CallItem>();
@@ -173,6 +173,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                         // never saved.
                         newCall.CallDurationSeconds += baseCall.CallDurationSeconds;
                         newCall.HoldTimeSeconds = 1;
+                        callsOnHook.Remove(IdentityKey(newCall));
                     }
                 }
                 if (call_analysis_results.Contains("E"))
@@ -184,7 +185,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 {   // detect call which are on hook, suposedly just first incoming call
                     // On-hook calls are only remembered here, not saved. They are written out only
                     // as part of the later "O" leg's duration.
-                    callsOnHook.Add(IdentityKey(newCall), newCall);
+                    callsOnHook[IdentityKey(newCall)] = newCall;
                 }
                 else if (callIsConference && callsConference.ContainsKey(IdentityKey(newCall)))
                 {
