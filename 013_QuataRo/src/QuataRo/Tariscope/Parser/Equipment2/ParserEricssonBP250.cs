@@ -14,6 +14,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
         private const string PBX_EQUPMENT = "Aastra BusinessPhone, Ericsson Business Phone 250, Mitel";
 
         private int _Year;
+        private bool _YearIsCurrent;
 
         /// <summary>
         /// The timestamp is MMDDhhmm, with no year or seconds. Duration is either four digits or
@@ -62,6 +63,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 // result is returned.
                 case "SETYEAR":
                     _Year = Convert.ToInt32(parameters[1]);
+                    _YearIsCurrent = false;
                     break;
             }
             return base.CustomCommand(parameters);
@@ -92,11 +94,12 @@ namespace QuataRo.Tariscope.Parser.Equipment2
         protected override void ParseRow(string row)
         {
             // Records carry no year, so the year set by SETYEAR is used. If none was set, the
-            // current year is used the first time a row is parsed. After that the year stays fixed
-            // even when the calendar year changes.
+            // current year is taken for each record, or the previous year when the record's month
+            // lies after the current month.
             if (_Year == 0)
             {
                 _Year = System.DateTime.Now.Year;
+                _YearIsCurrent = true;
             }
 
             if (System.Text.RegularExpressions.Regex.IsMatch(row, CDR_SimpleRegExp))
@@ -123,7 +126,16 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             var m = System.Text.RegularExpressions.Regex.Match(str, CDR_SimpleRegExp);
             // Seconds are always 0 because the record has minute precision. A date such as 0229 in
             // a non-leap year throws.
-            call.CallDateTime = new System.DateTime(_Year, Convert.ToInt32(m.Groups[1].Value), Convert.ToInt32(m.Groups[2].Value), Convert.ToInt32(m.Groups[3].Value), Convert.ToInt32(m.Groups[4].Value), 0);
+            int year = _Year;
+            int month = Convert.ToInt32(m.Groups[1].Value);
+            if (_YearIsCurrent)
+            {
+                var now = System.DateTime.Now;
+                year = now.Year;
+                if (month > now.Month)
+                    year--;
+            }
+            call.CallDateTime = new System.DateTime(year, month, Convert.ToInt32(m.Groups[2].Value), Convert.ToInt32(m.Groups[3].Value), Convert.ToInt32(m.Groups[4].Value), 0);
             string v = m.Groups[5].Value;
             // Four blank characters in place of the duration mean the call never connected. It is
             // stored as a setup attempt with a length of 0.
