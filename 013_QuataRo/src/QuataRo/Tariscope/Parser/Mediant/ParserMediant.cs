@@ -118,9 +118,10 @@ namespace QuataRo.Tariscope.Parser.Mediant
                 call.CallDurationSeconds = ch.DurationSeconds;
                 // The call is stamped with its release time rather than its setup time.
                 call.CallDateTime = ch.ReleaseTime;
-                // Named ring time but taken as release minus connect; if either time failed to
-                // parse, the span runs from MinValue.
-                call.RingTimeSeconds = (int)(ch.ReleaseTime - ch.ConnectTime).TotalSeconds;
+                // Ring time runs from setup to connect; an unanswered call rings until release.
+                call.RingTimeSeconds = ch.ConnectTime == DateTime.MinValue
+                    ? (int)(ch.ReleaseTime - ch.SetupTime).TotalSeconds
+                    : (int)(ch.ConnectTime - ch.SetupTime).TotalSeconds;
 
                 switch (ch.TrmReason)
                 {
