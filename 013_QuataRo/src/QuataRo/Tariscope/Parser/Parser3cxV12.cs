@@ -116,11 +116,11 @@ namespace QuataRo.Tariscope.Parser
             }
 
             // Dialnumber has not been set from the detail rows yet at this point, so the length
-            // check runs against whatever value CreateCall left in the call.
-            if (_cdrFormat.AuthCodePattern.IsNotEmpty() && fields[17].IsLike(_cdrFormat.AuthCodePattern + "*") && _cdrFormat.AuthCodePattern.Length < _call.Dialnumber.Length)
+            // check runs against the auth code column itself.
+            if (_cdrFormat.AuthCodePattern.IsNotEmpty() && fields[17].IsLike(_cdrFormat.AuthCodePattern + "*") && _cdrFormat.AuthCodePattern.Length < fields[17].Length)
             {
                 _call.AuthCode = fields[17].Substring(0, _cdrFormat.AuthCodePattern.Length);
-                _call.Dialnumber = _call.Dialnumber.Substring(_cdrFormat.AuthCodePattern.Length);
+                _call.Dialnumber = fields[17].Substring(_cdrFormat.AuthCodePattern.Length);
             }
             else
             {
