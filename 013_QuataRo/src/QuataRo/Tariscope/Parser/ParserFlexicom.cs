@@ -80,6 +80,8 @@ namespace QuataRo.Tariscope.Parser
                     // stream that joins partway through a record does not inflate the count.
                     if (_currentRowsPerRecord != 0)
                         _currentRowsPerRecord = _currentRowsPerRecord + 1;
+                    else
+                        return;
                 }
             }
             ParseOneRow(row, false);
@@ -122,18 +124,17 @@ namespace QuataRo.Tariscope.Parser
                 CallItem ci = DatabaseWriter.CreateCall();
                 // The "INT" marker is checked first and overrides the direction flag. "Y" means
                 // the call is incoming, and anything else counts as outgoing. A layout without an
-                // InternalCall entry makes the indexer throw here, so the record is logged and
-                // dropped.
+                // InternalCall entry is never treated as internal.
                 ci.CallDirection =
-                    RecordType[FieldName.InternalCall].GetStringValue(record) == "INT" ? CallDirection.Internal :
+                    RecordType.TryGetValue(FieldName.InternalCall, out FieldInfo fiInternal) && fiInternal.GetStringValue(record) == "INT" ? CallDirection.Internal :
                     RecordType[FieldName.CallDirection].GetStringValue(record) == "Y" ? CallDirection.Incoming :
                     CallDirection.Outgoing;
 
                 DateTime dt = RecordType[FieldName.Date].GetDateTimeValue(record);
                 TimeSpan ts = RecordType[FieldName.Time].GetTimeSpanValue(record);
-                // The "MM/dd" field has no year, so ParseExact fills in the current year. A record
-                // stamped late December but read in early January therefore gets the new year.
-                ci.CallDateTime = dt + ts;
+                // The "MM/dd" field has no year, so ParseExact fills in the current year. A date
+                // still ahead belongs to the previous year.
+                ci.CallDateTime = (dt > DateTime.Today ? dt.AddYears(-1) : dt) + ts;
 
                 // Colons are stripped and the digits are padded to six, then read as hh mm ss. For
                 // example, "1:05:30" becomes "010530", which is 5430 seconds. An hour value of 24
@@ -251,8 +252,8 @@ namespace QuataRo.Tariscope.Parser
             switch (rows.Count)
             {
                 case 1:
-                    // Column 112 must exist, or Substring throws here before any layout is chosen.
-                    string note = rows[0].Substring(112, 1);
+                    // A row too short to reach column 112 has no note.
+                    string note = rows[0].Length > 112 ? rows[0].Substring(112, 1) : "";
                     if (rows[0].Substring(21, 3) == "INT" || note == "N" || note == "I" || note == "L" || note == "P" || note == "U")
                         return RecTypeEleven;
 
