@@ -119,7 +119,13 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
             // saved here rather than waiting for a row that will not come.
             if (_internalBuffer.Length == 0) // не было конца строки (конец файла?)
                 if (currentCall != null)
+                {
                     DatabaseWriter.Save(currentCall);
+                    currentCall = null;
+                    previousRow = null;
+                    previousCall = null;
+                    previousRowFields = null;
+                }
         }
 
         protected override void ParseRow(string row)
@@ -186,7 +192,7 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
             string[] currentRowParts = row.Split(' ', StringSplitOptions.RemoveEmptyEntries);
             // i walks the configured field list and j walks the row tokens. They come apart when
             // an IN token is missing.
-            for (int i = 0, j = 0; i < currentRowParts.Length; i++, j++)
+            for (int i = 0, j = 0; i < Configuration.OnlineParms.Count() && j < currentRowParts.Length; i++, j++)
             {
                 if (Configuration.OnlineParms[i] == CoralFieldType.PLACEHOLDER)
                     continue;
@@ -211,7 +217,7 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
                 string[] elapsedparts = currentRowFields[CoralFieldType.ELAP].Split(':');
                 int longdur = int.Parse(elapsedparts[0]);
                 int shortdur = int.Parse(elapsedparts[1]);
-                var duration = new TimeSpan(longdur / 3600, longdur / 60, longdur % 60, shortdur);
+                var duration = new TimeSpan(0, longdur / 3600, longdur / 60 % 60, longdur % 60, shortdur);
                 call.CallDurationSeconds = (int)Math.Round(duration.TotalSeconds, 0);
             }
             catch (Exception w)
@@ -222,20 +228,19 @@ namespace QuataRo.Tariscope.Parser.Parsers.Coral6000
             // Метод расчета касательства к году совершения звонка.
             try // без try/catch возможно возникновение исключения System.ArgumentOutOfRangeException
             {
-                // The record carries no year. The current year is assumed, and the previous year
-                // is used when the duration is longer than the time elapsed since 1 January.
-                DateTime smdrdate = DateTime.ParseExact(currentRowFields[CoralFieldType.DATE], "MM/dd", CultureInfo.InvariantCulture);
+                // The record carries no year. The latest year in which the date exists and is not
+                // in the future is used.
+                DateTime smdrdate = DateTime.ParseExact(currentRowFields[CoralFieldType.DATE] + "/2000", "MM/dd/yyyy", CultureInfo.InvariantCulture);
                 string[] timeparts = currentRowFields[CoralFieldType.TIME].Split(':');
                 int hours = int.Parse(timeparts[0]);
                 int minutes = int.Parse(timeparts[1]);
                 TimeSpan exacttime = new(hours, minutes, 0);
 
-                var callDate = new DateTime(DateTime.Now.Year, smdrdate.Month, smdrdate.Day, exacttime.Hours, exacttime.Minutes, exacttime.Seconds);
-                var secondsettings = new DateTime(DateTime.Now.Year, 1, 1);
-                TimeSpan difference = callDate.Subtract(secondsettings);
-                double differenceinseconds = difference.TotalSeconds;
+                int year = DateTime.Now.Year;
+                while (smdrdate.Day > DateTime.DaysInMonth(year, smdrdate.Month) || new DateTime(year, smdrdate.Month, smdrdate.Day) > DateTime.Today)
+                    year--;
 
-                call.CallDateTime = new DateTime(call.CallDurationSeconds > differenceinseconds ? DateTime.Now.Year - 1 : DateTime.Now.Year, smdrdate.Month, smdrdate.Day, exacttime.Hours, exacttime.Minutes, exacttime.Seconds);
+                call.CallDateTime = new DateTime(year, smdrdate.Month, smdrdate.Day, exacttime.Hours, exacttime.Minutes, exacttime.Seconds);
             }
             catch (Exception e)
             {
