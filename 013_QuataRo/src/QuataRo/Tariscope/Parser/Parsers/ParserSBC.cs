@@ -22,8 +22,8 @@ namespace QuataRo.Tariscope.Parser.Parsers
         private const string PBX_NAME = "Ribbon Communications";
 
         /// <summary>
-        /// Length of the packet being processed; the outer loop and TruncateBuffer both read it, so
-        /// it must be set before either runs.
+        /// Length of the packet being processed; TruncateBuffer reads it, so
+        /// it must be set before that runs.
         /// </summary>
         private int _recordLength;
 
@@ -111,6 +111,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
             do
             {
                 int packetTypeIdxNum = 0;
+                int consumed = bufferArray.Length;
                 for (int i = 0; i <= bufferArray.Length - 1; i++)
                 {
                     bool callHasBeenParsed = true;
@@ -128,11 +129,10 @@ namespace QuataRo.Tariscope.Parser.Parsers
                         Logger.Debug($"Beginning of the Accounting-Request packet process");
                         //Finding Acct-Session-Id attribute, it is the second attribute in the packet (type 0x28)
                         //We need it to find a PacketType attribute due to it can be at pos 26 or 33. It depends what does the length of the AcctMultiSessionId string
-                        for (int s = i + 1; s <= bufferArray.Length - 1; s++)
+                        for (int s = i + 20; s <= bufferArray.Length - 1; s++)
                         {
-                            // Takes the first byte equal to 40 after the code, not a parsed
-                            // attribute header, so a 40 inside the authenticator could be matched
-                            // first.
+                            // Takes the first byte equal to 40 after the 20-byte header, not a parsed
+                            // attribute header.
                             if (bufferArray[s] == 40)
                             {
                                 packetTypeIdxNum = s;
@@ -156,9 +156,10 @@ namespace QuataRo.Tariscope.Parser.Parsers
                             _recordLength = bufferArray.Length;
                             break;
                         }
-                        // From here _recordLength is the packet length and drives both truncation
-                        // and the outer loop condition.
+                        // From here _recordLength is the packet length and drives truncation;
+                        // consumed marks the end of this packet for the outer loop.
                         _recordLength = attr.PacketLength;
+                        consumed = i + attr.PacketLength;
 
                         //removing the parsed packet from the buffer list
                         TruncateBuffer(_internalBuffer);
@@ -498,14 +499,14 @@ namespace QuataRo.Tariscope.Parser.Parsers
 
                                                 if (attr.NETIngressRemoteAddr != null)
                                                 {
-                                                    if (String.IsNullOrEmpty(attr.NETIngressRemoteAddr))
+                                                    if (!String.IsNullOrEmpty(attr.NETIngressRemoteAddr))
                                                     { call.Originator = "G" + attr.NETIngressRemoteAddr; }
                                                     else
                                                     { call.Originator = "G0.0.0.0"; }
                                                 }
                                                 else
                                                 {
-                                                    if (String.IsNullOrEmpty(attr.NETEgressRemoteAddr))
+                                                    if (!String.IsNullOrEmpty(attr.NETEgressRemoteAddr))
                                                     { call.Originator = "G" + attr.NETEgressRemoteAddr; }
                                                     else
                                                     { call.Originator = "G0.0.0.0"; }
@@ -519,14 +520,14 @@ namespace QuataRo.Tariscope.Parser.Parsers
 
                                                 if (attr.NETIngressRemoteAddr != null)
                                                 {
-                                                    if (String.IsNullOrEmpty(attr.NETIngressRemoteAddr))
+                                                    if (!String.IsNullOrEmpty(attr.NETIngressRemoteAddr))
                                                     { call.Terminator = "G" + attr.NETIngressRemoteAddr; }
                                                     else
                                                     { call.Terminator = "G0.0.0.0"; }
                                                 }
                                                 else
                                                 {
-                                                    if (String.IsNullOrEmpty(attr.NETEgressRemoteAddr))
+                                                    if (!String.IsNullOrEmpty(attr.NETEgressRemoteAddr))
                                                     { call.Terminator = "G" + attr.NETEgressRemoteAddr; }
                                                     else
                                                     { call.Terminator = "G0.0.0.0"; }
@@ -653,7 +654,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
                             }
 
                             // One Stop packet per byte scan; the outer loop repeats while
-                            // _recordLength is less than the array length.
+                            // unread bytes remain.
                             break;
                         }
                         else
@@ -663,8 +664,9 @@ namespace QuataRo.Tariscope.Parser.Parsers
                         }
                     }
                 }
+                ClearBufferArray(consumed);
 
-            } while (bufferArray.Length - _recordLength > 0);
+            } while (bufferArray.Length > 0);
 
         }
 
@@ -674,7 +676,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
         private void ClearBufferArray(int packetLength)
         {
             byte[] arrayAfterRemoving = new byte[bufferArray.Length - packetLength];
-            bufferArray.CopyTo(arrayAfterRemoving, packetLength - 1);
+            Array.Copy(bufferArray, packetLength, arrayAfterRemoving, 0, arrayAfterRemoving.Length);
             Array.Resize(ref bufferArray, arrayAfterRemoving.Length);
             arrayAfterRemoving.CopyTo(bufferArray, 0);
         }
