@@ -224,16 +224,18 @@ namespace QuataRo.Tariscope.WebAdministration.LDAP.Managers
                     var e = GetElementByGUID(this.Credentials, GUID);
                     foreach (DirectoryEntry item in e.Children)
                     {
-                        // With root entries present, this branch appends the parent entry to the
-                        // top level of Entries instead of to Children.
+                        // With root entries present, a child is pre-selected when its Name matches
+                        // one of them.
                         if (RootEntries.Count > 0)
                         {
+                            bool selected = false;
                             foreach (string str in RootEntries)
-                                if (str == elmodel.Name.ToString())
+                                if (str == item.Name.ToString())
                                 {
-                                    Entries.Add(new DirectoryEntryLowModel() { Name = elmodel.Name, GUID = elmodel.GUID.ToString(), Path = elmodel.Path, Selected = true });
+                                    selected = true;
                                     break;
                                 }
+                            elmodel.Children.Add(new DirectoryEntryLowModel() { Name = item.Name, GUID = item.Guid.ToString(), Path = elmodel.Path, Selected = selected });
                         }
                         else
                         {
@@ -286,7 +288,7 @@ namespace QuataRo.Tariscope.WebAdministration.LDAP.Managers
         {
             var rootDC = string.IsNullOrWhiteSpace(cred.RootDC) ? "" : "/" + cred.RootDC;
             // A blank GUID or "undefined" from the client binds to the root itself.
-            var result = new DirectoryEntry("LDAP://" + cred.ServerName + rootDC + (string.IsNullOrWhiteSpace(GUID) || GUID == "undefined" ? "" : "/<GUID=" + GUID + ">"), cred.Login, cred.Password);
+            var result = new DirectoryEntry("LDAP://" + cred.ServerName + rootDC + (string.IsNullOrWhiteSpace(GUID) || GUID == "undefined" ? "" : "/<GUID=" + GUID + ">"), cred.Login, cred.Password, (AuthenticationTypes)cred.AuthType);
             try
             {
                 // The try reads the stored Root, not result, so a bind failure for result is not
