@@ -105,7 +105,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine.DataLoaders
         /// </summary>
         public void Load(int PBXID, DateTime From, DateTime To)
         {
-            // Any failure is logged and swallowed, so Data may be left partly filled with whatever
+            // Any failure is logged and rethrown; Data may be left partly filled with whatever
             // blocks were flushed before the error.
             try
             {
@@ -162,6 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine.DataLoaders
             catch (Exception e)
             {
                 Logger.Exception(e);
+                throw;
             }
         }
         /// <summary>
