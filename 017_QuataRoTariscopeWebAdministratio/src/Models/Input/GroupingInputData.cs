@@ -67,8 +67,8 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine.Models.Input
                 default: PaidOtherCalls += 1; break;
             }
 
-            // The cost is added to PaidOtherCalls whatever the direction.
-            PaidOtherCalls += response.Cost;
+            // The cost is added to PaymentForCalls whatever the direction.
+            PaymentForCalls += response.Cost;
         }
 
         /// <summary>
