@@ -105,12 +105,12 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine.Models.Input
                 if (response.Period < 0)
                 {
                     ServiceCount_Auto = response.Count;
-                    ServiceAmount_Auto = response.Count;
+                    ServiceAmount_Auto = response.Amount;
                 }
                 else
                 {
                     ServiceCount_Other = response.Count;
-                    ServiceCost_Other = response.Count;
+                    ServiceCost_Other = response.ServiceCost;
                     ServiceAmount_Other = response.Amount;
                 }
             }
