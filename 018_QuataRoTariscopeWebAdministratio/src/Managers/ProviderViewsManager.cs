@@ -50,18 +50,24 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
 		{
 			try
 			{
-				File.Delete(BuildViewName(OldName, OwnerType, OwnerName, Group, true));
+				var oldPath = BuildViewName(OldName, OwnerType, OwnerName, Group, true);
+				var json = JsonConvert.SerializeObject(model);
 
 				var path = BuildViewName(NewName, OwnerType, OwnerName, Group, true);
 
 
-				if (File.Exists(path))
+				if (File.Exists(path) && path != oldPath)
 				{
 					path = IndexedFilename(BuildViewName(NewName, OwnerType, OwnerName, Group, false),
 						((ViewTypeModel.ProviderDetalization)).GetFileExtension(false));
 				};
 
-				File.WriteAllText(path, JsonConvert.SerializeObject(model));
+				File.WriteAllText(path, json);
+
+				if (path != oldPath)
+				{
+					File.Delete(oldPath);
+				}
 
 				return true;
 			}
