@@ -138,6 +138,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
             {
                 query += "ID>0";
             }
+            query = "(" + query + ")";
 
             if (EnabledDate)
             {
@@ -413,11 +414,8 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
             string newFullName, oldFullName;
             oldFullName = System.IO.Path.Combine(model.Path, model.Group ?? "", model.OldName) + model.Type.GetFileExtension();
 
-            if (string.IsNullOrWhiteSpace(newPath))
-            {
-                System.IO.File.Delete(oldFullName);
-            }
             newFullName = System.IO.Path.Combine(newPath ?? model.Path, model.Group ?? "", model.Name) + model.Type.GetFileExtension();
+            bool sameFile = string.IsNullOrWhiteSpace(newPath) && newFullName == oldFullName;
 
             switch (model.Type)
             {
@@ -436,12 +434,16 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                             }
                         }
                         fg.Fields.Reorder(new List<string>(model.Fields.Keys));
-                        if (System.IO.File.Exists(newFullName))
+                        if (System.IO.File.Exists(newFullName) && !sameFile)
                         {
                             newFullName = IndexedFilename(System.IO.Path.Combine(model.Path, model.Group ?? "", model.Name), "xml");
                         }
                         fg.Name = System.IO.Path.GetFileNameWithoutExtension(newFullName);
                         TariscopeViewCreator.SaveView(fg.Owner, fg.Name, fg.ToXml(), newFullName);
+                        if (string.IsNullOrWhiteSpace(newPath) && !sameFile)
+                        {
+                            System.IO.File.Delete(oldFullName);
+                        }
 
                         return new ViewModel()
                         {
@@ -467,12 +469,16 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                             }
                         }
                         fg.Fields.Reorder(new List<string>(model.Fields.Keys));
-                        if (System.IO.File.Exists(newFullName))
+                        if (System.IO.File.Exists(newFullName) && !sameFile)
                         {
                             newFullName = IndexedFilename(System.IO.Path.Combine(model.Path, model.Group ?? "", model.Name), "xml");
                         }
                         fg.Name = System.IO.Path.GetFileNameWithoutExtension(newFullName);
                         TariscopeViewCreator.SaveView(fg.Owner, fg.Name, fg.ToXml(), newFullName);
+                        if (string.IsNullOrWhiteSpace(newPath) && !sameFile)
+                        {
+                            System.IO.File.Delete(oldFullName);
+                        }
 
                         return new ViewModel()
                         {
@@ -498,12 +504,16 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                             }
                         }
                         fg.Fields.Reorder(new List<string>(model.Fields.Keys));
-                        if (System.IO.File.Exists(newFullName))
+                        if (System.IO.File.Exists(newFullName) && !sameFile)
                         {
                             newFullName = IndexedFilename(System.IO.Path.Combine(model.Path, model.Group ?? "", model.Name), "xml");
                         }
                         fg.Name = System.IO.Path.GetFileNameWithoutExtension(newFullName);
                         TariscopeViewCreator.SaveView(fg.Owner, fg.Name, fg.ToXml(), newFullName);
+                        if (string.IsNullOrWhiteSpace(newPath) && !sameFile)
+                        {
+                            System.IO.File.Delete(oldFullName);
+                        }
 
                         return new ViewModel()
                         {
@@ -584,6 +594,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                     //загрузить вид и сохранить
                     EditAnyViewModel files = OpenForEdit(model);
                     files.Name = System.IO.Path.GetFileNameWithoutExtension(newFullName);
+                    files.Group = "";
                     SaveEdited(files, System.IO.Path.Combine(TariscopeSettings.SharedViewsPath));
                 }
 
