@@ -160,7 +160,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
                 {
                     if (f.IsSortedBy)
                     {
-                        fieldSorting.Add((isGrouped || filter.Source.Contains('(') ? "" : filter.Source + ".") + f.ShortName + " " + (f.SortDirection == SortDirection.Asc ? "ASC" : "DESC"));
+                        fieldSorting.Add((isGrouped || filter.Source.Contains('(') ? "" : filter.Source.Replace("Calls AS ", string.Empty) + ".") + f.ShortName + " " + (f.SortDirection == SortDirection.Asc ? "ASC" : "DESC"));
                     }
                 }
                 fieldSorting.Reverse();
@@ -170,7 +170,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
             {
                 // "Calls AS " is removed so that an aliased source such as "Calls AS c" yields
                 // "c.ID".
-                OrderBy = "ORDER BY " + (isGrouped || filter.Source.Contains('(') ? "ID" : filter.Source.Replace("Calls AS ", string.Empty) + ".ID") + " ASC";
+                OrderBy = "ORDER BY " + (isGrouped ? filter.Fields.First(x => x.GroupFunction == GroupFunction.Count).FullName : filter.Source.Contains('(') ? "ID" : filter.Source.Replace("Calls AS ", string.Empty) + ".ID") + " ASC";
             }
 
             string pos = start != null ? string.Format("OFFSET {0} ROWS", start.Value) : "";
@@ -265,12 +265,12 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
         }
 
         /// <summary>
-        /// Uses the invariant culture, so "12.5" is read as twelve and a half, while "12,5" fails
-        /// because the comma is read as a thousands separator in the wrong place.
+        /// Uses the invariant culture with a comma taken as the decimal mark, so "12.5" and "12,5"
+        /// are both read as twelve and a half.
         /// </summary>
         private static string DecimalLiteral(string value)
         {
-            return decimal.Parse(value, NumberStyles.Number, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture);
+            return decimal.Parse(value.Replace(',', '.'), NumberStyles.Number, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture);
         }
 
         /// <summary>
