@@ -31,10 +31,9 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Models
 
         public override int GetHashCode()
         {
-            // Unlike Equals, the hash also mixes in ViewType and LastEdited, and Group twice.
-            var hashCode = ((((unchecked(-1874693559 * -1521134295) + EqualityComparer<string>.Default.GetHashCode(Name)) * -1521134295 + EqualityComparer<string>.Default.GetHashCode(Group)) * -1521134295 + EqualityComparer<string>.Default.GetHashCode(OwnerName)) * -1521134295 + ViewType.GetHashCode()) * -1521134295 + OwnerType.GetHashCode();
+            // Like Equals, the hash uses Name, OwnerName, Group and OwnerType; Group is mixed in twice.
+            var hashCode = (((unchecked(-1874693559 * -1521134295) + EqualityComparer<string>.Default.GetHashCode(Name)) * -1521134295 + EqualityComparer<string>.Default.GetHashCode(Group)) * -1521134295 + EqualityComparer<string>.Default.GetHashCode(OwnerName)) * -1521134295 + OwnerType.GetHashCode();
             hashCode = hashCode * -1521134295 + EqualityComparer<string>.Default.GetHashCode(Group);
-            hashCode = hashCode * -1521134295 + EqualityComparer<DateTime?>.Default.GetHashCode(LastEdited);
             return hashCode;
         }
 
