@@ -246,7 +246,7 @@ WriteAttributeValue("", 1292, id, 1292, 3, false);
 #line default
 #line hidden
 #nullable disable
-            WriteLiteral("    </div>\r\n</section>\r\n\r\n<script>\r\n        let type = \'");
+            WriteLiteral("    </div>\r\n</section>\r\n\r\n<script>\r\n    {\r\n        let type = \'");
 #nullable restore
 #line 42 "/Views/Dashboard/Widgets/CurrentTime.cshtml"
                // Each value is written inside quotes and multiplied by 1 so the script gets a
@@ -341,7 +341,7 @@ WriteAttributeValue("", 1292, id, 1292, 3, false);
 #line default
 #line hidden
 #nullable disable
-            WriteLiteral("\').text(str);\r\n            }\r\n        });\r\n</script>");
+            WriteLiteral("\').text(str);\r\n            }\r\n        });\r\n    }\r\n</script>");
         }
         #pragma warning restore 1998
         [global::Microsoft.AspNetCore.Mvc.Razor.Internal.RazorInjectAttribute]
