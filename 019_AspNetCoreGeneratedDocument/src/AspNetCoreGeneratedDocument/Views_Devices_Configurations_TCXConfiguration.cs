@@ -732,7 +732,7 @@ WriteLiteral(@"</a>
                                        // Each rule pairs a switch with a threshold box. The box is
                                        // always rendered and posted, whatever the switch state, so
                                        // the stored threshold is kept even while its rule is off.
-                                       Write(Html.CheckBoxFor(model => model.DropBalanceLessThen, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.DropBalanceLessThen, new { @class = "hidden", id = "DropBalanceLessThen" }));
 
 #line default
 #line hidden
@@ -769,7 +769,7 @@ WriteLiteral(@"
                                         <div class=""form-check"" style=""margin-top: 5px;"">
                                             ");
 #line 323 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                       Write(Html.CheckBoxFor(model => model.DropCostMoreThen, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.DropCostMoreThen, new { @class = "hidden", id = "DropCostMoreThen" }));
 
 #line default
 #line hidden
@@ -804,7 +804,7 @@ WriteLiteral(@"
                                         <div class=""form-check"" style=""margin-top: 5px;"">
                                             ");
 #line 334 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                       Write(Html.CheckBoxFor(model => model.DropDurationMoreThen, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.DropDurationMoreThen, new { @class = "hidden", id = "DropDurationMoreThen" }));
 
 #line default
 #line hidden
@@ -839,7 +839,7 @@ WriteLiteral(@"
                                         <div class=""form-check"" style=""margin-top: 5px;"">
                                             ");
 #line 345 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                       Write(Html.CheckBoxFor(model => model.DropNoAccessCode, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.DropNoAccessCode, new { @class = "hidden", id = "DropNoAccessCode" }));
 
 #line default
 #line hidden
@@ -871,7 +871,7 @@ WriteLiteral(@"
                                         <div class=""form-check"" style=""margin-top: 5px;"">
                                             ");
 #line 356 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                       Write(Html.CheckBoxFor(model => model.DropDirections, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.DropDirections, new { @class = "hidden", id = "DropDirections" }));
 
 #line default
 #line hidden
@@ -915,7 +915,7 @@ WriteLiteral(@"
                                         <div class=""form-check"" style=""margin-top: 5px;"">
                                             ");
 #line 367 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                       Write(Html.CheckBoxFor(model => model.ExportQueryInfo, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.ExportQueryInfo, new { @class = "hidden", id = "ExportQueryInfo" }));
 
 #line default
 #line hidden
@@ -955,7 +955,7 @@ WriteLiteral(@"
                                         <div class=""form-check"" style=""margin-top: 5px;"">
                                             ");
 #line 378 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                       Write(Html.CheckBoxFor(model => model.CorrectTransfresDirations, new { @class = "hidden", id = "settingsCheckbox" }));
+                                       Write(Html.CheckBoxFor(model => model.CorrectTransfresDirations, new { @class = "hidden", id = "CorrectTransfresDirations" }));
 
 #line default
 #line hidden
