@@ -124,6 +124,11 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Management
 							return;
 						}
 					}
+					else
+					{
+						MoveError?.Invoke(this, new MoveEventArg(false, ex.Message));
+						return;
+					}
 				}
 				catch (Exception ex)
 				{
