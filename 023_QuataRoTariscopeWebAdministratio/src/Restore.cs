@@ -141,12 +141,17 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Management
 			catch(Exception ex)
 			{
 				// Error 3101 means the database is in use: the same item is retried after dropping
-				// connections, with no limit. Any other error ends the chain without raising an
-				// event.
+				// connections, with no limit. Any other error ends the chain, closes the connection
+				// and raises RestoreError.
 				if(ex is SqlException && (ex as SqlException).Number == 3101)
 				{
 					KillConnections = true;
 					RestoreDatabase();
+				}
+				else
+				{
+					cn.Close();
+					RestoreError?.Invoke(this, new RestoreEventArg(false, ex.Message));
 				}
 				return;
 			}
