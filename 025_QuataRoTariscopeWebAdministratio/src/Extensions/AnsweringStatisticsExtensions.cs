@@ -134,7 +134,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Extensions
                 // RecType 4 marks unanswered calls. With ZeroDurationIsNotAnswered set,
                 // zero-second calls also count as unanswered, so the answered and unanswered
                 // counts always add up to the total.
-                sb.Append(config.ZeroDurationIsNotAnswered ? " and (RecType<>4 or CallSeconds>0)" : " and RecType<>4");
+                sb.Append(config.ZeroDurationIsNotAnswered ? " and (RecType<>4 and CallSeconds>0)" : " and RecType<>4");
             }
             else
             {
