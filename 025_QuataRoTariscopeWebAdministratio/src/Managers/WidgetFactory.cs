@@ -27,7 +27,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Managers
             // on every call.
             if (CachedWidgets == null || CachedWidgets.Count == 0)
             {
-                CachedWidgets = new();
+                List<WidgetBase> loaded = new();
                 // Only concrete classes whose direct base type is named WidgetBase are picked up;
                 // deeper subclasses and ResourceUsageWidget are skipped. Each must have a public
                 // parameterless constructor or Activator throws.
@@ -37,10 +37,11 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Managers
                 .Select(x => Activator.CreateInstance(x))
                 .Select(x => (WidgetBase)x)
                 .ToList();
-                CachedWidgets.AddRange(widgets);
+                loaded.AddRange(widgets);
                 // Sort relies on WidgetBase's own comparison; a widget type without one makes this
                 // throw.
-                CachedWidgets.Sort();
+                loaded.Sort();
+                CachedWidgets = loaded;
             }
             return CachedWidgets;
         }
