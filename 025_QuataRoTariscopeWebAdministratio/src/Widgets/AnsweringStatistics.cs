@@ -57,12 +57,17 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
             }
 
 
-            if (Answered > 0 && Unanswered > 0)
+            if (Answered + Unanswered > 0)
             {
                 var total = Answered + Unanswered;
 
                 UnansweredPercent = Unanswered * 100 / total;
                 AnsweredPercent = 100 - UnansweredPercent;
+            }
+            else
+            {
+                UnansweredPercent = 0;
+                AnsweredPercent = 0;
             }
             
         }
