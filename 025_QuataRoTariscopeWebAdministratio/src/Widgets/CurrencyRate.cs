@@ -96,7 +96,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
                     if (configuration.DisplayType == 0)
                         Message = configuration.IsInvert ? $"1 {C2} = {exchange.GetRateFrom(intC2).ToString($"F{configuration.Digits}")} {C1}" : $"1 {C1} = {(1 / exchange.GetRateTo(intC2)).ToString($"F{configuration.Digits}")} {C2}";
                     else
-                        Message = configuration.IsInvert ? $"{(1 / exchange.GetRateFrom(intC2)).ToString($"F{configuration.Digits}")} {C2}" : $"{exchange.GetRateTo(intC2).ToString($"F{configuration.Digits}")} {C1}";
+                        Message = configuration.IsInvert ? $"{exchange.GetRateFrom(intC2).ToString($"F{configuration.Digits}")} {C1}" : $"{(1 / exchange.GetRateTo(intC2)).ToString($"F{configuration.Digits}")} {C2}";
                 }
                 else
                 {
