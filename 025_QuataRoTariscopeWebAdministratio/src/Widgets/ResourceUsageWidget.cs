@@ -128,6 +128,8 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
 
         private void UpdateProccessInfo()
         {
+            CPUUsage = 0;
+            RAMUsageMB = 0;
             foreach (var item in Processes)
             {
                 try
