@@ -4,22 +4,27 @@ using System.Net;
 namespace QuataRo.Tariscope.WebAdministration.TCX
 {
     /// <summary>
-    /// Per-device session cookies and base URLs held for the process lifetime. The dictionaries
-    /// have no locking, so concurrent workers share them unsynchronised.
+    /// Per-device session cookies and base URLs held for the process lifetime. Access to the
+    /// dictionaries is serialised by a single lock, so concurrent workers can share them.
     /// </summary>
     public static class ConnectionСollector
     {
+        private static readonly object SyncRoot = new object();
+
         private static Dictionary<int, CookieCollection?> Connections = new Dictionary<int, CookieCollection?>();
 
         private static Dictionary<int, string> BaseURLs = new Dictionary<int, string>();
 
         public static CookieCollection? GetCookie(int DeviceID)
         {
+            lock (SyncRoot)
+            {
             if (Connections.ContainsKey(DeviceID))
             {
                 return Connections[DeviceID];
             }
             return null;
+            }
         }
 
         /// <summary>
@@ -27,6 +32,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
         /// </summary>
         public static void UpdateCookie(int DeviceID, CookieCollection? Cookie)
         {
+            lock (SyncRoot)
+            {
             if (Connections.ContainsKey(DeviceID))
             {
                 Connections[DeviceID] = Cookie;
@@ -34,19 +41,25 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             {
                 Connections.Add(DeviceID, Cookie);
             }
+            }
         }
 
         public static string GetBaseURL(int DeviceID)
         {
+            lock (SyncRoot)
+            {
             if (BaseURLs.ContainsKey(DeviceID))
             {
                 return BaseURLs[DeviceID];
             }
             return string.Empty;
+            }
         }
 
         public static void UpdateBaseURL(int DeviceID, string BaseURL)
         {
+            lock (SyncRoot)
+            {
             if (BaseURLs.ContainsKey(DeviceID))
             {
                 BaseURLs[DeviceID] = BaseURL;
@@ -54,11 +67,15 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             {
                 BaseURLs.Add(DeviceID, BaseURL);
             }
+            }
         }
 
         public static bool HasConnection(int DeviceID)
         {
-            return Connections.ContainsKey(DeviceID);
+            lock (SyncRoot)
+            {
+                return Connections.ContainsKey(DeviceID);
+            }
         }
 
         /// <summary>
@@ -66,7 +83,10 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
         /// </summary>
         public static bool IsConnected(int DeviceID)
         {
-            return Connections.ContainsKey(DeviceID) && Connections[DeviceID]!.Count > 0;
+            lock (SyncRoot)
+            {
+                return Connections.ContainsKey(DeviceID) && Connections[DeviceID]?.Count > 0;
+            }
         }
 
         /// <summary>
@@ -74,6 +94,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
         /// </summary>
         public static void ResetData(int DeviceID)
         {
+            lock (SyncRoot)
+            {
             if (Connections.ContainsKey(DeviceID))
             {
                 Connections.Remove(DeviceID);
@@ -82,6 +104,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             if (BaseURLs.ContainsKey(DeviceID))
             {
                 BaseURLs.Remove(DeviceID);
+            }
             }
         }
     }
