@@ -54,9 +54,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
                         {
                             foreach (var member in Connection.GetQueueMembers(q.Id))
                             {
-                                // Rows are stamped with the previous run's next-update time, not
-                                // the current time; on the first run that is 1900-01-01.
-                                stats.Insert(member.Number._value, q.Number, this.LastUpdate);
+                                // Rows are stamped with the current time.
+                                stats.Insert(member.Number._value, q.Number, DateTime.Now);
                                 count++;
                             }
                         }
