@@ -78,8 +78,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
 
                 foreach (ExtensionModel ext in extensions.list)
                 {
-                    // Matches by extension Number, while AddOrUpdateAbonent and the Try methods
-                    // match by Id.
+                    // Matches by extension Number, as do AddOrUpdateAbonent and the Try methods.
                     int abonentID = abonents.IDForDN(NodeID, ext.Number);
 
                     if (abonentID > 0)
@@ -110,7 +109,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             using SqlConnection cn = Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.GetConnection();
 
             PBX device = PBXs.Instance(cn).Details(DeviceID);
-            int abonentID = Abonents.Instance(cn).IDForDN(device.NodeID, extension.Id);
+            int abonentID = Abonents.Instance(cn).IDForDN(device.NodeID, extension.Number);
 
             if (abonentID > 0)
             {
@@ -190,12 +189,12 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
         public bool TryUpdateAbonent(SqlConnection cn, ExtensionModel? extension)
         {
             // Requires SetIDs to have run first, since NodeID defaults to 0.
-            if (extension!.Id == null)
+            if (extension!.Number == null)
             {
                 return false;
             }
 
-            int id = Abonents.Instance(cn).IDForDN(NodeID, extension!.Id);
+            int id = Abonents.Instance(cn).IDForDN(NodeID, extension!.Number);
 
             return id > 0 && UpdateAbonent(id, cn, extension);
         }
@@ -205,12 +204,12 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
         /// </summary>
         public bool TryAddAbonent(SqlConnection cn, ExtensionModel extension)
         {
-            if (extension!.Id == null)
+            if (extension!.Number == null)
             {
                 return false;
             }
 
-            int id = Abonents.Instance(cn).IDForDN(NodeID, extension!.Id);
+            int id = Abonents.Instance(cn).IDForDN(NodeID, extension!.Number);
 
             return id <= 0 && AddAbonent(cn, extension);
         }
