@@ -37,9 +37,9 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Helpers
                 command.Parameters.AddWithValue("@QueueNumber", (object)QueueNumber ?? string.Empty);
                 command.Parameters.AddWithValue("@DT", DT.ToString("yyyyMMdd HH:mm:ss"));
 
-               // ExecuteScalar on a plain insert returns null, which converts to 0, so this
-               // returns false unless the statement yields a positive first column.
-               return Convert.ToInt32(command.ExecuteScalar()) > 0 ? true : false;
+               // ExecuteNonQuery returns the number of affected rows, so this
+               // returns true when the row was stored.
+               return command.ExecuteNonQuery() > 0 ? true : false;
 
 
             }
