@@ -37,16 +37,21 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Helpers
                         break;
                     }
                     char nch = s2[i + 1];
-                    // Searches from p+1, so '*' always takes at least one character: "ab" does not
-                    // match "*ab", while "xab" does.
-                    int pp = s.IndexOf(nch,p+1);
+                    // Tries every position from p on, so '*' may also take no characters: "ab"
+                    // matches "*ab", as does "xab".
+                    for (int k = p; k < s.Length; k++)
+                    {
+                        if (s.Substring(k).IsLike(s2.Substring(i + 1)))
+                            return true;
+                    }
+                    int pp = s.IndexOf(nch,p);
                     if (pp < 0)
                     {
                         good = false;
                         break;
                     }
-                    // The jump lands on the first occurrence of the next pattern character, with
-                    // no backtracking to later ones.
+                    // Every later position was already tried above, so going on from here ends
+                    // without a match.
                     p = pp;
                 }
                 else
