@@ -56,10 +56,9 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          // Reloads the stored cookie every time, so a session saved by another instance for the
          // same device is reused.
          cookieCollection = ConnectionСollector.GetCookie(DeviceID);
-         if (cookieCollection == null)
+         if (cookieCollection == null || cookieCollection.Count == 0)
          {
-            // Only when nothing is stored; an empty but non-null collection is not refreshed here
-            // and makes Login return false.
+            // When nothing is stored or the stored collection is empty.
             UpdateCookie();
          }
 
@@ -134,6 +133,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
                   extensions.list.Add(new ExtensionModel()
                   {
                      Id = phone.ExtensionNumber,
+                     Number = phone.ExtensionNumber,
                      FirstName = phone.Name
                   });
                }
@@ -163,6 +163,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
                return new ExtensionModel
                {
                   Id = Extension,
+                  Number = Extension,
                   FirstName = res.ActiveObject.FirstName._value,
                   LastName = res.ActiveObject.LastName._value,
                   Email = res.ActiveObject.Email._value
@@ -175,6 +176,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
                return new ExtensionModel
                {
                   Id = phone.ExtensionNumber,
+                  Number = phone.ExtensionNumber,
                   FirstName = phone.Name
                };
             }
