@@ -48,6 +48,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             int UpdatedCalls = 0;
 
             tariscopeCallsManager = new TariscopeCallsManager(DeviceID, LastCallID);
+            var NextLastCallID = tariscopeCallsManager.GetLastID();
             var TransferedCalls = tariscopeCallsManager.GetTransferedCallsToday();
             using (SqlConnection sql = TariscopeSettings.Connection.GetConnection())
             {
@@ -101,8 +102,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
                   }
                }
             }
-            // Read after processing so the next run skips calls already seen.
-            LastCallID = tariscopeCallsManager.GetLastID();
+            // Read before the transfer query so calls added during this run are seen by the next run.
+            LastCallID = NextLastCallID;
             return UpdatedCalls;
          }));
       }
