@@ -5,6 +5,7 @@ using QuataRo.Tariscope.WebAdministration.Reporting.Models;
 using System;
 using System.Data;
 using System.Globalization;
+using System.Text.RegularExpressions;
 
 namespace QuataRo.Tariscope.WebAdministration.Reporting.Managers
 {
@@ -47,7 +48,11 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Managers
                     {
                         value = FormatQueryValue(param, value);
                     }
-                    query = query.Replace(bindToToken, value);
+                    else
+                    {
+                        value = "NULL";
+                    }
+                    query = Regex.Replace(query, Regex.Escape(bindToToken) + @"(?!\w)", m => value);
                 }
             }
 
@@ -96,7 +101,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Managers
                                 cmd.Parameters.AddWithValue(item.Key, Convert.ToDateTime(valueParam));
                                 break;
                             case ParameterDataType.Float:
-                                cmd.Parameters.AddWithValue(item.Key, Convert.ToInt64(valueParam));
+                                cmd.Parameters.AddWithValue(item.Key, Convert.ToDouble(valueParam, CultureInfo.InvariantCulture));
                                 break;
                             case ParameterDataType.Boolean:
                                 cmd.Parameters.AddWithValue(item.Key, Convert.ToBoolean(valueParam));
