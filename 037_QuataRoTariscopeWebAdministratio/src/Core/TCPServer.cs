@@ -1,5 +1,6 @@
 using QuataRo.Tariscope.WebAdministration.AI.Events;
 using System;
+using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
@@ -46,7 +47,15 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Core
 
                         // A short read leaves the remaining bytes zero; the id is decoded in
                         // machine byte order.
-                        await stream.ReadAsync(bytes, 0, bytes.Length);
+                        try
+                        {
+                            await stream.ReadAsync(bytes, 0, bytes.Length);
+                        }
+                        catch (IOException)
+                        {
+                            // A dropped or reset connection ends only this call.
+                            return;
+                        }
                         var Id = BitConverter.ToInt64(bytes, 0);
                         // Zero or negative ids are dropped without raising the event.
                         if (Id > 0)
