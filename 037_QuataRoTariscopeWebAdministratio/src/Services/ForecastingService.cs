@@ -239,9 +239,8 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
 
         /// <summary>
         /// Timer callback that reschedules itself every 30 minutes. It stops the timer first so
-        /// that a slow run cannot overlap the next tick. Because it is async void, an exception
-        /// thrown outside the try blocks (for example from SendEmailAsync or Save) ends the
-        /// callback before the timer is rearmed, and no further runs occur.
+        /// that a slow run cannot overlap the next tick. An exception from SendEmailAsync or Save
+        /// is logged, and the timer is still rearmed.
         /// </summary>
         private async void TimerElapsed(object state)
         {
@@ -303,6 +302,8 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                 // 30-minute tick until it succeeds.
                 if (IsOk)
                 {
+                    try
+                    {
                     // Mail is sent when SendEmail is on, and SendEmailOnlyIfExists then demands at
                     // least one abnormal subscriber. With SendEmailOnlyIfExists off, a report goes
                     // out even when the count is zero.
@@ -324,6 +325,11 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                     ConfigurationLoader.Save(TariscopeSettings.Configurations.PredictionConfigPath, Settings);
 
                     Logger.Status("Configuration updated.");
+                    }
+                    catch (Exception ex)
+                    {
+                        Logger.Exception(ex);
+                    }
                 }
             }
             
