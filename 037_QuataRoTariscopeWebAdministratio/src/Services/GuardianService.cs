@@ -336,6 +336,8 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
         {
             ThreadPool.QueueUserWorkItem(o =>
             {
+              try
+              {
                 // The flag is set on the worker thread. Calls that arrive while it is set are
                 // pushed to IDsInQueue rather than checked against half-built data.
                 IsInMaintenance = true;
@@ -370,6 +372,14 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                 // After the rebuild, the timer restarts after one second so calls queued during
                 // maintenance are drained.
                 MaintenanceTimer.Change(ImmediatelyScanTimeout, Timeout.Infinite);
+              }
+              catch (Exception ex)
+              {
+                Logger.Error("The maintenance process failed");
+                Logger.Exception(ex);
+                IsInMaintenance = false;
+                MaintenanceTimer.Change(MaintainingTimerTimeout, Timeout.Infinite);
+              }
             });
         }
 
@@ -492,13 +502,21 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             if (Settings.SendEmail)
             {
                 Logger.Status("Send an email with information about fraud");
-                await HubClient.SendEmailAsync(new SendEmailReuest
+                try
                 {
-                    Address = Settings.EmailAdresses,
-                    Subject = Settings.EmailSubject,
-                    Body = Settings.EmailBody.Replace("{body}", Message),
-                    IncludeDefault = false
-                });
+                    await HubClient.SendEmailAsync(new SendEmailReuest
+                    {
+                        Address = Settings.EmailAdresses,
+                        Subject = Settings.EmailSubject,
+                        Body = Settings.EmailBody.Replace("{body}", Message),
+                        IncludeDefault = false
+                    });
+                }
+                catch (Exception ex)
+                {
+                    Logger.Error("Unable to send an email with information about fraud");
+                    Logger.Exception(ex);
+                }
             }
         }
 
@@ -516,13 +534,21 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             if (Settings.SendEmail)
             {
                 Logger.Status("Send an email with information about fraud");
-                await HubClient.SendEmailAsync(new SendEmailReuest
+                try
                 {
-                    Address = Settings.EmailAdresses,
-                    Subject = Settings.EmailSubject,
-                    Body = Settings.EmailBody.Replace("{body}", Message),
-                    IncludeDefault = false
-                });
+                    await HubClient.SendEmailAsync(new SendEmailReuest
+                    {
+                        Address = Settings.EmailAdresses,
+                        Subject = Settings.EmailSubject,
+                        Body = Settings.EmailBody.Replace("{body}", Message),
+                        IncludeDefault = false
+                    });
+                }
+                catch (Exception ex)
+                {
+                    Logger.Error("Unable to send an email with information about fraud");
+                    Logger.Exception(ex);
+                }
             }
         }
 
