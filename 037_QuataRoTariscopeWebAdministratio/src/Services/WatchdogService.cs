@@ -234,19 +234,33 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             // One-shot: WatchdogAction re-arms the timer with the computed interval, so runs never
             // overlap.
             Timer.Change(Timeout.Infinite, Timeout.Infinite);
-            using var cn = MSSQL.GetConnection(Settings.DatabaseConnectionString);
-            
-            var controller = Engine.DAL.Watchdog.Instance(cn);
-
-            // Retrains when the config file is newer than the stored config date, or when the last
-            // training is over a day old and it is outside work time.
-            if (controller.GetConfigDate() < System.IO.File.GetLastWriteTime(TariscopeSettings.Configurations.WatchdogConfigPath) ||
-                 (controller.GetLastDate() < DateTime.Now.AddDays(-1.0) && !Settings.IsWorkTimeNow()))
+            try
             {
-                UpdateModels(controller);
-                controller.SetConfigDate(System.IO.File.GetLastWriteTime(TariscopeSettings.Configurations.WatchdogConfigPath));
+                using var cn = MSSQL.GetConnection(Settings.DatabaseConnectionString);
+
+                var controller = Engine.DAL.Watchdog.Instance(cn);
+
+                // Retrains when the config file is newer than the stored config date, or when the last
+                // training is over a day old and it is outside work time.
+                if (controller.GetConfigDate() < System.IO.File.GetLastWriteTime(TariscopeSettings.Configurations.WatchdogConfigPath) ||
+                     (controller.GetLastDate() < DateTime.Now.AddDays(-1.0) && !Settings.IsWorkTimeNow()))
+                {
+                    var configDate = System.IO.File.GetLastWriteTime(TariscopeSettings.Configurations.WatchdogConfigPath);
+                    var settings = ConfigurationLoader.Load<SilenceCycleProfile>(TariscopeSettings.Configurations.WatchdogConfigPath);
+                    settings.DatabaseConnectionString = ConnectionString;
+                    Settings = settings;
+                    SecondsDelta = Settings.DivisionType.ToSeconds();
+
+                    UpdateModels(controller);
+                    controller.SetConfigDate(configDate);
+                }
+                await WatchdogAction(controller);
             }
-            await WatchdogAction(controller);
+            catch (Exception e)
+            {
+                Logger.Exception(e);
+                Timer.Change(Settings.ActionIntervalSec * 1000, Timeout.Infinite);
+            }
         }
         /// <summary>
         /// Returns the exchanges known to the database minus those disabled in settings.
@@ -378,7 +392,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                     }
                     // The shortest predicted gap among exchanges drives the next run, so the
                     // busiest exchange is checked often enough.
-                    interval = intervals.Min();
+                    interval = intervals.Count > 0 ? intervals.Min() : Settings.ActionIntervalSec;
                 }
                 else
                 {
