@@ -139,8 +139,10 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             List<Category> wt = new();
             var cs = Categories.Instance(cn);
 
+            using var NULLCn = TariscopeSettings.Connection.GetConnection();
+
             // Import categories from networks
-            using (SqlCommand cm = MSSQL.NewQuery(cn, String.Format(GET_CATEGORIES_FROM_NETWORKS_QUERY, CallProviderID)))
+            using (SqlCommand cm = MSSQL.NewQuery(NULLCn, String.Format(GET_CATEGORIES_FROM_NETWORKS_QUERY, CallProviderID)))
             using (SqlDataReader rs = cm.ExecuteReader())
             {
                 while (rs.Read())
@@ -158,7 +160,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             }
 
             // Import categories from codes
-            using (SqlCommand cm = MSSQL.NewQuery(cn, String.Format(GET_CATEGORIES_FROM_CODES_QUERY, CallProviderID)))
+            using (SqlCommand cm = MSSQL.NewQuery(NULLCn, String.Format(GET_CATEGORIES_FROM_CODES_QUERY, CallProviderID)))
             using (SqlDataReader rs = cm.ExecuteReader())
             {
                 while (rs.Read())
