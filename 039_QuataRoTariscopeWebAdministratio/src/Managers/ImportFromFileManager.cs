@@ -135,6 +135,8 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
         /// </summary>
         private void Work(object data)
         {
+            try
+            {
             if (data is ContainerModel _data)
             {
                 using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
@@ -169,6 +171,11 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
 
                     this.Completed?.Invoke(new ImportFromFileCompleteEventArgs(Resource.Completed, true, _totalImported));
                 }
+            }
+            }
+            catch (Exception ex)
+            {
+                this.Completed?.Invoke(new ImportFromFileCompleteEventArgs(ex.Message, false, 0));
             }
         }
 
