@@ -481,6 +481,8 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                 // filled it before threads start.
                 Thread thread = new Thread(new ParameterizedThreadStart((obj) =>
                 {
+                    try
+                    {
                     using (SqlConnection cn = TariscopeSettings.Connection.GetConnection())
                     {
                         QuataRo.Tariscope.DAL.TelephoneCodes controler = QuataRo.Tariscope.DAL.TelephoneCodes.Instance(cn);
@@ -499,10 +501,16 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                             }
 
                             // A missing tariff or category GUID throws KeyNotFoundException inside
-                            // the thread, which is not caught there and ends the process rather
-                            // than being logged by the caller.
+                            // the thread, which ends this group's import and is logged by the
+                            // thread itself.
                             controler.SaveTarif(found.ID, CallProviderID, IDsBuffer[model.TarifLink], IDsBuffer[model.CategoryLink], model.CallType, false);
                         }
+                    }
+                    }
+                    catch (Exception e)
+                    {
+                        Logger.Status("Import codes and rates error.");
+                        Logger.Exception(e);
                     }
                 }));
 
