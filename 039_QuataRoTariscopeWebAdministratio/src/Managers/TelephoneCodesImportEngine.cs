@@ -40,7 +40,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
 
         /// <summary>
         /// Resets the counters and starts the worker thread, returning at once. The worker copies
-        /// the caller's UI culture, so resource strings and culture-dependent date parsing follow
+        /// the caller's culture and UI culture, so resource strings and culture-dependent date parsing follow
         /// the caller's culture.
         /// </summary>
         public void Start()
@@ -52,6 +52,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
 
             var Importator = new Thread(StartThread)
             {
+                CurrentCulture = Thread.CurrentThread.CurrentCulture,
                 CurrentUICulture = Thread.CurrentThread.CurrentUICulture
             };
             Importator.Start();
@@ -109,7 +110,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                             codes.Add(mixedCode);
 
 
-                            foreach (var code in codes)
+                            foreach (var code in codes.Select(x => x.Trim()))
                             {
                                 ulong userCode;
                                 // Only entries that parse as a ulong are kept, so codes with
