@@ -152,7 +152,8 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                 var matcches = matches.Split(',');
                 var indexes = new int[matcches.Length];
                 for (int i = 0; i < matcches.Length; i++)
-                    int.TryParse(matcches[i], out indexes[i]);
+                    if (!int.TryParse(matcches[i], out indexes[i]))
+                        indexes[i] = -1;
 
                 for (int i = 0; i < indexes.Length; i++)
                     if (indexes[i] != -1)
