@@ -82,6 +82,11 @@ namespace QuataRo.Tariscope.WebAdministration.Mailer
                     result.Exception = Task.Exception;
                 }
             }
+            finally
+            {
+                message.Dispose();
+                smtp.Dispose();
+            }
 
             return result;
         }
