@@ -11,6 +11,8 @@ namespace QuataRo.Tariscope.WebAdministration.Kestrel
     {
         private const int REQUEST_INTERVAL = 30;
         private Timer Timer;
+        private readonly object TimerLock = new object();
+        private bool Stopping;
 
         public string Type { get; private set; }
         public string Name { get; private set; }
@@ -27,6 +29,8 @@ namespace QuataRo.Tariscope.WebAdministration.Kestrel
 
         protected override void OnStart(string[] args)
         {
+            lock (TimerLock)
+                Stopping = false;
             Timer = new Timer(new TimerCallback(TimerElapsed));
             // A due time of zero runs the first check immediately; later checks are scheduled by
             // the callback itself.
@@ -37,8 +41,12 @@ namespace QuataRo.Tariscope.WebAdministration.Kestrel
         {
             // Stop the timer before killing so a pending callback does not restart the component
             // during shutdown.
-            Timer.Change(Timeout.Infinite, Timeout.Infinite);
-            Timer.Dispose();
+            lock (TimerLock)
+            {
+                Stopping = true;
+                Timer.Change(Timeout.Infinite, Timeout.Infinite);
+                Timer.Dispose();
+            }
             Kill();
         }
 
@@ -171,12 +179,18 @@ namespace QuataRo.Tariscope.WebAdministration.Kestrel
         {
             // One-shot scheduling: the timer is disarmed while checking so callbacks never
             // overlap, then rearmed for 30 seconds (30 * 1000 ms).
-            Timer.Change(Timeout.Infinite, Timeout.Infinite);
+            lock (TimerLock)
+            {
+                if (Stopping)
+                    return;
 
-            if (!IsRunning())
-                RunProcess();
+                Timer.Change(Timeout.Infinite, Timeout.Infinite);
 
-            Timer.Change(REQUEST_INTERVAL * 1000, Timeout.Infinite);
+                if (!IsRunning())
+                    RunProcess();
+
+                Timer.Change(REQUEST_INTERVAL * 1000, Timeout.Infinite);
+            }
         }
 
         /// <summary>
