@@ -448,6 +448,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                 if (Parser == null)
                 {
                     Logger.CriticalError("No parser found, please check your configuration.");
+                    return;
                 }
                 else if (Parser is ParserAuto AutoParser)
                 {
@@ -531,7 +532,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
             try
             {
                 using var Upload = HubClient.UploadLog();
-                using var fs = File.Open(LogFile, FileMode.Open);
+                using var fs = File.Open(LogFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite);
 
                 // The log is streamed in chunks of up to 1,000,000 bytes. Only the bytes actually
                 // read are copied into each message.
@@ -547,6 +548,9 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                         Content = Google.Protobuf.ByteString.CopyFrom(Buffer[0..BytesRead])
                     });
                 }
+
+                await Upload.RequestStream.CompleteAsync();
+                await Upload.ResponseAsync;
             }
             catch (Grpc.Core.RpcException ex)
             {
@@ -979,8 +983,15 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                 }
 
                 //connect subscribers
-                var Controller = new RestrictionController(Configuration, this);
-                Controller.UnrestrictRestrictedEntities();
+                try
+                {
+                    var Controller = new RestrictionController(Configuration, this);
+                    Controller.UnrestrictRestrictedEntities();
+                }
+                catch (Exception ex)
+                {
+                    Logger.Exception(ex);
+                }
 
                 //save observer configuration
                 await this.SaveConfiguration();
@@ -992,8 +1003,15 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
 
         private void LimitingUnrestrictTimerElapsed(object state)
         {
-            var Controller = new RestrictionController(Configuration, this);
-            Controller.ProcessQueuedActions();
+            try
+            {
+                var Controller = new RestrictionController(Configuration, this);
+                Controller.ProcessQueuedActions();
+            }
+            catch (Exception ex)
+            {
+                Logger.Exception(ex);
+            }
 
             LimitingUnrestrictTimer.Change(RECONNECT_DATABASE_INTERVAL, Timeout.Infinite);
         }
