@@ -46,9 +46,12 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             this.userManager = userManager;
             this.accountsImportManager = accountsImportManager;
             this.accountsSummaryManager.AbonentProcessed += AccountsSummaryManagerAbonentProcessed;
-            if (DataStore == null)
+            lock (DataStoreLock)
             {
-                DataStore = new Dictionary<string, object>();
+                if (DataStore == null)
+                {
+                    DataStore = new Dictionary<string, object>();
+                }
             }
         }
 
@@ -190,6 +193,8 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         private static Dictionary<string, object> DataStore;
 
+        private static readonly object DataStoreLock = new object();
+
         private static readonly ConcurrentDictionary<string, byte> IssuedExportFiles = new ConcurrentDictionary<string, byte>();
 
         [Route("AccountSummary/GetMonthActionStatus")]
@@ -198,8 +203,12 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             var user = await userManager.GetUserAsync(User);
 
-            int total = (int)DataStore[user.Email + "Total"];
-            int count = (int)DataStore[user.Email + "Count"];
+            int total, count;
+            lock (DataStoreLock)
+            {
+                total = (int)DataStore[user.Email + "Total"];
+                count = (int)DataStore[user.Email + "Count"];
+            }
             if (total == 0) return Json(new { state = false, total, count, percent = 0 });
             return Json(new { state = count == total, total, count, percent = count * 100 / total });
         }
@@ -209,15 +218,18 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public async Task<IActionResult> ResetMountStatusData()
         {
             var user = await userManager.GetUserAsync(User);
-            try
+            lock (DataStoreLock)
             {
-                DataStore[user.Email + "Total"] = 0;
-                DataStore[user.Email + "Count"] = 0;
-            }
-            catch
-            {
-                DataStore.Add(user.Email + "Total", 0);
-                DataStore.Add(user.Email + "Count", 0);
+                try
+                {
+                    DataStore[user.Email + "Total"] = 0;
+                    DataStore[user.Email + "Count"] = 0;
+                }
+                catch
+                {
+                    DataStore.Add(user.Email + "Total", 0);
+                    DataStore.Add(user.Email + "Count", 0);
+                }
             }
             return Json(new { state = true });
         }
@@ -361,7 +373,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         }
 
         [Route("AccountSummary/SaveImport")]
-        [HttpGet]
+        [HttpPost]
         public IActionResult SaveImport(int serviceid)
         {
 
@@ -663,16 +675,27 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [NonAction]
         private async void AccountsSummaryManagerAbonentProcessed(object sender, AccountsSummaryEventArg e)
         {
-            var user = await userManager.GetUserAsync(User);
+            TariscopeUser user;
             try
             {
-                DataStore[user.Email + "Total"] = e.GetTotalAbonents();
-                DataStore[user.Email + "Count"] = e.GetAbonentNumber();
+                user = await userManager.GetUserAsync(User);
             }
             catch
             {
-                DataStore.Add(user.Email + "Total", e.GetTotalAbonents());
-                DataStore.Add(user.Email + "Count", e.GetAbonentNumber());
+                return;
+            }
+            lock (DataStoreLock)
+            {
+                try
+                {
+                    DataStore[user.Email + "Total"] = e.GetTotalAbonents();
+                    DataStore[user.Email + "Count"] = e.GetAbonentNumber();
+                }
+                catch
+                {
+                    DataStore.Add(user.Email + "Total", e.GetTotalAbonents());
+                    DataStore.Add(user.Email + "Count", e.GetAbonentNumber());
+                }
             }
         }
 
