@@ -94,7 +94,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 				{
 					// FileMode.Create overwrites an existing file of the same name, so uploading a
 					// file again replaces it.
-					using (var fileStream = new FileStream(Path.Combine(Tempfolder, Path.GetFileName(file.Name)), FileMode.Create))
+					using (var fileStream = new FileStream(Path.Combine(Tempfolder, Path.GetFileName(file.FileName)), FileMode.Create))
 					{
 						await file.CopyToAsync(fileStream);
 					}
