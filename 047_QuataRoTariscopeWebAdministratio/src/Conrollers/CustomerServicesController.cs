@@ -102,8 +102,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             return Json(new { success = true });
         }
 
+        [Authorize(Roles = "admin")]
         [Route("CustomerServices/SaveImport")]
-        [HttpGet]
+        [HttpPost]
         public IActionResult SaveImport(int serviceid)
         {
             servicePricesImportManager.InsertNewServicePrices();
@@ -399,9 +400,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                return Json(new { success = false, message = ex.Message, stktrace = ex.StackTrace });
+                return Json(new { success = false });
             }
         }
 
