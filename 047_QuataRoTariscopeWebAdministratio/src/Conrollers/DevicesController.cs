@@ -47,6 +47,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         const string DEVICE_ID_KEY = "DevicesPBXIDKey";
         const string SAMPLE_FILE_PATH_KEY = "SampleFileKey";
         const string SAMPLE_CONTENT_KEY = "SampleContentKey";
+        const string EXPORT_FILE_PATH_KEY = "DevicesExportFileKey";
 
         /// <summary>
         /// Ctor
@@ -133,7 +134,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             try
             {
                 var fileData = Request.Form.Files[0];
-                string filePath = Path.Combine(Path.GetTempPath(), fileData.Name);
+                string filePath = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
 
                 using (var stream = new FileStream(filePath, FileMode.Create))
                 {
@@ -208,7 +209,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             try
             {
                 var file = Request.Form.Files[0];
-                string path = Path.Combine(Path.GetTempPath(), file.Name);
+                string path = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
                 using (var stream = new FileStream(path, FileMode.Create))
                 {
                     await file.CopyToAsync(stream);
@@ -887,6 +888,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         break;
                 }
                 await exporter.Save(devicesManager.Format, devicesManager, ExportFilePath);
+                HttpContext.Session.SetStringV(EXPORT_FILE_PATH_KEY, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "Export devices to " + type + ".");
                 return Json(new { Success = ExportSuccess, ExportFilePath = ExportFilePath });
             }
@@ -900,7 +902,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!String.IsNullOrWhiteSpace(file))
+            if (!String.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetStringV(EXPORT_FILE_PATH_KEY))
             {
                 var data = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file))
