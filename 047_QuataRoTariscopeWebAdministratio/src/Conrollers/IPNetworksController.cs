@@ -6,6 +6,7 @@ using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using System;
+using System.Collections.Concurrent;
 using System.IO;
 using System.Net.Mime;
 using System.Threading.Tasks;
@@ -17,6 +18,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly IPNetworkManager iPNetworkManager;
         private readonly ProvidersManager providersManager;
         private bool ExportSuccess;
+        private static readonly ConcurrentDictionary<string, bool> issuedExportFiles = new ConcurrentDictionary<string, bool>();
 
         public IPNetworksController(IPNetworkManager iPNetworkManager, ProvidersManager providersManager)
         {
@@ -161,6 +163,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 }
 
                 await exportFileManager.Save(iPNetworkManager.Format, iPNetworkManager, ExportFilePath);
+                issuedExportFiles.TryAdd(ExportFilePath, true);
 
                 LogHelper.WriteStatus(User, this, "Export IP Networks to " + type + ".");
 
@@ -184,7 +187,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type, string filename = "Export_ip_networks")
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && issuedExportFiles.TryRemove(file, out _))
             {
                 var fileBytes = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file))
