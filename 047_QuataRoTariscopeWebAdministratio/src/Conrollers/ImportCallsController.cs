@@ -90,7 +90,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 				foreach (IFormFile file in Request.Form.Files)
 				{
 					// FileMode.Create replaces any existing file of the same name.
-					using (var fileStream = new FileStream(Path.Combine(Tempfolder, Path.GetFileName(file.Name)), FileMode.Create))
+					using (var fileStream = new FileStream(Path.Combine(Tempfolder, Path.GetFileName(file.FileName)), FileMode.Create))
 					{
 						await file.CopyToAsync(fileStream);
 					}
