@@ -26,7 +26,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Authorize(Roles = "admin")]
         [HttpPost]
-        public IActionResult SaveProfile([FromQuery] MailerConfiguration Conf)
+        public IActionResult SaveProfile([FromForm] MailerConfiguration Conf)
         {
             if (string.IsNullOrWhiteSpace(Conf.Password))
             {
@@ -42,7 +42,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Authorize(Roles = "admin")]
         [HttpPost]
-        public async Task<IActionResult> SendTestMail([FromQuery] MailerConfiguration Conf)
+        public async Task<IActionResult> SendTestMail([FromForm] MailerConfiguration Conf)
         {
             var mailer = new Mailer.Mailer(Conf);
             if (string.IsNullOrWhiteSpace(Conf.Password))
