@@ -381,11 +381,11 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             try
             {
                 var file = Request.Form.Files[0];
-                var profileName = Path.GetFileNameWithoutExtension(file.Name);
+                var profileName = Path.GetFileNameWithoutExtension(file.FileName);
                 var contents = "";
                 using (var input = new StreamReader(file.OpenReadStream()))
                     contents = input.ReadToEnd();
-                profileName = observerServerManager.CreateObserver(profileName, contents, Path.GetExtension(file.Name).ToLower() == XML_EXTENSION);
+                profileName = observerServerManager.CreateObserver(profileName, contents, Path.GetExtension(file.FileName).ToLower() == XML_EXTENSION);
                 LogHelper.WriteStatus(User, this, $"Imported configuration for the observer ({profileName}).");
                 return Json(new { success = true, profileName = profileName });
             }
