@@ -338,7 +338,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             try
             {
                 var file = Request.Form.Files[0];
-                FilePath = Path.Combine(Path.GetTempPath(), Path.GetFileName(file.FileName));
+                FilePath = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName, Path.GetFileName(file.FileName));
                 using (var stream = new FileStream(FilePath, FileMode.Create))
                 {
                     await file.CopyToAsync(stream);
@@ -372,7 +372,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             try
             {
                 var file = Request.Form.Files[0];
-                string FilePath = Path.Combine(Path.GetTempPath(), Path.GetFileName(file.FileName));
+                string TempDir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+                Directory.CreateDirectory(TempDir);
+                string FilePath = Path.Combine(TempDir, Path.GetFileName(file.FileName));
                 using (var stream = new FileStream(FilePath, FileMode.Create))
                 {
                     await file.CopyToAsync(stream);
@@ -408,7 +410,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             try
             {
                 var file = Request.Form.Files[0];
-                FilePath = Path.Combine(Path.GetTempPath(), Path.GetFileName(file.FileName));
+                FilePath = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName, Path.GetFileName(file.FileName));
                 using (var stream = new FileStream(FilePath, FileMode.Create))
                 {
                     await file.CopyToAsync(stream);
@@ -458,7 +460,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 if (Request.Form.Files.Count > 0)
                 {
                     var file = Request.Form.Files[0];
-                    var FilePath = Path.Combine(Path.GetTempPath(), Path.GetFileName(file.FileName));
+                    var FilePath = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName, Path.GetFileName(file.FileName));
                     using (var stream = new FileStream(FilePath, FileMode.Create))
                     {
                         await file.CopyToAsync(stream);
