@@ -40,9 +40,21 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             }
 		}
 
+		private const string SUBSCRIBERS_EXPORT_FILE_KEY = "SubscribersExportFile";
+
+		private bool CanManageDepartment(int ID)
+		{
+			var user = userManager.GetUserAsync(User).GetAwaiter().GetResult();
+			var isAdmin = userManager.IsInRoleAsync(user, "admin").GetAwaiter().GetResult();
+			if (isAdmin) return true;
+			var adUsersDepartments = JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDepartments ?? "");
+			return AccountsSummaryManager.GetAllAllowedDepartments(adUsersDepartments).Contains(ID);
+		}
+
 		[HttpPost, Route("Subscribers/SaveDepartment/{ID:int}")]
 		public IActionResult SaveDepartment(int ID, string Name, string Description, string Address)
 		{
+			if (!CanManageDepartment(ID)) return StatusCode(403);
 			var success = subscribersManager.SaveDepartment(ID, Name, Description, Address);
 
 			if (success)
@@ -73,6 +85,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 		[HttpPost, Route("Subscribers/SaveDepartmentHeads/{ID:int}")]
 		public IActionResult SaveDepartmentHeads(int ID, string IDs)
 		{
+			if (!CanManageDepartment(ID)) return StatusCode(403);
 			var success = subscribersManager.SaveDepartmentHeads(ID, IDs);
 
 			if (success)
@@ -218,6 +231,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 await exportfileManager.Save(subscribersManager.Format, subscribersManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "Export subscribers to " + type + ".");
 
+                HttpContext.Session.SetString(SUBSCRIBERS_EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception ex)
@@ -229,7 +243,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!String.IsNullOrWhiteSpace(file))
+            if (!String.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(SUBSCRIBERS_EXPORT_FILE_KEY))
             {
                 byte[] fileBytes = System.IO.File.ReadAllBytes(file);
 
