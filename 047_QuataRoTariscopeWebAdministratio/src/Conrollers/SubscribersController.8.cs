@@ -26,18 +26,19 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
     public partial class SubscribersController : BaseManagementController
     {
         [Route("Subscribers/Check")]
-        [HttpGet]
+        [HttpPost]
         public async Task<IActionResult> Check(int pbxid, string description)
         {
-            // An import failure is logged and swallowed, so the user still reaches the subscriber
-            // list even when the damaged numbers were not inserted.
+            // An import failure is logged and reported to the user as an error, so the subscriber
+            // list is reached only when the damaged numbers were inserted.
             try
             {
                 brokenDNsImportManager.InsertBrokenDNs(pbxid, description);
             }
             catch (Exception ex) 
             {
-                Logger.Info($"Error during import of damaged DNs. {ex}");
+                Logger.Error($"Error during import of damaged DNs. {ex}");
+                return StatusCode(StatusCodes.Status500InternalServerError, "Error during import of damaged DNs.");
             }
 
             // The node ID from the session is passed to Index as a route value, so the list
