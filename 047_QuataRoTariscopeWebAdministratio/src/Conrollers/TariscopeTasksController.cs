@@ -207,7 +207,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             var user = await userManager.GetUserAsync(User);
 
             var admin = await userManager.IsInRoleAsync(user, "admin");
-            var devices = JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "");
+            var devices = JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "") ?? new Dictionary<int, bool>();
 
 
             ViewBag.Devices = string.Join(
