@@ -19,6 +19,7 @@ using QuataRo.Tariscope.WebAdministration.TariscopeViews.Models;
 using ViewTypeModel = QuataRo.Tariscope.WebAdministration.TariscopeViews.Models.ViewTypeModel;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
@@ -257,17 +258,45 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             }
             string fileOld = Path.Combine(Settings.TariscopeSettings.RootViewsPath, user.Email, Group ?? "", Name) + ".xml";
             string fileNew = Path.Combine(Settings.TariscopeSettings.RootViewsPath, user.Email, Group ?? "", NewName) + ".xml";
+            string userFolder = Path.Combine(Settings.TariscopeSettings.RootViewsPath, user.Email);
+            if (!IsInFolder(fileOld, userFolder) || !IsInFolder(fileNew, userFolder))
+            {
+                LogHelper.WriteStatus(User, this, $"View '{Name}' cannot be ranamed.");
+                return Json(new
+                {
+                    Successful = false
+                });
+            }
             ViewModel vm = new ViewModel()
             {
-                Name = NewName,
+                Name = Name,
                 OwnerName = OwnerName,
                 ViewType = Type,
                 OwnerType = OwnerType,
                 Group = Group
             };
-            FilterGridView view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, tariscopeViewsManager.GetSQLFilter(vm) ?? "", tariscopeViewsManager.GetRowLimit(vm));
+            FilterGridView view = TariscopeViewCreator.CreateView(Type, tariscopeViewsManager.GetSQLFilter(vm) ?? "", tariscopeViewsManager.GetRowLimit(vm));
             view.Owner = user.Email;
             view.RowLimit = tariscopeViewsManager.GetRowLimit(vm);
+            List<ViewFieldModel> oldFields = tariscopeViewsManager.GetFileds(vm);
+            view.SortedFieldNames = new List<string>();
+            foreach (FilterViewField item in view.Fields)
+            {
+                ViewFieldModel field = oldFields.FirstOrDefault(x => x.Name == item.FullName);
+                if (field == null)
+                {
+                    continue;
+                }
+                item.Visible = field.Visible;
+                item.IsSortedBy = field.SortedBy;
+                item.SortDirection = field.SortedDirection;
+                item.SetGroupFunction(field.Grouping);
+                if (field.SortedBy)
+                {
+                    view.SortedFieldNames.Add(item.FullName);
+                }
+            }
+            view.Fields.Reorder(oldFields.Where(x => x.Visible).Select(x => x.Name).ToList());
             if (System.IO.File.Exists(fileNew))
             {
                 // file already exists - get indexed filename
@@ -730,6 +759,17 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 }
             }
             string file = Path.Combine(Settings.TariscopeSettings.RootViewsPath, vm.OwnerName, Group ?? "", vm.Name) + ".xml";
+            TariscopeUser user = userManager.GetUserAsync(User).GetAwaiter().GetResult();
+            bool isAdmin = User.IsInRole("admin");
+            if ((!isAdmin && vm.OwnerName != user.Email)
+                || !IsInFolder(file, isAdmin ? Settings.TariscopeSettings.RootViewsPath : Path.Combine(Settings.TariscopeSettings.RootViewsPath, user.Email)))
+            {
+                LogHelper.WriteStatus(User, this, $"Changes for '{view.Name}' view cannot be saved.");
+                return Json(new
+                {
+                    Successful = false,
+                });
+            }
             System.IO.File.Delete(file);
             TariscopeViewCreator.SaveView(vm.OwnerName, view.Name, view.ToXml(), file);
             LogHelper.WriteStatus(User, this, $"Save changed for '{view.Name}' view.");
@@ -864,6 +904,17 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         }
 
         [NonAction]
+        private static bool IsInFolder(string file, string folder)
+        {
+            string root = Path.GetFullPath(folder);
+            if (!root.EndsWith(Path.DirectorySeparatorChar.ToString()))
+            {
+                root += Path.DirectorySeparatorChar;
+            }
+            return Path.GetFullPath(file).StartsWith(root, StringComparison.OrdinalIgnoreCase);
+        }
+
+        [NonAction]
         private void ManagerExportResult(object sender, ExportResultEventArgs e)
         {
             ExportSuccess = e.Successful;
@@ -904,7 +955,11 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             if (type == typeof(decimal))
             {
                 //Currencies need to have a " . " instead of a " , " so that filtering works well!
-                return value.ToString().Replace(',', '.');
+                value = value.ToString().Replace(',', '.');
+            }
+            if (!decimal.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, out _))
+            {
+                return "'" + value?.Replace("'", "''") + "'";
             }
             return value;
         }
@@ -943,7 +998,11 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 Group = Group ?? ""
             };
             FiltersStack fs = HttpContext.Session.Get<FiltersStack>(FILTERS_STACK_KEY);
-            fs.Add(FieldName + Predicate + ConvertValue(System.Type.GetType(FieldType), FieldValue));
+            if (!string.IsNullOrEmpty(FieldName)
+                && FieldName.All(c => char.IsLetterOrDigit(c) || c == '_' || c == '.' || c == '[' || c == ']'))
+            {
+                fs.Add(FieldName + Predicate + ConvertValue(System.Type.GetType(FieldType), FieldValue));
+            }
             SaveFiltersStack(vm, fs);
             return GetDisplayViewModel(vm, fs, 0, Count);
         }
@@ -1251,7 +1310,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private DisplayViewModel GetDisplayViewModel(ViewModel vm, FiltersStack fs, int Start, int Count)
         {
             var ViewRowLimit = tariscopeViewsManager.GetRowLimit(vm);
-            ViewRowLimit = ViewRowLimit == 0 ? Count : ViewRowLimit;
+            ViewRowLimit = ViewRowLimit == 0 || fs.DisabledRowLimit ? Count : Math.Min(Count, ViewRowLimit);
             return tariscopeViewsManager.Read(vm,
                 string.IsNullOrWhiteSpace(fs.CurrentFilter) ? null : fs.CurrentFilter,
                 fs.Fields == null || fs.Fields.Count == 0 ? null : fs.Fields,
