@@ -46,7 +46,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             ViewBag.IsProvider = await licenseService.IsProvider();
             TariscopeUser user = await userManager.GetUserAsync(User);
             bool IsAdmin = await userManager.IsInRoleAsync(user, "admin");
-            Dictionary<int, bool> allowed_nodes = JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "");
+            Dictionary<int, bool> allowed_nodes = JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "") ?? new Dictionary<int, bool>();
             string sqlForDevices = string.Join(",", allowed_nodes.Where(item => item.Value).Select(item => item.Key).ToArray());
             ViewsCollector collector = tariscopeViewsManager.LoadViews(user.Email, IsAdmin, IsAdmin ? userManager.Users.Select(item => item.Email).ToList() : null, "");
 
@@ -96,7 +96,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             TariscopeUser user = await userManager.GetUserAsync(User);
             string dir = Path.Combine(TariscopeSettings.RootViewsPath, user.Email, Group);
-            if (Directory.Exists(dir))
+            if (!IsInsideFolder(dir, Path.Combine(TariscopeSettings.RootViewsPath, user.Email)) || Directory.Exists(dir))
             {
                 return Json(new { r = false });
             }
@@ -118,7 +118,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             bool IsAdmin = await userManager.IsInRoleAsync(user, "admin");
 
             string dir = Path.Combine(TariscopeSettings.RootViewsPath, user.Email, Group ?? "");
-            if (string.IsNullOrWhiteSpace(Group) || !Directory.Exists(dir))
+            if (string.IsNullOrWhiteSpace(Group) || !IsInsideFolder(dir, Path.Combine(TariscopeSettings.RootViewsPath, user.Email)) || !Directory.Exists(dir))
             {
                 LogHelper.WriteStatus(User, this, "The '" + Group + "' group cannot be removed.");
                 return Json(new { r = false });
@@ -165,7 +165,8 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
             string odir = Path.Combine(TariscopeSettings.RootViewsPath, user.Email, OldGroup);
             string ndir = Path.Combine(TariscopeSettings.RootViewsPath, user.Email, NewGroup);
-            if (!Directory.Exists(odir) || Directory.Exists(ndir))
+            string udir = Path.Combine(TariscopeSettings.RootViewsPath, user.Email);
+            if (!IsInsideFolder(odir, udir) || !IsInsideFolder(ndir, udir) || !Directory.Exists(odir) || Directory.Exists(ndir))
             {
                 LogHelper.WriteStatus(User, this, "The '" + OldGroup + "' group cannot be renamed.");
                 return Json(new { r = false });
@@ -203,6 +204,11 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 NewGroup = "";
             }
             TariscopeUser user = await userManager.GetUserAsync(User);
+            string udir = Path.Combine(TariscopeSettings.RootViewsPath, user.Email);
+            if (!IsInsideFolder(Path.Combine(udir, Group ?? "", ViewName), udir) || !IsInsideFolder(Path.Combine(udir, NewGroup ?? "", ViewName), udir))
+            {
+                return Json(new { r = false });
+            }
 
             ViewModel old_item = new()
             {
@@ -251,7 +257,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             TariscopeUser user = await userManager.GetUserAsync(User);
             bool IsAdmin = await userManager.IsInRoleAsync(user, "admin");
             List<int> allowed_nodes = !IsAdmin ? JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedNodes ?? "").Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
-            List<int> allowed_devices = !IsAdmin ? JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "").Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
+            List<int> allowed_devices = !IsAdmin ? (JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "") ?? new Dictionary<int, bool>()).Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
             List<int> allowed_departments = !IsAdmin ? JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDepartments ?? "").Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
             if (!IsAdmin && allowed_departments.Count > 0)
             {
@@ -624,7 +630,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             TariscopeUser user = await userManager.GetUserAsync(User);
             bool IsAdmin = await userManager.IsInRoleAsync(user, "admin");
             List<int> allowed_nodes = !IsAdmin ? JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedNodes ?? "").Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
-            List<int> allowed_devices = !IsAdmin ? JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "").Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
+            List<int> allowed_devices = !IsAdmin ? (JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDevices ?? "") ?? new Dictionary<int, bool>()).Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
             List<int> allowed_departments = !IsAdmin ? JsonConvert.DeserializeObject<Dictionary<int, bool>>(user.AllowedDepartments ?? "").Where(item_n => item_n.Value).Select(item_n => item_n.Key).ToList() : null;
             if (!IsAdmin && allowed_departments.Count > 0)
             {
