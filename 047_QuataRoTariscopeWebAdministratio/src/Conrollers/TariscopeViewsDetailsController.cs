@@ -30,6 +30,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private const string ROW_LIMIT_KEY = "TariscopeViewDetailsRowLimit";
         private const string LEFT_HEAD_POSITION_KEY = "TariscopeViewDetailsLeftHeadPosition";
         private const string HIDE_EMPTY_KEY = "TariscopeViewDetailsHideempty";
+        private const string EXPORT_FILES_KEY = "TariscopeViewDetailsExportFiles";
 
         private readonly TariscopeViewsCallsDetailsManager tariscopeViewsCallsDetailsManager;
 
@@ -390,6 +391,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                         break;
                 }
                 await ManagerExport.Save(tariscopeViewsCallsDetailsManager.Format, tariscopeViewsCallsDetailsManager, ExportFilePath);
+                List<string> exportFiles = HttpContext.Session.Get<List<string>>(EXPORT_FILES_KEY) ?? new List<string>();
+                exportFiles.Add(ExportFilePath);
+                HttpContext.Session.Set(EXPORT_FILES_KEY, exportFiles);
                 LogHelper.WriteStatus(User, this, "Export call detailes to " + type + ".");
                 return Json(new { Result = ExportSuccess, ExportPath = ExportFilePath });
             }
@@ -405,6 +409,11 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             if (!string.IsNullOrWhiteSpace(file))
             {
+                List<string> exportFiles = HttpContext.Session.Get<List<string>>(EXPORT_FILES_KEY);
+                if (exportFiles == null || !exportFiles.Contains(file))
+                    return null;
+                exportFiles.Remove(file);
+                HttpContext.Session.Set(EXPORT_FILES_KEY, exportFiles);
                 byte[] bytes = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file))
                 {
