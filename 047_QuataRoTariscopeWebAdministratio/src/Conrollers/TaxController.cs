@@ -117,6 +117,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Authorize(Roles = "admin")]
         [HttpPost]
+        [ValidateAntiForgeryToken]
         public IActionResult Delete(int id)
         {
             TaxesManager.DeleteTax(id);
