@@ -50,6 +50,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
 
         [ServiceFilter(typeof(LicenseProviderOnly))]
         [HttpGet("summary/{type}")]
+        [Api("accounts.summary")]
         public IActionResult Summary(int id, int year, int month, int day, OutputType type = OutputType.json)
         {
             if (id <= 0)
@@ -138,7 +139,8 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
                 return BadRequest(new q<string>("Invalid payment type"));
 
             SubscriberPayment sp = new SubscriberPayment();
-            Accounts accounts = new Accounts(TariscopeSettings.Connection.GetConnection());
+            using var connection = TariscopeSettings.Connection.GetConnection();
+            Accounts accounts = new Accounts(connection);
             try
             {
                 int paymentId = accounts.AddPayment(id, date1, sum, string.Empty, bank, paymenttype);
