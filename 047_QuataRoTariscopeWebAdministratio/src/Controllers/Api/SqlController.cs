@@ -30,7 +30,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public async Task<IActionResult> Post([FromBody] SqlRequest model)
         {
             var response = await GetSql(model);
-            return Json(response);
+            return Content(response, "application/json");
         }
 
         [HttpPost("{type}")]
