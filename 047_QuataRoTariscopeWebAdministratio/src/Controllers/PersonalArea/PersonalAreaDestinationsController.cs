@@ -76,6 +76,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         [HttpPost]
         public IActionResult GetRows(int Offset, int Fetch, string Search, int ProviderID)
         {
+            this.telephoneCodesManager.ReadCookies(this.Request, this.Response);
             this.ViewBag.IsProviderView = ProviderID > 0;
 
             string Query = telephoneCodesManager.BuildQuery(telephoneCodesManager.GetWebCulture(), Search, Offset, Fetch, ProviderID);
