@@ -112,7 +112,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
 
                     });
                 }
-                FilePath = Path.Combine(Path.GetTempPath(), file.FileName);
+                FilePath = Path.Combine(Path.GetTempPath(), Path.GetFileName(file.FileName));
                 using (var fileStream = new FileStream(FilePath, FileMode.Create))
                 {
                     await file.CopyToAsync(fileStream);
@@ -293,7 +293,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
 
                         });
                     }
-                    FilePath = Path.Combine(Path.GetTempPath(), file.FileName);
+                    FilePath = Path.Combine(Path.GetTempPath(), Path.GetFileName(file.FileName));
                     using (var fileStream = new FileStream(FilePath, FileMode.Create))
                     {
                         await file.CopyToAsync(fileStream);
@@ -342,7 +342,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             using (var conn = TariscopeSettings.Connection.GetConnection())
             {
                 var bll = BLLissues.Instance(conn);
-                if (!bll.AbonentHasPermision(User.ID, IssueID))
+                if (!bll.AbonentHasPermision(User.ID, IssueID) || !bll.LoadMessages(IssueID, -1).Any(m => m.AttachmentID == AttID))
                 {                
                     return NotFound();
                 }
@@ -509,11 +509,11 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
             {
                 htmlMessage += "<!--abonent msg--><div class=\"MessageData AlignRight\"><span class=\"glyphicon glyphicon-ok ReadStatus " + cssON + "\" aria-hidden=\"true\" title=\"" + title + "\"></span><span class=\"MessageDate\">" + message.RecDate.ToString() + "</span><span class=\"MessageName\">" + @Resource.IssueAbonentNumber + message.AbonentID.ToString() + "</span></div>";
             }
-            htmlMessage += "<div class=\"Message " + MessageType + "\"><p>" + message.Message + "</p></div><div class=\"clearfix\"></div>";
+            htmlMessage += "<div class=\"Message " + MessageType + "\"><p>" + System.Net.WebUtility.HtmlEncode(message.Message) + "</p></div><div class=\"clearfix\"></div>";
             if (message.AttachmentID != null)
             {
                 string alignment = MessageType == "MyMessage" ? "AlignLeft" : "AlignRight";
-                htmlMessage += "<div class=\"MessageAttachmentContainer MessageData " + alignment + "\"><a href=\"/PersonalArea/Service/Issues/Chat/" + message.IssueID.ToString() + "/GetAttachment/" + message.AttachmentID.Value.ToString() + "\" target=\"_blank\" class=\"MessageAttachmentLink\" style=\"cursor: pointer;\">" + message.AttachmentName + message.AttachmentType + "</a></div>";
+                htmlMessage += "<div class=\"MessageAttachmentContainer MessageData " + alignment + "\"><a href=\"/PersonalArea/Service/Issues/Chat/" + message.IssueID.ToString() + "/GetAttachment/" + message.AttachmentID.Value.ToString() + "\" target=\"_blank\" class=\"MessageAttachmentLink\" style=\"cursor: pointer;\">" + System.Net.WebUtility.HtmlEncode(message.AttachmentName + message.AttachmentType) + "</a></div>";
             }
             htmlMessage += "<div class=\"MessageMargin\"></div></div>";
             return htmlMessage;
