@@ -31,6 +31,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
     {
         #region Private Constants
         private const string FILTERS_STACK_KEY = "TariscopePersonalAreaViewDataFiltersStack";
+        private const string EXPORT_FILE_KEY = "TariscopePersonalAreaViewDataExportFile";
         #endregion
 
         #region Private Fields
@@ -152,7 +153,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                     {
                         output.Add(TariscopeViewHelper.GenerateRowBody(tmp.RowsID, tmp.RowsType, row, tmp.ExtraHide));
                     }
-                    return Json(new { success = true, nodata = output.Count == 0, message = output, end = true, limit = false });
+                    return Json(new { success = true, nodata = output.Count == 0, message = output, end = false, limit = false });
                 }
                 else
                 {
@@ -210,6 +211,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                 }
                 await manager.Save(personalAreaViewDataManager.Format, personalAreaViewDataManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, $"Export the opened view - '{Name}' to {ExportType}");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception exc)
@@ -278,7 +280,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] content = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file))
@@ -458,7 +460,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         {
             ViewModel vm = new ViewModel { Name = Name, OwnerName = User.Email, ViewType = Type };
             FiltersStack fs = HttpContext.Session.Get<FiltersStack>(FILTERS_STACK_KEY);
-            fs.Add(FieldName + Predicate + ConvertValue(System.Type.GetType(FieldType), FieldValue));
+            if (personalAreaViewsManager.GetFileds(vm).Any(x => x.Name == FieldName))
+            {
+                fs.Add(FieldName + Predicate + ConvertValue(System.Type.GetType(FieldType), FieldValue));
+            }
             HttpContext.Session.Set(FILTERS_STACK_KEY, fs);
 
             ViewBag.Current = fs.CurrentIndex;
@@ -601,18 +606,16 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                 if (calls.Contains(row[0].ToString()))
                 {
                     string number = Convert.ToInt32(row[1]) == 3 ? row[3].ToString() : row[2].ToString();
-                    if (!updated.Contains(number))
+                    if (Name == "group_calls" && abonentsDirectoryManager.CanModifyCallCategory(User.ID, row[0].ToString()))
                     {
-                        if (Name == "group_calls" && abonentsDirectoryManager.CanModifyCallCategory(User.ID, row[0].ToString()))
-                        {
-                            callsManager.SetCallCategory(calls.Select(x => Int64.Parse(x)).ToList(),
-                                Category);
-                        }
-                        else
-                        {
-                            abonentUsersManager.UpdateCategory(User.ID, number,
-                                Category, Convert.ToDateTime(row[4]));
-                        }
+                        callsManager.SetCallCategory(new List<long> { Convert.ToInt64(row[0]) },
+                            Category);
+                        updated.Add(number);
+                    }
+                    else if (!updated.Contains(number))
+                    {
+                        abonentUsersManager.UpdateCategory(User.ID, number,
+                            Category, Convert.ToDateTime(row[4]));
                         updated.Add(number);
                     }
                 }
