@@ -295,6 +295,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
             string reportFile = Request.Form["ReportFilePath"];
             reportFile = reportFile.Replace("\\\\", "\\");
+            if (!User.IsInRole("admin") && !IsPathInFolder(TariscopeSettings.Paths.SharedReportsPath, reportFile) && !IsPathInFolder(Path.GetTempPath() + "\\TariscopeWebAdmin\\", reportFile))
+            {
+                return Json(new { success = false });
+            }
             string jsonVars = Request.Form["JsonVars"];
             string outFormat = Request.Form["FileFormat"];
 
