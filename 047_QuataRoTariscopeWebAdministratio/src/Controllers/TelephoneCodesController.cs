@@ -136,6 +136,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         [HttpPost]
         public IActionResult GetRows(int Offset, int Fetch, string Search, int ProviderID)
         {
+            telephoneCodesManager.ReadCookies(Request, Response);
             ViewBag.IsProviderView = ProviderID > 0;
 
             string sql = telephoneCodesManager.BuildQuery(telephoneCodesManager.GetWebCulture(), Search, Offset, Fetch, ProviderID);
@@ -385,6 +386,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
 
 
+        [Authorize(Roles = "admin")]
         [Route("TelephoneCodes/StartImportFromFile")]
         [HttpPost]
         public IActionResult StartImportFromFile()
