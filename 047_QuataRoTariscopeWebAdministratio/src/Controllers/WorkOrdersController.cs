@@ -264,7 +264,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 {
                     // The first performer id is resolved to a name and e-mail for display.
                     var u = await userManager.FindByIdAsync(name);
-                    name = u.Name + " (" + u.Email + ")";
+                    if (u != null) name = u.Name + " (" + u.Email + ")";
                 }
                     
                 // The order has several performers when person.Count > 1. Only the first one is
