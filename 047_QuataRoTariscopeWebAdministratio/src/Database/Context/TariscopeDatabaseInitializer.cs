@@ -62,7 +62,7 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Context
         //Инициализируем наше подключение context
         //1. Проверяем версию структуры базы из таблицы настроек, если она не поддерживается, то прокидываем эксепшен и указываем на проблемы
         //2. Проверяем наличие пользователя администратора, если его нет, то создаем, если он есть, то сбрасываем его ограничения.
-        public static async void InitializeDatabase(IApplicationBuilder app, TariscopeDatabaseContext db)
+        public static void InitializeDatabase(IApplicationBuilder app, TariscopeDatabaseContext db)
         {
             //Получаем информацию таблицы Settings
             if (int.TryParse(db.Settings.Find(SETTINGS_DB_VERSION)?.Value, out int dbVersion))
@@ -146,61 +146,61 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Context
                 var roleManager = serviceScope.ServiceProvider.GetRequiredService<RoleManager<IdentityRole>>();
 
                 // Each role is created only if absent, so repeated starts add no duplicates.
-                var r1 = await roleManager.FindByNameAsync(ADMIN_ROLE);
+                var r1 = roleManager.FindByNameAsync(ADMIN_ROLE).GetAwaiter().GetResult();
                 if (r1 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(ADMIN_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(ADMIN_ROLE)).GetAwaiter().GetResult();
                 }
-                var r2 = await roleManager.FindByNameAsync(EMPLOYEE_ROLE);
+                var r2 = roleManager.FindByNameAsync(EMPLOYEE_ROLE).GetAwaiter().GetResult();
                 if (r2 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(EMPLOYEE_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(EMPLOYEE_ROLE)).GetAwaiter().GetResult();
                 }
 
-                var r3 = await roleManager.FindByNameAsync(SIMPLE_USER_ROLE);
+                var r3 = roleManager.FindByNameAsync(SIMPLE_USER_ROLE).GetAwaiter().GetResult();
                 if (r3 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(SIMPLE_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(SIMPLE_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r9 = await roleManager.FindByNameAsync(COMP_USER_ROLE);
+                var r9 = roleManager.FindByNameAsync(COMP_USER_ROLE).GetAwaiter().GetResult();
                 if (r9 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(COMP_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(COMP_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r10 = await roleManager.FindByNameAsync(DB_ADMIN_ROLE);
+                var r10 = roleManager.FindByNameAsync(DB_ADMIN_ROLE).GetAwaiter().GetResult();
                 if (r10 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(DB_ADMIN_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(DB_ADMIN_ROLE)).GetAwaiter().GetResult();
                 }
-                var r11 = await roleManager.FindByNameAsync(DB_USER_ROLE);
+                var r11 = roleManager.FindByNameAsync(DB_USER_ROLE).GetAwaiter().GetResult();
                 if (r11 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(DB_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(DB_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r12 = await roleManager.FindByNameAsync(REPORT_USER_ROLE);
+                var r12 = roleManager.FindByNameAsync(REPORT_USER_ROLE).GetAwaiter().GetResult();
                 if (r12 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(REPORT_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(REPORT_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r13 = await roleManager.FindByNameAsync(ISSUE_USER_ROLE);
+                var r13 = roleManager.FindByNameAsync(ISSUE_USER_ROLE).GetAwaiter().GetResult();
                 if (r13 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(ISSUE_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(ISSUE_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r14 = await roleManager.FindByNameAsync(OBSERVER_USER_ROLE);
+                var r14 = roleManager.FindByNameAsync(OBSERVER_USER_ROLE).GetAwaiter().GetResult();
                 if (r14 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(OBSERVER_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(OBSERVER_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r15 = await roleManager.FindByNameAsync(DASHBOARD_USER_ROLE);
+                var r15 = roleManager.FindByNameAsync(DASHBOARD_USER_ROLE).GetAwaiter().GetResult();
                 if (r15 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(DASHBOARD_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(DASHBOARD_USER_ROLE)).GetAwaiter().GetResult();
                 }
-                var r16 = await roleManager.FindByNameAsync(AI_USER_ROLE);
+                var r16 = roleManager.FindByNameAsync(AI_USER_ROLE).GetAwaiter().GetResult();
                 if (r16 == null)
                 {
-                    await roleManager.CreateAsync(new IdentityRole(AI_USER_ROLE));
+                    roleManager.CreateAsync(new IdentityRole(AI_USER_ROLE)).GetAwaiter().GetResult();
                 }
                 //Задаем имя и пароль администратора
                 string adminEmail = DEFAULT_ADMIN_EMAIL;
@@ -209,7 +209,7 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Context
                 string adminPassword = "111111";
                 string adminName = Resource.AdminName;
                 //Добавляем его с правами администратора
-                var admin = await userManager.FindByEmailAsync(adminEmail);
+                var admin = userManager.FindByEmailAsync(adminEmail).GetAwaiter().GetResult();
                 if (admin == null)
                 {
                     // "{}" means empty allow and deny lists; the All flags stay false.
@@ -226,12 +226,12 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Context
                         DenyMenuItems = "{}",
                         AllowedNodes = "{}"
                     };
-                    var result = await userManager.CreateAsync(admin, adminPassword);
+                    var result = userManager.CreateAsync(admin, adminPassword).GetAwaiter().GetResult();
                     if (result.Succeeded)
                     {
                         // The admin role is assigned only on successful creation, never to an
                         // existing account.
-                        await userManager.AddToRoleAsync(admin, ADMIN_ROLE);
+                        userManager.AddToRoleAsync(admin, ADMIN_ROLE).GetAwaiter().GetResult();
                     }
                 }
                 else
@@ -242,7 +242,7 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Context
                     admin.AllowedDevices = "{}";
                     admin.DenyMenuItems = "{}";
                     admin.AllowedNodes = "{}";                    
-                    await userManager.UpdateAsync(admin);
+                    userManager.UpdateAsync(admin).GetAwaiter().GetResult();
                 }                
             }
             finally
