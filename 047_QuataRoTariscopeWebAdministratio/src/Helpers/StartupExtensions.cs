@@ -550,7 +550,7 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
             if (!string.IsNullOrWhiteSpace(startup_http) && int.TryParse(startup_grpc, out int grpcPort))
             {
                 // With TLS enabled, the gRPC port needs a certificate.
-                if (startup_https.Length > 0 && startup_https_enabled)
+                if (!string.IsNullOrEmpty(startup_https) && startup_https_enabled)
                 {
                     X509Certificate2 cert = null;
                     if (startup_ssl_load_file)
