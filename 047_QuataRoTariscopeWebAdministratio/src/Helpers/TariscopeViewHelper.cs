@@ -10,6 +10,7 @@ using QuataRo.Tariscope.WebAdministration.TariscopeViews.Models;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
 
 namespace QuataRo.Tariscope.WebAdministration.Helpers
 {
@@ -195,18 +196,23 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
         margins += "&nbsp;";
       }
 
-      string body = "<tr data-source=\"" + dataSource + "\" " + (hidden ? "hidden" : "") + " data-eusername=\"" + user + "\" data-egroup=\"" + vm.Group + "\" data-ug=\"" + user + vm.Group + "\">" +
-                            "<td data-name=\"ID\" hidden>" + vm.Name + "</td>" +
+      string body = "<tr data-source=\"" + dataSource + "\" " + (hidden ? "hidden" : "") + " data-eusername=\"" + Enc(user) + "\" data-egroup=\"" + Enc(vm.Group) + "\" data-ug=\"" + Enc(user + vm.Group) + "\">" +
+                            "<td data-name=\"ID\" hidden>" + Enc(vm.Name) + "</td>" +
                             $"<td data-name=\"OW\" hidden>{vm.OwnerType}</td>" +
                             $"<td data-name=\"Type\" hidden>{vm.ViewType}</td>" +
-                            "<td data-name=\"GR\" hidden>" + vm.Group + "</td>" +
-                            "<td data-name=\"Name\">" + margins + "<i class=\"far fa-plus-square fa-lg\" style=\"opacity: 0;\"/>&nbsp;" + vm.Name + "</td>" +
+                            "<td data-name=\"GR\" hidden>" + Enc(vm.Group) + "</td>" +
+                            "<td data-name=\"Name\">" + margins + "<i class=\"far fa-plus-square fa-lg\" style=\"opacity: 0;\"/>&nbsp;" + Enc(vm.Name) + "</td>" +
                             "<td data-name=\"TypeString\">" + LocalizationHelper.GetViewType(vm.ViewType) + "</td>" +
-                            "<td data-name=\"Owner\">" + vm.OwnerName + "</td>" +
+                            "<td data-name=\"Owner\">" + Enc(vm.OwnerName) + "</td>" +
                             "<td data-name=\"LE\">" + (vm.LastEdited.HasValue ? vm.LastEdited.Value.ToString() : "") + "</td>" +
                           "</tr>";
 
       return new HtmlString(body);
+    }
+
+    private static string Enc(object value)
+    {
+      return WebUtility.HtmlEncode(Convert.ToString(value));
     }
 
     public static string GenerateRowBody(List<string> ids, List<string> types, object[] items, List<string> extra)
@@ -220,9 +226,9 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
 
       for (int i = 0; i < items.Length; i++)
       {
-        body += $"<td class=\"" + (extra.Contains(ids[i]) ? "hiddenTableCol" : "") + "\"" + $"data-id='{items[idIndex]}' data-name='{ids[i]}'" + " " +
-          (relatedId != -1 ? $"data-related-id=\"{items[relatedId]}\"" : "") + " " + $"data-value='{items[i]}' data-type='{types[i]}' data-selector=\"false\" " +
-          $"style=\"cursor: default;\">{GetLocalizedCallViewField(ids[i].ToLower(), items[i])}</td>";
+        body += $"<td class=\"" + (extra.Contains(ids[i]) ? "hiddenTableCol" : "") + "\"" + $"data-id='{Enc(items[idIndex])}' data-name='{Enc(ids[i])}'" + " " +
+          (relatedId != -1 ? $"data-related-id=\"{Enc(items[relatedId])}\"" : "") + " " + $"data-value='{Enc(items[i])}' data-type='{Enc(types[i])}' data-selector=\"false\" " +
+          $"style=\"cursor: default;\">{Enc(GetLocalizedCallViewField(ids[i].ToLower(), items[i]))}</td>";
       }
 
       body += "</tr>";
@@ -237,7 +243,7 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
       for (int i = 0; i < Items.Length; i++)
       {
         string key = Heads.ElementAt(i).Key;
-        body += $"<td data-name='{key}'>{Items[i]}</td>";
+        body += $"<td data-name='{key}'>{Enc(Items[i])}</td>";
       }
 
       body += "</tr>";
@@ -251,7 +257,7 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
 
       foreach (object[] item in Items)
       {
-        body += $"<td data-name='{Heads}'>{item[HeadID]}</td>";
+        body += $"<td data-name='{Heads}'>{Enc(item[HeadID])}</td>";
       }
 
       return body;
