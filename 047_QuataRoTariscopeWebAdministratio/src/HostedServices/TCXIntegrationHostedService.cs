@@ -111,11 +111,20 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
             // A new source each round so Stop cancels only the current one.
             CancellationToken = new CancellationTokenSource();
 
-            var Result = await worker.DoWork(CancellationToken.Token);
+            try
+            {
+                var Result = await worker.DoWork(CancellationToken.Token);
 
-            Logger.Status(Result > 0 ? string.Format("[3CX Integration] Update duration for {0} calls.", Result) : "[3CX Integration] No calls to update duration.");
-
-            timer.Change(REQUEST_INTERVAL, -1);
+                Logger.Status(Result > 0 ? string.Format("[3CX Integration] Update duration for {0} calls.", Result) : "[3CX Integration] No calls to update duration.");
+            }
+            catch (Exception ex)
+            {
+                Logger.Status("[3CX Integration] Round not completed: " + ex.Message);
+            }
+            finally
+            {
+                timer.Change(REQUEST_INTERVAL, -1);
+            }
         }
     }
 }
