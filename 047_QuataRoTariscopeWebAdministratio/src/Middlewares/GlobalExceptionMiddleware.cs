@@ -48,7 +48,7 @@ namespace QuataRo.Tariscope.WebAdministration.Middlewares
 
                     httpContext.Response.StatusCode = 503;
                     // The redirect replaces the 503 with a redirect status, and the exception is
-                    // swallowed here, unlike the general case below.
+                    // swallowed here, as in the general case below.
                     httpContext.Response.Redirect(IsAbonent ? "/PersonalArea/Error" : "/Error/DataServer");
                     return;
                 }
@@ -61,8 +61,8 @@ namespace QuataRo.Tariscope.WebAdministration.Middlewares
 
                 httpContext.Response.StatusCode = 500;
                 httpContext.Response.Redirect(IsAbonent ? "/PersonalArea/Error/500" : "/Error/500");
-                // Rethrown after the redirect is set, so outer handlers still see the failure.
-                throw ex;
+                // The exception is swallowed once logged, so the redirect reaches the client.
+                return;
             }
         }
     }
