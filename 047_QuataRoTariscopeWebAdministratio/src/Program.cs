@@ -89,7 +89,7 @@ namespace QuataRo.Tariscope.WebAdministration
             // exit code.
             bool checkInix = Unix.Bash("inxi -C | grep 'CPU' | head -1").Contains("CPU");
             Logger.Status("inxi: " + (checkInix ? "OK" : "Fail"));
-            bool checkLibGdiPlus = Unix.Bash("apt show libgdiplus | grep 'Package'").Contains("libgdiplus");
+            bool checkLibGdiPlus = Unix.Bash("dpkg -s libgdiplus | grep 'Status'").Contains("install ok installed");
             Logger.Status("libgdiplus: " + (checkLibGdiPlus ? "OK" : "Fail"));
             bool checkWkHtmlToPdf = Unix.Bash("wkhtmltopdf -h | grep 'version' | head -1").Contains("version");
             Logger.Status("wkhtmltopdf: " + (checkWkHtmlToPdf ? "OK" : "Fail"));
