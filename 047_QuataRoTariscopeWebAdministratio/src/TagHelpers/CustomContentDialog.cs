@@ -32,10 +32,10 @@ namespace QuataRo.Tariscope.WebAdministration.TagHelpers
         public bool IsLarge { get; set; }
 
         /// <summary>
-        /// An async void override is not awaited by the caller; anything appended after the first
-        /// real await may land after rendering has already used the output.
+        /// Child content is retrieved synchronously so that everything is appended before rendering
+        /// uses the output.
         /// </summary>
-        public async override void Process(TagHelperContext context, TagHelperOutput output)
+        public override void Process(TagHelperContext context, TagHelperOutput output)
         {
             output.TagName = "div";
             output.Attributes.SetAttribute("class", "modal fade");
@@ -47,7 +47,7 @@ namespace QuataRo.Tariscope.WebAdministration.TagHelpers
                 output.Content.AppendHtml("<small class=\"text-info\">" + DetailsText + "</small>");
 
             // Renders the child markup, which is then placed inside the container div.
-            var content = await output.GetChildContentAsync();
+            var content = output.GetChildContentAsync().GetAwaiter().GetResult();
 
             output.Content.AppendHtml("</div><div class=\"modal-body\"><div id=\"" + ContainerId + "\" style=\"" + ContainerStyle + "\">" + content.GetContent() + "</div>");
 
@@ -67,12 +67,11 @@ namespace QuataRo.Tariscope.WebAdministration.TagHelpers
                     output.Content.AppendHtml("<button id=\"" + ButtonCenterId + "\" type=\"button\" " + (string.IsNullOrWhiteSpace(ButtonCenterDisabled) ? "" : ButtonCenterDisabled) + " class=\"btn btn-" + ButtonCenterType + "\" data-dismiss=\"" + ButtonCenterDismis + "\">" + ButtonCenterText + "</button>");
                 if (Right)
                     output.Content.AppendHtml("<button id=\"" + ButtonRightId + "\" type =\"button\" " + (string.IsNullOrWhiteSpace(ButtonRightDisabled) ? "" : ButtonRightDisabled) + " class=\"btn btn-" + ButtonRightType + "\" data-dismiss=\"" + ButtonRightDismis + "\">" + ButtonRightText + "</button>");
-                // Closes only the btn-group; the text-right div is closed by the next append.
-                output.Content.AppendHtml("</div>");
+                // Closes the btn-group and the text-right div.
+                output.Content.AppendHtml("</div></div>");
             }
-            // With no buttons this closes modal-body, modal-content, modal-dialog and one more div
-            // than was opened, so the nesting differs from the button case.
-            output.Content.AppendHtml("</div></div></div></div>");
+            // Closes modal-body, modal-content and modal-dialog.
+            output.Content.AppendHtml("</div></div></div>");
 
 
             output.TagMode = TagMode.StartTagAndEndTag;
