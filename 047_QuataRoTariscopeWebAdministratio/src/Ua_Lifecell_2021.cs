@@ -137,7 +137,10 @@ public class Ua_Lifecell_2021 : IScript
                     }
 
                 }
-                catch { }
+                catch (Exception ex)
+                {
+                    Logger.Exception(new Exception($"Exception in line #{i}", ex));
+                }
 
 
             }
