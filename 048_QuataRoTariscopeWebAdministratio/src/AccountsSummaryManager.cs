@@ -552,15 +552,15 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         }
 
         /// <summary>
-        /// Closes the month that contains dt by storing the day after it moves forward one month.
+        /// Closes the month that contains dt by storing the first day of the following month.
         /// The stored date only ever moves forward; an earlier month passed here never reopens
-        /// anything. For example, dt of 15 Jan stores 15 Feb, so every date before 15 Feb is
+        /// anything. For example, dt of 15 Jan stores 1 Feb, so every date before 1 Feb is
         /// locked.
         /// </summary>
         public void LockMonth(DateTime dt)
         {
             var to = GetLockDate();
-            dt = dt.AddMonths(1);
+            dt = new DateTime(dt.Year, dt.Month, 1).AddMonths(1);
             if (to < dt)
             {
                 using (var cn = TariscopeSettings.Connection.GetConnection())
