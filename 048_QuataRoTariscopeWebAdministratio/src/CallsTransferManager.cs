@@ -244,11 +244,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     AuditInfoController.Instance(con).Add(AuditEventTypeEnum.Other, string.Empty, string.Format("Completed manual calls transfer from local CDR source PbxId={0}, Records added: {1}", PbxId, this.AddedRecords));
                 }
-                // These final lines run after both catch blocks and set HasError back to false,
-                // overwriting any error flagged above.
+                // These final lines run after both catch blocks and keep any error flagged above.
                 Status.InAction = false;
                 Status.Completed = true;
-                Status.HasError = false;
         }
 
         private void ThisPBXModuleNewCall(object sender, NewCallEventArgs e)
