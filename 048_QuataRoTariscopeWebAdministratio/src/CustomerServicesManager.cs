@@ -303,9 +303,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             var check = HistoryPool.FirstOrDefault(x => x.ID == chim.ID);
             if (check == null)
             {
-                // A new pool entry gets Count + 1 as its ID. For example, a pool of 2 gives ID 3.
-                // A removal followed by an add can reuse an ID that is still in the pool.
-                chim.ID = HistoryPool.Count + 1;
+                // A new pool entry gets the highest ID in the pool + 1, or 1 for an empty pool.
+                // An ID that is still in the pool is never reused.
+                chim.ID = HistoryPool.Count == 0 ? 1 : HistoryPool.Max(x => x.ID) + 1;
             }
             else
             {
