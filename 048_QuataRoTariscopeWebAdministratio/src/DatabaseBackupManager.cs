@@ -55,7 +55,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 		/// </summary>
 		~DatabaseBackupManager()
 		{
-			if (Directory.Exists(this.pcTempPath)) Directory.Delete(this.pcTempPath, true);
+			try
+			{
+				if (Directory.Exists(this.pcTempPath)) Directory.Delete(this.pcTempPath, true);
+			}
+			catch (IOException) { }
+			catch (UnauthorizedAccessException) { }
 		}
 
 		public void LoadFiles(string path, bool IsIncluded = false, string pattern = "*.bak")
@@ -106,28 +111,31 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 			if (item == null) return false;
 
-			// Priorities run from 1 to Count as set by LoadFiles, so the first item cannot move up
-			// and the last cannot move down.
+			// Priorities start at 1 as set by LoadFiles, so the first item cannot move up. After
+			// ExcludePC they may have gaps, so the way down is left to the neighbour lookup below.
 			if (top && item.Priority == 1) return false;
-			if (!top && item.Priority == Files.Count) return false;
 
 			DatabaseBackupFileModel before;
 
 			if (top)
 			{
-				// The neighbour must exist for this swap, which holds only while priorities stay
-				// contiguous. Gaps, for example after ExcludePC, leave before as null.
-				before = this.Files.FirstOrDefault(x => x.Priority == item.Priority - 1);
+				// The nearest neighbour is taken, so gaps in priorities, for example after
+				// ExcludePC, are skipped; with no neighbour nothing moves.
+				before = this.Files.Where(x => x.Priority < item.Priority).OrderByDescending(x => x.Priority).FirstOrDefault();
+				if (before == null) return false;
 
-				--item.Priority;
-				++before.Priority;
+				int p = item.Priority;
+				item.Priority = before.Priority;
+				before.Priority = p;
 			}
 			else
 			{
-				before = this.Files.FirstOrDefault(x => x.Priority == item.Priority + 1);
+				before = this.Files.Where(x => x.Priority > item.Priority).OrderBy(x => x.Priority).FirstOrDefault();
+				if (before == null) return false;
 
-				++item.Priority;
-				--before.Priority;
+				int p = item.Priority;
+				item.Priority = before.Priority;
+				before.Priority = p;
 			}
 
 			// The list is rebuilt in priority order after a swap, so its position and Priority
