@@ -117,7 +117,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     // CategoryID 0 means the credit applies to every category and has no row of
                     // its own.
-                    if (dcList[i].CategoryID != 0)
+                    if (dcList[i].CategoryID != null && dcList[i].CategoryID != 0)
                     {
                         cname = categs.First(c => c.ID == dcList[i].CategoryID).Name;
                     }
@@ -150,15 +150,14 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             if (dvm.RestrictType == "0") { rt = RestrictType.Money; } else { rt = RestrictType.Seconds; }
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
-                // A failure in Add is swallowed and the caller gets no signal that nothing was
-                // stored.
+                // A failure in Add is passed on to the caller.
                 try
                 {
                     DepartmentCredits.Instance(conn).Add(depid, dvm.CategoryIDNum, dvm.Credit, rt, dvm.RestrictClass);
                 }
                 catch 
                 {
-                    return;
+                    throw;
                 }
             }
         }
