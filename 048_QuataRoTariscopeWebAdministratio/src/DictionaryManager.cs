@@ -210,11 +210,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         public int RowsCount => DictionaryList.Count;
 
         /// <summary>
-        /// Column 1 (Type) is text; ID and Value columns are reported as int.
+        /// Columns 1 (Type) and 2 (Value) are text; the ID column is reported as int.
         /// </summary>
         public Type GetCellType(int row, int column)
         {
-            if (column == 1)
+            if (column == 1 || column == 2)
             {
                 return typeof(string);
             }
