@@ -124,8 +124,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 // is processed, because every record the script emits raises ItemAdded, which
                 // saves it at once.
                 _scriptProcessor.InitializeScriptFromAssembly(scriptAssembly);
-                // An exception thrown by one file stops the files after it, yet the run below is
-                // still reported as completed without error.
+                // An exception thrown by one file stops the files after it, and the run below is
+                // then reported as completed with an error.
                 RunScriptOnDataFiles(filenames);
                 // StartTime is stamped only after all files are processed, so it records when the
                 // run finished rather than when it began.
@@ -133,7 +133,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 Status.TotalFiles = filenames.Count;
                 Status.InAction = false;
                 Status.Completed = true;
-                Status.HasError = false;
+                Status.HasError = _dataFilesFailed;
                 // The audit entry opens its own connection because each saved record uses and
                 // disposes a short-lived one.
                 using (SqlConnection cn = TariscopeSettings.Connection.GetConnection()) // restore connection
@@ -154,6 +154,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         }
 
         private Scripting _scriptProcessor;
+        private bool _dataFilesFailed;
 
         private static string ResolveScriptPath(string fileName)
         {
@@ -192,6 +193,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         private void RunScriptOnDataFiles(List<string> dataFileNames)
         {
+            _dataFilesFailed = false;
             try
             {
                 foreach (var dataFileName in dataFileNames)
@@ -202,6 +204,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             catch (Exception e)
             {
                 var q = e.Message;
+                Logger.Exception(e);
+                Status.Message = q;
+                _dataFilesFailed = true;
             }
         }
 
