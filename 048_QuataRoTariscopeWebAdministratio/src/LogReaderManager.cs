@@ -82,7 +82,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 				LastLogSize = LogStream.Length;
 			}
 
-			string[] tmp = Encoding.UTF8.GetString(Buffer).Replace('\0',' ').Replace("\r\n", "\n").Replace(" ", "&nbsp;").Split('\n');
+			string[] tmp = System.Net.WebUtility.HtmlEncode(Encoding.UTF8.GetString(Buffer).Replace('\0',' ').Replace("\r\n", "\n")).Replace(" ", "&nbsp;").Split('\n');
 			foreach(string ln in tmp)
 				Lines.Add(ln);
 
@@ -130,7 +130,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 				LastLogSize = LogStream.Length;
 			}
 
-            string[] tmp = Encoding.UTF8.GetString(Buffer).Replace('\0', ' ').Replace("\r\n", "\n").Replace(" ", "&nbsp;").Split('\n');
+            string[] tmp = System.Net.WebUtility.HtmlEncode(Encoding.UTF8.GetString(Buffer).Replace('\0', ' ').Replace("\r\n", "\n")).Replace(" ", "&nbsp;").Split('\n');
 
             foreach (string ln in tmp)
 				Lines.Add(ln);
