@@ -162,7 +162,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
                 case 1: return typeof(int);
                 case 2: return typeof(int);
                 case 3: return typeof(string);
-                case 4: return typeof(int);
+                case 4: return typeof(string);
                 default: return typeof(string);
             }
         }
