@@ -161,6 +161,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
             {
                 Logger.Error("Background recharge error:");
                 Logger.Exception(ex);
+                IsRunning = false;
             }
         }
         
