@@ -4,6 +4,7 @@ using QuataRo.Tariscope.Syncronization;
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Globalization;
 using System.Linq;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using static QuataRo.Tariscope.Syncronization.modImportHelpers;
@@ -184,9 +185,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
                 {
                     if (arrMatch[i] != "null")
                     {
-                        // Text that does not parse becomes 0, so it maps to the first column
-                        // rather than failing.
-                        int.TryParse(arrMatch[i], out convMatch[i]);
+                        // Text that does not parse leaves the field unmapped, as "null" does.
+                        if (!int.TryParse(arrMatch[i], out convMatch[i]))
+                            convMatch[i] = -1;
                     }
                     else
                     {
@@ -302,7 +303,18 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
                                 }
                                 break;
                             case "From date":
-                                if (DateTime.TryParse(dataRow.ItemArray[i].ToString(), out DateTime fromDateDT))
+                                DateTime fromDateDT;
+                                bool dateParsed;
+                                if (dataRow.ItemArray[i] is DateTime)
+                                {
+                                    fromDateDT = (DateTime)dataRow.ItemArray[i];
+                                    dateParsed = true;
+                                }
+                                else if (!string.IsNullOrWhiteSpace(DateFormat))
+                                    dateParsed = DateTime.TryParseExact(dataRow.ItemArray[i].ToString().Trim(), DateFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, out fromDateDT);
+                                else
+                                    dateParsed = DateTime.TryParse(dataRow.ItemArray[i].ToString(), out fromDateDT);
+                                if (dateParsed)
                                 {
                                     serviceHistoryItem.FromDate = fromDateDT;
                                 }
