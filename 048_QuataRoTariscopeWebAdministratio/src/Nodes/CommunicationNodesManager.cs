@@ -249,7 +249,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
             return Array.IndexOf(limits, Value);
         }
 
-        private int IndexToLimitingValue(int Index)
+        public int IndexToLimitingValue(int Index)
         {
             // Inverse of LimitingValueToIndex and must keep the same table order; an Index outside
             // 0..5 throws IndexOutOfRangeException.
