@@ -893,10 +893,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
 
                 foreach (var i in IDs.Split(','))
                 {
+                    if (string.IsNullOrWhiteSpace(i)) continue;
                     // int.Parse throws on a non-numeric entry. By then the old heads have already
                     // been deleted and no new ones are inserted.
                     cmdlist.Add(string.Format("({0}, {1})", ID, int.Parse(i)));
                 }
+                if (cmdlist.Count == 0) return true;
 
                 (new SqlCommand("INSERT INTO DepartmentHeads(DepartmentID, SubscriberID) VALUES " + string.Join(",", cmdlist) + ";", con)).ExecuteNonQuery();
                 return true;
@@ -2314,9 +2316,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Nodes
                         return list.OrderBy(item => item.FullName).ToList<Abonent>();
                 case "FirstDN":
                     if (!IsAsc)
-                        return list.OrderByDescending(item => item.Fields.ContainsKey("DN") ? item.Fields["ID"] : (object)item.FirstDN).ToList<Abonent>();
+                        return list.OrderByDescending(item => item.Fields.ContainsKey("DN") ? item.Fields["DN"]?.ToString() : item.FirstDN).ToList<Abonent>();
                     else
-                        return list.OrderBy(item => item.Fields.ContainsKey("DN") ? item.Fields["ID"] : (object)item.FirstDN).ToList<Abonent>();
+                        return list.OrderBy(item => item.Fields.ContainsKey("DN") ? item.Fields["DN"]?.ToString() : item.FirstDN).ToList<Abonent>();
                 case "AbonentPlaneID":
                     if (!IsAsc)
                         return list.OrderByDescending(item => item.AbonentPlaneID).ToList<Abonent>();
