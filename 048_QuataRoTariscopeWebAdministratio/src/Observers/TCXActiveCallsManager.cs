@@ -22,6 +22,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Observers
         /// </summary>
         static readonly Dictionary<int, List<ObserverActiveCallCacheModel>> CacheClosed = new Dictionary<int, List<ObserverActiveCallCacheModel>>();
         static readonly Dictionary<int, List<TelephonyConnection>> CacheActive = new Dictionary<int, List<TelephonyConnection>>();
+        static readonly object CacheLock = new object();
 
         public TCXActiveCallsManager(int DeviceID)
         {
@@ -39,6 +40,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Observers
             }
 
             List<TelephonyConnection> result = new List<TelephonyConnection>();
+            lock (CacheLock)
+            {
             // Snapshot of the calls seen on the previous Load for this device; it is taken before
             // the cache is reset, so calls missing from the new PBX list can be found by comparing
             // it with the result.
@@ -103,6 +106,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Observers
             }            
 
             return result;
+            }
         }
 
         public void Drop(string ID)
