@@ -150,7 +150,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         private List<TelephonyConnection> load3CX(int DeviceID)
         {
-            return new TCXActiveCallsManager(DeviceID).Load();
+            using (var manager = new TCXActiveCallsManager(DeviceID))
+                return manager.Load();
         }
     }
 }
