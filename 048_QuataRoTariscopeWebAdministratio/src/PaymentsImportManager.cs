@@ -106,7 +106,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 var s = matches.Split(',');
                 var a = new int[s.Length];
                 for (int i = 0; i < s.Length; i++)
-                    int.TryParse(s[i], out a[i]);
+                    if (!int.TryParse(s[i], out a[i]))
+                        a[i] = -1;
                 for (int i = 0; i < a.Length; i++)
                     FieldMatchList[i].SourceField = a[i] == -1 ? null : Columns[a[i]];
                 return true;
@@ -185,7 +186,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                                     }
                                     break;
                                 case "DN":
-                                    if (payment.AbonentId <= 0 || payment.AbonentId == null || !setFullName)
+                                    if (payment.AbonentId <= 0 || payment.AbonentId == null || !(setId || setAccountId || setFullName))
                                     {
                                         try
                                         {
