@@ -215,8 +215,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 						s.CopyToTarifSetting(ref setting);
 						TarifSettingsTable.Save(setting);
 
-						// Pool entries flagged for deletion but never saved fall into the last
-						// branch and are inserted as well.
+						// Pool entries flagged for deletion but never saved are skipped.
 						foreach (ProviderRateModifierModel x in ModifiersPool[s.ID].ModifiersPool)
 						{
 							if (x.ForDelete && x.IsFromDB)
@@ -227,7 +226,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 								x.CopyToTarifModifier(ref tm, id);
 								TarifModifierTable.Save(tm);
 							}
-							else
+							else if (!x.ForDelete)
 							{
 								TarifModifierTable.Add(x.ToTarifModifier(id));
 							}
@@ -243,7 +242,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 								x.CopyToTarifStage(ref ts, id);
 								TarifStagesTable.Save(ts);
                             }
-							else
+							else if (!x.ForDelete)
 							{
 								TarifStagesTable.Add(x.ToTarifStage(id));
 							}
