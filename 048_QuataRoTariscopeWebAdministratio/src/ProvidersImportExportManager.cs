@@ -64,6 +64,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                         using (var zip_file = File.Create(temp_zip))
                         {
                             zip_file.Write(stream_zip.ToArray());
+                            zip_file.Close();
                             using (var unpacker = UnpackerFactory.GetUnpacker(ArchiveType.ZIP))
                             {
                                 unpacker.Unpack(temp_zip, temp_folder);
@@ -80,7 +81,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 else
                     throw  new InvalidDataException("invalid file type");
             }
-            catch { }
+            catch { throw; }
         }
     }
 }
