@@ -147,10 +147,10 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     ServicesPool = new List<RatePlaneServiceModel>();
                 }
 
-                // Unsaved services get local IDs counted from the pool size. With two services
-                // buffered, the next one gets ID 3. These IDs only apply inside ServicesPool until
+                // Unsaved services get local IDs one above the highest ID in the pool. With IDs 1
+                // and 3 buffered, the next one gets ID 4. These IDs only apply inside ServicesPool until
                 // the plan is saved.
-                rpsm.ID = ServicesPool.Count + 1;
+                rpsm.ID = ServicesPool.Count == 0 ? 1 : ServicesPool.Max(x => x.ID) + 1;
                 ServicesPool.Add(rpsm);
             }
 
