@@ -4,6 +4,8 @@ using QuataRo.Tariscope.WebAdministration.Settings;
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Linq;
+using System.Text.RegularExpressions;
 using System.Threading;
 using System.Threading.Tasks;
 
@@ -23,17 +25,16 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         public CancellationTokenSource CancelationToker { get; set; }
 
         /// <summary>
-        /// Splits a script on GO separators. Newlines become spaces first, so a GO at the start of
-        /// a line becomes " GO" and matches; a GO at the very start of the script has no leading
-        /// space and is not split.
+        /// Splits a script on GO separators. A separator is a line holding only GO, in any case,
+        /// optionally surrounded by spaces or tabs; line breaks inside batches are kept.
         /// </summary>
         public List<string> GetQueries(string Data)
         {
             List<string> Queries = new List<string>();
-            Data = Data.Replace('\n', ' ');
-            // Only "GO" and "go" in those exact cases are separators, and the match also fires
-            // inside text such as " GOTO" or " good".
-            Queries.AddRange(Data.Split(new string[] { " GO", " go" }, StringSplitOptions.RemoveEmptyEntries));
+            Data = Data.Replace("\r\n", "\n");
+            // GO counts as a separator only when it stands alone on its line, so text such as
+            // "GOTO" or "good" is not split.
+            Queries.AddRange(Regex.Split(Data, @"^[ \t]*GO[ \t]*$", RegexOptions.Multiline | RegexOptions.IgnoreCase).Where(q => !string.IsNullOrWhiteSpace(q)));
             return Queries;   
         }
         /// <summary>
