@@ -248,7 +248,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                             {
                                 // Modifiers and stages follow one rule: rows from the database are
                                 // deleted or updated according to ForDelete, and every other entry
-                                // is added under `id`.
+                                // not marked for delete is added under `id`.
                                 if (tm_item.ForDelete && tm_item.IsFromDB)
                                 {
                                     tm.Delete(tm_item.ID);
@@ -259,7 +259,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                                     tm_item.CopyToTarifModifier(ref temp, id);
                                     tm.Save(temp);
                                 }
-                                else
+                                else if (!tm_item.ForDelete)
                                 {
                                     tm.Add(tm_item.ToTarifModifier(id));
                                 }
@@ -277,7 +277,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                                     ts_item.CopyToTarifStage(ref temp, id);
                                     tstages.Save(temp);
                                 }
-                                else
+                                else if (!ts_item.ForDelete)
                                 {
                                     tstages.Add(ts_item.ToTarifStage(id));
                                 }
