@@ -241,9 +241,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
                 for (int i = 0; i < matchesArr.Length; i++)
                 {
-                    // An unparsable item leaves 0 in its slot, so it maps to the first column
-                    // rather than being skipped.
-                    int.TryParse(matchesArr[i], out indexArr[i]);
+                    // An unparsable item leaves its entry alone, as -1 does.
+                    if (!int.TryParse(matchesArr[i], out indexArr[i]))
+                        indexArr[i] = -1;
                 }
 
                 for (int i = 0; i < indexArr.Length; i++)
@@ -329,7 +329,16 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             engine.Complete += EngineComplete;
             // Loads the whole table (row limit 0, against 5 in PreloadFile) and hands it to the
             // engine with the file path.
-            engine.Start(FilePath, modImportHelpers.GetDataTable(FileType, FilePath, Table, 0));
+            try
+            {
+                engine.Start(FilePath, modImportHelpers.GetDataTable(FileType, FilePath, Table, 0));
+            }
+            catch (Exception ex)
+            {
+                ImportError = true;
+                ImportErrorMessage = ex.Message;
+                DeleteTempFile();
+            }
         }
 
         /// <summary>
