@@ -75,7 +75,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 DocumentVisibility = item.DocumentVisibility > 0,
                 ProfileName = item.ProfileName,
                 FilterText = item.FilterText,
-                FileType = item.FilterText,
+                // Report tasks keep their file type in FilterText; the others in the file name.
+                FileType = item.Action == ActionTypeEnum.Report ? item.FilterText : item.FileType,
                 Vars = item.Variables,
                 EXEPath = item.FilePath + "\\" + item.Filename,
                 SQLList = item.AbonentsListSQL,
