@@ -82,9 +82,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             if (string.IsNullOrWhiteSpace(SearchParam))
                 return list;
 
-            // The lowercased fields are matched against SearchParam as given, so a search term
-            // with capitals never matches. Name, Description and ReportName must be non-null, or
-            // this throws.
+            SearchParam = SearchParam.ToLower();
+            // The lowercased fields are matched against the lowercased SearchParam. Name,
+            // Description and ReportName must be non-null, or this throws.
             return list.Where(x => x.Name.ToLower().Contains(SearchParam) ||
             x.Description.ToLower().Contains(SearchParam) || x.ReportName.ToLower().Contains(SearchParam)).ToList();
         }
