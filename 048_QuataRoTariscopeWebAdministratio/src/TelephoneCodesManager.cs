@@ -343,12 +343,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 if ((code.AreaCode == LOCAL_CODE_AREA && code.ParentId == LOCAL_CODE_PARENT_ID) != IsLocal)
                 {
                     DAL.DeleteCode(ID);
-                    // Brackets are passed again here while Name already contains them, so
-                    // AddNewCode appends the bracket text a second time.
+                    // Name already contains the bracket text, so no brackets are passed to
+                    // AddNewCode.
                     if (AddNewCode(
                         ID, 
                         Name, 
-                        Brackets,
+                        string.Empty,
                         Code, 
                         From, 
                         To, 
