@@ -535,12 +535,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			Dictionary<int, string> result = new Dictionary<int, string>();
 			// Every key is pre-filled with an empty label so that keys not reached by the loop
 			// below still exist.
-			for (int i = 1; i < (Total * Views) + 1; i++)
+			for (int i = 1; i < Total + 1; i++)
 			{
 				result.Add(i, "");
 			}
 			int position = 1;
-			for (int j = 1; j < (Total * Views) + 1; j = j + Views)
+			for (int j = 1; j < Total + 1; j = j + Views)
 			{
 				for (int i = 0; i < Views; i++)
 				{
@@ -557,11 +557,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			DateTime wInitial = GetPeriodBegin(Begin, ChartPeriodEnum.Week);
 
 			Dictionary<int, string> result = new Dictionary<int, string>();
-			for (int i = 1; i < (Total * Views) + 1; i++)
+			for (int i = 1; i < Total + 1; i++)
 			{
 				result.Add(i, "");
 			}
-			for (int j = 1; j < (Total * Views) + 1; j = j + Views)
+			for (int j = 1; j < Total + 1; j = j + Views)
 			{
 				// Day names are taken in the UI culture, starting from Monday of the chart's week.
 				var Title = wInitial.ToString("dddd", CultureInfo.CurrentUICulture);
@@ -579,11 +579,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			DateTime dInitial = GetPeriodBegin(Begin, ChartPeriodEnum.Day);
 
 			Dictionary<int, string> result = new Dictionary<int, string>();
-			for (int i = 1; i < (Total * Views) + 1; i++)
+			for (int i = 1; i < Total + 1; i++)
 			{
 				result.Add(i, "");
 			}
-			for (int j = 1; j < (Total * Views) + 1; j = j + Views)
+			for (int j = 1; j < Total + 1; j = j + Views)
 			{
 				var Title = dInitial.ToString("HH:ss", CultureInfo.CurrentUICulture) ?? "";
 				for (int i = 0; i < Views; i++)
@@ -600,11 +600,11 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			DateTime hInitial = GetPeriodBegin(Begin, ChartPeriodEnum.Hour);
 
 			Dictionary<int, string> result = new Dictionary<int, string>();
-			for (int i = 1; i < (Total * Views) + 1; i++)
+			for (int i = 1; i < Total + 1; i++)
 			{
 				result.Add(i, "");
 			}
-			for (int j = 1; j < (Total * Views) + 1; j = j + Views)
+			for (int j = 1; j < Total + 1; j = j + Views)
 			{
 				var Title = hInitial.ToString("mm:ff", CultureInfo.CurrentUICulture) ?? "";
 				for (int i = 0; i < Views; i++)
@@ -618,12 +618,13 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
 		private Dictionary<int, string> GetTicksForMinute(DateTime Begin, int Total, int Views)
 		{
+			Begin = GetPeriodBegin(Begin, ChartPeriodEnum.Minute);
 			Dictionary<int, string> result = new Dictionary<int, string>();
-			for (int i = 1; i < (Total * Views) + 1; i++)
+			for (int i = 1; i < Total + 1; i++)
 			{
 				result.Add(i, "");
 			}
-			for (int j = 1; j < (Total * Views) + 1; j = j + Views)
+			for (int j = 1; j < Total + 1; j = j + Views)
 			{
 				var Title = Begin.ToString("ss", CultureInfo.InvariantCulture);
 				for (int i = 0; i < Views; i++)
