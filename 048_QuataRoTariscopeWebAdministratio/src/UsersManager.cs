@@ -62,12 +62,12 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             switch (SortColumnName)
             {
                 case "Name":
-                    return IsAsc ? list.OrderByDescending(item => item.Name).ToList() : list.OrderBy(item => item.Name).ToList();
+                    return IsAsc ? list.OrderBy(item => item.Name).ToList() : list.OrderByDescending(item => item.Name).ToList();
                 case "Email":
-                    return IsAsc ? list.OrderByDescending(item => item.Mail).ToList() : list.OrderBy(item => item.Mail).ToList();
+                    return IsAsc ? list.OrderBy(item => item.Mail).ToList() : list.OrderByDescending(item => item.Mail).ToList();
                 // Role can be sorted on even though it is not one of the exported columns.
                 case "Role":
-                    return IsAsc ? list.OrderByDescending(item => item.Role).ToList() : list.OrderBy(item => item.Role).ToList();
+                    return IsAsc ? list.OrderBy(item => item.Role).ToList() : list.OrderByDescending(item => item.Role).ToList();
             }
             // An unset or unrecognised sort column returns the same list instance unchanged, not a
             // copy.
