@@ -39,6 +39,12 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Tests
             while (!server.Listening) await Task.Delay(10);
 
             await SendAsync(port, 0);      // no call id: dropped
+            using (var dropped = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp))
+            {
+                // A client that resets its connection before sending ends only its own call.
+                await dropped.ConnectAsync(IPAddress.Loopback, port);
+                dropped.LingerState = new LingerOption(true, 0);
+            }
             await SendAsync(port, 123456789012);
 
             Assert.True(received.TryTake(out long id, 5000));
