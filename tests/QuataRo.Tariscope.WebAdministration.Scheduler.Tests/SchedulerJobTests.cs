@@ -219,7 +219,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
         [Fact]
         public async Task NewsletterJob_SendsItsTextToEachListedAddress()
         {
-            Insert("NewsletterList", new[] { "Email", "Name" }, new object[] { "ann@example.com", "Ann" }, new object[] { " ", "Nobody" }, new object[] { "bob@example.com", "Bob" });
+            Insert("NewsletterList", new[] { "Email", "Name" }, new object[] { DBNull.Value, "Al" }, new object[] { "ann@example.com", "Ann" }, new object[] { " ", "Nobody" }, new object[] { "bob@example.com", "Bob" });
             var job = new Job
             {
                 Action = ActionTypeEnum.Newsletter,
