@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Threading;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Builder;
 using Microsoft.AspNetCore.Hosting;
@@ -61,8 +62,9 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
 
             var stopped = new TaskCompletionSource<TaskCompletedEventArgs>();
             var running = NewExecuteTask(Which("sleep"), "30", new TaskCompletionSource<TaskCompletedEventArgs>());
-            // The killed process's exit may also report in; the stop's own completion is awaited.
-            running.OnCompleted += (s, a) => { if (!a.IsSuccess) stopped.TrySetResult(a); };
+            // The killed process's exit must not report in as a second, successful completion.
+            int completions = 0;
+            running.OnCompleted += (s, a) => { Interlocked.Increment(ref completions); if (!a.IsSuccess) stopped.TrySetResult(a); };
             running.Start();
             running.Stop();
 
@@ -70,6 +72,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Tests
             Assert.False(e.IsSuccess);
             Assert.Equal("cancel", e.Message);
             Assert.Equal(TariscopeTaskState.Stop, running.State);
+            await Task.Delay(1000);
+            Assert.Equal(1, completions);
         }
 
         [Fact]
