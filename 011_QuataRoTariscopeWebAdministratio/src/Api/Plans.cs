@@ -19,8 +19,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             Plans plan = new();
             List<Plans> planlist = new();
             // Only plans whose names are longer than one character are listed, ordered by ID. A
-            // NULL Description or Attribute throws on the cast, and the list is cut short after
-            // the error is logged.
+            // NULL Description or Attribute throws on the cast; the error is logged and rethrown.
             string query = "SELECT ID, Name, Description, Attribute FROM Planes WHERE LEN(Name) > 1 ORDER BY ID";
             try
             {
@@ -43,6 +42,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             catch (Exception ex)
             {
                 Logger.Error("The next error occurred: "+ex);
+                throw;
             }
 
             return planlist;
