@@ -79,6 +79,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             catch (Exception ex)
             {
                 Logger.Error("The next error occurred: "+ex);
+                throw;
             }
             return servicelist;
         }
