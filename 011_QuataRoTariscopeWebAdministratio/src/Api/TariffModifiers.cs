@@ -63,9 +63,8 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             }
             catch (Exception ex)
             {
-                // On error the modifiers read so far are returned, so a partial list can look
-                // complete.
                 Logger.Error("The next error occurred when it was received data from TarifModifiers: " + ex);
+                throw;
             }
 
             return modifiers;
