@@ -21,8 +21,8 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             ScaleFactor = 0;
         }
         /// <summary>
-        /// Returns stages for the given TarifID, or an empty list on no rows or any error. Errors
-        /// are only logged.
+        /// Returns stages for the given TarifID, or an empty list on no rows. Errors are logged and
+        /// rethrown.
         /// </summary>
         public List<TariffStages> GetTariffStagesList(int tariffId)
         {
@@ -55,6 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             catch (Exception ex)
             {
                 Logger.Error("The next error occurred when it was received data from TarifStages: " + ex);
+                throw;
             }
             return list;
         }
