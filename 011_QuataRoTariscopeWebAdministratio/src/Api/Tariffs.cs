@@ -38,8 +38,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
         public List<TariffModifiers> tariffModifiers { get; set; }
 
         /// <summary>
-        /// Null filters are passed through as they are. Any failure is logged and not thrown, so
-        /// the caller gets the rows read so far, possibly none.
+        /// Null filters are passed through as they are. Any failure is logged and rethrown.
         /// </summary>
         public List<Tariffs> GetTariffsList(int? providerid, int? planid, int? rateid)
         {
@@ -69,7 +68,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
                             tariffs.currencyid = (int)reader["CurrencyID"];
                             tariffs.value = (decimal)reader["Tarif"];
                             // Convert.ToInt16 accepts only -32768..32767. A larger value throws,
-                            // which ends the read with a partial list.
+                            // which ends the read with an error.
                             tariffs.roundto = Convert.ToInt16(reader["RoundTo"]);
                             tariffs.freeseconds = (int)reader["FreeSeconds"];
                             tariffs.substractseconds = (int)reader["SubstractSeconds"];
@@ -101,6 +100,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             catch (Exception ex)
             {
                 Logger.Error("The next error occurred: " + ex);
+                throw;
             }
             return tariffsList;
         }
