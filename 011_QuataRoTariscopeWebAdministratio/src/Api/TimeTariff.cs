@@ -18,7 +18,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
         public decimal minimumcost { get; set; }
 
         /// <summary>
-        /// Rows are matched on TarifID = id. Errors are logged and give the rows read so far.
+        /// Rows are matched on TarifID = id. Errors are logged and rethrown.
         /// </summary>
         public List<TimeTariff> GetTimeTariff(int id)
         {
@@ -55,6 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             catch(Exception ex)
             {
                 Logger.Error("The next error occurred: " + ex);
+                throw;
             }
             return list;
         }
