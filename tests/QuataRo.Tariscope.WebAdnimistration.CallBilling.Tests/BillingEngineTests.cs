@@ -61,7 +61,8 @@ public class BillingEngineTests
         public Task<int> GetAbonentPlanAsync(int AbonentID, DateTime CallDateTime) => Task.FromResult(0);
         public Task<decimal?> GetFactorForServiceAsync(int AbonentID, string ServiceName) => Task.FromResult<decimal?>(null);
         public Task<int> GetDNIDAsync(int AbonentID, string Telephone, DateTime CallDateTime, int PBXID) => Task.FromResult(0);
-        public Task<StageSettingData> GetRateStageSettingAsync(int RateSettingID, long Usage) => Task.FromResult(new StageSettingData());
+        // One stage: the first minute at half the rate, then the plain rate.
+        public Task<StageSettingData> GetRateStageSettingAsync(int RateSettingID, long Usage) => Task.FromResult(Usage < 60 ? new StageSettingData { MaxAmount = 60, Factor = 0.5M } : new StageSettingData());
         public Task<int> GetProviderByCallProviderIDAsync(int CallProviderID) => Task.FromResult(0);
     }
 
@@ -84,6 +85,36 @@ public class BillingEngineTests
         // Neither account updates nor accounts are on, so nothing is booked.
         Assert.Empty(data.Booked);
         Assert.Contains(result.TraceData, x => x.Step == BillingStepsEnum.PrimaryCallRate && x.Result == StepResultsEnum.Found);
+    }
+
+    [Fact]
+    public async Task StagedRate_AddsTheLastStageToTheEarlierOnes()
+    {
+        var data = new TestData();
+        data.Rate.ExistStages = true;
+        data.Rate.SingleCallStages = true;
+
+        await new BillingEngine(data, true).TarifCallAsync(1);
+
+        // 120 s: 60 s at half of 1.20 per minute, then 60 s at 1.20.
+        Assert.Equal(1.80M, data.Updated.Cost);
+    }
+
+    [Fact]
+    public async Task IncomingCallWithWithheldNumber_IsRatedAsIncoming()
+    {
+        var data = new TestData();
+        data.Destinations.Originator = "L1";
+        data.Destinations.Terminator = "100";
+        data.Destinations.OriginalCLID = null;
+        data.Destinations.OriginalDialnumber = "100";
+
+        var result = await new BillingEngine(data, true).TarifCallAsync(1);
+
+        Assert.True(result.IsSuccess);
+        Assert.Equal(CallDirection.Incoming, data.Updated.Direction);
+        Assert.Equal(EnumCallType.Local, data.Updated.CallType);
+        Assert.Equal(10, data.Updated.ToAbonentID);
     }
 
     [Fact]
