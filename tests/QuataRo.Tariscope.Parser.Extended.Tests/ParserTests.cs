@@ -176,6 +176,25 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void AvayaSessionManager_DurationWithWholeSecondsKeepsTheSeconds()
+        {
+            var p = new ParserAvayaSessionManager();
+            var writer = Prepare(p, new List<ParserErrorEventArgs>());
+            string call = "<call>\r\n"
+                + "<call_time>2024-03-15T10:00:00+00:00</call_time><duration>PT2M30S</duration><condition_code>9</condition_code>"
+                + "<feature_flag>0</feature_flag><bcc>0</bcc><ma_uui>0</ma_uui><resource_flag>0</resource_flag><bandwidth>0</bandwidth>"
+                + "<av_gsid>0</av_gsid><codec>G711</codec><parties><dialed_number>5551234</dialed_number><calling_number>2001</calling_number></parties>"
+                + "<sip_entities><terminating>sbc1</terminating><originating>sm1</originating></sip_entities>"
+                + "<ip_addresses><calling>10.0.0.1</calling><called>10.0.0.2</called></ip_addresses>"
+                + "<usage><voice>1</voice><video>0</video><fax>0</fax><text>0</text><other>0</other></usage>"
+                + "<tenant_ids><calling>1</calling><called>1</called></tenant_ids>\r\n</call>\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(call));
+
+            Assert.Equal(150, Assert.Single(writer.Saved).CallDurationSeconds);
+        }
+
+        [Fact]
         public void Elcom_PipeSeparatedIncomingRowTakesTheTrunkAsOriginator()
         {
             var p = new ParserElcom();
@@ -213,6 +232,21 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal("2001", c.Terminator);
             Assert.Equal("5551234", c.CLID);
             Assert.StartsWith("SipBridge>", Assert.Single(errors).Block);
+        }
+
+        [Fact]
+        public void Sbc_BatchOfTwoAccountingStartPacketsIsReadToItsEnd()
+        {
+            var p = new QuataRo.Tariscope.Parser.Parsers.ParserSBC { ConnectionString = StandInConnectionString() };
+            var errors = new List<ParserErrorEventArgs>();
+            Prepare(p, errors);
+            // Accounting-Request (code 4), length 26, zero authenticator, Acct-Status-Type Start.
+            var packet = new byte[] { 4, 1, 0, 26 }.Concat(new byte[16]).Concat(new byte[] { 40, 6, 0, 0, 0, 1 }).ToArray();
+
+            var parse = System.Threading.Tasks.Task.Run(() => p.ParseBlock(packet.Concat(packet).ToArray()));
+
+            Assert.True(parse.Wait(10000));
+            Assert.Empty(errors);
         }
     }
 }
