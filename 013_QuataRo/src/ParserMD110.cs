@@ -106,9 +106,10 @@ public class ParserMD110 : ParserTextStream
 
         CallItem call = DatabaseWriter.CreateCall();
 
-        // The record carries month and day only, so the year is always the current one; records
-        // from the end of the previous year read in January get the wrong year.
+        // The record carries month and day only, so the year is the current one, or the previous
+        // one for a date still ahead.
         DateTime fecha = new DateTime(DateTime.Now.Year, int.Parse(row.Substring(0, 2)), int.Parse(row.Substring(2, 2)));
+        if (fecha > DateTime.Today) fecha = fecha.AddYears(-1);
         TimeSpan hora = new TimeSpan(int.Parse(row.Substring(4, 2)), int.Parse(row.Substring(6, 2)), 0);
         call.CallDateTime = fecha + hora;
 
