@@ -143,8 +143,9 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             DateTime callDate = DateTime.ParseExact(GetField(row, RecordField.Date), "MM/dd", CultureInfo.InvariantCulture);
 
             // The row carries only month and day. The year comes from SETYEAR, or from the current
-            // year when it is not set.
+            // year when it is not set, or the previous one for a date still ahead.
             callDate = new DateTime(_year ?? DateTime.Now.Year, callDate.Month, callDate.Day);
+            if (_year == null && callDate > DateTime.Today) callDate = callDate.AddYears(-1);
 
             string startTimeString = GetField(row, RecordField.StartTime);
             TimeSpan startTime = DateTime.ParseExact(startTimeString.Substring(0, 5), "hh:mm", CultureInfo.InvariantCulture).TimeOfDay;
@@ -335,8 +336,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 Int16 month = Convert.ToInt16(row.Substring(1, 2));
                 Int16 day = Convert.ToInt16(row.Substring(4, 2));
                 // The year always comes from the clock here, and SETYEAR has no effect on this
-                // layout. A December row read in January lands in the new year.
-                int year = DateTime.Now.Year;
+                // layout. A month still ahead belongs to the previous year.
+                int year = DateTime.Now.Year - (month > DateTime.Now.Month ? 1 : 0);
                 Int16 hours = Convert.ToInt16(row.Substring(7, 2));
                 Int16 minutes = Convert.ToInt16(row.Substring(10, 2));
                 Int16 seconds = Convert.ToInt16(row.Substring(13, 2));
