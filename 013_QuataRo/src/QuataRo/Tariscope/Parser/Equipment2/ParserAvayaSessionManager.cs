@@ -56,7 +56,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
 		protected override void ParseRow(string row)
 		{
-			// Text rows carry no year, so the current year is used unless SETYEAR has set one.
+			// Text rows carry no year, so the current year is used unless SETYEAR has set one. A date
+			// still ahead in the current year belongs to the previous one.
 			var Year = DateTime.Now.Year;
 
 			if (this._forceYear > 0)
@@ -76,6 +77,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 				// A date row starts a block; every following call row uses this date until the
 				// next date row.
 				this._callDate = new DateTime(Year, callDate.Month, callDate.Day);
+				if (this._forceYear <= 0 && this._callDate > DateTime.Today) this._callDate = this._callDate.AddYears(-1);
 				return;
 			}
 
