@@ -190,5 +190,20 @@ namespace TSWebAdmin.MainApp.Tests
                 Assert.True(owner.Visible);
             }
         }
+
+        [Fact]
+        public void LongDistanceCodeAloneOffersTheFormatBuiltFromIt()
+        {
+            ResetSettings("{}");
+            using (var form = new MigrateTelephones())
+            {
+                Field<TextBox>(form, "tbCountryCode").Text = "7";
+                Field<TextBox>(form, "tbRegionCode").Text = "495";
+                Field<TextBox>(form, "tbLongDistance").Text = "8";
+
+                Assert.True(Field<CheckBox>(form, "cbInter").Enabled);
+                Assert.False(Field<CheckBox>(form, "cbLongInter").Enabled);
+            }
+        }
     }
 }
