@@ -72,5 +72,20 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Tests
             Assert.Equal("Cost BETWEEN 1.5 AND 10", "1.5".CostFromToToSql("10"));
             Assert.Equal("NodeID = -1", new List<int>().AllowedNodesToSql());
         }
+
+        [Fact]
+        public void DuplicateSearchKeepsTheViewFilterInsideTheChosenMonth()
+        {
+            string root = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            System.IO.Directory.CreateDirectory(System.IO.Path.Combine(root, "u1"));
+            Settings.TariscopeSettings.RootViewsPath = root;
+            var view = TariscopeViewCreator.CreateView(ViewTypeModel.Calls, "PBXID=1 OR PBXID=2", 0);
+            QuataRo.Shared.Extensions.Serializer.ToXmlFile(view, System.IO.Path.Combine(root, "u1", "Two.xml"));
+
+            string sql = new TariscopeViewsManager().BuildSQLForFindDublicates(true, 2024, 2, 0, 0, 1,
+                new ViewModel { Name = "Two", OwnerName = "u1", OwnerType = ViewOwnerModel.Your }, null);
+
+            Assert.Equal("(PBXID=1 OR PBXID=2) AND (CallDateTime>='20240201' AND CallDateTime<'20240301')", sql);
+        }
     }
 }
