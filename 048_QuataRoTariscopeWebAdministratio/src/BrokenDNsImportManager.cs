@@ -161,9 +161,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     if (str_matches[i] != "null")
                     {
-                        // A value that does not parse leaves 0, which maps the field to the first
-                        // column.
-                        Int32.TryParse(str_matches[i], out int_matches[i]);
+                        // A value that does not parse leaves the field unmapped.
+                        if (!Int32.TryParse(str_matches[i], out int_matches[i]))
+                            int_matches[i] = -1;
                     }
                     else
                     {
