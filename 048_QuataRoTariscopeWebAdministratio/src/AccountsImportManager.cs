@@ -130,13 +130,14 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 {
                     // Entries beyond the three match fields are not rejected here; they only fail
                     // in the next loop.
-                    int.TryParse(options[i], out matchesArr[i]);
+                    if (!int.TryParse(options[i], out matchesArr[i]))
+                        matchesArr[i] = -1;
                 }
                 for (int i = 0; i < matchesArr.Length; i++)
                 {
                     // Indexes refer to Columns, so TryDetectColumns must run first. An index out
                     // of range or more entries than fields throws, and false is returned. An entry
-                    // that does not parse becomes 0, which is the first column, not "unmatched".
+                    // that does not parse leaves the field unmatched.
                     FieldMatchList[i].SourceField = matchesArr[i] != -1 ? Columns[matchesArr[i]] : null;
                 }
 
