@@ -67,6 +67,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
 
       private static void IncrementConnectionsToReset(int DeviceID)
       {
+         lock (ConnectionsToReset)
+         {
          if (ConnectionsToReset.ContainsKey(DeviceID))
             ConnectionsToReset[DeviceID] = ConnectionsToReset[DeviceID] + 1;
          else
@@ -77,6 +79,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          {
             ConnectionsToReset[DeviceID] = 1;
             ConnectionСollector.ResetData(DeviceID);
+         }
          }
       }
 
