@@ -106,5 +106,27 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Tests
             Assert.All(unreadable, x => Assert.False(x.IsSuccess));
             Assert.False(File.Exists(broken));
         }
+
+        [Fact]
+        public void ImportThatCannotReachTheDatabaseEndsUnsuccessfully()
+        {
+            string file = Path.GetTempFileName();
+            File.WriteAllText(file, @"{ ""Data"": { ""+33"": { ""Code"": ""33"", ""Names"": { ""en-US"": ""France"" } } } }");
+            Settings.TariscopeSettings.Connection.ConnectionString = "Server=127.0.0.1,1;Encrypt=False;Connect Timeout=2";
+            var completed = new System.Collections.Concurrent.BlockingCollection<ImportFromFileCompleteEventArgs>();
+            try
+            {
+                var manager = new ImportFromFileManager(new ImportFromFileOptions { File = file, AllCountries = true });
+                manager.Completed += completed.Add;
+                manager.Start();
+
+                Assert.True(completed.TryTake(out var result, TimeSpan.FromSeconds(60)));
+                Assert.False(result.IsSuccess);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
     }
 }
