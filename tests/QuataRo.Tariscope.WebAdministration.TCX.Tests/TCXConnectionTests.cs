@@ -105,6 +105,27 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Tests
         }
 
         [Fact]
+        public void ExtensionOfACallCarriesTheNumberThatAbonentsAreMatchedBy()
+        {
+            using var pbx = new FakePbx((request, body) => request.Url.AbsolutePath switch
+            {
+                "/api/ExtensionList/set" => (200, "{\"Id\":7,\"ActiveObject\":{\"Id\":\"101\",\"FirstName\":{\"_value\":\"Ann\"},\"LastName\":{\"_value\":\"Lee\"},\"Email\":{\"_value\":\"\"}}}", null),
+                _ => (404, "", null)
+            });
+            const int deviceId = 4712;
+            ConnectionСollector.UpdateBaseURL(deviceId, pbx.Url);
+            ConnectionСollector.UpdateCookie(deviceId, new CookieCollection { new Cookie("session", "abc", "/", "127.0.0.1") });
+
+            ExtensionModel extension;
+            using (var connection = new TCXConnection(deviceId))
+                extension = connection.GetExtension("101");
+            ConnectionСollector.ResetData(deviceId);
+
+            Assert.Equal("101", extension.Number);
+            Assert.Equal("Lee", extension.LastName);
+        }
+
+        [Fact]
         public void ActiveCallsAreReadAsNumbersAndDirections()
         {
             var call = new ActiveCallModel { Caller = "John Smith (101)", Callee = "Desk 5551234" };
