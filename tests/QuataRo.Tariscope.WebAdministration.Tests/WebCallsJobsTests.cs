@@ -1,8 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Threading.Tasks;
+using Microsoft.AspNetCore.Http;
+using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
+using Microsoft.Extensions.DependencyInjection;
+using Microsoft.Extensions.Primitives;
+using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
 using QuataRo.Tariscope.WebAdministration.Settings;
@@ -64,6 +70,40 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             Assert.Empty(Assert.IsAssignableFrom<System.Collections.IList>(view.Model));
             Assert.Equal(new[] { "id=0" }, web.Sent("ab_mc_pbxdetails"));
+        }
+
+        [Fact]
+        public async Task CallViews_OpenForAnAdminWhoHasNoAllowedDevicesStored()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var roles = web.Services.GetRequiredService<RoleManager<IdentityRole>>();
+            if (!await roles.RoleExistsAsync("admin")) await roles.CreateAsync(new IdentityRole("admin"));
+            var users = web.Services.GetRequiredService<UserManager<TariscopeUser>>();
+            var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "views@example.com", Email = "views@example.com" };
+            Assert.True((await users.CreateAsync(user)).Succeeded);
+            Assert.True((await users.AddToRoleAsync(user, "admin")).Succeeded);
+            var views = web.Controller<TariscopeViewsController>();
+
+            web.View(views, await views.Index(), "Index");
+        }
+
+        [Fact]
+        public async Task CallsTransfer_UploadOfTwoFilesInOneRequest_KeepsBoth()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var transfer = web.Controller<CallsTransferController>();
+            transfer.Index();
+            var files = new FormFileCollection();
+            foreach (string name in new[] { "a.cdr", "b.cdr" })
+                files.Add(new FormFile(new MemoryStream(new byte[] { 1 }), 0, 1, "file", name));
+            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues>(), files);
+            transfer = web.Controller<CallsTransferController>("Upload");
+
+            Assert.Equal("{\"success\":true}", WebServer.Json(await transfer.Upload()));
+
+            transfer = web.Controller<CallsTransferController>("GetFiles");
+            var table = web.Partial(transfer, transfer.GetFiles(), "CDRFilesTable");
+            Assert.Equal(new[] { "a.cdr", "b.cdr" }, ((List<QuataRo.Tariscope.WebAdministration.Models.CDRFileModel>)table.Model).Select(x => x.Name).OrderBy(x => x));
         }
     }
 }
