@@ -3,10 +3,12 @@ using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
+using Microsoft.AspNetCore.Razor.TagHelpers;
 using Microsoft.EntityFrameworkCore;
 using Microsoft.Extensions.Caching.Distributed;
 using Microsoft.Extensions.Caching.Memory;
@@ -22,6 +24,7 @@ using QuataRo.Tariscope.WebAdministration.Middlewares;
 using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.WebAdministration.Models.Api;
 using QuataRo.Tariscope.WebAdministration.Services;
+using QuataRo.Tariscope.WebAdministration.TagHelpers;
 using Xunit;
 
 namespace QuataRo.Tariscope.WebAdministration.Tests
@@ -110,6 +113,30 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             // The stand-in finds no account for the ID, so the user is null, but it is only looked
             // up once the token has validated for this address.
             return context.Items.ContainsKey("User");
+        }
+
+        [Fact]
+        public async Task AFailingPage_RedirectsToTheErrorPage()
+        {
+            var context = new DefaultHttpContext();
+
+            await new GlobalExceptionMiddleware(c => throw new InvalidOperationException("page failed")).InvokeAsync(context);
+
+            Assert.Equal(302, context.Response.StatusCode);
+            Assert.Equal("/Error/500", context.Response.Headers["Location"]);
+        }
+
+        [Fact]
+        public void ContentDialogWithoutButtons_ClosesOnlyTheElementsItOpens()
+        {
+            var output = new TagHelperOutput("custom-content-dialog", new TagHelperAttributeList(),
+                (cached, encoder) => Task.FromResult<TagHelperContent>(new DefaultTagHelperContent().SetHtmlContent("<p>Body</p>")));
+
+            new CustomContentDialog { ModalId = "dialog" }.Process(new TagHelperContext(new TagHelperAttributeList(), new Dictionary<object, object>(), "1"), output);
+
+            string html = output.Content.GetContent();
+            Assert.Contains("<p>Body</p>", html);
+            Assert.Equal(Regex.Matches(html, "<div").Count, Regex.Matches(html, "</div>").Count);
         }
 
         [Fact]

@@ -105,5 +105,15 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             var table = web.Partial(transfer, transfer.GetFiles(), "CDRFilesTable");
             Assert.Equal(new[] { "a.cdr", "b.cdr" }, ((List<QuataRo.Tariscope.WebAdministration.Models.CDRFileModel>)table.Model).Select(x => x.Name).OrderBy(x => x));
         }
+
+        [Fact]
+        public void CallViewRow_KeepsAPartyNameWithAnApostropheWhole()
+        {
+            string row = QuataRo.Tariscope.WebAdministration.Helpers.TariscopeViewHelper.GenerateRowBody(
+                new List<string> { "ID", "CallingParty" }, new List<string> { "Int64", "String" }, new object[] { 5L, "O'Brien & Co" }, new List<string>());
+
+            Assert.Contains("data-value='O&#39;Brien &amp; Co'", row);
+            Assert.Contains(">O&#39;Brien &amp; Co</td>", row);
+        }
     }
 }
