@@ -146,23 +146,30 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
         }
 
         /// <summary>
-        /// async void: exceptions escape to the timer thread, and the loop does not take lockObj
+        /// async void: exceptions are caught and logged here, and the loop does not take lockObj
         /// while LoadWorkers can change the list.
         /// </summary>
         private async void DoWork(object State)
         {
-            foreach (var worker in Workers)
+            try
             {
-                var Task = worker.DoWork();
-
-                // Workers run one after another, each awaited before the next.
-                var Result = await Task;
-                var Information = worker.GetLogInformation(Result);
-
-                if (!string.IsNullOrWhiteSpace(Information))
+                foreach (var worker in Workers)
                 {
-                    Logger.Status(Information);
+                    var Task = worker.DoWork();
+
+                    // Workers run one after another, each awaited before the next.
+                    var Result = await Task;
+                    var Information = worker.GetLogInformation(Result);
+
+                    if (!string.IsNullOrWhiteSpace(Information))
+                    {
+                        Logger.Status(Information);
+                    }
                 }
+            }
+            catch (Exception ex)
+            {
+                Logger.Exception(ex);
             }
         }
     }
