@@ -44,9 +44,9 @@ namespace QuataRo.Tariscope.WebAdministration.Services
             switch (SortColumnName)
             {
                 case "Username":
-                    return IsAsc ? list.OrderByDescending(item => item.Username).ToList() : list.OrderBy(item => item.Username).ToList();
+                    return IsAsc ? list.OrderBy(item => item.Username).ToList() : list.OrderByDescending(item => item.Username).ToList();
                 case "Description":
-                    return IsAsc ? list.OrderByDescending(item => item.Description).ToList() : list.OrderBy(item => item.Description).ToList();
+                    return IsAsc ? list.OrderBy(item => item.Description).ToList() : list.OrderByDescending(item => item.Description).ToList();
             }
             return list;
         }
