@@ -60,6 +60,18 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         }
 
         [Fact]
+        public async Task SqlPanel_RunsTheStatementAfterALineComment()
+        {
+            using var web = new WebServer(standIn, "admin");
+            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues> { ["sql"] = "-- the count\nSELECT 1\nGO\nSELECT 2" });
+            var panel = web.Controller<SQLPanelController>("Run");
+
+            await panel.Run();
+
+            Assert.Equal(new[] { "-- the count\nSELECT 1", "SELECT 2" }, web.Sql.Select(x => x.Text.Trim()));
+        }
+
+        [Fact]
         public void Integration3CX_SettingsPage_ShowsTheStoredSettings()
         {
             using var web = new WebServer(standIn, "admin");
