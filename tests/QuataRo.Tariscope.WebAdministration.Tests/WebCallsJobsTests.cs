@@ -11,6 +11,8 @@ using Microsoft.Extensions.Primitives;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.WebAdministration.Managers;
+using QuataRo.Tariscope.WebAdministration.Models.Chart;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using Xunit;
 
@@ -114,6 +116,18 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             Assert.Contains("data-value='O&#39;Brien &amp; Co'", row);
             Assert.Contains(">O&#39;Brien &amp; Co</td>", row);
+        }
+
+        [Fact]
+        public async Task TrafficChart_OfTwoViews_HasOneTickPerPointFromTheMinutesStart()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var sources = new ChartDataSourceCollectorModel { Sources = { new ChartDataSourceModel { Name = "in" }, new ChartDataSourceModel { Name = "out" } } };
+
+            var chart = await new TrafficCalcManager().GetDataForMinute(new DateTime(2024, 5, 6, 10, 15, 30), sources);
+
+            Assert.Equal(chart.Views.SelectMany(v => v.Data.Keys).OrderBy(k => k), chart.Ticks.Keys.OrderBy(k => k));
+            Assert.Equal(new[] { "00", "00", "01", "01" }, chart.Ticks.OrderBy(t => t.Key).Take(4).Select(t => t.Value));
         }
     }
 }
