@@ -9,7 +9,9 @@ using Microsoft.Extensions.DependencyInjection;
 using Microsoft.Extensions.Primitives;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
+using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using Xunit;
@@ -124,6 +126,15 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             Assert.Contains("'ab_mc_jobadd'", e.Message);
             Assert.Equal(("/var/backups", "backup"), (model.FilePath, model.FileMask));
+        }
+
+        [Fact]
+        public void Tasks_ShowTheFileTypeWhereEachTaskKeepsIt()
+        {
+            var sync = new Job { Action = ActionTypeEnum.SynchronizeSubscribersAD, Filename = "users.csv" }.ToTariscopeTaskModel();
+            var report = new Job { Action = ActionTypeEnum.Report, Filename = "calls", FilterText = "PDF" }.ToTariscopeTaskModel();
+
+            Assert.Equal((".csv", "PDF"), (sync.FileType, report.FileType));
         }
     }
 }
