@@ -124,7 +124,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             if (UseAccount.HasValue) if (UseAccount.Value == -1) UseAccount = null;
             if (Limiting.HasValue) if (Limiting.Value == -1) Limiting = null;
             if (Raiting.HasValue) if (Raiting.Value == -1) Raiting = null;
-            communicationNodesManager.SetSettings(UseAccount, Limiting, Raiting, AutoID);
+            communicationNodesManager.SetSettings(UseAccount, Limiting.HasValue ? communicationNodesManager.IndexToLimitingValue(Limiting.Value) : null, Raiting, AutoID);
             LogHelper.WriteStatus(User, this, "Nodes settings was changed.");
             return Json(new { d = true });
         }
