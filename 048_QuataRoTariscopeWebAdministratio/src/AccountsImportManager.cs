@@ -192,7 +192,9 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                             DateTime dateFromFile;
                             // A date that fails to parse leaves DateTime.MinValue, and that value
                             // is passed on as the record date.
-                            DateTime.TryParse(row.ItemArray[i].ToString(), out dateFromFile);
+                            if (row.ItemArray[i] is DateTime) dateFromFile = (DateTime)row.ItemArray[i];
+                            else if (string.IsNullOrWhiteSpace(DateFormat)) DateTime.TryParse(row.ItemArray[i].ToString(), out dateFromFile);
+                            else DateTime.TryParseExact(row.ItemArray[i].ToString().Trim(), DateFormat, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dateFromFile);
                             item.RecDate = dateFromFile;
                             break;
                         case "Charged sum":
