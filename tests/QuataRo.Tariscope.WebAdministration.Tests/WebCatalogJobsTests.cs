@@ -1,9 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Mvc;
+using Microsoft.Extensions.DependencyInjection;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.WebAdministration.Managers;
 using Xunit;
 
 namespace QuataRo.Tariscope.WebAdministration.Tests
@@ -46,6 +49,21 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             Assert.Equal("d", view.ViewData["MultiState"]);
             Assert.Equal("e", view.ViewData["DisTree"]);
+        }
+
+        [Fact]
+        public void Services_HistoryOfANewService_GivesAnEntryAddedAfterADeletionAnIdOfItsOwn()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var manager = web.Services.GetRequiredService<CustomerServicesManager>();
+            manager.InitHistoryPool();
+            var services = web.Controller<CustomerServicesController>("EditHistoryItem");
+            for (int day = 1; day <= 3; day++) services.EditHistoryItem(0, 0, day, day + ".01.2024 00:00");
+
+            services.DeleteHistoryItem(0, 1);
+            services.EditHistoryItem(0, 0, 4, "4.01.2024 00:00");
+
+            Assert.Equal(new[] { 2, 3, 4 }, manager.HistoryPool.Select(x => x.ID).OrderBy(x => x));
         }
     }
 }
