@@ -7,6 +7,7 @@ using Microsoft.Extensions.DependencyInjection;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
 using QuataRo.Tariscope.WebAdministration.Managers;
+using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
 using Xunit;
 
 namespace QuataRo.Tariscope.WebAdministration.Tests
@@ -36,6 +37,17 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.IsType<Dictionary<int, string>>(view.ViewData["Plans"]);
             web.Sent("SELECT P.ID, (P.NAME + '-' + N.Name) AS FullName FROM PBXs AS P JOIN Nodes AS N ON N.ID = P.NodeID");
             web.Sent("ab_mc_planedetails");
+        }
+
+        [Fact]
+        public void Departments_HeadsListEndingInAComma_StoresEveryHead()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var subscribers = web.Services.GetRequiredService<SubscribersManager>();
+
+            Assert.True(subscribers.SaveDepartmentHeads(5, "7,8,"));
+
+            web.Sent("INSERT INTO DepartmentHeads(DepartmentID, SubscriberID) VALUES (5, 7),(5, 8);");
         }
 
         [Fact]
