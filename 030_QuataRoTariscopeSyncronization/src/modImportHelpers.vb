@@ -205,6 +205,17 @@ Public Module modImportHelpers
         Return result
     End Function
 
+    ' DateFormat, when set, gives the layout of date text in the file; a cell that is already a
+    ' date is taken as it is.
+    Public Function TryParseDate(Value As Object, DateFormat As String, <Runtime.InteropServices.Out> ByRef Result As Date) As Boolean
+        If TypeOf Value Is Date Then
+            Result = CDate(Value)
+            Return True
+        End If
+        If String.IsNullOrWhiteSpace(DateFormat) Then Return Date.TryParse(Value.ToString(), Result)
+        Return Date.TryParseExact(Value.ToString().Trim(), DateFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, Result)
+    End Function
+
     Private Function TryGetFieldValueString(FieldName As String, row As DataRow) As String
         Dim result As String
 

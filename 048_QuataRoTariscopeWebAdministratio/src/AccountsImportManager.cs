@@ -192,9 +192,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                             DateTime dateFromFile;
                             // A date that fails to parse leaves DateTime.MinValue, and that value
                             // is passed on as the record date.
-                            if (row.ItemArray[i] is DateTime) dateFromFile = (DateTime)row.ItemArray[i];
-                            else if (string.IsNullOrWhiteSpace(DateFormat)) DateTime.TryParse(row.ItemArray[i].ToString(), out dateFromFile);
-                            else DateTime.TryParseExact(row.ItemArray[i].ToString().Trim(), DateFormat, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dateFromFile);
+                            modImportHelpers.TryParseDate(row.ItemArray[i], DateFormat, out dateFromFile);
                             item.RecDate = dateFromFile;
                             break;
                         case "Charged sum":

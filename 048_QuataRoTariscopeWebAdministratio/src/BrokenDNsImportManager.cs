@@ -17,15 +17,6 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         public int Loaded { get; set; }
         public string DateFormat { get; set; }
 
-        // DateFormat, when set, gives the layout of date text in the file; a cell that is already
-        // a date is taken as it is.
-        private bool TryParseDate(object value, out DateTime date)
-        {
-            if (value is DateTime) { date = (DateTime)value; return true; }
-            if (string.IsNullOrWhiteSpace(DateFormat)) return DateTime.TryParse(value.ToString(), out date);
-            return DateTime.TryParseExact(value.ToString().Trim(), DateFormat, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out date);
-        }
-
         public modImportHelpers.ImportFileType FileType { get; private set; }
         public string FilePath { get; private set; }
         public string Table { get; private set; }
@@ -289,7 +280,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                             case "From date":
                                 {
                                     DateTime outDate;
-                                    if (TryParseDate(dr.ItemArray[i], out outDate))
+                                    if (modImportHelpers.TryParseDate(dr.ItemArray[i], DateFormat, out outDate))
                                         bdn.FromDate = outDate;
                                     else
                                         exception = true;
@@ -298,7 +289,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                             case "To date":
                                 {
                                     DateTime outDate;
-                                    if (TryParseDate(dr.ItemArray[i], out outDate))
+                                    if (modImportHelpers.TryParseDate(dr.ItemArray[i], DateFormat, out outDate))
                                     {
                                         // ToDate must be strictly after FromDate, so "From date"
                                         // has to come in an earlier column than "To date" for this

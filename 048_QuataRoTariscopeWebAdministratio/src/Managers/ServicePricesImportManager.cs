@@ -4,7 +4,6 @@ using QuataRo.Tariscope.Syncronization;
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Globalization;
 using System.Linq;
 using QuataRo.Tariscope.WebAdministration.Settings;
 using static QuataRo.Tariscope.Syncronization.modImportHelpers;
@@ -303,18 +302,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
                                 }
                                 break;
                             case "From date":
-                                DateTime fromDateDT;
-                                bool dateParsed;
-                                if (dataRow.ItemArray[i] is DateTime)
-                                {
-                                    fromDateDT = (DateTime)dataRow.ItemArray[i];
-                                    dateParsed = true;
-                                }
-                                else if (!string.IsNullOrWhiteSpace(DateFormat))
-                                    dateParsed = DateTime.TryParseExact(dataRow.ItemArray[i].ToString().Trim(), DateFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, out fromDateDT);
-                                else
-                                    dateParsed = DateTime.TryParse(dataRow.ItemArray[i].ToString(), out fromDateDT);
-                                if (dateParsed)
+                                if (TryParseDate(dataRow.ItemArray[i], DateFormat, out DateTime fromDateDT))
                                 {
                                     serviceHistoryItem.FromDate = fromDateDT;
                                 }
