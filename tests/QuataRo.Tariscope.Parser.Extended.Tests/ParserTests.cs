@@ -64,6 +64,15 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             return _standIn;
         }
 
+        private static string AvayaCall(string duration) => "<call>\r\n"
+            + "<call_time>2024-03-15T10:00:00+00:00</call_time><duration>" + duration + "</duration><condition_code>9</condition_code>"
+            + "<feature_flag>0</feature_flag><bcc>0</bcc><ma_uui>0</ma_uui><resource_flag>0</resource_flag><bandwidth>0</bandwidth>"
+            + "<av_gsid>0</av_gsid><codec>G711</codec><parties><dialed_number>5551234</dialed_number><calling_number>2001</calling_number></parties>"
+            + "<sip_entities><terminating>sbc1</terminating><originating>sm1</originating></sip_entities>"
+            + "<ip_addresses><calling>10.0.0.1</calling><called>10.0.0.2</called></ip_addresses>"
+            + "<usage><voice>1</voice><video>0</video><fax>0</fax><text>0</text><other>0</other></usage>"
+            + "<tenant_ids><calling>1</calling><called>1</called></tenant_ids>\r\n</call>\r\n";
+
         private static byte[] Tlv(ushort tag, params byte[] value)
         {
             return new[] { (byte)(tag >> 8), (byte)tag, (byte)(value.Length >> 8), (byte)value.Length }.Concat(value).ToArray();
@@ -154,14 +163,7 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             var p = new ParserAvayaSessionManager();
             var errors = new List<ParserErrorEventArgs>();
             var writer = Prepare(p, errors);
-            string call = "<call>\r\n"
-                + "<call_time>2024-03-15T10:00:00+00:00</call_time><duration>PT2M30.0S</duration><condition_code>9</condition_code>"
-                + "<feature_flag>0</feature_flag><bcc>0</bcc><ma_uui>0</ma_uui><resource_flag>0</resource_flag><bandwidth>0</bandwidth>"
-                + "<av_gsid>0</av_gsid><codec>G711</codec><parties><dialed_number>5551234</dialed_number><calling_number>2001</calling_number></parties>"
-                + "<sip_entities><terminating>sbc1</terminating><originating>sm1</originating></sip_entities>"
-                + "<ip_addresses><calling>10.0.0.1</calling><called>10.0.0.2</called></ip_addresses>"
-                + "<usage><voice>1</voice><video>0</video><fax>0</fax><text>0</text><other>0</other></usage>"
-                + "<tenant_ids><calling>1</calling><called>1</called></tenant_ids>\r\n</call>\r\n";
+            string call = AvayaCall("PT2M30.0S");
 
             p.ParseBlock(Encoding.ASCII.GetBytes(call + "<call>\r\n<duration>PT1M0.0S</duration>\r\n</call>\r\n"));
 
@@ -180,14 +182,7 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         {
             var p = new ParserAvayaSessionManager();
             var writer = Prepare(p, new List<ParserErrorEventArgs>());
-            string call = "<call>\r\n"
-                + "<call_time>2024-03-15T10:00:00+00:00</call_time><duration>PT2M30S</duration><condition_code>9</condition_code>"
-                + "<feature_flag>0</feature_flag><bcc>0</bcc><ma_uui>0</ma_uui><resource_flag>0</resource_flag><bandwidth>0</bandwidth>"
-                + "<av_gsid>0</av_gsid><codec>G711</codec><parties><dialed_number>5551234</dialed_number><calling_number>2001</calling_number></parties>"
-                + "<sip_entities><terminating>sbc1</terminating><originating>sm1</originating></sip_entities>"
-                + "<ip_addresses><calling>10.0.0.1</calling><called>10.0.0.2</called></ip_addresses>"
-                + "<usage><voice>1</voice><video>0</video><fax>0</fax><text>0</text><other>0</other></usage>"
-                + "<tenant_ids><calling>1</calling><called>1</called></tenant_ids>\r\n</call>\r\n";
+            string call = AvayaCall("PT2M30S");
 
             p.ParseBlock(Encoding.ASCII.GetBytes(call));
 
