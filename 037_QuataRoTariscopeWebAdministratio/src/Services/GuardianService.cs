@@ -499,6 +499,11 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             });
             string Message = $"Fraud is likely detected: Type - {Type}, Call ID - {ID}, Direction - {DID}";
             Logger.Status(Message);
+            await SendFraudEmail(Message);
+        }
+
+        private async Task SendFraudEmail(string Message)
+        {
             if (Settings.SendEmail)
             {
                 Logger.Status("Send an email with information about fraud");
@@ -531,25 +536,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
             });
             string Message = $"Fraud is likely detected: Type - {Type}, Call ID - {ID}";
             Logger.Status(Message);
-            if (Settings.SendEmail)
-            {
-                Logger.Status("Send an email with information about fraud");
-                try
-                {
-                    await HubClient.SendEmailAsync(new SendEmailReuest
-                    {
-                        Address = Settings.EmailAdresses,
-                        Subject = Settings.EmailSubject,
-                        Body = Settings.EmailBody.Replace("{body}", Message),
-                        IncludeDefault = false
-                    });
-                }
-                catch (Exception ex)
-                {
-                    Logger.Error("Unable to send an email with information about fraud");
-                    Logger.Exception(ex);
-                }
-            }
+            await SendFraudEmail(Message);
         }
 
         private void AlertAnomaly()
