@@ -106,14 +106,23 @@ namespace Fenbelix
                 }
                 catch (System.IO.IOException)
                 {
+                    DropClient(i--);
                 }
                 catch (SocketException)
                 {
+                    DropClient(i--);
                 }
                 catch (Exception)
                 {
+                    DropClient(i--);
                 }
             }
+        }
+
+        private void DropClient(int index)
+        {
+            try { clients[index].Close(); } catch (Exception) { }
+            clients.RemoveAt(index);
         }
     }
 }
