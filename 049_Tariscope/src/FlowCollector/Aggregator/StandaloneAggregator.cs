@@ -17,6 +17,7 @@ namespace FlowCollector.Aggregator
 
         private readonly FlowsStorage StorageInstance;
         private Dictionary<FlowKey, FlowRecord> BufferedFlows;
+        private readonly object BufferedFlowsLock = new object();
         private Thread thrAggregator;
         private bool IsWorking;
         private ManualResetEvent ForceAggregate;
@@ -177,7 +178,7 @@ namespace FlowCollector.Aggregator
                     {
                         Logger.Debug("Flow records arrived: {0}", records.Count);
                         // Агрегируем полученные  записи
-                        lock (BufferedFlows)
+                        lock (BufferedFlowsLock)
                         {
                             Logger.Debug("Records in aggregator buffer: {0}", BufferedFlows.Count);
                             foreach (FlowRecord record in records)
@@ -245,7 +246,7 @@ namespace FlowCollector.Aggregator
 
                     //если текущая коллекция записей больше ноля то записываем её в временную беря блокировку
                     //и создаем новую коллекцию записей длиной ноль
-                    lock (BufferedFlows)
+                    lock (BufferedFlowsLock)
                     {
                         // The old dictionary is handed to the writer thread and a new one is
                         // created under the lock, so aggregation continues while the database
