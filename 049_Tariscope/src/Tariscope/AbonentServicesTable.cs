@@ -37,7 +37,7 @@ namespace Tariscope
             string sqlCommand = "ab_collector_load_abonentservices";
             int result = 0;
             // The reload runs under the same lock as DeleteByServiceID, so a delete never sees a
-            // half-cleared list. GetAbonentServiceID reads and adds without this lock.
+            // half-cleared list. GetAbonentServiceID reads and adds under this lock as well.
             lock (slAbonentServices)
             {
                 try
@@ -112,13 +112,14 @@ namespace Tariscope
 
 
             // The first match wins, and the date range of the link is not checked.
-            if (slAbonentServices.TryGetValue(AbonentID, out tempListAbServices))
-                foreach (AbonentServicesRecord rec in tempListAbServices)
-                    if (rec.ServiceID == ServiceID && rec.DNID == DNID)
-                    {
-                        tempAbonentServiceID = rec.ID;
-                        break;
-                    }
+            lock (slAbonentServices)
+                if (slAbonentServices.TryGetValue(AbonentID, out tempListAbServices))
+                    foreach (AbonentServicesRecord rec in tempListAbServices)
+                        if (rec.ServiceID == ServiceID && (rec.DNID == DNID || (DNID == 0 && rec.DNID == -1)))
+                        {
+                            tempAbonentServiceID = rec.ID;
+                            break;
+                        }
 
             if (tempAbonentServiceID == -1)
             {
@@ -148,18 +149,19 @@ namespace Tariscope
                     tsqlCommand.ExecuteNonQuery();
                     tempAbonentServiceID = Convert.ToInt32(tsqlCommand.Parameters["@abservid"].Value);
                     //обновление локальной таблицы - абонент существует
-                    if (slAbonentServices.TryGetValue(AbonentID, out tempListAbServices))
-                        tempListAbServices.Add(new AbonentServicesRecord(tempAbonentServiceID, AbonentID,
-                            ServiceID, new DateTime(1900, 1, 1, 0, 0, 0), new DateTime(3000, 1, 1, 0, 0, 0),
-                            " ", DNID, decimal.One));
-                    else //абонента нет - добавление нового абонента AbonentID с соответствующими настройками
-                    {
-                        tempListAbServices = new List<AbonentServicesRecord>();
-                        tempListAbServices.Add(new AbonentServicesRecord(tempAbonentServiceID, AbonentID,
-                            ServiceID, new DateTime(1900, 1, 1, 0, 0, 0), new DateTime(3000, 1, 1, 0, 0, 0),
-                            " ", DNID, decimal.One));
-                        slAbonentServices.Add(AbonentID, tempListAbServices);
-                    }
+                    lock (slAbonentServices)
+                        if (slAbonentServices.TryGetValue(AbonentID, out tempListAbServices))
+                            tempListAbServices.Add(new AbonentServicesRecord(tempAbonentServiceID, AbonentID,
+                                ServiceID, new DateTime(1900, 1, 1, 0, 0, 0), new DateTime(3000, 1, 1, 0, 0, 0),
+                                " ", DNID, decimal.One));
+                        else //абонента нет - добавление нового абонента AbonentID с соответствующими настройками
+                        {
+                            tempListAbServices = new List<AbonentServicesRecord>();
+                            tempListAbServices.Add(new AbonentServicesRecord(tempAbonentServiceID, AbonentID,
+                                ServiceID, new DateTime(1900, 1, 1, 0, 0, 0), new DateTime(3000, 1, 1, 0, 0, 0),
+                                " ", DNID, decimal.One));
+                            slAbonentServices.Add(AbonentID, tempListAbServices);
+                        }
                 }
                 catch(Exception ex)
                 {
