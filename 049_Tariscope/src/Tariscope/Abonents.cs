@@ -124,7 +124,8 @@ namespace Tariscope
         {
             List<Abonent> tmpAbonent = null;
             
-            // Reads without the load lock, so a lookup during a reload can miss or fail.
+            // Reads under the load lock, so a lookup waits for a reload to finish.
+            lock (slIPbyAbonentList)
             if (slIPbyAbonentList.TryGetValue(AbonentIP, out tmpAbonent))
             {
                 try
