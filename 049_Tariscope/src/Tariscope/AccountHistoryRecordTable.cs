@@ -106,6 +106,7 @@ namespace Tariscope
                 }
                  using (SqlConnection Connection = new SqlConnection(ConnectionString))
                  {
+                    Connection.Open();
                     SqlCommand scm = MSSQL.NewCommand(Connection, "ab_mc_getaccountrecord", true);
                     scm.Parameters["@abonentid"].Value = AbonentID;
                     scm.Parameters["@serviceid"].Value = ServiceID;
@@ -115,18 +116,26 @@ namespace Tariscope
                     scm.ExecuteNonQuery();
 
 
-                     // There are no null checks here; any null or cast failure falls into the
-                     // catch, which returns 0 without caching.
+                     // A null record ID means there is no record, and the method returns zero
+                     // charge without caching anything; a null charge or traffic counts as zero.
+                     if (scm.Parameters[0].Value == DBNull.Value || scm.Parameters[0].Value == null)
+                     {
+                         return 0;
+                     }
                      int tempAccountRecordID = (int)scm.Parameters[0].Value;
-                    decimal tempCharge = (decimal)scm.Parameters["@outcharge"].Value;
-                    ulong tempTraffic = (ulong)scm.Parameters["@outtraffic"].Value;
+                    decimal tempCharge = 0;
+                    if (scm.Parameters["@outcharge"].Value != DBNull.Value && scm.Parameters["@outcharge"].Value != null)
+                        { tempCharge = Convert.ToDecimal(scm.Parameters["@outcharge"].Value); }
+                    ulong tempTraffic = 0;
+                    if (scm.Parameters["@outtraffic"].Value != DBNull.Value && scm.Parameters["@outtraffic"].Value != null)
+                        { tempTraffic = Convert.ToUInt64(scm.Parameters["@outtraffic"].Value); }
                     AccountHistoryRecords.Add(hisRecordFindingString,new AccountHistoryRecord(tempAccountRecordID, AbonentID, ServiceID, tempCharge, FromDate, ToDate, tempTraffic));
                     return tempCharge;
                 }
             }
             catch
             {
-                return 0;
+                throw;
             }
         }
         #endregion public methods
