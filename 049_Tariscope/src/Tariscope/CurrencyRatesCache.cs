@@ -77,14 +77,15 @@ namespace Tariscope
                 // conversion.
                 if (mainCurrency != tmpCurrencyID && tmpTarif > 0)
                 {
+                    slTempSortedMatchesValues.Clear();
                     foreach (Rate rec in listCurrency)
                     {
                         //если курс на которую можно помножить выбранную стоимость тарифа еще не наступил то умножить не на что
                         if (rec.RecDate <= flowDate && rec.CurrencyID == tmpCurrencyID && rec.ToCurrencyID == mainCurrency)
                         {
                             // Two matching rates with the same date make Add throw. The catch then
-                            // returns the unconverted value, and the scratch list stays uncleared
-                            // for the next call.
+                            // returns the unconverted value, and the next call clears the scratch
+                            // list before use.
                             slTempSortedMatchesValues.Add(rec.RecDate, rec.Rate1);
                         }
                     }
