@@ -79,10 +79,10 @@ namespace Tariscope
                     // of day finds no entry unless the stored key has the same time.
                     if (!tempList.TryGetValue(flowDate,out result))
                     {
-                        // The weekday checked below is the one for year 3000, not for the real
-                        // date, once this shift is made.
-                        flowDate = flowDate.AddYears(3000 - flowDate.Year);
-                        if (!tempList.TryGetValue(flowDate, out result))
+                        // The shifted date is used only for the yearly lookup; the weekday
+                        // checked below is the one for the real date.
+                        DateTime yearlyDate = flowDate.AddYears(3000 - flowDate.Year);
+                        if (!tempList.TryGetValue(yearlyDate, out result))
                         {
                             //запуск вычисления - пн-пт - рабочий день, сб-вс - выходной
                             if (flowDate.DayOfWeek == DayOfWeek.Saturday)
