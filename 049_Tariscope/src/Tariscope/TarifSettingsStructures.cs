@@ -90,8 +90,7 @@ namespace Tariscope
             string accDescript = "";
             bool bExcludeTrafficFlag = true;
 
-            // Locks are always taken in this order; the getters below read the lists without
-            // locking.
+            // Locks are always taken in this order.
             lock (slTarifSettings)
             {
                 lock (slTarifIDvsAccountDescription)
@@ -168,19 +167,22 @@ namespace Tariscope
             int result = 0;
             SortedList<DateTime, int> ILocal = new SortedList<DateTime, int>();
 
-            if ( slTarifSettings.TryGetValue(tarifID, out allrecords) )
+            lock (slTarifSettings)
             {
-                foreach (TarifSettingsRecord item in allrecords)
+                if ( slTarifSettings.TryGetValue(tarifID, out allrecords) )
                 {
-                    if (item.PlaneID == planeID)
+                    foreach (TarifSettingsRecord item in allrecords)
                     {
-                        ILocal.Add(item.RecDate, item.Id);
+                        if (item.PlaneID == planeID)
+                        {
+                            ILocal[item.RecDate] = item.Id;
+                        }
                     }
-                }
 
-                if (ILocal.Count > 0)
-                {
-                    result = ILocal.Values[ILocal.Count - 1];//берем последний по дате элемент из списка
+                    if (ILocal.Count > 0)
+                    {
+                        result = ILocal.Values[ILocal.Count - 1];//берем последний по дате элемент из списка
+                    }
                 }
             }
 
@@ -189,9 +191,12 @@ namespace Tariscope
 
         public string GetAccountDescriptionForTarif(int IDTarif)
         {
-            if (slTarifIDvsAccountDescription.ContainsKey(IDTarif))
+            lock (slTarifIDvsAccountDescription)
             {
-                return slTarifIDvsAccountDescription[IDTarif];
+                if (slTarifIDvsAccountDescription.ContainsKey(IDTarif))
+                {
+                    return slTarifIDvsAccountDescription[IDTarif];
+                }
             }
             // The empty result is then used as the service name to look up or create in
             // GetServiceID.
@@ -200,13 +205,16 @@ namespace Tariscope
 
         public bool GetAccountDNsFlagForTarif(int TarifId, int IDTarif)
         {
-            if (slTarifSettings.ContainsKey(TarifId))
+            lock (slTarifSettings)
             {
-                foreach (TarifSettingsRecord item in slTarifSettings[TarifId])
+                if (slTarifSettings.ContainsKey(TarifId))
                 {
-                    if (item.Id == IDTarif)
+                    foreach (TarifSettingsRecord item in slTarifSettings[TarifId])
                     {
-                        return item.AddCostToCustomIP;
+                        if (item.Id == IDTarif)
+                        {
+                            return item.AddCostToCustomIP;
+                        }
                     }
                 }
             }
@@ -222,7 +230,10 @@ namespace Tariscope
         public List<TarifSettingsRecord> GetTarifSettingRecordsByTarifID(int tarifID)
         {
             List<TarifSettingsRecord> result = null;
-            slTarifSettings.TryGetValue(tarifID, out result);
+            lock (slTarifSettings)
+            {
+                slTarifSettings.TryGetValue(tarifID, out result);
+            }
             return result;
         }
 
