@@ -31,16 +31,16 @@ namespace Tariscope
         /// </summary>
         public void LoadDatabaseInfo()
         {
-            // The connection is handed to the loaders unopened; it is never opened here, so
-            // loaders that need an open connection will fail and end up in the empty catch.
             using (SqlConnection connection = new SqlConnection(this.ConnectionString))
             {
                 try
                 {
+                    connection.Open();
+
                     #region initial data
                     // Each loader returns 0 on success and a positive value on failure; the first
-                    // failure skips every later loader and both timer starts, and the empty catch
-                    // below hides it.
+                    // failure skips every later loader and both timer starts, and the catch
+                    // below logs it.
                     if ( abonents.LoadToAbonents(connection) > 0)
                         throw new Exception("Tarification: Error in LoadToAbonents()");
 
@@ -80,8 +80,9 @@ namespace Tariscope
                     timerUpdateTraffic.Elapsed += new ElapsedEventHandler(timerUpdateTraffic_Elapsed);
                     timerUpdateTraffic.Start();
                 }
-                catch (Exception)
+                catch (Exception err)
                 {
+                    Logger.Exception("LoadDatabaseInfo()", err);
                 }
             }
         }
@@ -199,17 +200,23 @@ namespace Tariscope
                             // fields.
                             key = abonentID + "|" + abonServicesId + "|" + dateFrom.ToString("yyyyMMdd hhmmss") + "|" + dateTo.ToString("yyyyMMdd hhmmss") + "|" + (bAccountDNs ? (abonent.DNID.ToString()) : "0") + "|" + (bAccountDNs ? ("_") : accountDescription);
 
-                            if (!AbonentTrafficList.ContainsKey(key))
+                            lock (AbonentTrafficList)
                             {
-                                // The first sample for a key seeds the running total from the
-                                // traffic already stored, so the volume scale is applied to the
-                                // month-to-date total.
-                                AbonentTrafficList.Add(key, new AbonentTraffic() { TotalAmount = accountHistory.GetCurrentTraffic(abonentID, abonServicesId, dateFrom, dateTo) });
+                                if (!AbonentTrafficList.ContainsKey(key))
+                                {
+                                    // The first sample for a key seeds the running total from the
+                                    // traffic already stored, so the volume scale is applied to the
+                                    // month-to-date total.
+                                    AbonentTrafficList.Add(key, new AbonentTraffic() { TotalAmount = accountHistory.GetCurrentTraffic(abonentID, abonServicesId, dateFrom, dateTo) });
 
-                                if (!AbonentsCostsList.ContainsKey(key))
-                                    AbonentsCostsList.Add(key, 0);
-                                else
-                                    Logger.Debug("Unknown Abonent key found! " + key);
+                                    lock (AbonentsCostsList)
+                                    {
+                                        if (!AbonentsCostsList.ContainsKey(key))
+                                            AbonentsCostsList.Add(key, 0);
+                                        else
+                                            Logger.Debug("Unknown Abonent key found! " + key);
+                                    }
+                                }
                             }
                         }
                         catch (Exception errInner)
@@ -321,9 +328,12 @@ namespace Tariscope
                 //проверка на корректность списка
                 if (ILocal.Count > 0)
                 {
-                    // The record with the latest date wins, whether that date lies before or after
-                    // the flow date.
-                    IDTarif = ILocal.Values[ILocal.Count-1];//берем последний по дате элемент из списка
+                    // The record with the latest date not after the flow date wins; if all lie
+                    // after it, the earliest is used.
+                    int idxTarif = ILocal.Count - 1;
+                    while (idxTarif > 0 && ILocal.Keys[idxTarif] > flowDate)
+                        idxTarif--;
+                    IDTarif = ILocal.Values[idxTarif];//берем последний по дате элемент из списка
 
                     foreach (TarifSettingsRecord LTSR in lsTSR)
                     {
@@ -389,8 +399,7 @@ namespace Tariscope
 
         public void ChargeCostThread(object ThreadParameter)
         {
-            // Receives either the timer snapshot or, from FlushData, the live AbonentsCostsList,
-            // which is then read without its lock and not reset.
+            // Receives a snapshot taken under the lock, either from the timer or from FlushData.
             SortedList<string, decimal> threadTarifTempCost = (SortedList<string, decimal>)ThreadParameter;
 
             using (SqlConnection connection = new SqlConnection(ConnectionString))
@@ -401,8 +410,8 @@ namespace Tariscope
 
                     SqlCommand sqlInsertChargeToBase = MSSQL.NewCommand(connection, "ab_accounts_addcosttoaccount2", true);
 
-                    // A failure on one key ends the loop, so later keys in this batch are lost
-                    // from the snapshot while their live entries have already been zeroed.
+                    // A failed insert on one key is logged and its charge is returned to the live
+                    // list, and the loop goes on with the later keys.
                     for (int i = 0; i < threadTarifTempCost.Count; ++i)
                     {
                         string[] sKey = threadTarifTempCost.Keys[i].Split('|');
@@ -417,7 +426,22 @@ namespace Tariscope
                         sqlInsertChargeToBase.Parameters["@serviceusedamount"].Value = DBNull.Value;
                         sqlInsertChargeToBase.Parameters["@charge"].Value = threadTarifTempCost.Values[i];
 
-                        sqlInsertChargeToBase.ExecuteNonQuery();
+                        try
+                        {
+                            sqlInsertChargeToBase.ExecuteNonQuery();
+                        }
+                        catch (Exception errInsert)
+                        {
+                            Logger.Exception("WriteChargeToBase() ", errInsert);
+                            string failedKey = threadTarifTempCost.Keys[i];
+                            lock (AbonentsCostsList)
+                            {
+                                if (AbonentsCostsList.ContainsKey(failedKey))
+                                    AbonentsCostsList[failedKey] += threadTarifTempCost.Values[i];
+                                else
+                                    AbonentsCostsList.Add(failedKey, threadTarifTempCost.Values[i]);
+                            }
+                        }
                     }
                 }
                 catch (Exception err)
@@ -473,7 +497,7 @@ namespace Tariscope
                                     // is queued for removal.
                                     if ((int)sqlInsertChargeToBase.Parameters[0].Value != 0)
                                     {
-                                        ulong total_amount = (ulong)sqlInsertChargeToBase.Parameters["@serviceusedamount"].Value;
+                                        ulong total_amount = Convert.ToUInt64(sqlInsertChargeToBase.Parameters["@serviceusedamount"].Value);
                                         AbonentTrafficList[key].TotalAmount = total_amount;
                                         AbonentTrafficList[key].Amount = 0;
                                     }
@@ -532,7 +556,14 @@ namespace Tariscope
         {
             try
             {
-                ChargeCostThread(AbonentsCostsList);
+                SortedList<string, decimal> values;
+                lock (AbonentsCostsList)
+                {
+                    values = new SortedList<string, decimal>(AbonentsCostsList);
+                    for (int i = 0; i < AbonentsCostsList.Count; i++)
+                        AbonentsCostsList[AbonentsCostsList.Keys[i]] = 0;
+                }
+                ChargeCostThread(values);
                 ChargeTrafficThread(null);
             }
             catch (Exception err)
