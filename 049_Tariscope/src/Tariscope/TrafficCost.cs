@@ -13,9 +13,9 @@ namespace Tariscope
         {
             try
             {
-                // Returns only 1 or 0, never -1, so a sort using it is not a consistent ordering.
+                // Orders by TrafficRate, returning a negative, zero or positive value.
                 // A non-TrafficCost argument yields 0.
-                return TrafficRate > ((TrafficCost)obj).TrafficRate ? 1 : 0;
+                return TrafficRate.CompareTo(((TrafficCost)obj).TrafficRate);
             }
             catch
             {
