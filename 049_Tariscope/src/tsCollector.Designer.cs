@@ -233,7 +233,9 @@ public class tsCollector : ServiceBase
             CollectorInstance.Start();
             Logger.Status(Messages.CollectorRestarted);
 
+            if (AggregatorInstance != null) AggregatorInstance.Stop();
             ConfigureAggregatorParameters();
+            AggregatorInstance.Start();
 
             Logger.Status(Messages.ParametersRefreshed);
         }
