@@ -99,7 +99,8 @@ namespace CollectorMC.Applets
                         case StorageType.MsSql:
                             return CreateMsSqlTable(cmdText);
                         case StorageType.MySql:
-                            return CreateMySqlTable(cmdText);
+                            // MySQL tinyint is signed, so byte columns are declared unsigned to hold 0-255.
+                            return CreateMySqlTable(cmdText.Replace(" tinyint,", " tinyint unsigned,").Replace(" tinyint )", " tinyint unsigned )"));
                         default:
                             throw new Exception(string.Format("Unsupported storage"));
 
