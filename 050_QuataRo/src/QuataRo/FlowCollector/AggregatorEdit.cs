@@ -228,9 +228,22 @@ namespace QuataRo.FlowCollector
             // disk only through the SaveConfiguration call below.
             cfg.AggregatorSpecialOptions = aggCfg.ToXml();
 
-            // Convert.ToInt32 uses the current culture and throws on empty or non-numeric text or
-            // a value beyond Int32, so nothing is saved or signalled and the dirty flag stays set.
-            cfg.DatabaseFlushInterval = Convert.ToInt32(this.txtDatabaseSaveInterval.Text);
+            // Convert.ToInt32 uses the current culture and rejects empty or non-numeric text or
+            // a value beyond Int32; the error is shown, nothing is saved or signalled and the dirty flag stays set.
+            try
+                {
+                cfg.DatabaseFlushInterval = Convert.ToInt32(this.txtDatabaseSaveInterval.Text);
+                }
+            catch (FormatException ex)
+                {
+                GlobalErrorHandler.ShowExceptionMessage(ex, null);
+                return;
+                }
+            catch (OverflowException ex)
+                {
+                GlobalErrorHandler.ShowExceptionMessage(ex, null);
+                return;
+                }
 
             ConfigurationController.SaveConfiguration(cfg);
 
