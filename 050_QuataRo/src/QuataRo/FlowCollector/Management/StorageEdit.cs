@@ -230,8 +230,8 @@ namespace QuataRo.FlowCollector.Management
             }
             // The saved preset index is applied after the template files are added so an index
             // pointing to a template file can be selected. If that file no longer exists, the
-            // index may be out of range and the assignment throws.
-            this.cbFieldsSet.SelectedIndex = this._storageConfig.PresetType;
+            // index is out of range and index 0 is selected instead.
+            this.cbFieldsSet.SelectedIndex = this._storageConfig.PresetType < this.cbFieldsSet.Items.Count ? this._storageConfig.PresetType : 0;
             this.olvSavedFields.SetObjects(this._allFields);
             this._isDirty = false;
         }
@@ -842,6 +842,7 @@ namespace QuataRo.FlowCollector.Management
                         // built; RefreshList checks for this same marker to restore the checkbox,
                         // so both must stay in step with BulkInsertCommand.
                         this.txInsertCommand.Text = "bulk";
+                        this._isDirty = true;
                         return;
                     }
                     break;
