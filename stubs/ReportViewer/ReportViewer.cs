@@ -183,6 +183,8 @@ namespace Microsoft.Reporting.WinForms
         public bool Cancel { get; set; }
     }
 
+    public delegate void DrillthroughEventHandler(object sender, DrillthroughEventArgs e);
+
     /// <summary>A report file processed on this machine.</summary>
     public class LocalReport : Report
     {
@@ -274,6 +276,9 @@ namespace Microsoft.Reporting.WinForms
         public LocalReport LocalReport { get; private set; }
         public IReportViewerMessages Messages { get; set; }
         public ProcessingMode ProcessingMode { get; set; }
+
+        /// <summary>A drill-through action in the report was taken; the stand-in shows no actions, so it never raises it.</summary>
+        public event DrillthroughEventHandler Drillthrough;
 
         /// <summary>Starts over with a new local report.</summary>
         public void Reset()

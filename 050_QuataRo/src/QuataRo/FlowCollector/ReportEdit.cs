@@ -358,10 +358,15 @@ namespace QuataRo.FlowCollector
             string[] streams;
             Warning[] warnings;
             var bytes = ReportSpace.LocalReport.Render("HTML4.0", null, out mimeType, out encoding, out fileNameExtension, out streams, out warnings);
-            FileStream fs =
-            new FileStream(@"c:\output.pdf", FileMode.Create);
-            fs.Write(bytes, 0, bytes.Length);
-            fs.Close();
+            using (SaveFileDialog sfd = new SaveFileDialog { DefaultExt = fileNameExtension, AddExtension = true, Filter = fileNameExtension + "|*." + fileNameExtension })
+            {
+                if (sfd.ShowDialog() != DialogResult.OK)
+                    return;
+                FileStream fs =
+                new FileStream(sfd.FileName, FileMode.Create);
+                fs.Write(bytes, 0, bytes.Length);
+                fs.Close();
+            }
         }
 
         private void ReportEdit_Resize(object sender, EventArgs e)
@@ -401,6 +406,7 @@ namespace QuataRo.FlowCollector
             this.ReportSpace.LocalReport.EnableExternalImages = true;
             this.ReportSpace.LocalReport.EnableHyperlinks = true;
             this.ReportSpace.Name = "ReportSpace";
+            this.ReportSpace.Drillthrough += this.DrillthroughEventHandler;
             // 
             // toolStrip1
             // 
