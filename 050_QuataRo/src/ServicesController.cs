@@ -186,11 +186,15 @@ internal class ServicesController : UserControl, IManagementApplet
 		{
 			// Only a named account needs the logon-as-service right; the check ignores case, so
 			// any spelling of LocalSystem is skipped.
+			string account = null;
+			string password = null;
 			if (!chkSystemAccount.Checked && string.Compare(txtUserAccount.Text, "Localsystem", true) != 0)
 			{
 				WindowsAccountRights.SetLogonAsServicePrivelege(txtUserAccount.Text);
+				account = txtUserAccount.Text;
+				password = txtUserPassword.Text;
 			}
-			ServiceInstallerAPI.InstallService(svcFullPath, svcName, svcDisplayName, null, null, svcDescription);
+			ServiceInstallerAPI.InstallService(svcFullPath, svcName, svcDisplayName, account, password, svcDescription);
 		}
 	}
 
