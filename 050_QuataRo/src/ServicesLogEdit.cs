@@ -120,7 +120,7 @@ internal class ServicesLogEdit : UserControl, IManagementApplet
 	/// </summary>
 	public bool StartSearch(string searchText)
 	{
-		this.txtLog.Find(searchText, RichTextBoxFinds.Reverse);
+		this.txtLog.Find(searchText, 0, this.txtLog.SelectionStart, RichTextBoxFinds.Reverse);
 		return true;
 	}
 	#endregion
