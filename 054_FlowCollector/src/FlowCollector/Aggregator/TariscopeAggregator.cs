@@ -32,10 +32,11 @@ namespace FlowCollector.Aggregator
 		private Dictionary<int, HashSet<IpNetworkRange>> ExternalNetworks = null;
 		private Dictionary<int, List<IpNetworkRange>> InternalNetworks = null;
 		/// <summary>
-		/// Swapped for a new dictionary on each flush; the worker and the flush both lock on the
-		/// current instance.
+		/// Swapped for a new dictionary on each flush; the worker and the flush both lock on
+		/// BufferLock.
 		/// </summary>
 		private Dictionary<AggregatorKey, FlowRecord> BufferedFlows = new Dictionary<AggregatorKey, FlowRecord>();
+		private readonly object BufferLock = new object();
 		private List<string> UnknownRoutersList = new List<string>();
 		private Timer tmrWriteDatabase = null;
 		private FlowCollectorConfig pConfig = null;
@@ -68,7 +69,7 @@ namespace FlowCollector.Aggregator
 					{
 						Logger.Debug(() => string.Format("Records: {0}", listRecords.Count));
 
-						lock (BufferedFlows)
+						lock (BufferLock)
 						{
 							foreach (FlowRecord rec in listRecords)
 							{
@@ -194,7 +195,7 @@ namespace FlowCollector.Aggregator
 
 		/// <summary>
 		/// Order matters: the timer is disposed first so it cannot start another flush, then the
-		/// remaining buffer is flushed before the worker is joined.
+		/// worker is joined before the remaining buffer is flushed.
 		/// </summary>
 		public override bool Stop()
 		{
@@ -205,14 +206,15 @@ namespace FlowCollector.Aggregator
 				tmrWriteDatabase = null;
 			}
 
-			FlushToDatabase();
-
 			if (thrAgregator != null)
 			{
 				// Sets the shared stop event; the worker itself exits only through m_IsRunning.
 				StopAggregateEvent.Set();
-				thrAgregator.Join();
+				if (thrAgregator.IsAlive)
+					thrAgregator.Join();
 			}
+
+			FlushToDatabase();
 
 			return true;
 		}
@@ -230,6 +232,11 @@ namespace FlowCollector.Aggregator
 				TestDatabaseConnection();
 
 				LoadTariscopeInformation();
+				if (RouterEquipment == null || ExternalNetworks == null || InternalNetworks == null)
+				{
+					Logger.Error("Aggregator equipment information is not loaded");
+					return false;
+				}
 
 				// First tick comes after one DatabaseFlushInterval, then repeats at that interval.
 				tmrWriteDatabase = new Timer(FlushToDatabase, null, this.Configuration.DatabaseFlushInterval, this.Configuration.DatabaseFlushInterval);
@@ -310,7 +317,7 @@ namespace FlowCollector.Aggregator
 				{
 					Logger.Debug("Flushing to database ");
 					Dictionary<AggregatorKey, FlowRecord> oldbuffer = null;
-					lock (BufferedFlows)
+					lock (BufferLock)
 					{
 						oldbuffer = BufferedFlows;
 						BufferedFlows = new Dictionary<AggregatorKey, FlowRecord>();
@@ -501,7 +508,7 @@ namespace FlowCollector.Aggregator
 
 		/// <summary>
 		/// Rounds the record time down to its bucket; e.g. 12:37:45 gives 12:30:00 for Every10Min
-		/// and 12:00:00 for OnePerHour. Sub-second parts are kept, except for OnePerDay.
+		/// and 12:00:00 for OnePerHour. Sub-second parts are kept only for NoAggregate.
 		/// </summary>
 		private DateTime AggregateTime(DateTime RecordTime)
 		{
@@ -511,14 +518,14 @@ namespace FlowCollector.Aggregator
 					return RecordTime;
 
 				case AggregateTimeModeEnum.EveryMinute:
-					return RecordTime.AddSeconds(-RecordTime.Second);
+					return RecordTime.AddTicks(-(RecordTime.Ticks % TimeSpan.TicksPerMinute));
 
 				case AggregateTimeModeEnum.Every10Min:
-					DateTime sec = RecordTime.AddSeconds(-RecordTime.Second);
+					DateTime sec = RecordTime.AddTicks(-(RecordTime.Ticks % TimeSpan.TicksPerMinute));
 					return sec.AddMinutes(-RecordTime.Minute % 10);
 
 				case AggregateTimeModeEnum.OnePerHour:
-					return RecordTime.AddSeconds(-RecordTime.Second).AddMinutes(-RecordTime.Minute);
+					return RecordTime.AddTicks(-(RecordTime.Ticks % TimeSpan.TicksPerHour));
 
 				case AggregateTimeModeEnum.OnePerDay:
 					return RecordTime.Date;
