@@ -154,8 +154,8 @@ namespace QuataRo.FlowCollector.Aggregator
         FlowCollector.Aggregator.Tariscope.TariscopeAggregatorConfiguration SpecialOptions;
 
         /// <summary>
-        /// Assumes Configuration has already been set. Loading failures are only logged, so maps
-        /// can stay null and the worker will fail on its first record.
+        /// Assumes Configuration has already been set. Loading failures are logged and Start
+        /// returns false.
         /// </summary>
         public override bool Start()
         {
@@ -168,6 +168,8 @@ namespace QuataRo.FlowCollector.Aggregator
 
                 TestDatabaseConnection();
                 InitializeTariscopeConfiguration();
+                if (RouterEquipment is null || ExternalNetworks is null || InternalNetworks is null)
+                    return false;
                 InitializeDatabaseWriter();
 
                 m_IsRunning = true;
@@ -185,15 +187,15 @@ namespace QuataRo.FlowCollector.Aggregator
         public override bool Stop()
         {
             m_IsRunning = false;
+            if (thrAgregator.IsAlive)
+                thrAgregator.Join();
+
             if (tmrWriteDatabase is object)
             {
                 tmrWriteDatabase.Dispose();
                 tmrWriteDatabase = null;
             }
             FlushToDatabase();
-
-            if (thrAgregator is object)
-                thrAgregator.Join();
 
 
             return true;
@@ -352,6 +354,7 @@ namespace QuataRo.FlowCollector.Aggregator
                     // 2) Creates and loads the datatable
                     using (DataTable table = CreateBulkInsertColumns())
                     {
+                        table.PrimaryKey = new[] { table.Columns[0], table.Columns[1], table.Columns[2], table.Columns[3], table.Columns[4], table.Columns[5], table.Columns[7], table.Columns[8] };
                         // 3) format row method if needed
                         foreach (KeyValuePair<AggregatorKey, FlowRecord> item in Dictionary)
                         {
@@ -378,7 +381,7 @@ namespace QuataRo.FlowCollector.Aggregator
                                     outrow[6] = item.Value.outBytes;
                                     outrow[7] = item.Key.Protocol;
                                     outrow[8] = nexthop;
-                                    table.Rows.Add(outrow);
+                                    AddOrSumRow(table, outrow);
                                 }
                                 if (item.Value.inBytes > 0)
                                 {
@@ -392,7 +395,7 @@ namespace QuataRo.FlowCollector.Aggregator
                                     inrow[6] = item.Value.inBytes;
                                     inrow[7] = item.Key.Protocol;
                                     inrow[8] = nexthop;
-                                    table.Rows.Add(inrow);
+                                    AddOrSumRow(table, inrow);
                                 }
                             }
                             catch (Exception ex)
@@ -449,6 +452,15 @@ namespace QuataRo.FlowCollector.Aggregator
                 { "NextHop", typeof(Int32)}
                 }
             };
+        }
+
+        private static void AddOrSumRow(DataTable table, DataRow row)
+        {
+            DataRow existing = table.Rows.Find(new object[] { row[0], row[1], row[2], row[3], row[4], row[5], row[7], row[8] });
+            if (existing is object)
+                existing[6] = (long)existing[6] + (long)row[6];
+            else
+                table.Rows.Add(row);
         }
 
         // Init Tariscope Aggregator configuration
