@@ -376,10 +376,19 @@ namespace QuataRo.FlowCollector.Protocols
         /// <summary>
         /// Creates a clone of the flow record. This is used prior to packet editing during replay.
         /// </summary>
-        /// <returns>Returns a memberwise clone of the FlowRecord object.</returns>
+        /// <returns>Returns a clone of the FlowRecord object with its own copy of the fields.</returns>
         public FlowRecord Clone()
         {
-            return (FlowRecord)MemberwiseClone();
+            FlowRecord copy = (FlowRecord)MemberwiseClone();
+            if (Fields != null)
+            {
+                copy.Fields = new Dictionary<TemplateType, byte[]>(Fields.Count);
+                foreach (var field in Fields)
+                {
+                    copy.Fields[field.Key] = field.Value == null ? null : (byte[])field.Value.Clone();
+                }
+            }
+            return copy;
         }
         #endregion
     }//FlowRecord
