@@ -174,8 +174,9 @@ public class FileStorage : StorageBase
 					sw.Close();
 				}
 			}
-			catch
+			catch (Exception ex)
 			{
+				Logger.Exception(ex);
 			}
 			finally
 			{
