@@ -52,9 +52,10 @@ public class MsSqlStorage : StorageBase
 	}
 
 	List<FlowRecord> recordsBuffer = new List<FlowRecord>();
+	readonly object recordsBufferLock = new object();
 	public override void AppendRecords(IEnumerable<FlowRecord> Data)
 	{
-		lock (recordsBuffer)
+		lock (recordsBufferLock)
 			recordsBuffer.AddRange(Data);
 	}
 
@@ -66,7 +67,7 @@ public class MsSqlStorage : StorageBase
 		List<FlowRecord> fullset;
 
 		//Here, we replace the old variable with the thread's copy, and create a new version for the buffer.
-		lock (recordsBuffer)
+		lock (recordsBufferLock)
 		{
 			fullset = recordsBuffer;
 			recordsBuffer = new List<FlowRecord>();
@@ -243,7 +244,7 @@ public class MsSqlStorage : StorageBase
 
 	public override void FlushBuffer()
 	{
-		lock (recordsBuffer)
+		lock (recordsBufferLock)
 			recordsBuffer.Clear();
 
 		Logger.Info("MSSQL Storage buffer dropped");
