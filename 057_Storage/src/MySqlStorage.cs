@@ -42,6 +42,9 @@ public class MySqlStorage : StorageBase
 
 				case 1045:
 					throw new Exception("Invalid username/password, please try again");
+
+				default:
+					throw;
 			}
 		}
 
