@@ -74,6 +74,7 @@ namespace NamedPipes
       this.hPipe = Client.CreateFile(this.PipeName, 3221225472U, 0U, IntPtr.Zero, 3U, 1073741824U, IntPtr.Zero);
       if (this.hPipe.IsInvalid)
         return;
+      this.pipeStream = new FileStream(this.hPipe, FileAccess.ReadWrite, 4096, true);
       this.isConnected = true;
       this.readThread = new Thread(new ThreadStart(this.Read));
       this.readThread.Start();
@@ -81,9 +82,8 @@ namespace NamedPipes
 
     public void Read()
     {
-      // The stream is created on the read thread, so calling SendMessage straight after Connect
-      // can find pipeStream still null.
-      this.pipeStream = new FileStream(this.hPipe, FileAccess.ReadWrite, 4096, true);
+      // The stream is created in Connect before the read thread starts, so SendMessage can be
+      // called straight after Connect.
       byte[] numArray = new byte[4096];
       ASCIIEncoding asciiEncoding = new ASCIIEncoding();
       while (true)
@@ -110,6 +110,7 @@ namespace NamedPipes
         else
           break;
       }
+      this.isConnected = false;
       this.pipeStream.Close();
       this.hPipe.Close();
     }
