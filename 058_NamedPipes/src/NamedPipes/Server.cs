@@ -109,12 +109,17 @@ namespace NamedPipes
           SafeFileHandle safeFileHandle = Server.CreateNamedPipe(this.PipeName, 1073741827U, 0U, 255U, 4096U, 4096U, 0U, IntPtr.Zero);
           if (safeFileHandle.IsInvalid)
             break;
-          // Blocks until a client connects; a zero result stops the listener rather than retrying.
+          // Blocks until a client connects; a zero result stops the listener rather than retrying,
+          // unless the client had already connected before the call.
           int num = Server.ConnectNamedPipe(safeFileHandle, IntPtr.Zero);
-          if (num == 0)
+          if (num == 0 && Marshal.GetLastWin32Error() != 535)
+          {
+            safeFileHandle.Close();
             break;
+          }
           NamedPipes.Server.Client client = new NamedPipes.Server.Client();
           client.handle = safeFileHandle;
+          client.stream = new FileStream(client.handle, FileAccess.ReadWrite, 4096, true);
           Thread thread;
           List<Server.Client> clients;
           // The client list is locked because listener, client and sender threads all change or
@@ -140,9 +145,6 @@ namespace NamedPipes
     private void ClientListen(object data)
     {
       Server.Client client = (Server.Client) data;
-      // The stream is assigned on the client thread after the client has been added to the list,
-      // so SendMessage can meet a client whose stream is still null.
-      client.stream = new FileStream(client.handle, FileAccess.ReadWrite, 4096, true);
       byte[] numArray = new byte[4096];
       ASCIIEncoding asciiEncoding = new ASCIIEncoding();
       while (true)
