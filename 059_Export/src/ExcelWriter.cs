@@ -24,7 +24,7 @@ public class ExcelWriter : TariscopeExportBase
 		{
 			ValidateExtension(ref path);
 
-			using (ExcelPackage excel = new ExcelPackage(new FileInfo(path)))
+			using (ExcelPackage excel = new ExcelPackage())
 			{
 				ExcelWorksheet ws = excel.Workbook.Worksheets.Add("Tariscope Export");
 
@@ -44,7 +44,7 @@ public class ExcelWriter : TariscopeExportBase
 				excel.Workbook.Properties.Company = "QuataRo";
 				excel.Workbook.Properties.SetCustomPropertyValue("AssemblyName", "Tariscope");
 
-				excel.Save();
+				excel.SaveAs(new FileInfo(path));
 			}
 
 			OnSaveFinished(new SaveEventArgs(true));
