@@ -74,6 +74,7 @@ public class ExeConfig
         }
         catch (ConfigurationErrorsException)
         {
+            throw;
         }
     }
 
@@ -110,6 +111,7 @@ public class ExeConfig
         }
         catch (ConfigurationErrorsException)
         {
+            throw;
         }
     }
 
