@@ -19,9 +19,9 @@ public static class CsvHelper
         // A delimiter inside quotes is kept as text; an empty source returns an empty array.
         for (int i = 0; i < statement.Length; i++)
         {
-            // A quote at index 1 is handled as an opening quote even when already inside quotes.
+            // A quote at index 1 is handled as an opening quote only when outside quotes.
             if ((statement[i] == strQuote && !quoted)
-                  || (statement[i] == strQuote && i == 1))
+                  || (statement[i] == strQuote && i == 1 && !quoted))
             {
                 if ((i + 1) < statement.Length && statement[i + 1] == strQuote)
                 {
