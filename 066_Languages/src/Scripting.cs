@@ -31,6 +31,7 @@ public class Scripting
     public Scripting(IScriptHost host, IScriptDatabaseHelper dbHelper)
     {
         _host = host;
+        _host.ItemAdded += _scriptHost_ItemAdded;
         _hostDatabaseHelper = dbHelper;
     }
 
