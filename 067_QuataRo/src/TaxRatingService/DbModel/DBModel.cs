@@ -177,7 +177,7 @@ namespace TaxRatingService.DbModel
 
             // A local service gets at most one link. If any link already exists for it, the call
             // returns without changing anything, even when stService is different.
-            if (IsLinkExist(tsid) == "true")
+            if (tsid == "" || stid == "" || IsLinkExist(tsid) == "true")
                 return;
 
             strget = "INSERT INTO SureTaxLink(STServiceID,TSServiceID) values (@stid,@tsid)";
@@ -710,7 +710,7 @@ namespace TaxRatingService.DbModel
 
             // Does nothing if this subscriber already has this exemption, so each pair is stored
             // only once.
-            if (IsExemptionExist(abid, exid) == "true")
+            if (abid == "" || exid == "" || IsExemptionExist(abid, exid) == "true")
                 return;
 
             strget = "INSERT INTO SureTaxExemptionsLink(ExemptionID,AbonentID) values (@exid,@abid)";
