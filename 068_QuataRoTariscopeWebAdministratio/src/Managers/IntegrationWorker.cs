@@ -153,8 +153,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Integration.Managers
                     while (rs.Read())
                     {
                         CallDatetime = rs.GetDateTime(0);
-                        OriginalCLID = rs.GetString(1);
-                        Terminator = rs.GetString(2);
+                        OriginalCLID = rs.IsDBNull(1) ? String.Empty : rs.GetString(1);
+                        Terminator = rs.IsDBNull(2) ? String.Empty : rs.GetString(2);
                     }
                 }
             }
