@@ -103,6 +103,7 @@ namespace Tariscope
         {
             int service_id = -1;
 
+            lock (lsServices)
             foreach (ServiceRecord item in lsServices)
             {
                 if ( item.Name == serviceName )
@@ -134,6 +135,7 @@ namespace Tariscope
                     service_id = Convert.ToInt32(command.Parameters["@ret"].Value);
 
                     //addServices
+                    lock (lsServices)
                     lsServices.Add(new ServiceRecord(service_id, serviceName, 1, -3, false, 0));
                 }
                 catch ( Exception err )
