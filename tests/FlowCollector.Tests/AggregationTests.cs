@@ -114,6 +114,18 @@ namespace FlowCollector.Tests
             Assert.Equal(new[] { 1.0, 0.5, 1.0 }, parts.ConvertAll(x => x.ScaleFactor));
             Assert.Equal(4 * 1048576UL, Assert.Single(tarification.CalculateScaledTarif(6, 0, 4 * 1048576UL)).TrafficRate);
         }
+
+        [Fact]
+        public void AServiceLinkLoadedWithoutADnIsFoundForAChargeWithoutADn()
+        {
+            var table = new AbonentServicesTable();
+            var links = (SortedList<int, List<AbonentServicesRecord>>)typeof(AbonentServicesTable).GetField("slAbonentServices", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(table);
+            // As the reload stores a link whose DN is NULL.
+            links.Add(7, new List<AbonentServicesRecord> { new AbonentServicesRecord(42, 7, 3, DateTime.MinValue, DateTime.MaxValue, " ", -1, decimal.One) });
+
+            // The charge of a tariff that does not account DNs asks with DN 0; a miss would add a new link in the database.
+            Assert.Equal(42, table.GetAbonentServiceID(7, 3, 0, new System.Data.SqlClient.SqlConnection()));
+        }
     }
 
     internal static class ArrayExtensions
