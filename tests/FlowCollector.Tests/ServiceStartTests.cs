@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
+using FlowCollector.Aggregator;
 using IPCollector;
 using QuataRo.Shared.Extensions;
 using Xunit;
@@ -47,6 +49,44 @@ namespace FlowCollector.Tests
             finally
             {
                 Logger.Instance.EventAdded -= handler;
+                File.Delete(configFile);
+                File.Delete(Path.Combine(FlowCollectorConfig.LogPath, profile + ".log"));
+            }
+        }
+
+        [Fact]
+        public void SettingsRefreshReplacesTheRunningAggregatorWithAStartedOne()
+        {
+            int port;
+            using (var probe = new UdpClient(new IPEndPoint(IPAddress.Any, 0)))
+                port = ((IPEndPoint)probe.Client.LocalEndPoint).Port;
+            string profile = "test" + Guid.NewGuid().ToString("N");
+            string configFile = FlowCollectorConfig.GetConfigurationFileName(profile);
+            PathHelpers.EnsurePathExists(FlowCollectorConfig.LogPath);
+            var options = new FlowCollector.Aggregator.Standalone.StandaloneAggregatorConfiguration { Storage = new QuataRo.FlowCollector.Storage.StorageProperties() };
+            new FlowCollectorConfig { Ports = port.ToString(), AggregatorSpecialOptions = options.ToXml() }.ToXmlFile(configFile);
+
+            var service = new tsCollector(profile);
+            Func<string, object> field = name => typeof(tsCollector).GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(service);
+            Action<string, object[]> call = (name, args) => typeof(tsCollector).GetMethod(name, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(service, args);
+            typeof(tsCollector).GetField("ApplicationConfigPath", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(service, FlowCollectorConfig.LogPath);
+            try
+            {
+                // Resumed, then sent the service command that applies changed settings.
+                call("OnContinue", new object[0]);
+                var running = (IFlowAggregator)field("AggregatorInstance");
+                Assert.True(running.IsRunning());
+
+                call("OnCustomCommand", new object[] { 129 });
+
+                var refreshed = (IFlowAggregator)field("AggregatorInstance");
+                Assert.NotSame(running, refreshed);
+                Assert.False(running.IsRunning());
+                Assert.True(refreshed.IsRunning());
+            }
+            finally
+            {
+                call("OnStop", new object[0]);
                 File.Delete(configFile);
                 File.Delete(Path.Combine(FlowCollectorConfig.LogPath, profile + ".log"));
             }
