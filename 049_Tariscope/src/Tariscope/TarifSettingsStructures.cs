@@ -158,10 +158,10 @@ namespace Tariscope
         }
 
         /// <summary>
-        /// Same selection as CalculateTarif: the latest-dated record for the plan. Returns 0 when
-        /// there is none.
+        /// Same selection as CalculateTarif: the latest record for the plan not dated after the
+        /// flow, or the earliest if all are. Returns 0 when there is none.
         /// </summary>
-        public int GetIDforTarif(int tarifID, int planeID)
+        public int GetIDforTarif(int tarifID, int planeID, DateTime flowDate)
         {
             List<TarifSettingsRecord> allrecords = null;
             int result = 0;
@@ -181,7 +181,10 @@ namespace Tariscope
 
                     if (ILocal.Count > 0)
                     {
-                        result = ILocal.Values[ILocal.Count - 1];//берем последний по дате элемент из списка
+                        int idxTarif = ILocal.Count - 1;
+                        while (idxTarif > 0 && ILocal.Keys[idxTarif] > flowDate)
+                            idxTarif--;
+                        result = ILocal.Values[idxTarif];//берем последний по дате элемент из списка
                     }
                 }
             }

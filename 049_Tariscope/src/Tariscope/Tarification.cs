@@ -174,10 +174,10 @@ namespace Tariscope
                         string key = "";
                         try
                         {
-                            string accountDescription = tarifSettings.GetAccountDescriptionForTarif(tarifSettings.GetIDforTarif(tarifID, planeID));
+                            string accountDescription = tarifSettings.GetAccountDescriptionForTarif(tarifSettings.GetIDforTarif(tarifID, planeID, FlowDateTime));
                             int serviceID = services.GetServiceID(accountDescription, connection);
 
-                            bool bAccountDNs = tarifSettings.GetAccountDNsFlagForTarif(tarifID, tarifSettings.GetIDforTarif(tarifID, planeID));
+                            bool bAccountDNs = tarifSettings.GetAccountDNsFlagForTarif(tarifID, tarifSettings.GetIDforTarif(tarifID, planeID, FlowDateTime));
 
                             abonServicesId = abonentServices.GetAbonentServiceID(abonentID, serviceID, (bAccountDNs) ? (abonent.DNID) : 0, connection);
                             if (abonServicesId == 0)
