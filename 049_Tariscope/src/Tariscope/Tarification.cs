@@ -319,9 +319,7 @@ namespace Tariscope
                 {
                     if (LTSR.PlaneID == planeID)
                     {
-                        // Keyed by record date, so two records for one plan with an identical date
-                        // throw on Add and abort the whole charge.
-                        ILocal.Add(LTSR.RecDate, LTSR.Id);
+                        ILocal[LTSR.RecDate] = LTSR.Id;
                     }
                 }
 
