@@ -55,6 +55,7 @@ namespace Tariscope
             }
                 using (SqlConnection Connection = new SqlConnection(ConnectionString))
                 {
+                    Connection.Open();
                     SqlCommand scm = MSSQL.NewCommand(Connection, "ab_mc_getaccountrecord", true);
                     scm.Parameters["@abonentid"].Value = AbonentID;
                     scm.Parameters["@serviceid"].Value = ServiceID;
