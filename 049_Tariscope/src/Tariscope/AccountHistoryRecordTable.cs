@@ -72,7 +72,7 @@ namespace Tariscope
                     int tempAccountRecordID = (int)scm.Parameters[0].Value;
                     ulong tempTraffic = 0;
                     if (scm.Parameters["@outtraffic"].Value != DBNull.Value && scm.Parameters["@outtraffic"].Value != null)
-                        { tempTraffic = (ulong)scm.Parameters["@outtraffic"].Value; }
+                        { tempTraffic = Convert.ToUInt64(scm.Parameters["@outtraffic"].Value); }
                     decimal tempCharge;
                     tempCharge = 0;
                     if (scm.Parameters["@outcharge"].Value != DBNull.Value && scm.Parameters["@outcharge"].Value != null)
