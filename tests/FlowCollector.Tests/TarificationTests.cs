@@ -39,5 +39,18 @@ namespace FlowCollector.Tests
             Assert.Equal(10, settings.GetIDforTarif(1, 1, flow));
             Assert.Equal(5m, tarification.CalculateTarif(1, 1, new DateTime(2024, 7, 1), 0, out id));
         }
+
+        [Fact]
+        public void TwoTariffRecordsOfOneDateDoNotStopTheCharge()
+        {
+            Tarification tarification = WithTariffRecords(10, new DateTime(2024, 1, 1), 2m, 12, new DateTime(2024, 1, 1), 3m);
+            var settings = (TarifSettingsTable)Field(tarification, "tarifSettings");
+            DateTime flow = new DateTime(2024, 3, 15, 10, 0, 0);
+
+            int id;
+            Assert.Equal(12, settings.GetIDforTarif(1, 1, flow));
+            Assert.Equal(3m, tarification.CalculateTarif(1, 1, flow, 0, out id));
+            Assert.Equal(12, id);
+        }
     }
 }
