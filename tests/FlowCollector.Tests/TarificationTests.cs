@@ -52,5 +52,15 @@ namespace FlowCollector.Tests
             Assert.Equal(3m, tarification.CalculateTarif(1, 1, flow, 0, out id));
             Assert.Equal(12, id);
         }
+
+        [Fact]
+        public void ADayWithNoEntryTakesTheDayTypeOfItsOwnWeekday()
+        {
+            var modifiers = new DateModifiers();
+            modifiers.slDateModifiers.Add(1, new SortedList<DateTime, byte> { { new DateTime(2024, 1, 1), 4 } });
+
+            Assert.Equal(2, modifiers.GetDayType(new DateTime(2024, 3, 16), 1));
+            Assert.Equal(3, modifiers.GetDayType(new DateTime(2024, 3, 17), 1));
+        }
     }
 }
