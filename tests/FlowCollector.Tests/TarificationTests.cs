@@ -62,5 +62,19 @@ namespace FlowCollector.Tests
             Assert.Equal(2, modifiers.GetDayType(new DateTime(2024, 3, 16), 1));
             Assert.Equal(3, modifiers.GetDayType(new DateTime(2024, 3, 17), 1));
         }
+
+        [Fact]
+        public void AConversionThatFailedLeavesNoRateForTheNextOne()
+        {
+            var rates = new CurrencyRatesCache();
+            rates.AddCurrency(new Rate(new DateTime(2024, 3, 1), 2, 3m, 1));
+            rates.AddCurrency(new Rate(new DateTime(2024, 3, 1), 2, 3m, 1));
+            rates.AddCurrency(new Rate(new DateTime(2024, 2, 1), 3, 10m, 1));
+            DateTime flow = new DateTime(2024, 4, 5);
+
+            rates.ConvertToMainCurrency(flow, 2, 1m);
+
+            Assert.Equal(20m, rates.ConvertToMainCurrency(flow, 3, 2m));
+        }
     }
 }
