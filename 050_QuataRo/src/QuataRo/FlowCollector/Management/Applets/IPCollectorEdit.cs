@@ -221,8 +221,17 @@ namespace QuataRo.FlowCollector.Management.Applets
       config.TextLogPath = txtLogsFolder.Text;
       config.AggregateType = AggregatorType.CustomDatabase;
       // Widening to long before multiplying keeps large sizes from overflowing int: 4096 MB gives
-      // 4294967296 bytes. int.Parse throws if the box is empty or not a plain integer.
-      config.MaxBinFileSize = Convert.ToInt64(int.Parse(txtMaxLogSize.Text))*MB;
+      // 4294967296 bytes. An empty box or one that is not a plain integer shows the error, and
+      // nothing is saved or signalled.
+      try
+      {
+        config.MaxBinFileSize = Convert.ToInt64(int.Parse(txtMaxLogSize.Text))*MB;
+      }
+      catch (Exception ex) when (ex is FormatException || ex is OverflowException)
+      {
+        QuataRo.Shared.Dialogs.GlobalErrorHandler.ShowExceptionMessage(ex, null);
+        return;
+      }
       config.ConnectionString = _serviceCnString.ConnectionString;
       // No ValueMember is set, so SelectedValue holds the same enum value as SelectedItem.
       config.LogLevel = (LogLevels) cmbLogLevel.SelectedValue;
