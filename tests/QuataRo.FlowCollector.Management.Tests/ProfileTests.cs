@@ -1,8 +1,13 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using FlowCollector.Aggregator.Standalone;
 using FlowCollector.Applets;
 using IPCollector;
 using QuataRo.FlowCollector.Management.Applets;
+using QuataRo.FlowCollector.Protocols;
 using QuataRo.Shared.Extensions;
 using Xunit;
 
@@ -55,6 +60,27 @@ namespace QuataRo.FlowCollector.Management.Tests
             Assert.Equal(logs, read.TextLogPath);
             Assert.Equal(4096L * 1048576L, read.MaxBinFileSize);
             Assert.Equal(AggregatorType.CustomDatabase, read.AggregateType);
+        }
+
+        [Fact]
+        public void StorageApplet_LoadsAProfileWhosePresetTemplateFileIsGone()
+        {
+            // Preset 99 was a template file in the templates folder that no longer exists.
+            var aggCfg = new StandaloneAggregatorConfiguration();
+            aggCfg.Storage.PresetType = 99;
+            aggCfg.Storage.Fields = new List<int> { (int)TemplateType.IPV4_SRC_ADDR, (int)TemplateType.L4_DST_PORT };
+            ConfigurationController.SaveConfiguration(new FlowCollectorConfig { AggregatorSpecialOptions = aggCfg.ToXml() });
+
+            using (var applet = new StorageEdit())
+            {
+                IManagementApplet a = applet;
+                a.Init(new FakeHost());
+                Assert.True(a.ToolbarPressed("Refresh"));
+
+                BindingFlags flags = BindingFlags.Instance | BindingFlags.NonPublic;
+                Assert.Equal(0, ((ComboBox)typeof(StorageEdit).GetField("cbFieldsSet", flags).GetValue(applet)).SelectedIndex);
+                Assert.Equal(new List<TemplateType> { TemplateType.IPV4_SRC_ADDR, TemplateType.L4_DST_PORT }, (List<TemplateType>)typeof(StorageEdit).GetField("_selectedFields", flags).GetValue(applet));
+            }
         }
 
         [Fact]
