@@ -1,9 +1,11 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using CollectorMC.Applets;
 using FlowCollector.Applets;
+using MySql.Data.MySqlClient;
 using QuataRo.FlowCollector.Protocols;
 using Xunit;
 
@@ -79,6 +81,43 @@ namespace QuataRo.FlowCollector.Management.Tests
                 Assert.Equal("", identity.Invoke(dlg, new object[] { StorageType.MsSql, 0 }));
                 Assert.Equal("[ID] [bigint] IDENTITY(1,1) NOT NULL,", identity.Invoke(dlg, new object[] { StorageType.MsSql, 1 }));
                 Assert.Equal("ID BIGINT UNSIGNED NOT NULL AUTO_INCREMENT UNIQUE,", identity.Invoke(dlg, new object[] { StorageType.MySql, 2 }));
+            }
+        }
+
+        [Fact]
+        public void CreateTable_OnMySql_ByteColumnsHoldValuesUpTo255()
+        {
+            // Needs the MariaDB database flowcollector_test with user flowcollector/flowcollector on 127.0.0.1.
+            const string cnString = "Server=127.0.0.1;Database=flowcollector_test;Uid=flowcollector;Pwd=flowcollector;SslMode=Disabled";
+            string table = "flows_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            var fields = new List<AggregateTemplateItem>
+            {
+                new AggregateTemplateItem(TemplateType.PROTOCOL) { TargetColumn = "PROTOCOL", TargetColumnType = "byte" },
+                new AggregateTemplateItem(TemplateType.SRC_TOS) { TargetColumn = "SRC_TOS", TargetColumnType = "byte" },
+            };
+            using (var cn = new MySqlConnection(cnString))
+            {
+                cn.Open();
+                using (var dlg = new frmCreateTableDlg(cnString, StorageType.MySql, new List<TemplateType> { TemplateType.PROTOCOL, TemplateType.SRC_TOS }, fields))
+                {
+                    dlg.TargetTable = table;
+                    Assert.True((bool)typeof(frmCreateTableDlg).GetMethod("CreateTable", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(dlg, null));
+                }
+                try
+                {
+                    // Protocol 132 (SCTP) and a TOS of 184 (expedited forwarding) are above 127.
+                    new MySqlCommand("INSERT INTO " + table + " (PROTOCOL, SRC_TOS) VALUES (132, 184)", cn).ExecuteNonQuery();
+                    using (var rd = new MySqlCommand("SELECT PROTOCOL, SRC_TOS FROM " + table, cn).ExecuteReader())
+                    {
+                        Assert.True(rd.Read());
+                        Assert.Equal(132, Convert.ToInt32(rd[0]));
+                        Assert.Equal(184, Convert.ToInt32(rd[1]));
+                    }
+                }
+                finally
+                {
+                    new MySqlCommand("DROP TABLE " + table, cn).ExecuteNonQuery();
+                }
             }
         }
 
