@@ -122,6 +122,18 @@ namespace QuataRo.FlowCollector.Management.Tests
         }
 
         [Fact]
+        public void InsertCommand_TickingBulk_MarksThePageUnsaved()
+        {
+            using (StorageEdit edit = Storage(TemplateType.IPV4_SRC_ADDR))
+            {
+                Field<ComboBox>(edit, "cbStorageType").SelectedIndex = (int)StorageType.MsSql;
+                typeof(StorageEdit).GetField("_isDirty", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(edit, false);
+                Field<CheckBox>(edit, "chkBulkInsert").Checked = true;
+                Assert.True(Field<bool>(edit, "_isDirty"));
+            }
+        }
+
+        [Fact]
         public void FieldItem_NamesTheProtocolsThatCarryIt()
         {
             Assert.Equal("NetFlow v5/NetFlow v9/IpFix", new AggregateTemplateItem(TemplateType.IPV4_SRC_ADDR).Version);
