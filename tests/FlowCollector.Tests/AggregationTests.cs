@@ -74,6 +74,16 @@ namespace FlowCollector.Tests
             Assert.Equal(new DateTime(2024, 3, 15, 12, 0, 0), Call(Tariscope(null), "AggregateTime", new DateTime(2024, 3, 15, 12, 37, 45)));
         }
 
+        [Theory]
+        [InlineData(AggregateTimeModeEnum.EveryMinute)]
+        [InlineData(AggregateTimeModeEnum.Every10Min)]
+        [InlineData(AggregateTimeModeEnum.OnePerHour)]
+        public void TariscopeAggregatorPutsRecordsOfOneBucketUnderOneTime(AggregateTimeModeEnum mode)
+        {
+            var aggregator = Tariscope(new TariscopeAggregatorConfiguration { AggregateTime = mode });
+            Assert.Equal(Call(aggregator, "AggregateTime", new DateTime(2024, 3, 15, 12, 37, 45, 120)), Call(aggregator, "AggregateTime", new DateTime(2024, 3, 15, 12, 37, 46, 870)));
+        }
+
         [Fact]
         public void AddressesAreClassifiedByTheNetworkRangesOfTheirEquipment()
         {
