@@ -85,6 +85,16 @@ namespace FlowCollector.Tests
         }
 
         [Fact]
+        public void TariscopeAggregatorWithoutItsDatabaseRefusesToStartAndStillStops()
+        {
+            var aggregator = Tariscope(null);
+            aggregator.Configuration.ConnectionString = "Data Source=127.0.0.1,1;User ID=sa;Password=x;Connect Timeout=2";
+
+            Assert.False(aggregator.Start());
+            Assert.True(aggregator.Stop());
+        }
+
+        [Fact]
         public void AddressesAreClassifiedByTheNetworkRangesOfTheirEquipment()
         {
             var aggregator = Tariscope(null);
