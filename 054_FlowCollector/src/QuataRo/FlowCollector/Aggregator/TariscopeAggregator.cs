@@ -589,7 +589,7 @@ namespace QuataRo.FlowCollector.Aggregator
         /// <summary>
         /// Truncates to a slot. For example, 10:37:42 gives 10:37:00 with AggregateSeconds,
         /// 10:30:00 with DecaMinutes, 10:00:00 with Minutes, and midnight with Alltime.
-        /// Milliseconds are kept except with Alltime.
+        /// Milliseconds are kept only with NoAggregate.
         /// </summary>
         DateTime AggregateTime(DateTime RecordTime)
         {
@@ -598,11 +598,11 @@ namespace QuataRo.FlowCollector.Aggregator
                 case AggregateTimeModeEnum.NoAggregate:
                     return RecordTime;
                 case AggregateTimeModeEnum.AggregateSeconds:
-                    return RecordTime.AddSeconds(-RecordTime.Second);
+                    return RecordTime.AddTicks(-(RecordTime.Ticks % TimeSpan.TicksPerMinute));
                 case AggregateTimeModeEnum.AggregateDecaMinutes:
-                    return RecordTime.AddSeconds(-RecordTime.Second).AddMinutes(-RecordTime.Minute % 10);
+                    return RecordTime.AddTicks(-(RecordTime.Ticks % TimeSpan.TicksPerMinute)).AddMinutes(-RecordTime.Minute % 10);
                 case AggregateTimeModeEnum.AggregateMinutes:
-                    return RecordTime.AddSeconds(-RecordTime.Second).AddMinutes(-RecordTime.Minute);
+                    return RecordTime.AddTicks(-(RecordTime.Ticks % TimeSpan.TicksPerHour));
                 case AggregateTimeModeEnum.AggregateAlltime:
                     return RecordTime.Date;
                 default:
