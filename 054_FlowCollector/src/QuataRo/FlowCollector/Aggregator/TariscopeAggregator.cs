@@ -100,9 +100,10 @@ namespace QuataRo.FlowCollector.Aggregator
 
         readonly FlowsStorage FlowStorageInstance;
         /// <summary>
-        /// Replaced wholesale on each flush and guarded by locking the current instance.
+        /// Replaced wholesale on each flush and guarded by BufferLock.
         /// </summary>
         Dictionary<AggregatorKey, FlowRecord> BufferedFlows = new Dictionary<AggregatorKey, FlowRecord>();
+        readonly object BufferLock = new object();
         private List<string> UnknownRoutersList = new List<string>();
 
         private Dictionary<string, int> RouterEquipment;
@@ -293,7 +294,7 @@ namespace QuataRo.FlowCollector.Aggregator
                         };
 
                         // The lock keeps merges in step with the buffer swap in FlushToDatabase.
-                        lock (BufferedFlows)
+                        lock (BufferLock)
                         {
                             if (BufferedFlows.TryGetValue(Key, out FlowRecord r))
                             {
@@ -503,7 +504,7 @@ namespace QuataRo.FlowCollector.Aggregator
                 {
                     Logger.Debug($"Flushing to database");
                     Dictionary<AggregatorKey, FlowRecord> dictionaryToUpload;
-                    lock (BufferedFlows)
+                    lock (BufferLock)
                     {
                         // After the swap, the worker adds to the new buffer while the old one is
                         // uploaded without contention.
