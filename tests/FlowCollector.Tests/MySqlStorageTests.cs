@@ -18,6 +18,19 @@ namespace FlowCollector.Tests
             ?? "Server=127.0.0.1;Database=flowcollector_test;Uid=flowcollector;Pwd=flowcollector;SslMode=Disabled";
 
         [Fact]
+        public void ConnectToAMissingDatabaseThrows()
+        {
+            var storage = StorageFactory.GetStorage(new StorageProperties
+            {
+                Type = StorageType.MySql,
+                ConnectionString = new MySqlConnectionStringBuilder(ConnectionString) { Database = "flowcollector_missing" }.ConnectionString,
+                CommandText = "SELECT 1"
+            });
+
+            Assert.ThrowsAny<Exception>(() => storage.Connect());
+        }
+
+        [Fact]
         public void RecordsAreInsertedWithTheStorageCommand()
         {
             string table = "flows_" + Guid.NewGuid().ToString("N").Substring(0, 8);
