@@ -78,6 +78,19 @@ public class ExportTests : IDisposable
     }
 
     [Fact]
+    public void Xlsx_SavedAgainOverAnExistingFile_ReplacesIt()
+    {
+        string path = Path.Combine(_dir, "calls.xlsx");
+        Assert.True(Save(new ExcelWriter(new Table()), path));
+
+        Assert.True(Save(new ExcelWriter(new Table()), path));
+
+        using var package = new ExcelPackage(new FileInfo(path));
+        var sheet = Assert.Single(package.Workbook.Worksheets);
+        Assert.Equal("Number", sheet.Cells[1, 1].Value);
+    }
+
+    [Fact]
     public void Xlsx_CancelledSave_LeavesNoFileAndReportsFailure()
     {
         var writer = new ExcelWriter(new Table());
