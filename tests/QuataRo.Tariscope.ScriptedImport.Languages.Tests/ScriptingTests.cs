@@ -76,6 +76,12 @@ public class CsvCallsImport : IScript
         }
 
         [Fact]
+        public void AnEmptyQuotedFirstFieldKeepsTheFieldsAfterIt()
+        {
+            Assert.Equal(new[] { "", "201", "5551234" }, CsvHelper.SplitCSV("\"\";201;5551234", ';'));
+        }
+
+        [Fact]
         public void OnlyDeferredItemsAreKept_AndACancelStopsTheScript()
         {
             string csv = WriteCsv("2024-03-15 10:00:00;201;5551;1;A",
