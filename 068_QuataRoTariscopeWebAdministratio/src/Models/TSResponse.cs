@@ -11,12 +11,12 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Integration.Models
         public TSResponse() { }
 
         /// <summary>
-        /// Expects column 0 as a 64-bit ID and column 1 as a non-null string, as GET_CALL_CHAIN
-        /// returns them.
+        /// Expects column 0 as a 64-bit ID and column 1 as a string, as GET_CALL_CHAIN returns
+        /// them; a null terminator reads as empty.
         /// </summary>
         public TSResponse(SqlDataReader rs) { 
             ID = rs.GetInt64(0);
-            Terminator = rs.GetString(1);
+            Terminator = rs.IsDBNull(1) ? string.Empty : rs.GetString(1);
         }
     }
 }
