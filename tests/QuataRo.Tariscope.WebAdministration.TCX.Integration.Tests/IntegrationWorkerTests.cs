@@ -1,5 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.Data;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using Microsoft.Data.SqlClient;
 using QuataRo.Tariscope.WebAdministration.TCX.Integration.Managers;
 using QuataRo.Tariscope.WebAdministration.TCX.Integration.Models;
 using Xunit;
@@ -40,5 +45,54 @@ public class IntegrationWorkerTests
         Assert.Equal("012345", worker.FixCLID("0012345"));
         Assert.Equal("70812345", worker.FixCLID("0812345"));
         Assert.Equal("812345", worker.FixCLID("812345"));
+    }
+
+    private static string _standIn;
+
+    // The SQL Server stand-in (stubs/SqlServer) listening in this process; it keeps the rows
+    // written to it.
+    private static SqlConnection StandIn()
+    {
+        if (_standIn == null)
+        {
+            var probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            int port = ((IPEndPoint)probe.LocalEndpoint).Port;
+            probe.Stop();
+            Assembly.Load("SqlServer").GetType("SqlServer.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { new[] { port.ToString() } });
+            _standIn = $"Data Source=127.0.0.1,{port};User ID=sa;Password=x;Encrypt=False;Connect Timeout=10";
+        }
+        var cn = new SqlConnection(_standIn);
+        cn.Open();
+        return cn;
+    }
+
+    private static void AddBillingCall(SqlConnection cn, long id, long parent, string clid, string terminator)
+    {
+        using var cmd = new SqlCommand("INSERT INTO viCalls (ID, ParentCallID, PBXID, CallDateTime, OriginalCLID, Terminator) VALUES (@id, @parent, @pbx, @time, @clid, @term)", cn);
+        cmd.Parameters.Add("@id", SqlDbType.BigInt).Value = id;
+        cmd.Parameters.Add("@parent", SqlDbType.BigInt).Value = parent;
+        cmd.Parameters.Add("@pbx", SqlDbType.Int).Value = 3;
+        cmd.Parameters.Add("@time", SqlDbType.DateTime2).Value = T0;
+        cmd.Parameters.Add("@clid", SqlDbType.NVarChar, 50).Value = (object)clid ?? DBNull.Value;
+        cmd.Parameters.Add("@term", SqlDbType.NVarChar, 50).Value = (object)terminator ?? DBNull.Value;
+        cmd.ExecuteNonQuery();
+    }
+
+    [Fact]
+    public void BillingCallsWithoutCallerNumberOrTerminator_AreSkippedNotFatal()
+    {
+        using var cn = StandIn();
+        // A call with no caller number, and a chain whose second leg has no terminator.
+        AddBillingCall(cn, 700, 700, null, "101");
+        AddBillingCall(cn, 710, 710, "5551234", "101");
+        AddBillingCall(cn, 711, 710, "5551234", null);
+        var worker = new IntegrationWorker(cn, new Settings { PBXID = 3 });
+
+        Assert.False(worker.UpdateCalls(700, null));
+        var chain = worker.GetTSCalls(710);
+        Assert.Equal(new[] { 710L, 711L }, chain.ConvertAll(x => x.ID));
+        Assert.Equal("", chain[1].Terminator);
     }
 }
