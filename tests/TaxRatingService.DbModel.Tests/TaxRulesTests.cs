@@ -1,7 +1,12 @@
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using Microsoft.Data.SqlClient;
 using Newtonsoft.Json.Linq;
 using QuataRo.Tariscope.WebAdministration.SureTax.Models;
+using TaxRatingService.DbModel;
 using TaxRatingService.Rating;
 using Xunit;
 
@@ -76,5 +81,27 @@ public class TaxRulesTests
         Assert.True(Response.IsTaxFree(abonent, new Response.TaxLine { TaxTypeCode = "035", TaxTypeDesc = "FEDERAL USF" }));
         Assert.False(Response.IsTaxFree(abonent, new Response.TaxLine { TaxTypeCode = "107", TaxTypeDesc = "COUNTY TAX" }));
         Assert.False(Response.IsTaxFree(null, new Response.TaxLine { TaxTypeCode = "106", TaxTypeDesc = "STATE SALES TAX" }));
+    }
+
+    [Fact]
+    public void LinkingAnUnknownLocalService_StoresNoLink()
+    {
+        // The SQL Server stand-in (stubs/SqlServer) listening in this process; it keeps the rows
+        // written to it.
+        var probe = new TcpListener(IPAddress.Loopback, 0);
+        probe.Start();
+        int port = ((IPEndPoint)probe.LocalEndpoint).Port;
+        probe.Stop();
+        Assembly.Load("SqlServer").GetType("SqlServer.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static)
+            .Invoke(null, new object[] { new[] { port.ToString() } });
+        DBModel.ConnectionString = $"Data Source=127.0.0.1,{port};User ID=sa;Password=x;Encrypt=False;Connect Timeout=10";
+        using var cn = new SqlConnection(DBModel.ConnectionString);
+        cn.Open();
+        new SqlCommand("INSERT INTO SureTaxServices (ID, TaxKey, DescriptionT) VALUES (5, '010101', 'Local calls')", cn).ExecuteNonQuery();
+
+        new DBModel().LinkServices("No such service", "010101 Local calls");
+
+        using var reader = new SqlCommand("SELECT STServiceID FROM SureTaxLink", cn).ExecuteReader();
+        Assert.False(reader.Read());
     }
 }
