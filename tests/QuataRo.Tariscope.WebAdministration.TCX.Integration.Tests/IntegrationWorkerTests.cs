@@ -1,9 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Net;
-using System.Net.Sockets;
-using System.Reflection;
 using Microsoft.Data.SqlClient;
 using QuataRo.Tariscope.WebAdministration.TCX.Integration.Managers;
 using QuataRo.Tariscope.WebAdministration.TCX.Integration.Models;
@@ -47,27 +44,6 @@ public class IntegrationWorkerTests
         Assert.Equal("812345", worker.FixCLID("812345"));
     }
 
-    private static string _standIn;
-
-    // The SQL Server stand-in (stubs/SqlServer) listening in this process; it keeps the rows
-    // written to it.
-    private static SqlConnection StandIn()
-    {
-        if (_standIn == null)
-        {
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            Assembly.Load("SqlServer").GetType("SqlServer.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static)
-                .Invoke(null, new object[] { new[] { port.ToString() } });
-            _standIn = $"Data Source=127.0.0.1,{port};User ID=sa;Password=x;Encrypt=False;Connect Timeout=10";
-        }
-        var cn = new SqlConnection(_standIn);
-        cn.Open();
-        return cn;
-    }
-
     private static void AddBillingCall(SqlConnection cn, long id, long parent, string clid, string terminator)
     {
         using var cmd = new SqlCommand("INSERT INTO viCalls (ID, ParentCallID, PBXID, CallDateTime, OriginalCLID, Terminator) VALUES (@id, @parent, @pbx, @time, @clid, @term)", cn);
@@ -83,7 +59,9 @@ public class IntegrationWorkerTests
     [Fact]
     public void BillingCallsWithoutCallerNumberOrTerminator_AreSkippedNotFatal()
     {
-        using var cn = StandIn();
+        using var standIn = new SqlServerStandIn();
+        using var cn = new SqlConnection(standIn.ConnectionString);
+        cn.Open();
         // A call with no caller number, and a chain whose second leg has no terminator.
         AddBillingCall(cn, 700, 700, null, "101");
         AddBillingCall(cn, 710, 710, "5551234", "101");

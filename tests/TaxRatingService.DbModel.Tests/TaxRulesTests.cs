@@ -1,8 +1,5 @@
 using System.Collections.Generic;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
-using System.Reflection;
 using Microsoft.Data.SqlClient;
 using Newtonsoft.Json.Linq;
 using QuataRo.Tariscope.WebAdministration.SureTax.Models;
@@ -86,15 +83,8 @@ public class TaxRulesTests
     [Fact]
     public void LinkingAnUnknownLocalService_StoresNoLink()
     {
-        // The SQL Server stand-in (stubs/SqlServer) listening in this process; it keeps the rows
-        // written to it.
-        var probe = new TcpListener(IPAddress.Loopback, 0);
-        probe.Start();
-        int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-        probe.Stop();
-        Assembly.Load("SqlServer").GetType("SqlServer.Program").GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static)
-            .Invoke(null, new object[] { new[] { port.ToString() } });
-        DBModel.ConnectionString = $"Data Source=127.0.0.1,{port};User ID=sa;Password=x;Encrypt=False;Connect Timeout=10";
+        using var standIn = new SqlServerStandIn();
+        DBModel.ConnectionString = standIn.ConnectionString;
         using var cn = new SqlConnection(DBModel.ConnectionString);
         cn.Open();
         new SqlCommand("INSERT INTO SureTaxServices (ID, TaxKey, DescriptionT) VALUES (5, '010101', 'Local calls')", cn).ExecuteNonQuery();
