@@ -13,18 +13,24 @@ namespace FlowCollector.Tests
 {
     public class ServiceStartTests
     {
-        [Fact]
-        public void StartWithoutALicenceKeyStopsTheServiceAndLogsWhy()
+        // A new profile that listens on a free UDP port, with the aggregator options as the
+        // service writes them for a new profile.
+        private static string WriteProfile(out int port, out string configFile)
         {
-            int port;
             using (var probe = new UdpClient(new IPEndPoint(IPAddress.Any, 0)))
                 port = ((IPEndPoint)probe.Client.LocalEndPoint).Port;
             string profile = "test" + Guid.NewGuid().ToString("N");
-            string configFile = FlowCollectorConfig.GetConfigurationFileName(profile);
+            configFile = FlowCollectorConfig.GetConfigurationFileName(profile);
             PathHelpers.EnsurePathExists(FlowCollectorConfig.LogPath);
-            // The aggregator options as the service writes them for a new profile.
             var options = new FlowCollector.Aggregator.Standalone.StandaloneAggregatorConfiguration { Storage = new QuataRo.FlowCollector.Storage.StorageProperties() };
             new FlowCollectorConfig { Ports = port.ToString(), AggregatorSpecialOptions = options.ToXml() }.ToXmlFile(configFile);
+            return profile;
+        }
+
+        [Fact]
+        public void StartWithoutALicenceKeyStopsTheServiceAndLogsWhy()
+        {
+            string profile = WriteProfile(out int port, out string configFile);
 
             var events = new List<KeyValuePair<LogLevels, string>>();
             Logger.EventAddedHandler handler = (level, text) => { lock (events) events.Add(new KeyValuePair<LogLevels, string>(level, text)); };
@@ -57,14 +63,7 @@ namespace FlowCollector.Tests
         [Fact]
         public void SettingsRefreshReplacesTheRunningAggregatorWithAStartedOne()
         {
-            int port;
-            using (var probe = new UdpClient(new IPEndPoint(IPAddress.Any, 0)))
-                port = ((IPEndPoint)probe.Client.LocalEndPoint).Port;
-            string profile = "test" + Guid.NewGuid().ToString("N");
-            string configFile = FlowCollectorConfig.GetConfigurationFileName(profile);
-            PathHelpers.EnsurePathExists(FlowCollectorConfig.LogPath);
-            var options = new FlowCollector.Aggregator.Standalone.StandaloneAggregatorConfiguration { Storage = new QuataRo.FlowCollector.Storage.StorageProperties() };
-            new FlowCollectorConfig { Ports = port.ToString(), AggregatorSpecialOptions = options.ToXml() }.ToXmlFile(configFile);
+            string profile = WriteProfile(out _, out string configFile);
 
             var service = new tsCollector(profile);
             Func<string, object> field = name => typeof(tsCollector).GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(service);
