@@ -68,10 +68,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
         public override bool IsSupported(PbxParserFeature featureType)
         {
-            var isSupported = base.IsSupported(featureType);
-            
-
-            return isSupported;
+            return base.IsSupported(featureType);
         }
 
         public override string PBXName
