@@ -11,7 +11,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
     public class ParserEricssonBP250 : ParserTextStream
     {
         private const string PBX_NAME = "Ericsson Business Phone 250";
-        private const string PBX_EQUPMENT = "Aastra BusinessPhone, Ericsson Business Phone 250, Mitel";
+        private const string PBX_EQUIPMENT = "Aastra BusinessPhone, Ericsson Business Phone 250, Mitel";
 
         private int _Year;
         private bool _YearIsCurrent;
@@ -56,7 +56,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             switch (parameters[0])
             {
                 case "EQUIPMENT":
-                    return PBX_EQUPMENT;
+                    return PBX_EQUIPMENT;
                 case "PREFERREDSOURCE":
                     return "TCP Client";
                 // SETYEAR stores the year and then still falls through to the base handler, whose

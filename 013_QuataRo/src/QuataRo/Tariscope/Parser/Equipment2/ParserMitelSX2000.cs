@@ -456,7 +456,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                                     // If the parent leg was internal, this leg is rewritten as
                                     // internal with the placeholder terminator, and prefixes are
                                     // removed from the parties.
-                                    if (GetCallDirectionSMDR2007(iinIdentifier) == (int)CallDirection.Internal)
+                                    if (GetCallDirectionSMDR207(iinIdentifier) == (int)CallDirection.Internal)
                                     {
                                         call.CallDirection = CallDirection.Internal;
                                         call.Originator = RemovePrefixes(call.Terminator, prefixes);
@@ -752,7 +752,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             }
             return retVal;
         }
-        private int GetCallDirectionSMDR2007(long id)
+        private int GetCallDirectionSMDR207(long id)
         {
             int value = 0;
             string query = "SELECT top(1) CallDirection FROM viCalls WHERE ID = '" + id.ToString() + "'";

@@ -73,14 +73,14 @@ namespace QuataRo.Tariscope.Parser.Mediant
             // 800 layout.
             if (Mediant1000.IsValidRow(rowText))
             {
-                ParseMedian1000(rowText);
+                ParseMediant1000(rowText);
             }
             else if (Mediant800.IsValidRow(rowText))
             {
                 ParseMediant800(rowText);
             }
         }
-        private void ParseMedian1000(string rowText)
+        private void ParseMediant1000(string rowText)
         {
             if (Mediant1000.GetRecordType(rowText) != MediantRecordType.CALL_END)
             {

@@ -102,8 +102,8 @@ namespace QuataRo.Tariscope.Parser.Parsers
             _internalBuffer.Clear();
             // Queried once before the loop because every call in this batch uses the same
             // equipment and plan choice.
-            bool isDNplanForTheBX = IsDNplanForPBX(_equipmentId);
-            if (isDNplanForTheBX == false)
+            bool isDNplanForPBX = IsDNplanForPBX(_equipmentId);
+            if (isDNplanForPBX == false)
             {
                 Logger.Debug($"There are no DN plans for SBC");
             }
@@ -470,7 +470,7 @@ namespace QuataRo.Tariscope.Parser.Parsers
                                         else
                                         { call.RingTimeSeconds = 0; }
 
-                                        if (isDNplanForTheBX == true)
+                                        if (isDNplanForPBX == true)
                                         {
                                             bool dnlo = false;
                                             bool dnod = false;
