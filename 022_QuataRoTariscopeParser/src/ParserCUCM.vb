@@ -235,7 +235,7 @@ Public Class ParserCUCM
     End Sub
 
     Private Sub HandleConferenceCall(newCall As CallItem, OrigLegID As Long, TermLegID As Long, GlobalCallID As Long)
-        newCall.RecordType = 3
+        newCall.RecordType = RecordTypeEnum.Conference
         Dim parentCall As CallItem = Nothing
         Try
             ' A missing key throws and is swallowed, which leaves parentCall as Nothing. The
@@ -590,7 +590,7 @@ Public Class ParserCUCM
         ' time then runs to disconnect instead of to connect. For example, origination 100 and
         ' connect 112 give 12 s; not connected with disconnect 130 gives 30 s.
         If GetItemInteger(fields, "dateTimeConnect") = 0 Then
-            newCall.RecordType = 4
+            newCall.RecordType = RecordTypeEnum.NotAnswered
             newCall.RingTimeSeconds = Val(GetItem(fields, "dateTimeDisconnect")) - Val(GetItem(fields, "dateTimeOrigination"))
         Else
             newCall.RingTimeSeconds = Val(GetItem(fields, "dateTimeConnect")) - Val(GetItem(fields, "dateTimeOrigination"))
@@ -612,14 +612,14 @@ Public Class ParserCUCM
         ' Only the first record per global call id is buffered as a conference parent. Later
         ' records with the same id do not replace it.
         If GetItemInteger(fields, "destCallTerminationOnBehalfOf") = 4 Then
-            newCall.RecordType = 2
+            newCall.RecordType = RecordTypeEnum.Transfer
             If _conferences.ContainsKey(cucmGlobalCallID) = False Then
                 _conferences.Add(cucmGlobalCallID, newCall)
                 Logger.Debug("Total conferences buffered: {0}", _conferences.Count)
             End If
         ElseIf CInt(origCauseValue) = 393216 OrElse CInt(callDestCauseValue) = 393216 Then
             ' Not a last records, but marked as transfer record.
-            newCall.RecordType = 2
+            newCall.RecordType = RecordTypeEnum.Transfer
 
             Dim x As New CallLegIdentifiers()
             x.OrigLegCallID = cucmOrigIdCallId
@@ -637,7 +637,7 @@ Public Class ParserCUCM
             'FOR TRANSFER CALL or CONFERENCE CALL
             Select Case CInt(cdrTransferState)
                 Case 10 ' CDR joined on transfer
-                    newCall.RecordType = 2
+                    newCall.RecordType = RecordTypeEnum.Transfer
 
                     Dim part1 As CallItem = Nothing           'CallItem that contain leg of origLegCallIdentifier <> 0
                     Dim part2 As CallItem = Nothing           'CallItem that contain leg of destLegIdentifier <> 0
@@ -705,7 +705,7 @@ Public Class ParserCUCM
         If _cdrFormat.UseDNPlanes = False OrElse (IsDNInPlane(newCall.Originator) OrElse IsDNInPlane(newCall.Terminator)) Then
             'Write transfer record only if originator or terminator numbers are in DN planes
 
-            If _cdrFormat.IgnoreNoAnswered = False OrElse newCall.RecordType <> 4 Then
+            If _cdrFormat.IgnoreNoAnswered = False OrElse newCall.RecordType <> RecordTypeEnum.NotAnswered Then
                 ' A call whose final number differs from the originally called one, with no
                 ' hunt pilot, is split into two legs. For example, with calls to 2001
                 ' forwarded to 2002, the first leg goes to 2001 and the second runs from 2001
