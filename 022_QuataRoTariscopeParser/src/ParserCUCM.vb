@@ -636,7 +636,7 @@ Public Class ParserCUCM
         Else
             'FOR TRANSFER CALL or CONFERENCE CALL
             Select Case CInt(cdrTransferState)
-                Case 10 ' CDR joined on transfer
+                Case CucmCdrJoinOnBehalf.FromTransfer ' CDR joined on transfer
                     newCall.RecordType = RecordTypeEnum.Transfer
 
                     Dim part1 As CallItem = Nothing           'CallItem that contain leg of origLegCallIdentifier <> 0
@@ -688,7 +688,7 @@ Public Class ParserCUCM
                             Me.UpdateConsulativeTransferParent(newCall, part1, part2)
                         End If
                     End If
-                Case 4  'Conference call
+                Case CucmCdrJoinOnBehalf.Conference  'Conference call
                     HandleConferenceCall(newCall, cucmOrigIdCallId, cucmDestLegCallID, cucmGlobalCallID)
                 Case 27  '#CONFERENCE_CALL
                     If newCall.CallDirection = CallDirection.Incoming Then
