@@ -259,11 +259,11 @@ Public MustInherit Class ParserBase
 
             ' Text is converted to Decimal, so leading zeros are ignored ("0105" is inside 100
             ' to 9999). Non-numeric text such as * or # makes the catch return False.
-            Dim txt = CType(number, Decimal)
+            Dim numberValue = CType(number, Decimal)
 
             ' Both bounds are inclusive. An unset plan makes Any throw, which also ends in
             ' False.
-            Return localPlans.Any(Function(itm) txt >= itm.FromDN AndAlso txt <= itm.ToDN)
+            Return localPlans.Any(Function(itm) numberValue >= itm.FromDN AndAlso numberValue <= itm.ToDN)
 
         Catch
             Return False
