@@ -201,8 +201,7 @@ Public Class Accounts
         cmd.Parameters("@fromdate").Value = RecDate
 
         ' The command is passed as state so the callback can end the read and dispose it.
-        Dim ar = cmd.BeginExecuteReader(Callback, cmd)
-        Return ar
+        Return cmd.BeginExecuteReader(Callback, cmd)
     End Function
 
     Public Function GetLastAccountHistory(AbonentID As Integer, Amount As Integer, ItemType As AccountHistoryItemType) As List(Of AccountItem)
@@ -262,8 +261,7 @@ Public Class Accounts
         cmd.CommandTimeout = 500
         cmd.Parameters("@abonentid").Value = CurrentAbonentID
         cmd.Parameters("@fromdate").Value = PeriodStart
-        Dim r = cmd.BeginExecuteReader(Callback, cmd)
-        Return r
+        Return cmd.BeginExecuteReader(Callback, cmd)
     End Function
 
     Public Function MonthList(CurrentAbonentID As Integer, FirstDayOfMonth As Date) As List(Of AccountItem)

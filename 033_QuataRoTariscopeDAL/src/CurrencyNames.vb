@@ -38,8 +38,7 @@ Public Class CurrencyNames
             ' Any failure yields 0, and so does a NULL result, because CInt throws on DBNull and
             ' the Catch turns that into 0. Callers cannot tell "no main currency" from an error.
             Dim cmd As New Microsoft.Data.SqlClient.SqlCommand("SELECT dbo.ab_mc_maincurrencyid()", cn) With {.CommandType = CommandType.Text}
-            Dim tmp As Integer = CInt(cmd.ExecuteScalar)
-            Return tmp
+            Return CInt(cmd.ExecuteScalar)
         Catch
             Return 0
         End Try
