@@ -274,7 +274,7 @@ Public Class PBX
 
 	Public Sub New()
 		' Plan 1 is Plane.Empty, which Planes.Load leaves out.
-		AutoPlaneID = 1
+		AutoPlaneID = Plane.Empty
 	End Sub
 	Public Sub New(rs As SqlDataReader)
 		Read(rs)
