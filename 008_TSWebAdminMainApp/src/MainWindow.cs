@@ -179,7 +179,7 @@ namespace TSWebAdmin.MainApp
       {
         // Only the HTTP ports are written here; the HTTPS ports keep whatever the HTTPS setup
         // dialog saved.
-        appSetting.Write("Startup", "Http", string.Join(",", this.HTTPPorts));
+        appSetting.Write("Startup", "Http", string.Join(MainWindow.PORT_SEPARATOR, this.HTTPPorts));
         // The service runs kestrel.exe with the argument Main under LocalSystem. The path is
         // quoted so an install folder with spaces stays a single argument.
         ServiceInstallerAPI.InstallService($"\"{KestrelPath}\" Main", MainWindow.SERVICE_NAME, "Tariscope", "LocalSystem", string.Empty, Resource.TSWEBDescription);
