@@ -27,9 +27,9 @@ Public Class WorkOrders
     ''' Returns Nothing when no row matches. Only the first row is read.
     ''' </summary>
     Public Function Details(id As Integer) As WorkOrder
-        Dim cdm = MSSQL.NewCommand(cn, "ab_mc_workorderdetails")
-        cdm.Parameters("@id").Value = id
-        Using rs = cdm.ExecuteReader()
+        Dim cmd = MSSQL.NewCommand(cn, "ab_mc_workorderdetails")
+        cmd.Parameters("@id").Value = id
+        Using rs = cmd.ExecuteReader()
             If rs.Read() Then
                 Return New WorkOrder(rs)
             End If

@@ -70,9 +70,9 @@ Public Class MSSQL
     Public Shared Sub SetLanguege(cn As SqlConnection)
         ' The key must exist. The "en" fallback covers only a missing default value.
         Dim clc = Registry.LocalMachine.OpenSubKey("SOFTWARE\QuataRo\Tariscope\Culture", False).GetValue(String.Empty, "en").ToString()
-        Dim cdm = cn.CreateCommand()
-        cdm.CommandText = $"Select top 1 Value from Settings where [Key] = '{MSSQL.CultureCodeKey}'"
-        Dim res = cdm.ExecuteScalar()
+        Dim cmd = cn.CreateCommand()
+        cmd.CommandText = $"Select top 1 Value from Settings where [Key] = '{MSSQL.CultureCodeKey}'"
+        Dim res = cmd.ExecuteScalar()
         ' A row whose Value is NULL returns DBNull, not Nothing, so it is updated rather than
         ' inserted again.
         If res Is Nothing OrElse Not clc.Equals(res.ToString()) Then
@@ -82,10 +82,10 @@ Public Class MSSQL
             Else
                 q = $"Insert Into Settings ([Key], Value, [Description]) Values('{MSSQL.CultureCodeKey}',@Value,'')"
             End If
-            cdm.CommandText = q
+            cmd.CommandText = q
             ' Added after the select, so that query runs without parameters.
-            cdm.Parameters.AddWithValue("@Value", clc)
-            cdm.ExecuteNonQuery()
+            cmd.Parameters.AddWithValue("@Value", clc)
+            cmd.ExecuteNonQuery()
         End If
     End Sub
 
