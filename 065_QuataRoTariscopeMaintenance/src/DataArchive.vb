@@ -39,36 +39,36 @@ Public Class DataArchive
                 'Calls File 
                 Dim CmdSql As New SqlCommand(String.Format(SqlCmdCalls.Value, FilterText), Sql)
                 CmdSql.CommandTimeout = 0
-                Dim Asyn0 = CmdSql.BeginExecuteReader()
-                While Not Asyn0.IsCompleted
+                Dim AsyncResult = CmdSql.BeginExecuteReader()
+                While Not AsyncResult.IsCompleted
                     Threading.Thread.Sleep(100)
                 End While
 
                 Using csvfile = System.IO.File.CreateText(Path.Combine(TempFolder, "calls.csv"))
                     CsvWrite.Stream = csvfile
                     RaiseEvent StatusChange(My.Resources.Info.ArchiveWritingFile + " (Calls)")
-                    Using result = CmdSql.EndExecuteReader(Asyn0)
+                    Using result = CmdSql.EndExecuteReader(AsyncResult)
                         CsvWrite.Write(result)
                     End Using
                 End Using
 
                 'IPv4Traffic File 
                 CmdSql.CommandText = String.Format(SqlCmdIPV4Traffic.Value, FilterText.Replace("CallDateTime", "StartDateTime"))
-                Asyn0 = CmdSql.BeginExecuteReader()
-                While Not Asyn0.IsCompleted
+                AsyncResult = CmdSql.BeginExecuteReader()
+                While Not AsyncResult.IsCompleted
                     Threading.Thread.Sleep(100)
                 End While
                 Using csvfile = System.IO.File.CreateText(Path.Combine(TempFolder, "IPv4Traffic.csv"))
                     CsvWrite.Stream = csvfile
                     RaiseEvent StatusChange(My.Resources.Info.ArchiveWritingFile + " (IPv4)")
-                    Using result = CmdSql.EndExecuteReader(Asyn0)
+                    Using result = CmdSql.EndExecuteReader(AsyncResult)
                         CsvWrite.Write(result)
                     End Using
                 End Using
             End Using
 
-            Using Archove = PackerFactory.GetPacker(ArchiveType.TAR)
-                Archove.PackFolder(TempFolder, Filename)
+            Using Packer = PackerFactory.GetPacker(ArchiveType.TAR)
+                Packer.PackFolder(TempFolder, Filename)
 
             End Using
 
