@@ -97,10 +97,10 @@ Public Class TariscopeDbUpdate
             While dicEnumerator.MoveNext
                 Dim dicDItem As DictionaryEntry = CType(dicEnumerator.Current, DictionaryEntry)
                 ' For example, "custom_093_094" splits into "custom", "093" and "094".
-                Dim type1 = dicDItem.Key.Split("_")
+                Dim parts = dicDItem.Key.Split("_")
 
                 ' A single pass works because each step's target sorts after its source.
-                If Version = type1(1) Then UpgradeVersion(type1(1), type1(2))
+                If Version = parts(1) Then UpgradeVersion(parts(1), parts(2))
             End While
 
             RaiseEvent UpgradeComplete(False)
@@ -132,9 +132,9 @@ Public Class TariscopeDbUpdate
     Public Function GetLastVersion() As String
         Dim values As IList = lstResources.GetValueList()
         ' The last sorted entry has the highest target. An empty list throws here.
-        Dim type1 = values(values.Count - 1).ToString.Split("_")
+        Dim parts = values(values.Count - 1).ToString.Split("_")
 
-        Return type1(2)
+        Return parts(2)
     End Function
 
     ''' <summary>
