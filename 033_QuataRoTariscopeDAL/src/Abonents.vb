@@ -380,7 +380,7 @@ Public Class Abonents
         Return MSSQL.NewCommand(cn2, "ab_mc_abonentsave", True)
     End Function
 
-    Public Function GetSaveAbonen2tCmd() As SqlCommand
+    Public Function GetSaveAbonent2Cmd() As SqlCommand
         Return Abonents.GetSaveAbonent2Cmd(cn)
     End Function
 
