@@ -48,7 +48,7 @@ Public Class Tarifs
         Return L
     End Function
 
-    Public Sub DeleteTsrifSettingsByPlane(ByVal tarifId As Integer, ByVal planeId As Integer)
+    Public Sub DeleteTarifSettingsByPlane(ByVal tarifId As Integer, ByVal planeId As Integer)
         Dim c = MSSQL.NewCommand(cn, "ab_mc_tarifplanedelete", True)
         c.Parameters("@tarifid").Value = tarifId
         c.Parameters("@planeid").Value = planeId

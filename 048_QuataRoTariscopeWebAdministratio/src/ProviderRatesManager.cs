@@ -883,7 +883,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 				{
 					if (!IsTarifCharged(rateId))
 					{
-						TarifsTable.DeleteTsrifSettingsByPlane(rateId, id);
+						TarifsTable.DeleteTarifSettingsByPlane(rateId, id);
 					}
 					else
 					{

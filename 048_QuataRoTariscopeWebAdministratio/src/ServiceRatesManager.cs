@@ -532,7 +532,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 var tarifs = Tarifs.Instance(connection);
                 foreach (var item in list)
                 {
-                    tarifs.DeleteTsrifSettingsByPlane(item, id);
+                    tarifs.DeleteTarifSettingsByPlane(item, id);
                 }
             }
             return true;
