@@ -20,8 +20,8 @@ Module modMain
         Dim args = Environment.GetCommandLineArgs()
         If args.Length > 2 Then AppName = args(2)
 
-        Dim masterdb = "Tariscope"
-        If args.Length > 1 Then masterdb = args(1)
+        Dim databaseName = "Tariscope"
+        If args.Length > 1 Then databaseName = args(1)
 
         Dim force = args.Contains("Force")
 
@@ -30,13 +30,13 @@ Module modMain
         ' both cases the catalog is the chosen database.
         Dim connectionsettings = IIf(String.IsNullOrWhiteSpace(rc),
             New SqlConnectionStringBuilder() With {.DataSource = Environment.MachineName,
-                                                          .InitialCatalog = masterdb,
+                                                          .InitialCatalog = databaseName,
                                                           .IntegratedSecurity = True},
-            New SqlConnectionStringBuilder(rc) With {.InitialCatalog = masterdb})
+            New SqlConnectionStringBuilder(rc) With {.InitialCatalog = databaseName})
 
         Using dlg As New ConnectionDialog.SQLConnectionDialog(connectionsettings)
 
-            dlg.SetupAndLockCataloge(masterdb)
+            dlg.SetupAndLockCataloge(databaseName)
 
             Dim result As DialogResult = 0
             ' The dialog is shown again until the restore reports OK. A failed open or restore
@@ -55,10 +55,10 @@ Module modMain
                         Try
                             cn.Open()
 
-                            Using pg As New frmRestoreStatus With {.ActiveConnection = cn, .ConnectionSettings = connectionSettings2, .DataPartitionName = masterdb, .LogPartitionName = masterdb + "_log", .DirectoryName = My.Application.Info.DirectoryPath}
+                            Using pg As New frmRestoreStatus With {.ActiveConnection = cn, .ConnectionSettings = connectionSettings2, .DataPartitionName = databaseName, .LogPartitionName = databaseName + "_log", .DirectoryName = My.Application.Info.DirectoryPath}
                                 ' For "Tariscope" this is Database\tariscope_clear.bak beside the
                                 ' program.
-                                pg.BackupItems.Add(Path.Combine(My.Application.Info.DirectoryPath, $"Database\{masterdb.ToLower}_clear.bak"))
+                                pg.BackupItems.Add(Path.Combine(My.Application.Info.DirectoryPath, $"Database\{databaseName.ToLower}_clear.bak"))
                                 result = pg.StartProcess()
                             End Using
                         Catch ex As Exception
