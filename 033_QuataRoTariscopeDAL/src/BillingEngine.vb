@@ -215,13 +215,13 @@ Public Class BillingEngine
     End Function
 
     ''' <summary>
-    ''' Returns p2 when the value is DBNull, otherwise p1 converted to T by late binding.
+    ''' Returns defaultValue when value is DBNull, otherwise value converted to T by late binding.
     ''' </summary>
-    Private Shared Function ValidateDbValue(Of T)(ByVal p1 As Object, ByVal p2 As T) As T
-        If p1 Is DBNull.Value Then
-            Return p2
+    Private Shared Function ValidateDbValue(Of T)(ByVal value As Object, ByVal defaultValue As T) As T
+        If value Is DBNull.Value Then
+            Return defaultValue
         Else
-            Return p1
+            Return value
         End If
     End Function
 End Class

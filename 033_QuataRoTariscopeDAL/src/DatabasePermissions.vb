@@ -133,10 +133,10 @@ Public Class DatabasePermissions
         End Try
     End Function
 
-    Public Sub LockLogin(NewUser As DatabaseUser, p2 As Boolean)
+    Public Sub LockLogin(NewUser As DatabaseUser, Disable As Boolean)
         ' The login name cannot be a parameter in ALTER LOGIN. It is bracket-quoted, with each ']'
-        ' doubled. p2 True disables the login and False enables it. Errors propagate.
-        Dim q = New SqlCommand(String.Format("ALTER LOGIN [{0}] {1}", If(NewUser.Login, String.Empty).Replace("]", "]]"), If(p2 = False, "ENABLE", "DISABLE")), cn)
+        ' doubled. Disable True disables the login and False enables it. Errors propagate.
+        Dim q = New SqlCommand(String.Format("ALTER LOGIN [{0}] {1}", If(NewUser.Login, String.Empty).Replace("]", "]]"), If(Disable = False, "ENABLE", "DISABLE")), cn)
         q.ExecuteNonQuery()
     End Sub
 
