@@ -59,7 +59,7 @@ Public Class SQLConnectDialog
 #End Region
 
 #Region "EnableUI"
-    Private Sub EnableUI(ByVal Flag As Boolean, ByVal LoadinfLabel As String)
+    Private Sub EnableUI(ByVal Flag As Boolean, ByVal LoadingLabel As String)
         LayoutTable.Enabled = Flag
         cmbSQLServer.Enabled = Flag
         ' With FixedDatabaseName the database box stays disabled even when the rest of the UI is
@@ -72,17 +72,17 @@ Public Class SQLConnectDialog
         cmdConnect.Enabled = Flag
         picProgress.Visible = Not Flag
         lblStatus.Visible = Not Flag
-        lblStatus.Text = LoadinfLabel
+        lblStatus.Text = LoadingLabel
     End Sub
-    Private Sub EnableUISync(ByVal Flag As Boolean, ByVal LoadinfLabel As String)
+    Private Sub EnableUISync(ByVal Flag As Boolean, ByVal LoadingLabel As String)
         Try
             If Not Me.IsDisposed Then
                 If Me.InvokeRequired Then
                     ' Any exception is ignored, so a worker finishing while the form closes does
                     ' not raise an error.
-                    Me.Invoke(New VoidHandler(Sub() EnableUI(Flag, LoadinfLabel)))
+                    Me.Invoke(New VoidHandler(Sub() EnableUI(Flag, LoadingLabel)))
                 Else
-                    EnableUI(Flag, LoadinfLabel)
+                    EnableUI(Flag, LoadingLabel)
                 End If
             End If
         Catch
