@@ -266,7 +266,7 @@ namespace TSWebAdmin.MainApp
       this.Stop();
     }
 
-    private void Form1_Load(object sender, EventArgs e)
+    private void MainWindow_Load(object sender, EventArgs e)
     {
       using (AppSettingsStream appSetting = new AppSettingsStream(MainWindow.ConfigPath))
       {
@@ -690,7 +690,7 @@ namespace TSWebAdmin.MainApp
       this.MinimizeBox = false;
       this.Name = "MainWindow";
       this.FormClosing += new FormClosingEventHandler(this.MainWindow_FormClosing);
-      this.Load += new EventHandler(this.Form1_Load);
+      this.Load += new EventHandler(this.MainWindow_Load);
       this.menuStrip1.ResumeLayout(false);
       this.menuStrip1.PerformLayout();
       this.groupBox1.ResumeLayout(false);
