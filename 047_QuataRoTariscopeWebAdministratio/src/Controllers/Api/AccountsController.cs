@@ -29,10 +29,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult Summary(int id, int year, int month, int day)
         {
             if (id <= 0)
-                return BadRequest(new q<string>("Unable to get the subscribers, you must provide an id."));
+                return BadRequest(new ApiErrorMessage<string>("Unable to get the subscribers, you must provide an id."));
 
             if (!IsAbonentExist(id))
-                return BadRequest(new q<string>($"Unable to get account summary of subscriber with id ({id}). Subscriber not found."));
+                return BadRequest(new ApiErrorMessage<string>($"Unable to get account summary of subscriber with id ({id}). Subscriber not found."));
 
             try
             {
@@ -44,7 +44,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             }
             catch
             {
-                return BadRequest(new q<string>("Cannot determine date from arguments."));
+                return BadRequest(new ApiErrorMessage<string>("Cannot determine date from arguments."));
             }
         }
 
@@ -54,10 +54,10 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult Summary(int id, int year, int month, int day, OutputType type = OutputType.json)
         {
             if (id <= 0)
-                return BadRequest(new q<string>("Unable to get the subscribers, you must provide an id."));
+                return BadRequest(new ApiErrorMessage<string>("Unable to get the subscribers, you must provide an id."));
 
             if (!IsAbonentExist(id))
-                return BadRequest(new q<string>($"Unable to get account summary of subscriber with id ({id}). Subscriber not found."));
+                return BadRequest(new ApiErrorMessage<string>($"Unable to get account summary of subscriber with id ({id}). Subscriber not found."));
 
             try
             {
@@ -78,7 +78,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             }
             catch
             {
-                return BadRequest(new q<string>("Cannot determine date from arguments."));
+                return BadRequest(new ApiErrorMessage<string>("Cannot determine date from arguments."));
             }
         }
 
@@ -88,17 +88,17 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult Charges(int id, string fromdate, string todate, OutputType type = OutputType.json)
         {
             if (id <= 0)
-                return BadRequest(new q<string>("Unable to get the subscribers, you must provide the correct id."));
+                return BadRequest(new ApiErrorMessage<string>("Unable to get the subscribers, you must provide the correct id."));
 
             if (!IsAbonentExist(id))
-                return BadRequest(new q<string>($"Unable to get the date of subscriber with id ({id}). The subscriber not found."));
+                return BadRequest(new ApiErrorMessage<string>($"Unable to get the date of subscriber with id ({id}). The subscriber not found."));
 
             DateTime date1;
             if (!DateTime.TryParse(fromdate, out date1))
-                return BadRequest(new q<string>("Invalid format of the first date"));
+                return BadRequest(new ApiErrorMessage<string>("Invalid format of the first date"));
 
             if (!DateTime.TryParse(todate, out date1))
-                return BadRequest(new q<string>("Invalid format of the second date"));
+                return BadRequest(new ApiErrorMessage<string>("Invalid format of the second date"));
 
             try
             {
@@ -110,7 +110,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             }
             catch
             {
-                return BadRequest(new q<string>("Cannot get information from the database"));
+                return BadRequest(new ApiErrorMessage<string>("Cannot get information from the database"));
             }
         }
 
@@ -120,23 +120,23 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult Payment(int id, string paymentday, string payment, int paymenttype, string bank, OutputType type = OutputType.json)
         {
             if (id <= 0)
-                return BadRequest(new q<string>("Unable to get the subscribers, you must provide the correct subsriberid."));
+                return BadRequest(new ApiErrorMessage<string>("Unable to get the subscribers, you must provide the correct subsriberid."));
 
             if (!IsAbonentExist(id))
-                return BadRequest(new q<string>($"Unable to get the date of subscriber with id ({id}). The subscriber not found."));
+                return BadRequest(new ApiErrorMessage<string>($"Unable to get the date of subscriber with id ({id}). The subscriber not found."));
 
             DateTime date1;
             if (!DateTime.TryParse(paymentday, out date1))
-                return BadRequest(new q<string>("Invalid format of the payment date"));
+                return BadRequest(new ApiErrorMessage<string>("Invalid format of the payment date"));
 
             if (payment.IndexOf(",") != 0)
                 payment = payment.Replace(",", ".");
 
             if (!decimal.TryParse(payment, out decimal sum))
-                return BadRequest(new q<string>("Invalid format of the payment"));
+                return BadRequest(new ApiErrorMessage<string>("Invalid format of the payment"));
 
             if (paymenttype < 0 || paymenttype > 3)
-                return BadRequest(new q<string>("Invalid payment type"));
+                return BadRequest(new ApiErrorMessage<string>("Invalid payment type"));
 
             SubscriberPayment sp = new SubscriberPayment();
             using var connection = TariscopeSettings.Connection.GetConnection();
@@ -153,7 +153,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             }
             catch
             {
-                return BadRequest(new q<string>("Cannot save the payment into the database"));
+                return BadRequest(new ApiErrorMessage<string>("Cannot save the payment into the database"));
             }
         }
 
@@ -163,22 +163,22 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult Payments(int id, string fromdate, string todate, int paymentid, OutputType type = OutputType.json)
         {
             if (id <= 0)
-                return BadRequest(new q<string>("Unable to get the subscribers, you must provide the correct subsriberid."));
+                return BadRequest(new ApiErrorMessage<string>("Unable to get the subscribers, you must provide the correct subsriberid."));
 
             if (!IsAbonentExist(id))
-                return BadRequest(new q<string>($"Unable to get the date of subscriber with id ({id}). The subscriber not found."));
+                return BadRequest(new ApiErrorMessage<string>($"Unable to get the date of subscriber with id ({id}). The subscriber not found."));
 
             if (paymentid != 0)
             {
                 if (paymentid < 0)
-                    return BadRequest(new q<string>("Invalid id of the payment"));
+                    return BadRequest(new ApiErrorMessage<string>("Invalid id of the payment"));
 
                 DateTime date1;
                 if (!DateTime.TryParse(fromdate, out date1))
-                    return BadRequest(new q<string>("Invalid format of the first date"));
+                    return BadRequest(new ApiErrorMessage<string>("Invalid format of the first date"));
 
                 if (!DateTime.TryParse(todate, out date1))
-                    return BadRequest(new q<string>("Invalid format of the second date"));
+                    return BadRequest(new ApiErrorMessage<string>("Invalid format of the second date"));
             }
 
             Payments pays = new Payments();
@@ -191,7 +191,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
             }
             catch
             {
-                return BadRequest(new q<string>("Cannot get the payments into the database"));
+                return BadRequest(new ApiErrorMessage<string>("Cannot get the payments into the database"));
             }
         }
 

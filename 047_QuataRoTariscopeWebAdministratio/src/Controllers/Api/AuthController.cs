@@ -25,7 +25,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         {
             var response = await GetPost(model);
             if (response is null)
-                return BadRequest(new q<string>("Username or password is incorrect"));
+                return BadRequest(new ApiErrorMessage<string>("Username or password is incorrect"));
             
             Logger.Status($"[API, {model.username} ({Request.HttpContext.Connection.RemoteIpAddress})] Sign In.");
             return Ok(response);
@@ -36,7 +36,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         {
             var response = await GetPost(model);
             if (response is null)
-                return BadRequest(new q<string>("Username or password is incorrect"));
+                return BadRequest(new ApiErrorMessage<string>("Username or password is incorrect"));
 
             Logger.Status($"[API, {model.username} ({Request.HttpContext.Connection.RemoteIpAddress})] Sign In.");
             switch (type)

@@ -23,19 +23,19 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public IActionResult CallsInfo(int? id, string direction, DateTime? fromdate, DateTime? todate, int? pbxid)
         {
             if (!id.HasValue)
-                return BadRequest(new q<string>("Subscriber's ID is absent"));
+                return BadRequest(new ApiErrorMessage<string>("Subscriber's ID is absent"));
 
             if (direction == null)
-                return BadRequest(new q<string>("direction is absent"));
+                return BadRequest(new ApiErrorMessage<string>("direction is absent"));
 
             if (!fromdate.HasValue)
-                return BadRequest(new q<string>("fromDate is absent"));
+                return BadRequest(new ApiErrorMessage<string>("fromDate is absent"));
 
             if (!todate.HasValue)
-                return BadRequest(new q<string>("todate is absent"));
+                return BadRequest(new ApiErrorMessage<string>("todate is absent"));
 
             if (!pbxid.HasValue)
-                return BadRequest(new q<string>("pbxid is absent"));
+                return BadRequest(new ApiErrorMessage<string>("pbxid is absent"));
 
             QuataRo.Tariscope.WebAdministration.Models.Api.Calls cs = new QuataRo.Tariscope.WebAdministration.Models.Api.Calls();
             var Calls = cs.GetCallsInfo(id, direction, fromdate, todate, pbxid);

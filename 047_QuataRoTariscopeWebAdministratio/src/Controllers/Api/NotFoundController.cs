@@ -14,6 +14,6 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Api
         public NotFoundController(IHttpContextAccessor contextAccessor) : base(contextAccessor) { }
 
         [HttpGet]
-        public IActionResult Get() => new JsonResult(new q<string>("Method not found")) { StatusCode = (int)HttpStatusCode.NotFound };
+        public IActionResult Get() => new JsonResult(new ApiErrorMessage<string>("Method not found")) { StatusCode = (int)HttpStatusCode.NotFound };
     }
 }

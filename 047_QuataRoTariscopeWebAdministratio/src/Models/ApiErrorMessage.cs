@@ -3,11 +3,11 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
     /// <summary>
     /// The body of a refused REST API request: the reason, as "message".
     /// </summary>
-    public class q<T>
+    public class ApiErrorMessage<T>
     {
         public T message { get; set; }
 
-        public q(T message)
+        public ApiErrorMessage(T message)
         {
             this.message = message;
         }
