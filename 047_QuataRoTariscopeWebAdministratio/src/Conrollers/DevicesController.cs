@@ -160,8 +160,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public FileResult DownloadConfig(int ID, string Name)
         {
             var data = devicesManager.ExportConfiguration(ID);
-            var file = File(data, "application/octet-stream", $"{Name}_config_{DateTime.Now.Year}{DateTime.Now.Month}{DateTime.Now.Day}{DateTime.Now.Hour}{DateTime.Now.Minute}{DateTime.Now.Second}.xml");
-            return file;
+            return File(data, "application/octet-stream", $"{Name}_config_{DateTime.Now.Year}{DateTime.Now.Month}{DateTime.Now.Day}{DateTime.Now.Hour}{DateTime.Now.Minute}{DateTime.Now.Second}.xml");
         }
 
         /// <summary>

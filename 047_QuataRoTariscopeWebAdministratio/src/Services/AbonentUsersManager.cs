@@ -51,8 +51,7 @@ namespace QuataRo.Tariscope.WebAdministration.Services
         {
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
-                var result = Departments.Instance(conn).LoadSubordinates(AbonentID).ToDictionary(x => x.ID, y=>y.Name);                
-                return result;
+                return Departments.Instance(conn).LoadSubordinates(AbonentID).ToDictionary(x => x.ID, y=>y.Name);
             }
 
         }
