@@ -225,7 +225,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 			using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
 			{
 				SqlCommand command = new SqlCommand(string.Empty, connection);
-				string dbName = (new SqlConnectionStringBuilder(TariscopeSettings.Connection.ConnectionString) as SqlConnectionStringBuilder).InitialCatalog;
+				string dbName = new SqlConnectionStringBuilder(TariscopeSettings.Connection.ConnectionString).InitialCatalog;
 				// Only non-system processes connected to the current database are listed.
 				command.CommandText = "SELECT * FROM ab_getconnections WHERE [IsSystemProcess]=0 AND [Database]=@database";
 				command.Parameters.AddWithValue("@database", dbName);
