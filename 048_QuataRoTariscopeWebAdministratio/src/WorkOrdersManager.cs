@@ -31,9 +31,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
                 var manager = WorkOrders.Instance(connection);
-                var result = manager.Save(order);
-
-                return result;
+                return manager.Save(order);
             }
         }
 
@@ -48,9 +46,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 order.EndWork = DateTime.Now;
                 order.State = OrderStateEnum.Completed;
 
-                var result = manager.Save(order);
-
-                return result;
+                return manager.Save(order);
             }
         }
 

@@ -85,9 +85,7 @@ namespace QuataRo.Tariscope.WebAdministration.TariscopeViews.Managers
 			{
 				var path = BuildViewName(Name, OwnerType, OwnerName, Group, true);
 
-				var obj = JsonConvert.DeserializeObject<ProviderDetalizationView>(File.ReadAllText(path));
-
-				return obj;
+				return JsonConvert.DeserializeObject<ProviderDetalizationView>(File.ReadAllText(path));
 			}
 			catch (Exception ex)
 			{

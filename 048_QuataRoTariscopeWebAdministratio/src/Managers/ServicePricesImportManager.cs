@@ -82,8 +82,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers
         public List<string> GetTablesName(string path)
         {
             FilePath = path;
-            var tList = GetTables(FileType, FilePath);
-            return tList;
+            return GetTables(FileType, FilePath);
         }
 
         /// <summary>
