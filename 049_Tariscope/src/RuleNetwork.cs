@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 
 [Serializable]
-public class RuleNetwork1 : System.IComparable
+public class RuleNetwork : System.IComparable
 {
     private long fromIp, toIp;
     private string description;
@@ -25,23 +25,23 @@ public class RuleNetwork1 : System.IComparable
         set { description = value; }
     }
 
-    public RuleNetwork1()
+    public RuleNetwork()
     {
     }
 
-    public RuleNetwork1(long from, long to)
+    public RuleNetwork(long from, long to)
     {
         fromIp = from;
         toIp = to;
     }
 
-    public RuleNetwork1(string from, string to)
+    public RuleNetwork(string from, string to)
     {
         fromIp = IpNetworkProcessor.IP2Int(from);
         toIp = IpNetworkProcessor.IP2Int(to);
     }
 
-    public RuleNetwork1(string cidr)
+    public RuleNetwork(string cidr)
     {
         uint fromAddr, toAddr;
         IpNetworkProcessor.CIRDNetworkToIpRange(cidr, out fromAddr, out toAddr);
@@ -63,7 +63,7 @@ public class RuleNetwork1 : System.IComparable
 
     public int CompareTo(object obj)
     {
-        RuleNetwork1 cObj = (RuleNetwork1)obj;
+        RuleNetwork cObj = (RuleNetwork)obj;
 
         if (this.fromIp >= cObj.FromIp) return 1; else  return -1;
     }
