@@ -117,7 +117,7 @@ public class HtmlWriter : TariscopeExportBase
 		ExportStyle style = _table.GetTableStyle();
 		StringBuilder resultBuilder = new StringBuilder("{\n");
 
-		resultBuilder.Append($"\t{HtmlStyle.BORDER_WIDTH} {(int)1}pt;\n");
+		resultBuilder.Append($"\t{HtmlStyle.BORDER_WIDTH} {1}pt;\n");
 		resultBuilder.Append($"\t{HtmlStyle.BORDER_COLLAPSE} {"collapse"};\n");
 		resultBuilder.Append($"\t{HtmlStyle.BORDER_COLOR} {GetHexColor(Color.Black)};\n");
 		resultBuilder.Append($"\t{HtmlStyle.FONT_FAMILY} {style.Font.FontFamily.Name};\n");

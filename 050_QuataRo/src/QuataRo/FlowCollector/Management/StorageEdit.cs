@@ -885,7 +885,7 @@ namespace QuataRo.FlowCollector.Management
             // columns are SrcAddr and DstAddr and a ", " separator: "INSERT INTO t (SrcAddr,
             // DstAddr) VALUES ($SrcAddr, $DstAddr)". For a text file the template is just
             // "@values@", so only the "$"-prefixed names joined by the file separator remain.
-            str = str.Replace("@columns@", string.Join((string) str2, list.ToArray())).Replace("@values@", string.Join((string) str2, list2.ToArray()));
+            str = str.Replace("@columns@", string.Join(str2, list.ToArray())).Replace("@values@", string.Join(str2, list2.ToArray()));
             this.txInsertCommand.Text = str;
             // Every rebuild marks the page dirty, including the one triggered while RefreshList
             // loads the settings; RefreshList clears the flag again at its end for that reason.

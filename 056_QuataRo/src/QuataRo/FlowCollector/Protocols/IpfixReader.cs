@@ -74,7 +74,7 @@ namespace QuataRo.FlowCollector.Protocols
                         IpfixTemplate template = null;
                         if (Templates.TryGetValue(templKey, out template))
                         {
-                            int recordsCount = (template.PduSize == 0 ? (int)0 : (int)(fsHdr.setLength / template.PduSize));
+                            int recordsCount = (template.PduSize == 0 ? 0 : fsHdr.setLength / template.PduSize);
                             IntPtr recordBuff = intptrBuff;
 
                             for (int i = 0; i < recordsCount; i++)
