@@ -58,22 +58,22 @@ public class Logger
       Logger.Instance.MaxLogLevel = LogLevel;
       Logger.Instance.LogPath = LogPath;
       // The file name is built from the profile, e.g. profile "App" gives "<LogPath>\App.log".
-      Logger.Instance.LogFile = Path.Combine(Logger.Instance.LogPath, string.Format("{0}.log", (object)Logger.Instance.ProfileName));
+      Logger.Instance.LogFile = Path.Combine(Logger.Instance.LogPath, string.Format("{0}.log", Logger.Instance.ProfileName));
       PathHelpers.EnsurePathExists(Logger.Instance.LogPath);
     }
   }
 
   public static void Status(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Status);
 
-  public static void Status<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1), LogLevels.Status);
+  public static void Status<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, param1), LogLevels.Status);
 
   public static void Error(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Error);
 
-  public static void Error<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1), LogLevels.Error);
+  public static void Error<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, param1), LogLevels.Error);
 
-  public static void Error<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1, (object) param2), LogLevels.Error);
+  public static void Error<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, param1, param2), LogLevels.Error);
 
-  public static void Exception(string location, Exception ex) => Logger.Instance.WriteLog(string.Format("LOCATION: {0}\nEXCEPTION MSG: {1}\nSTACKTRACE: {2}", (object) location, (object) ex.Message, (object) ex.StackTrace), LogLevels.Error);
+  public static void Exception(string location, Exception ex) => Logger.Instance.WriteLog(string.Format("LOCATION: {0}\nEXCEPTION MSG: {1}\nSTACKTRACE: {2}", location, ex.Message, ex.StackTrace), LogLevels.Error);
 
   /// <summary>
   /// Uses the name of the method that threw as the location; TargetSite can be null, and then this
@@ -83,15 +83,15 @@ public class Logger
 
   public static void CriticalError(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.CriticalError);
 
-  public static void CriticalError<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1), LogLevels.CriticalError);
+  public static void CriticalError<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, param1), LogLevels.CriticalError);
 
-  public static void CriticalError<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1, (object) param2), LogLevels.CriticalError);
+  public static void CriticalError<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, param1, param2), LogLevels.CriticalError);
 
   public static void Debug(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Debug);
 
-  public static void Debug<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1), LogLevels.Debug);
+  public static void Debug<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, param1), LogLevels.Debug);
 
-  public static void Debug<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1, (object) param2), LogLevels.Debug);
+  public static void Debug<T1>(string MessageText, T1 param1, T1 param2) => Logger.Instance.WriteLog(string.Format(MessageText, param1, param2), LogLevels.Debug);
 
   /// <summary>The message is built only when the debug level is enabled.</summary>
   public static void Debug(Func<string> MessageText)
@@ -104,7 +104,7 @@ public class Logger
 
   public static void Info(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Info);
 
-  public static void Info<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, (object) param1), LogLevels.Info);
+  public static void Info<T1>(string MessageText, T1 param1) => Logger.Instance.WriteLog(string.Format(MessageText, param1), LogLevels.Info);
 
   public static void Advice(string MessageText) => Logger.Instance.WriteLog(MessageText, LogLevels.Advice);
 
@@ -130,7 +130,7 @@ public class Logger
         if (File.Exists(this.LogFile) && new FileInfo(this.LogFile).Length > 104857600L)
         {
           DateTime dateTime;
-          File.Move(this.LogFile, this.LogFile.Replace(".log", string.Format("_{0}.log", (object) (dateTime = DateTime.Now).ToString("yyyyMMdd-hhmmss"))));
+          File.Move(this.LogFile, this.LogFile.Replace(".log", string.Format("_{0}.log", (dateTime = DateTime.Now).ToString("yyyyMMdd-hhmmss"))));
           File.WriteAllText(this.LogFile, string.Empty, Encoding.Default);
         }
       }

@@ -23,30 +23,30 @@ public class NetworkConverter
   public static uint BytesToUInt32(byte[] bytes, int startOffset = 0)
   {
     uint num = 0;
-    for (short index = 0; (int) index < 4; ++index)
-      num += (uint) bytes[startOffset + (int) index] << 8 * (3 - (int) index);
+    for (short index = 0; index < 4; ++index)
+      num += (uint) bytes[startOffset + index] << 8 * (3 - index);
     return num;
   }
 
   public static ulong BytesToUInt64(byte[] bytes, int startOffset = 0)
   {
     ulong num = 0;
-    for (short index = 0; (int) index < 8; ++index)
-      num += (ulong) bytes[startOffset + (int) index] << 8 * (7 - (int) index);
+    for (short index = 0; index < 8; ++index)
+      num += (ulong) bytes[startOffset + index] << 8 * (7 - index);
     return num;
   }
 
   public static ushort BytesToUInt16(byte[] bytes, int startOffset = 0)
   {
-    int num = (int) bytes[startOffset] << 8;
-    return (ushort) (num + (int) bytes[startOffset + 1]);
+    int num = bytes[startOffset] << 8;
+    return (ushort) (num + bytes[startOffset + 1]);
   }
 
   public static int BytesToInt32(byte[] bytes)
   {
     // Little-endian, and it subtracts 128 from the top byte: {0,0,0,0x80} gives 0 and {1,0,0,0x80}
     // gives 1.
-    int num = ((int) bytes[3] - 128) * 16777216 + (int) bytes[2] * 65536;
-    return num + (int) bytes[1] * 256 + (int) bytes[0];
+    int num = (bytes[3] - 128) * 16777216 + bytes[2] * 65536;
+    return num + bytes[1] * 256 + bytes[0];
   }
 }

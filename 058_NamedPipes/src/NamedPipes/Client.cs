@@ -34,7 +34,7 @@ namespace NamedPipes
         do
         {
           messageReceivedHandler1 = MessageReceivedHandler;
-          Client.MessageReceivedHandler messageReceiveHandler2 = (Client.MessageReceivedHandler) Delegate.Combine((Delegate) messageReceivedHandler1, (Delegate) value);
+          Client.MessageReceivedHandler messageReceiveHandler2 = (Client.MessageReceivedHandler) Delegate.Combine(messageReceivedHandler1, value);
           MessageReceivedHandler = Interlocked.CompareExchange<Client.MessageReceivedHandler>(ref this.MessageReceivedEvent, messageReceiveHandler2, messageReceivedHandler1);
         }
         while (MessageReceivedHandler != messageReceivedHandler1);
@@ -46,7 +46,7 @@ namespace NamedPipes
         do
         {
           messageReceivedHandler1 = MessageReceivedHandler;
-          Client.MessageReceivedHandler messageReceiveHandler2 = (Client.MessageReceivedHandler) Delegate.Remove((Delegate) messageReceivedHandler1, (Delegate) value);
+          Client.MessageReceivedHandler messageReceiveHandler2 = (Client.MessageReceivedHandler) Delegate.Remove(messageReceivedHandler1, value);
           MessageReceivedHandler = Interlocked.CompareExchange<Client.MessageReceivedHandler>(ref MessageReceivedEvent, messageReceiveHandler2, messageReceivedHandler1);
         }
         while (MessageReceivedHandler != messageReceivedHandler1);

@@ -39,7 +39,7 @@ namespace NamedPipes
         do
         {
           messageReceivedHandler1 = MessageReceivedHandler;
-          Server.MessageReceivedHandler MessageReceivedHandler2 = (Server.MessageReceivedHandler) Delegate.Combine((Delegate) messageReceivedHandler1, (Delegate) value);
+          Server.MessageReceivedHandler MessageReceivedHandler2 = (Server.MessageReceivedHandler) Delegate.Combine(messageReceivedHandler1, value);
           MessageReceivedHandler = Interlocked.CompareExchange<Server.MessageReceivedHandler>(ref this.MessageReceivedEvent, MessageReceivedHandler2, messageReceivedHandler1);
         }
         while (MessageReceivedHandler != messageReceivedHandler1);
@@ -51,7 +51,7 @@ namespace NamedPipes
         do
         {
           messageReceivedHandler1 = MessageReceivedHandler;
-          Server.MessageReceivedHandler MessageReceivedHandler2 = (Server.MessageReceivedHandler) Delegate.Remove((Delegate) messageReceivedHandler1, (Delegate) value);
+          Server.MessageReceivedHandler MessageReceivedHandler2 = (Server.MessageReceivedHandler) Delegate.Remove(messageReceivedHandler1, value);
           MessageReceivedHandler = Interlocked.CompareExchange<Server.MessageReceivedHandler>(ref MessageReceivedEvent, MessageReceivedHandler2, messageReceivedHandler1);
         }
         while (MessageReceivedHandler != messageReceivedHandler1);
@@ -124,17 +124,17 @@ namespace NamedPipes
           List<Server.Client> clients;
           // The client list is locked because listener, client and sender threads all change or
           // walk it.
-          Monitor.Enter((object) (clients = this.clients));
+          Monitor.Enter(clients = this.clients);
           try
           {
             this.clients.Add(client);
           }
           finally
           {
-            Monitor.Exit((object) clients);
+            Monitor.Exit(clients);
           }
           thread = new Thread(new ParameterizedThreadStart(this.ClientListen));
-          thread.Start((object) client);
+          thread.Start(client);
         }
       }
       catch (ThreadAbortException ex)
@@ -173,14 +173,14 @@ namespace NamedPipes
       client.stream.Close();
       client.handle.Close();
       List<Server.Client> clients;
-      Monitor.Enter((object) (clients = this.clients));
+      Monitor.Enter(clients = this.clients);
       try
       {
         this.clients.Remove(client);
       }
       finally
       {
-        Monitor.Exit((object) clients);
+        Monitor.Exit(clients);
       }
     }
 
@@ -191,7 +191,7 @@ namespace NamedPipes
     public void SendMessage(string message)
     {
       List<Server.Client> clients;
-      Monitor.Enter((object) (clients = this.clients));
+      Monitor.Enter(clients = this.clients);
       try
       {
         ASCIIEncoding asciiEncoding = new ASCIIEncoding();
@@ -204,7 +204,7 @@ namespace NamedPipes
       }
       finally
       {
-        Monitor.Exit((object) clients);
+        Monitor.Exit(clients);
       }
     }
 

@@ -19,8 +19,8 @@ namespace SerializeExtensions
         using (MemoryStream memoryStream = new MemoryStream())
         {
           // XmlTextWriter with Encoding.UTF8 writes a byte-order mark at the start of the buffer.
-          XmlTextWriter textWriter = new XmlTextWriter((Stream) memoryStream, Encoding.UTF8);
-          xmlSerializer.Serialize((XmlWriter) textWriter, (object) toSerialize);
+          XmlTextWriter textWriter = new XmlTextWriter(memoryStream, Encoding.UTF8);
+          xmlSerializer.Serialize(textWriter, toSerialize);
           textWriter.Close();
           File.WriteAllBytes(xmlFilename, memoryStream.ToArray());
           return true;
@@ -39,8 +39,8 @@ namespace SerializeExtensions
         XmlSerializer xmlSerializer = new XmlSerializer(typeof (T));
         using (MemoryStream memoryStream = new MemoryStream())
         {
-          XmlTextWriter textWriter = new XmlTextWriter((Stream) memoryStream, Encoding.UTF8);
-          xmlSerializer.Serialize((XmlWriter) textWriter, (object) toSerialize);
+          XmlTextWriter textWriter = new XmlTextWriter(memoryStream, Encoding.UTF8);
+          xmlSerializer.Serialize(textWriter, toSerialize);
           textWriter.Close();
           // Because of that byte-order mark, the returned string starts with U+FEFF. An error
           // returns an empty string.
@@ -63,7 +63,7 @@ namespace SerializeExtensions
       XmlSerializer xmlSerializer = new XmlSerializer(typeof (T));
       using (MemoryStream memoryStream = new MemoryStream(Encoding.UTF8.GetBytes(xmlText)))
       {
-        obj = (T) xmlSerializer.Deserialize((Stream) memoryStream);
+        obj = (T) xmlSerializer.Deserialize(memoryStream);
       }
       return obj;
     }
@@ -74,7 +74,7 @@ namespace SerializeExtensions
       XmlSerializer xmlSerializer = new XmlSerializer(typeof (T));
       using (MemoryStream memoryStream = new MemoryStream(File.ReadAllBytes(xmlFilename)))
       {
-        obj = (T) xmlSerializer.Deserialize((Stream) memoryStream);
+        obj = (T) xmlSerializer.Deserialize(memoryStream);
       }
       return obj;
     }
