@@ -501,8 +501,7 @@ namespace FlowCollector.Aggregator
 				return new TariscopeNetworkInfo(addrref, 0, 0, true);
 			else
 			{
-				TariscopeNetworkInfo nIP = GetNetworkByAddr(addrref, PBXID);
-				return nIP;
+				return GetNetworkByAddr(addrref, PBXID);
 			}
 		}
 

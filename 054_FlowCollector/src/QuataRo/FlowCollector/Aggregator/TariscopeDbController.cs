@@ -82,8 +82,7 @@ namespace QuataRo.FlowCollector.Aggregator
 
         internal SqlCommand GetAddCommand()
         {
-            SqlCommand Command = MSSQL.NewCommand(cn, "ab_addiprecord2");
-            return Command;
+            return MSSQL.NewCommand(cn, "ab_addiprecord2");
         }
 
         /// <summary>
