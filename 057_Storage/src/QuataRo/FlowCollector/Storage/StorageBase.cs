@@ -66,7 +66,7 @@ namespace QuataRo.FlowCollector.Storage
           return "0x" + NetworkConverter.GetHexString(new byte[12]) + NetworkConverter.GetHexString(ipBytes);
         }
 
-        case (TemplateType)65000:
+        case TemplateType.RecordCollected:
         {
           return "'" + record.RecordDate.ToString("yyyyMMdd HH:mm:ss") + "'";
         }
