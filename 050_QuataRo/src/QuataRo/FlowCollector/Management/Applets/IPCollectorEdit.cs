@@ -176,7 +176,7 @@ namespace QuataRo.FlowCollector.Management.Applets
       txtLogsFolder.Text = config.TextLogPath;
       // Integer division drops any part of a megabyte, so 1572864 bytes shows as "1". Saving then
       // writes back 1048576.
-      txtMaxLogSize.Text = (config.MaxBinFileSize / 1048576L).ToString(CultureInfo.InvariantCulture);
+      txtMaxLogSize.Text = (config.MaxBinFileSize / MB).ToString(CultureInfo.InvariantCulture);
 
       var svrBuilder = new SqlConnectionStringBuilder(_cnString);
       // When the configuration has no connection string, the host's connection string is used
