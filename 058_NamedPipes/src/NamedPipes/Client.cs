@@ -29,27 +29,27 @@ namespace NamedPipes
       // handler list in between.
       add
       {
-        Client.MessageReceivedHandler MessageReceivedHandler = this.MessageReceivedEvent;
-        Client.MessageReceivedHandler messageReceivedHandler1;
+        Client.MessageReceivedHandler current = this.MessageReceivedEvent;
+        Client.MessageReceivedHandler previous;
         do
         {
-          messageReceivedHandler1 = MessageReceivedHandler;
-          Client.MessageReceivedHandler messageReceiveHandler2 = (Client.MessageReceivedHandler) Delegate.Combine(messageReceivedHandler1, value);
-          MessageReceivedHandler = Interlocked.CompareExchange<Client.MessageReceivedHandler>(ref this.MessageReceivedEvent, messageReceiveHandler2, messageReceivedHandler1);
+          previous = current;
+          Client.MessageReceivedHandler updated = (Client.MessageReceivedHandler) Delegate.Combine(previous, value);
+          current = Interlocked.CompareExchange<Client.MessageReceivedHandler>(ref this.MessageReceivedEvent, updated, previous);
         }
-        while (MessageReceivedHandler != messageReceivedHandler1);
+        while (current != previous);
       }
       remove
       {
-        Client.MessageReceivedHandler MessageReceivedHandler = MessageReceivedEvent;
-        Client.MessageReceivedHandler messageReceivedHandler1;
+        Client.MessageReceivedHandler current = MessageReceivedEvent;
+        Client.MessageReceivedHandler previous;
         do
         {
-          messageReceivedHandler1 = MessageReceivedHandler;
-          Client.MessageReceivedHandler messageReceiveHandler2 = (Client.MessageReceivedHandler) Delegate.Remove(messageReceivedHandler1, value);
-          MessageReceivedHandler = Interlocked.CompareExchange<Client.MessageReceivedHandler>(ref MessageReceivedEvent, messageReceiveHandler2, messageReceivedHandler1);
+          previous = current;
+          Client.MessageReceivedHandler updated = (Client.MessageReceivedHandler) Delegate.Remove(previous, value);
+          current = Interlocked.CompareExchange<Client.MessageReceivedHandler>(ref MessageReceivedEvent, updated, previous);
         }
-        while (MessageReceivedHandler != messageReceivedHandler1);
+        while (current != previous);
       }
     }
 
@@ -84,17 +84,17 @@ namespace NamedPipes
     {
       // The stream is created in Connect before the read thread starts, so SendMessage can be
       // called straight after Connect.
-      byte[] numArray = new byte[4096];
+      byte[] buffer = new byte[4096];
       ASCIIEncoding asciiEncoding = new ASCIIEncoding();
       while (true)
       {
-        int num = 0;
+        int bytesRead = 0;
         try
         {
           // A single read returns whatever bytes are available, up to 4096, so one message can
           // arrive split across events or several can arrive joined. Text is decoded as ASCII, so
           // non-ASCII characters come through as '?'.
-          num = this.pipeStream.Read(numArray, 0, 4096);
+          bytesRead = this.pipeStream.Read(buffer, 0, 4096);
         }
         catch
         {
@@ -102,10 +102,10 @@ namespace NamedPipes
         }
         // A zero-byte read means the server closed its end; the loop ends and both the stream and
         // the handle are closed.
-        if (num != 0)
+        if (bytesRead != 0)
         {
           if (this.MessageReceivedEvent != null)
-            this.MessageReceivedEvent(asciiEncoding.GetString(numArray, 0, num));
+            this.MessageReceivedEvent(asciiEncoding.GetString(buffer, 0, bytesRead));
         }
         else
           break;

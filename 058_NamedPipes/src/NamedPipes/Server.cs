@@ -34,27 +34,27 @@ namespace NamedPipes
     {
       add
       {
-        Server.MessageReceivedHandler MessageReceivedHandler = this.MessageReceivedEvent;
-        Server.MessageReceivedHandler messageReceivedHandler1;
+        Server.MessageReceivedHandler current = this.MessageReceivedEvent;
+        Server.MessageReceivedHandler previous;
         do
         {
-          messageReceivedHandler1 = MessageReceivedHandler;
-          Server.MessageReceivedHandler MessageReceivedHandler2 = (Server.MessageReceivedHandler) Delegate.Combine(messageReceivedHandler1, value);
-          MessageReceivedHandler = Interlocked.CompareExchange<Server.MessageReceivedHandler>(ref this.MessageReceivedEvent, MessageReceivedHandler2, messageReceivedHandler1);
+          previous = current;
+          Server.MessageReceivedHandler updated = (Server.MessageReceivedHandler) Delegate.Combine(previous, value);
+          current = Interlocked.CompareExchange<Server.MessageReceivedHandler>(ref this.MessageReceivedEvent, updated, previous);
         }
-        while (MessageReceivedHandler != messageReceivedHandler1);
+        while (current != previous);
       }
       remove
       {
-        Server.MessageReceivedHandler MessageReceivedHandler = MessageReceivedEvent;
-        Server.MessageReceivedHandler messageReceivedHandler1;
+        Server.MessageReceivedHandler current = MessageReceivedEvent;
+        Server.MessageReceivedHandler previous;
         do
         {
-          messageReceivedHandler1 = MessageReceivedHandler;
-          Server.MessageReceivedHandler MessageReceivedHandler2 = (Server.MessageReceivedHandler) Delegate.Remove(messageReceivedHandler1, value);
-          MessageReceivedHandler = Interlocked.CompareExchange<Server.MessageReceivedHandler>(ref MessageReceivedEvent, MessageReceivedHandler2, messageReceivedHandler1);
+          previous = current;
+          Server.MessageReceivedHandler updated = (Server.MessageReceivedHandler) Delegate.Remove(previous, value);
+          current = Interlocked.CompareExchange<Server.MessageReceivedHandler>(ref MessageReceivedEvent, updated, previous);
         }
-        while (MessageReceivedHandler != messageReceivedHandler1);
+        while (current != previous);
       }
     }
 
@@ -111,8 +111,8 @@ namespace NamedPipes
             break;
           // Blocks until a client connects; a zero result stops the listener rather than retrying,
           // unless the client had already connected before the call.
-          int num = Server.ConnectNamedPipe(safeFileHandle, IntPtr.Zero);
-          if (num == 0 && Marshal.GetLastWin32Error() != 535)
+          int connected = Server.ConnectNamedPipe(safeFileHandle, IntPtr.Zero);
+          if (connected == 0 && Marshal.GetLastWin32Error() != 535)
           {
             safeFileHandle.Close();
             break;
@@ -145,25 +145,25 @@ namespace NamedPipes
     private void ClientListen(object data)
     {
       Server.Client client = (Server.Client) data;
-      byte[] numArray = new byte[4096];
+      byte[] buffer = new byte[4096];
       ASCIIEncoding asciiEncoding = new ASCIIEncoding();
       while (true)
       {
-        int num = 0;
+        int bytesRead = 0;
         try
         {
           // Reads are chunked in the same way as on the client side: message boundaries are not
           // kept and text is decoded as ASCII.
-          num = client.stream.Read(numArray, 0, 4096);
+          bytesRead = client.stream.Read(buffer, 0, 4096);
         }
         catch
         {
           break;
         }
-        if (num != 0)
+        if (bytesRead != 0)
         {
           if (this.MessageReceivedEvent != null)
-            this.MessageReceivedEvent(client, asciiEncoding.GetString(numArray, 0, num));
+            this.MessageReceivedEvent(client, asciiEncoding.GetString(buffer, 0, bytesRead));
         }
         else
           break;
