@@ -215,9 +215,9 @@ namespace QuataRo.FlowCollector.Management
             // Template file names from an earlier refresh are removed first so repeated refreshes
             // do not add duplicates; only the built-in entries, which do not end in ".xml", are
             // kept.
-            foreach (string str in ((from itm in this.cbFieldsSet.Items.OfType<string>() where itm.EndsWith(".xml") select itm)).ToList<string>())
+            foreach (string templateFile in ((from itm in this.cbFieldsSet.Items.OfType<string>() where itm.EndsWith(".xml") select itm)).ToList<string>())
             {
-                this.cbFieldsSet.Items.Remove(str);
+                this.cbFieldsSet.Items.Remove(templateFile);
             }
             // A missing or unreadable templates folder just leaves the list with the built-in
             // presets.
@@ -825,8 +825,8 @@ namespace QuataRo.FlowCollector.Management
 
         private void BuildInsertCommandText()
         {
-            string str = string.Empty;
-            string str2 = ", ";
+            string commandText = string.Empty;
+            string separator = ", ";
             switch (((StorageType) this.cbStorageType.SelectedIndex))
             {
                 case StorageType.MsSql:
@@ -834,7 +834,7 @@ namespace QuataRo.FlowCollector.Management
                     // always get a generated command even if the checkbox was left ticked.
                     if (!this.chkBulkInsert.Checked)
                     {
-                        str = $"INSERT INTO {this.txMsSqlTableName.Text} ({"@columns@"}) VALUES ({"@values@"})";
+                        commandText = $"INSERT INTO {this.txMsSqlTableName.Text} ({"@columns@"}) VALUES ({"@values@"})";
                     }
                     else
                     {
@@ -848,16 +848,16 @@ namespace QuataRo.FlowCollector.Management
                     break;
 
                 case StorageType.MySql:
-                    str = $"INSERT INTO {this.txMySqlTableName.Text} ({"@columns@"}) VALUES ({"@values@"})";
+                    commandText = $"INSERT INTO {this.txMySqlTableName.Text} ({"@columns@"}) VALUES ({"@values@"})";
                     break;
 
                 case StorageType.TextFile:
-                    str = "@values@";
-                    str2 = this.txTxtFileSeparator.Text;
+                    commandText = "@values@";
+                    separator = this.txTxtFileSeparator.Text;
                     break;
             }
-            List<string> list = new List<string>();
-            List<string> list2 = new List<string>();
+            List<string> columns = new List<string>();
+            List<string> values = new List<string>();
             foreach (TemplateType type in this._selectedFields)
             {
                 try
@@ -869,12 +869,12 @@ namespace QuataRo.FlowCollector.Management
                     if (index >= 0)
                     {
                         AggregateTemplateItem item = this._allFields[index];
-                        string str3 = item.TargetColumn;
+                        string targetColumn = item.TargetColumn;
                         // The column list falls back to the enum name of the flow field when no
                         // target column is set, but the value token on the next line always uses
                         // the target column, so such a field yields a bare "$".
-                        list.Add(str3.IsNullOrWhitespace() ? item.FlowField.ToString() : str3);
-                        list2.Add("$" + str3);
+                        columns.Add(targetColumn.IsNullOrWhitespace() ? item.FlowField.ToString() : targetColumn);
+                        values.Add("$" + targetColumn);
                     }
                 }
                 catch
@@ -885,8 +885,8 @@ namespace QuataRo.FlowCollector.Management
             // columns are SrcAddr and DstAddr and a ", " separator: "INSERT INTO t (SrcAddr,
             // DstAddr) VALUES ($SrcAddr, $DstAddr)". For a text file the template is just
             // "@values@", so only the "$"-prefixed names joined by the file separator remain.
-            str = str.Replace("@columns@", string.Join(str2, list.ToArray())).Replace("@values@", string.Join(str2, list2.ToArray()));
-            this.txInsertCommand.Text = str;
+            commandText = commandText.Replace("@columns@", string.Join(separator, columns.ToArray())).Replace("@values@", string.Join(separator, values.ToArray()));
+            this.txInsertCommand.Text = commandText;
             // Every rebuild marks the page dirty, including the one triggered while RefreshList
             // loads the settings; RefreshList clears the flag again at its end for that reason.
             this._isDirty = true;
