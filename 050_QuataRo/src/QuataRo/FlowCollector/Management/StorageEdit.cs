@@ -189,15 +189,15 @@ namespace QuataRo.FlowCollector.Management
                 }
                 case StorageType.MySql:
                 {
-                    MySqlConnectionStringBuilder builder2 = new MySqlConnectionStringBuilder(this._storageConfig.ConnectionString);
-                    this.txMySqlServer.Text = builder2.Server;
+                    MySqlConnectionStringBuilder builder = new MySqlConnectionStringBuilder(this._storageConfig.ConnectionString);
+                    this.txMySqlServer.Text = builder.Server;
                     // Clamped to the spinner maximum of 65535 because assigning a larger Value to
                     // a NumericUpDown throws.
-                    this.numMySqlPort.Value = Math.Min(builder2.Port, (uint) this.numMySqlPort.Maximum);
-                    this.txMySqlLogin.Text = builder2.UserID;
-                    this.txMySqlPwd.Text = builder2.Password;
+                    this.numMySqlPort.Value = Math.Min(builder.Port, (uint) this.numMySqlPort.Maximum);
+                    this.txMySqlLogin.Text = builder.UserID;
+                    this.txMySqlPwd.Text = builder.Password;
                     this.txMySqlTableName.Text = this._storageConfig.TargetTableName;
-                    this.txMySqlDatabase.Text = builder2.Database;
+                    this.txMySqlDatabase.Text = builder.Database;
                     break;
                 }
                 case StorageType.TextFile:
@@ -271,21 +271,21 @@ namespace QuataRo.FlowCollector.Management
                 }
                 case StorageType.MySql:
                 {
-                    MySqlConnectionStringBuilder builder2 = new MySqlConnectionStringBuilder();
+                    MySqlConnectionStringBuilder builder = new MySqlConnectionStringBuilder();
                     try
                     {
-                        builder2.ConnectionString = this._storageConfig.ConnectionString;
+                        builder.ConnectionString = this._storageConfig.ConnectionString;
                     }
                     catch
                     {
                     }
-                    builder2.Server = this.txMySqlServer.Text;
-                    builder2.Port = (uint) this.numMySqlPort.Value;
-                    builder2.UserID = this.txMySqlLogin.Text;
-                    builder2.Password = this.txMySqlPwd.Text;
-                    builder2.Database = this.txMySqlDatabase.Text;
+                    builder.Server = this.txMySqlServer.Text;
+                    builder.Port = (uint) this.numMySqlPort.Value;
+                    builder.UserID = this.txMySqlLogin.Text;
+                    builder.Password = this.txMySqlPwd.Text;
+                    builder.Database = this.txMySqlDatabase.Text;
                     this._storageConfig.TargetTableName = this.txMySqlTableName.Text;
-                    this._storageConfig.ConnectionString = builder2.ConnectionString;
+                    this._storageConfig.ConnectionString = builder.ConnectionString;
                     break;
                 }
                 case StorageType.TextFile:
@@ -727,9 +727,9 @@ namespace QuataRo.FlowCollector.Management
                 this.TestConnection();
                 MessageBox.Show(FlowCollector.Applets.ConnectionSuccessfullyVerified, Application.ProductName);
             }
-            catch (Exception exception1)
+            catch (Exception exception)
             {
-                MessageBox.Show(string.Format(FlowCollector.Applets.CannotConnect, exception1.Message), Application.ProductName);
+                MessageBox.Show(string.Format(FlowCollector.Applets.CannotConnect, exception.Message), Application.ProductName);
             }
             base.Cursor = Cursors.Default;
         }
@@ -1053,9 +1053,9 @@ namespace QuataRo.FlowCollector.Management
                     MessageBox.Show(string.Format(FlowCollector.Applets.CannotCreateDatabase, exception.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;
                 }
-                catch (Exception exception2)
+                catch (Exception exception)
                 {
-                    MessageBox.Show(string.Format(FlowCollector.Applets.CannotCreateDatabase, exception2.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    MessageBox.Show(string.Format(FlowCollector.Applets.CannotCreateDatabase, exception.Message), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;
                 }
             }

@@ -244,9 +244,9 @@ namespace QuataRo.Shared.Export
                 // Two units are added to each row's height as padding.
                 var rowHeight = _table.GetRowHeight(startRow) + 2;
 
-                for (int startColumn2 = startColumn; startColumn2 < endColumn; startColumn2++)
+                for (int column = startColumn; column < endColumn; column++)
                 {
-                    var style = _table.GetCellStyle(startRow, startColumn2);
+                    var style = _table.GetCellStyle(startRow, column);
 
                     // Checked before any cell of the row is added, so a row is never split across
                     // pages.
@@ -254,13 +254,13 @@ namespace QuataRo.Shared.Export
                     {
                         return pdfTable;
                     }
-                    var cellText = _table.GetCellText(startRow, startColumn2);
-                    if (_table.GetColumnVisible(startColumn2))
+                    var cellText = _table.GetCellText(startRow, column);
+                    if (_table.GetColumnVisible(column))
                     {
                         var cellFont = new iTextSharp.text.Font(GetFont(style.Font), style.Font.Size, ConvertFontStyle(style.Font), new BaseColor(style.ForeColor.R, style.ForeColor.G, style.ForeColor.B, style.ForeColor.A));
                         // Hidden columns take no slot in the PDF table, so the index into
                         // AbsoluteWidths subtracts those skipped so far.
-                        var indexInPdf = startColumn2 - startColumn - hiddenColumnsCount;
+                        var indexInPdf = column - startColumn - hiddenColumnsCount;
 
                         if (indexInPdf < 0)
                         {
