@@ -1,11 +1,3 @@
-Public Enum DataSourceConnectionState
-    Unknown
-    Closed
-    Connecting
-    Authenticating
-    Connected
-End Enum
-
 ''' <summary>
 ''' Plain values, not bit flags: SendData Or ReceiveData gives 3, equal to Immediate.
 ''' </summary>

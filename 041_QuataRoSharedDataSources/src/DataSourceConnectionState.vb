@@ -1,0 +1,7 @@
+Public Enum DataSourceConnectionState
+    Unknown
+    Closed
+    Connecting
+    Authenticating
+    Connected
+End Enum
