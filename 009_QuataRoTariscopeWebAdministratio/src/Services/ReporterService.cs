@@ -269,9 +269,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
 
         private async Task ErrorHandler(ErrorType Error, string EntryPoint)
         {
-            ErrorType errorType = Error;
-
-            switch (errorType)
+            switch (Error)
             {
                 case ErrorType.NotImplemented:
                     Logger.Error("Server method not implemented. Entry point: " + EntryPoint);
@@ -401,9 +399,8 @@ namespace QuataRo.Tariscope.WebAdministration.Reporter.Services
         private void SubscriberOnEvent(object sender, PostEnvetArgsHandler e)
         {
             Server.Streamer.Event Event = e.Event;
-            EventType eventType = Event.Type;
 
-            switch (eventType)
+            switch (Event.Type)
             {
                 case EventType.GenerateReport:
 
