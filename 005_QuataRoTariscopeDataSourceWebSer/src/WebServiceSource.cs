@@ -105,7 +105,7 @@ namespace QuataRo.Tariscope.DataSource.WebServicesOXO
             // The timer is one-shot: it is created idle, fires once after 1 ms, and each tick
             // schedules the next one.
             timer = new Timer(TimerElased);
-            timer.Change(1, -1);
+            timer.Change(1, Timeout.Infinite);
 
             Logger.Info($"Alcatel OXO scanner opened with update interval: {configuration.RefreshInterval}");
             OnConnectionChanged(this, new DataSourceConnectionEventArgs(DataSourceConnectionState.Connected));
@@ -320,7 +320,7 @@ namespace QuataRo.Tariscope.DataSource.WebServicesOXO
         private void TimerElased(object state)
         {
             // Disabling the timer keeps a slow round from overlapping the next tick.
-            timer.Change(-1, -1); //Timer stop
+            timer.Change(Timeout.Infinite, Timeout.Infinite); //Timer stop
             try
             {
                 if (sessionId == -1) //Login
@@ -344,7 +344,7 @@ namespace QuataRo.Tariscope.DataSource.WebServicesOXO
                     // This sits in finally so polling continues after errors. For example,
                     // RefreshInterval 10 gives a 10000 ms delay. It is caught because Close may
                     // have disposed or nulled the timer meanwhile.
-                    timer.Change(configuration.RefreshInterval * 1000, -1); //Timer restart
+                    timer.Change(configuration.RefreshInterval * 1000, Timeout.Infinite); //Timer restart
                 }
                 catch (Exception e)
                 {

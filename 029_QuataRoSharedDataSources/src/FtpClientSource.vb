@@ -86,7 +86,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
         _scannerTimer = New Threading.Timer(AddressOf Timer_Elapsed)
         ' Due time 1 ms and period -1 make a single run. Each run reschedules itself, so scans
         ' never overlap.
-        _scannerTimer.Change(1, -1)
+        _scannerTimer.Change(1, Timeout.Infinite)
         Logger.Debug($"FTP Client scanner opened with update interval: {_configuration.RefreshInterval}")
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
@@ -120,7 +120,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
     Private Sub Timer_Elapsed(state As Object)
         ' Stops the timer first so a slow scan cannot be re-entered. The Finally block schedules
         ' the next run.
-        _scannerTimer.Change(-1, -1)
+        _scannerTimer.Change(Timeout.Infinite, Timeout.Infinite)
         Try
             OnMessage(Me, New DataSourceMessageEventArgs($"Scan start, LastDate={_configuration.LastDate}"))
             Dim host As String = _configuration.ServerName
@@ -241,7 +241,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
                 ' Runs after errors too, so the date is saved and scanning continues. The default
                 ' 10 minutes gives a due time of 600,000 ms.
                 OnSaveConfiguration(Me, New EventArgs)
-                _scannerTimer.Change(CLng(_configuration.RefreshInterval.TotalMilliseconds), -1)
+                _scannerTimer.Change(CLng(_configuration.RefreshInterval.TotalMilliseconds), Timeout.Infinite)
             Catch ex As Exception
                 OnError(Me, New DataSourceMessageEventArgs($"{ex.Message}"))
             End Try

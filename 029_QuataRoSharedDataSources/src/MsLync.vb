@@ -74,7 +74,7 @@ Public Class MsLync
         ' The timer is created with no due time. Change(1, -1) runs the first scan after 1 ms,
         ' once only. Each scan rearms the timer at its end, so scans never overlap.
         _scannerTimer = New Threading.Timer(New Threading.TimerCallback(AddressOf Timer_Elapsed))
-        _scannerTimer.Change(1, -1)
+        _scannerTimer.Change(1, Threading.Timeout.Infinite)
         OnMessage(Me, New DataSourceMessageEventArgs(String.Format("MsLync scanner opened with update interval: {0}", _configuration.RefreshInterval)))
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
@@ -100,7 +100,7 @@ Public Class MsLync
 
     Private Sub Timer_Elapsed(state As Object)
         ' stop the fetch timer 
-        _scannerTimer.Change(-1, -1)
+        _scannerTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
 
         Dim rowProcessed As Integer = 0
         Dim rowFound As Integer = 0
@@ -194,7 +194,7 @@ Public Class MsLync
             Try
                 ' Default 1 minute gives 60000 ms. An interval above Int32.MaxValue ms makes CInt
                 ' overflow; that is reported and the timer stays stopped.
-                _scannerTimer.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), -1)
+                _scannerTimer.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), Threading.Timeout.Infinite)
             Catch ex As Exception
                 OnError(Me, New DataSourceMessageEventArgs(String.Format("{0}", ex.Message)))
             End Try

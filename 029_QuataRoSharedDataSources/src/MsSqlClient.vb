@@ -82,7 +82,7 @@ Public Class MsSqlClientSource
         _scannerTimer = New Threading.Timer(New Threading.TimerCallback(AddressOf Timer_Elapsed))
         ' Runs the first scan after 1 ms, once; each scan rearms the timer, so scans never
         ' overlap.
-        _scannerTimer.Change(1, -1)
+        _scannerTimer.Change(1, Threading.Timeout.Infinite)
         OnMessage(Me, New DataSourceMessageEventArgs(String.Format("MsSql scanner opened with update interval: {0}", _configuration.RefreshInterval)))
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
@@ -121,7 +121,7 @@ Public Class MsSqlClientSource
 
     Private Sub Timer_Elapsed(state As Object)
         ' stop the fetch timer 
-        _scannerTimer.Change(-1, -1)
+        _scannerTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
 
         Dim rowProcessed As Integer = 0
         Dim rowFound As Integer = 0
@@ -264,7 +264,7 @@ Public Class MsSqlClientSource
             Try
                 ' Default 10 minutes gives 600000 ms; an interval above Int32.MaxValue ms
                 ' overflows and the timer stays stopped.
-                _scannerTimer.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), -1)
+                _scannerTimer.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), Threading.Timeout.Infinite)
             Catch ex As Exception
                 OnError(Me, New DataSourceMessageEventArgs(String.Format("{0}", ex.Message)))
             End Try

@@ -61,7 +61,7 @@ Public Class MySqlClientSource
 
     Public Overrides Sub Open()
         _scannerTimer = New System.Threading.Timer(New System.Threading.TimerCallback(AddressOf Timer_Elapsed))
-        _scannerTimer.Change(1, -1)
+        _scannerTimer.Change(1, System.Threading.Timeout.Infinite)
         OnMessage(Me, New DataSourceMessageEventArgs(String.Format("MySql scanner opened with update interval: {0}", _configuration.RefreshInterval)))
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
@@ -83,7 +83,7 @@ Public Class MySqlClientSource
 
     Private Sub Timer_Elapsed(ByVal FetchState As Object)
         ' stop the fetch timer 
-        _scannerTimer.Change(-1, -1)
+        _scannerTimer.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
 
         Dim rowProcessed As Integer = 0
         ' Used only in the message, so that message shows the position at the start of the scan.
@@ -160,7 +160,7 @@ Public Class MySqlClientSource
             Try
                 ' An interval above Int32.MaxValue ms overflows; that is reported and the timer
                 ' stays stopped.
-                _scannerTimer.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), -1)
+                _scannerTimer.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), System.Threading.Timeout.Infinite)
             Catch ex As Exception
                 OnError(Me, New DataSourceMessageEventArgs(String.Format("{0}", ex.Message)))
             End Try

@@ -150,7 +150,7 @@ Public Class SftpClientSource
     ''' </summary>
     Public Overrides Sub Open()
         _scannerTimer = New Timer(AddressOf Timer_Elapsed)
-        _scannerTimer.Change(1, -1) 'start a timer
+        _scannerTimer.Change(1, Timeout.Infinite) 'start a timer
         Logger.Debug($"SFTP Client scanner opened with update interval: {_configuration.RefreshInterval}")
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
@@ -263,7 +263,7 @@ Public Class SftpClientSource
     ''' </summary>
     ''' <param name="state">The timer state.</param>
     Private Sub Timer_Elapsed(ByVal state As Object)
-        _scannerTimer.Change(-1, -1) 'stop a timer
+        _scannerTimer.Change(Timeout.Infinite, Timeout.Infinite) 'stop a timer
         Try
             OnMessage(Me, New DataSourceMessageEventArgs($"Scan start, LastDate={_configuration.LastDate}"))
 
@@ -371,7 +371,7 @@ Public Class SftpClientSource
         Finally
             Try
                 OnSaveConfiguration(Me, New EventArgs())
-                _scannerTimer.Change(CType(_configuration.RefreshInterval.TotalMilliseconds, Integer), -1) 'restart a timer
+                _scannerTimer.Change(CType(_configuration.RefreshInterval.TotalMilliseconds, Integer), Timeout.Infinite) 'restart a timer
             Catch ex As Exception
                 OnError(Me, New DataSourceMessageEventArgs($"{ex.Message}"))
             End Try

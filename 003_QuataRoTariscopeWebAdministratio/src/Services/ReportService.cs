@@ -120,9 +120,9 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
         /// </summary>
         public void Wait()
         {
-            // The period is -1, so the timer fires once after 20 s (20000 ms). TimerElapsed
+            // The period is Timeout.Infinite, so the timer fires once after 20 s (20000 ms). TimerElapsed
             // re-arms it when needed.
-            Timer.Change(TIMER_INTERVAL, -1);
+            Timer.Change(TIMER_INTERVAL, Timeout.Infinite);
             WaitHandle.WaitAny(new[] { ResetEvent });
         }
         /// <summary>
@@ -132,7 +132,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
         async void TimerElapsed(object state)
         {
             //Чтобы не было много обращений и порождение новых потоков пока обрабатываются
-            Timer.Change(-1, -1);
+            Timer.Change(Timeout.Infinite, Timeout.Infinite);
 
             // Finished requests are collected here and removed only after polling. Removing from
             // Requests inside its own foreach would throw InvalidOperationException.
@@ -229,7 +229,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
 
             // Re-arm only while work remains. Otherwise signal the event so that Wait() returns.
             if (Requests.Count > 0)
-                Timer.Change(TIMER_INTERVAL, -1);
+                Timer.Change(TIMER_INTERVAL, Timeout.Infinite);
             else
                 ResetEvent.Set();
         }
