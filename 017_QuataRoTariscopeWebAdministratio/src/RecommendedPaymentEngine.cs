@@ -149,8 +149,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
 
             // If the loader's result is not a PredictionInputData, the "as" cast gives null to
             // SinglePrediction.
-            var result = SinglePrediction(Context, Model, DataLoader.GetDataForAbonent(Id, dt.FirstDay(), dt.LastDay()) as PredictionInputData);
-            return result;
+            return SinglePrediction(Context, Model, DataLoader.GetDataForAbonent(Id, dt.FirstDay(), dt.LastDay()) as PredictionInputData);
         }
 
         /// <summary>

@@ -202,8 +202,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Services
 
         public async Task<Reporter.ReportNotificationData> GetReportState(string ReportId)
         {
-            var result = await ReporterClient.GetStateAsync(new Reporter.ReportIdMessage() { Id = ReportId });
-            return result;
+            return await ReporterClient.GetStateAsync(new Reporter.ReportIdMessage() { Id = ReportId });
         }
 
         public async Task PopReport(string ReportId)
