@@ -58,7 +58,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI
                     break;
             }
 
-            Logger.Configure(TariscopeSettings.Logs.LogPath, LogFileName, (LogLevels)6);
+            Logger.Configure(TariscopeSettings.Logs.LogPath, LogFileName, LogLevels.Debug);
             Logger.Status(new string('=', 25));
             Logger.Status(new string('=', 25));
             Logger.Status($"Tariscope {ServiceType} is started");
