@@ -147,7 +147,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
             var data = Context.Data.LoadFromTextFile<SilenceCycleInputData>(TestData, hasHeader: true, separatorChar: ',', allowSparse: false);
             // Returns one day of slots: for example a full day of 86400 seconds over one-hour
             // slots of 3600 gives 24 rows.
-            return Context.Data.CreateEnumerable<SilenceCycleInputData>(data, false).Take((Int32)DayDivisionType.FullDay.ToSeconds() / (Int32)Settings.DivisionType.ToSeconds());
+            return Context.Data.CreateEnumerable<SilenceCycleInputData>(data, false).Take(DayDivisionType.FullDay.ToSeconds() / Settings.DivisionType.ToSeconds());
         }
     }
 }

@@ -436,7 +436,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
         /// </summary>
         int GenerateDeviation(Engine.DAL.Watchdog controller, int PBXID = -1)
         {
-            var Current = (float)controller.GetTimeSincelLastCall(PBXID);
+            var Current = controller.GetTimeSincelLastCall(PBXID);
             // Caps the observed silence at one division length, e.g. 3600 for hourly divisions,
             // matching the range predictions are made for.
             if (Current > SecondsDelta)
@@ -448,13 +448,13 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
 
             Logger.Status(PBXID == -1 ? $"Real interval: {Current}, Predicted interval: {Predicted}, Deviation: {Deviation}%" :
                                         $"PBX: {PBXID}, Real interval: {Current}, Predicted interval: {Predicted}, Deviation: {Deviation}%");
-            if (IsError((float)Deviation, Current, Predicted, controller))
+            if (IsError(Deviation, Current, Predicted, controller))
             {
                 Errors.Add(new Engine.Models.SilenceErrorNotification()
                 {
                     PBXID = PBXID,
                     Predicted = Predicted,
-                    Deviation = (float)Deviation,
+                    Deviation = Deviation,
                     Real = Current,
                     Date = DateTime.Now,
                     Max = SecondsDelta
