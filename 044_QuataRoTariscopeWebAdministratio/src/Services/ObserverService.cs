@@ -378,7 +378,7 @@ namespace QuataRo.Tariscope.WebAdministration.Observer.Services
                 Program.Exit("No equipment configured. Please configure profile.");
             }
 
-            (Configuration as ConfigurationBase<ObserverConfiguration>).Decrypt();
+            Configuration.Decrypt();
             Logger.Debug("Observer configuration loaded");
             // The logger is reconfigured only after loading, so earlier messages go to the default
             // log setup.
