@@ -75,8 +75,6 @@ public class Scripting
                                                                                                                     .WithOptimizationLevel(OptimizationLevel.Debug));
         EmitResult emitResult;
 
-        Assembly DLL;
-
         using (var ms = new MemoryStream())
         {
             emitResult = compilation.Emit(ms);
@@ -100,9 +98,7 @@ public class Scripting
 
                 // Assemblies loaded into the default context are never unloaded, so each compile
                 // stays in memory for the process lifetime.
-                DLL = AssemblyLoadContext.Default.LoadFromStream(ms);
-
-                return DLL;
+                return AssemblyLoadContext.Default.LoadFromStream(ms);
             }
         }
         
