@@ -134,9 +134,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
             IDataView TestData = mlContext.Data.LoadFromTextFile<PredictionInputData>(this.TestData, separatorChar: ',', hasHeader: true);
             var predictions = model.Transform(TestData);
 
-            var metrics = mlContext.Regression.Evaluate(predictions, "Label", "Score");
-
-            return metrics;
+            return mlContext.Regression.Evaluate(predictions, "Label", "Score");
         }
 
         /// <summary>

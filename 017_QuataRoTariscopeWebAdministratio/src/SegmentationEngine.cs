@@ -177,9 +177,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine
             // Create predictions and compute metrics of the model by comparing to actual values in our test dataset.
             var predictions = model.Transform(data);
             // No label column is given, so the evaluation can only use the features and scores.
-            var metrics = Context.Clustering.Evaluate(predictions, scoreColumnName: "Score", featureColumnName: "Features");
-
-            return metrics;
+            return Context.Clustering.Evaluate(predictions, scoreColumnName: "Score", featureColumnName: "Features");
         }
 
         /// <summary>
