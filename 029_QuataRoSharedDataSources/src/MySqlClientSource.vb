@@ -89,7 +89,7 @@ Public Class MySqlClientSource
         ' Used only in the message, so that message shows the position at the start of the scan.
         Dim actualLastId As Date = _configuration.LastID
         ' Starts at Date.MinValue and becomes the latest end time seen in this scan.
-        Dim mastId As Date
+        Dim maxId As Date
         Dim actualLastDate As Date = _configuration.LastDate
 
         Try
@@ -138,8 +138,8 @@ Public Class MySqlClientSource
                             ' in this process continue from the last row sent, even though it was
                             ' not saved.
                             Dim colDate As Date = SqlMyReader.GetDateTime(SqlMyReader.FieldCount - 1)
-                            If colDate > mastId Then mastId = colDate
-                            _configuration.LastID = mastId
+                            If colDate > maxId Then maxId = colDate
+                            _configuration.LastID = maxId
                         End While
 
                     End If
