@@ -18,7 +18,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
 {
    /// <summary>
    /// Wraps one PBX device's web API; the base URL and session cookie come from
-   /// ConnectionСollector, which keeps them per device.
+   /// ConnectionCollector, which keeps them per device.
    /// </summary>
    public class TCXConnection : IDisposable
    {
@@ -42,8 +42,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
       internal TCXConnection(int DeviceID)
       {
          this.DeviceID = DeviceID;
-         BaseURL = ConnectionСollector.GetBaseURL(DeviceID);
-         cookieCollection = ConnectionСollector.GetCookie(DeviceID);
+         BaseURL = ConnectionCollector.GetBaseURL(DeviceID);
+         cookieCollection = ConnectionCollector.GetCookie(DeviceID);
       }
 
       /// <summary>
@@ -55,7 +55,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
       {
          // Reloads the stored cookie every time, so a session saved by another instance for the
          // same device is reused.
-         cookieCollection = ConnectionСollector.GetCookie(DeviceID);
+         cookieCollection = ConnectionCollector.GetCookie(DeviceID);
          if (cookieCollection == null || cookieCollection.Count == 0)
          {
             // When nothing is stored or the stored collection is empty.
@@ -276,7 +276,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             TCXConfiguration configuraton = new TCXConfiguration();
             configuraton = (configuraton as object).FromXml<TCXConfiguration>(PBXs.Instance(sql).GetConfiguration(DeviceID));
             BaseURL = $"{configuraton.FQDN}:{configuraton.Port}";
-            ConnectionСollector.UpdateBaseURL(DeviceID, BaseURL);
+            ConnectionCollector.UpdateBaseURL(DeviceID, BaseURL);
             return new CredentialsModel
             {
                Username = configuraton.Username,
@@ -289,7 +289,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
       {
          cookieCollection = Authorization(GetCredentials());
          // A copy is stored so the shared entry is not changed through this instance's collection.
-         ConnectionСollector.UpdateCookie(DeviceID, cookieCollection.DeepClone());
+         ConnectionCollector.UpdateCookie(DeviceID, cookieCollection.DeepClone());
       }
 
       private CookieCollection Authorization(CredentialsModel credentials)

@@ -43,8 +43,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          var connection = new TCXConnection(DeviceID);
          connection.RequestError += ConnectionRequestError;
 
-         bool HasConnections = ConnectionСollector.HasConnection(DeviceID);
-         bool Connected = ConnectionСollector.IsConnected(DeviceID);
+         bool HasConnections = ConnectionCollector.HasConnection(DeviceID);
+         bool Connected = ConnectionCollector.IsConnected(DeviceID);
 
          if (HasConnections && Connected)
             return connection;
@@ -78,7 +78,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          if (ConnectionsToReset[DeviceID] > COUNT_TO_RESET)
          {
             ConnectionsToReset[DeviceID] = 1;
-            ConnectionСollector.ResetData(DeviceID);
+            ConnectionCollector.ResetData(DeviceID);
          }
          }
       }

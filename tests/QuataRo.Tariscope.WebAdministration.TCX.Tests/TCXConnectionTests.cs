@@ -90,13 +90,13 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Tests
                 _ => (404, "", null)
             });
             const int deviceId = 4711;
-            ConnectionСollector.UpdateBaseURL(deviceId, pbx.Url);
-            ConnectionСollector.UpdateCookie(deviceId, new CookieCollection { new Cookie("session", "abc", "/", "127.0.0.1") });
+            ConnectionCollector.UpdateBaseURL(deviceId, pbx.Url);
+            ConnectionCollector.UpdateCookie(deviceId, new CookieCollection { new Cookie("session", "abc", "/", "127.0.0.1") });
 
             ExtensionListModel extensions;
             using (var connection = new TCXConnection(deviceId))
                 extensions = connection.GetExtensions();
-            ConnectionСollector.ResetData(deviceId);
+            ConnectionCollector.ResetData(deviceId);
 
             Assert.Equal(new[] { "101", "102" }, extensions.list.ConvertAll(x => x.Id));
             Assert.Equal("Lee", extensions.list[0].LastName);
@@ -113,13 +113,13 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Tests
                 _ => (404, "", null)
             });
             const int deviceId = 4712;
-            ConnectionСollector.UpdateBaseURL(deviceId, pbx.Url);
-            ConnectionСollector.UpdateCookie(deviceId, new CookieCollection { new Cookie("session", "abc", "/", "127.0.0.1") });
+            ConnectionCollector.UpdateBaseURL(deviceId, pbx.Url);
+            ConnectionCollector.UpdateCookie(deviceId, new CookieCollection { new Cookie("session", "abc", "/", "127.0.0.1") });
 
             ExtensionModel extension;
             using (var connection = new TCXConnection(deviceId))
                 extension = connection.GetExtension("101");
-            ConnectionСollector.ResetData(deviceId);
+            ConnectionCollector.ResetData(deviceId);
 
             Assert.Equal("101", extension.Number);
             Assert.Equal("Lee", extension.LastName);

@@ -402,7 +402,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult ResetConnection(int ID)
         {
-            ConnectionСollector.ResetData(ID);
+            ConnectionCollector.ResetData(ID);
             LogHelper.WriteStatus(User, this, $"Connection for 3CX reset. PBX ID: {ID}");
             LogHelper.WriteStatus(User, this, $"Reset workers.");
             TCXBackgroundWorkersHostedService.LoadWorkers();

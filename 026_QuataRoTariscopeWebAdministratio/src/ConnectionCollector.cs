@@ -7,7 +7,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
     /// Per-device session cookies and base URLs held for the process lifetime. Access to the
     /// dictionaries is serialised by a single lock, so concurrent workers can share them.
     /// </summary>
-    public static class ConnectionСollector
+    public static class ConnectionCollector
     {
         private static readonly object SyncRoot = new object();
 
