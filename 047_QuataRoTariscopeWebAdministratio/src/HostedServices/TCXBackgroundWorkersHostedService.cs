@@ -111,7 +111,7 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
 
                                     if (configuration.CorrectTransfresDirations)
                                     {
-                                        Workers.Add(new TransferCorrectingBackgroundWorke(pbx.ID, configuration.RingTimeDelta));
+                                        Workers.Add(new TransferCorrectingBackgroundWorker(pbx.ID, configuration.RingTimeDelta));
                                     }
 
                                     if (configuration.ExportQueryInfo)

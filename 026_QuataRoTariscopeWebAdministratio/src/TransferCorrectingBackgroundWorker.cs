@@ -18,7 +18,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
    /// Per run, matches today's transferred calls against the phone system's call log and rewrites
    /// their start time, duration and ring time, then re-tariffs them.
    /// </summary>
-   public class TransferCorrectingBackgroundWorke : IBackgroundWorker, IDisposable
+   public class TransferCorrectingBackgroundWorker : IBackgroundWorker, IDisposable
    {
       public TCXConnection Connection { get; set; }
       public int DeviceID { get; set; }
@@ -31,7 +31,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
       /// </summary>
       private long LastCallID;
 
-      public TransferCorrectingBackgroundWorke(int DeviceID, int RingDelta)
+      public TransferCorrectingBackgroundWorker(int DeviceID, int RingDelta)
       {
          this.DeviceID = DeviceID;
          this.RingDelta = RingDelta;
