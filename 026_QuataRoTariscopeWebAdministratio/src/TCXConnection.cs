@@ -26,7 +26,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
       private readonly int DeviceID;
       private string BaseURL;
 
-      public event TCXConnectionEvenHandler RequestError;
+      public event TCXConnectionEventHandler RequestError;
 
       static TCXConnection()
       {
@@ -388,7 +388,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          if (RequestError != null)
          {
             foreach (Delegate d in RequestError.GetInvocationList())
-               RequestError -= d as TCXConnectionEvenHandler;
+               RequestError -= d as TCXConnectionEventHandler;
          }
       }
    }

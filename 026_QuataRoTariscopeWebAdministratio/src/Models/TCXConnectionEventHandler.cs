@@ -1,7 +1,7 @@
 namespace QuataRo.Tariscope.WebAdministration.TCX.Models
 {
     #region TCXConnection Event Handler
-    public delegate void TCXConnectionEvenHandler(object sender, TCXConnectionEventArgs e);
+    public delegate void TCXConnectionEventHandler(object sender, TCXConnectionEventArgs e);
 	#endregion
 
 }
