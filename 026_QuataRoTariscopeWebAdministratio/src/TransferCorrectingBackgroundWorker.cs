@@ -39,7 +39,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
 
       public Task<int> DoWork()
       {
-         return Task.Factory.StartNew((Func<int>)(() =>
+         return Task.Factory.StartNew(() =>
          {
             Connection = TCXConnectionFactory.GetConnection(DeviceID);
             if (Connection == null)
@@ -87,7 +87,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
                      {
                         // For the first leg, ring time is the gap between the stored start and the
                         // logged call time.
-                        RingTime = Math.Abs((int)(call.StartTime - (DateTime)actualCall.CallTime).TotalSeconds);
+                        RingTime = Math.Abs((int)(call.StartTime - actualCall.CallTime).TotalSeconds);
                      }
 
                      NextActualCall = actualCall.CallTime.AddSeconds(actualCallDuration.TotalSeconds);
@@ -105,7 +105,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
             // Read before the transfer query so calls added during this run are seen by the next run.
             LastCallID = NextLastCallID;
             return UpdatedCalls;
-         }));
+         });
       }
 
       /// <summary>
