@@ -273,14 +273,14 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          // saves it for the device.
          using (SqlConnection sql = TariscopeSettings.Connection.GetConnection())
          {
-            TCXConfiguration configuraton = new TCXConfiguration();
-            configuraton = (configuraton as object).FromXml<TCXConfiguration>(PBXs.Instance(sql).GetConfiguration(DeviceID));
-            BaseURL = $"{configuraton.FQDN}:{configuraton.Port}";
+            TCXConfiguration configuration = new TCXConfiguration();
+            configuration = (configuration as object).FromXml<TCXConfiguration>(PBXs.Instance(sql).GetConfiguration(DeviceID));
+            BaseURL = $"{configuration.FQDN}:{configuration.Port}";
             ConnectionCollector.UpdateBaseURL(DeviceID, BaseURL);
             return new CredentialsModel
             {
-               Username = configuraton.Username,
-               Password = configuraton.Password
+               Username = configuration.Username,
+               Password = configuration.Password
             };
          }
       }

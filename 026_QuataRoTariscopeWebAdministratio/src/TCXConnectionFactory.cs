@@ -24,20 +24,20 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
 
       public static TCXConnection GetConnection(int DeviceID)
       {
-         bool Monitotring = false;
+         bool Monitoring = false;
          using (var sql = TariscopeSettings.Connection.GetConnection())
          {
             try
             {
                // Any error reading or parsing the configuration leaves monitoring off, so no
                // connection is returned.
-               Monitotring = (new TCXConfiguration() as object).FromXml<TCXConfiguration>(
+               Monitoring = (new TCXConfiguration() as object).FromXml<TCXConfiguration>(
                   PBXs.Instance(sql).GetConfiguration(DeviceID)).MonitorActiveCalls;
             }
             catch { }
          }
 
-         if (!Monitotring)
+         if (!Monitoring)
             return null;
 
          var connection = new TCXConnection(DeviceID);
