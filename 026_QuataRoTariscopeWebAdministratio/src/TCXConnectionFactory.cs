@@ -83,7 +83,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX
          }
       }
 
-      public static TestConnectionResultModel TestCnnection(string BaseURL, int Port, string Login, string Password)
+      public static TestConnectionResultModel TestConnection(string BaseURL, int Port, string Login, string Password)
       {
          string Message = string.Empty;
          try

@@ -71,8 +71,8 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Tests
                 ? (200, "AuthSuccess", "session=abc; path=/")
                 : (401, "Bad credentials", null));
 
-            var accepted = TCXConnectionFactory.TestCnnection("http://127.0.0.1", pbx.Port, "admin", "secret");
-            var refused = TCXConnectionFactory.TestCnnection("http://127.0.0.1", pbx.Port, "admin", "wrong");
+            var accepted = TCXConnectionFactory.TestConnection("http://127.0.0.1", pbx.Port, "admin", "secret");
+            var refused = TCXConnectionFactory.TestConnection("http://127.0.0.1", pbx.Port, "admin", "wrong");
 
             Assert.True(accepted.Success);
             Assert.StartsWith("POST /api/login {\"Username\":\"admin\"", pbx.Requests[0]);

@@ -272,7 +272,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             return Json(new
             {
                 Success = true,
-                Connection = TCXConnectionFactory.TestCnnection(BaseURL, Port, Login, Password)
+                Connection = TCXConnectionFactory.TestConnection(BaseURL, Port, Login, Password)
             });
         }
 
