@@ -19,7 +19,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Configurations
                         "#B146C2", "#00CC6A", "#FF4343", "#9A0089", "#881798", "#10893E", "#107C10"
                     };
 
-            public static string GetOneRandomeColor()
+            public static string GetOneRandomColor()
             {
                 var rnd1 = new Random((int)DateTime.Now.Ticks);
                 return colors[rnd1.Next(0, colors.Count - 1)];

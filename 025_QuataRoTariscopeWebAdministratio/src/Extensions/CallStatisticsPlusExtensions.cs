@@ -146,7 +146,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Extensions
             // Value is always a quoted string literal with single quotes doubled, so it's becomes
             // 'it''s'. A null Value gives '' because null concatenates as empty. Comparisons
             // against numeric columns leave the conversion to the server.
-            sqlBuilder.Append(" and " + QuoteIdentifier(Convert.ToString(config.Field)) + " " + GetComareType(config.Compare) + " '" + Convert.ToString(config.Value)?.Replace("'", "''") + "'");
+            sqlBuilder.Append(" and " + QuoteIdentifier(Convert.ToString(config.Field)) + " " + GetCompareType(config.Compare) + " '" + Convert.ToString(config.Value)?.Replace("'", "''") + "'");
             return sqlBuilder.ToString();
         }
         /// <summary>
@@ -165,7 +165,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Extensions
         /// <summary>
         /// Any value not listed here falls back to equality.
         /// </summary>
-        private static string GetComareType(CompareType ctype)
+        private static string GetCompareType(CompareType ctype)
         {
             if(ctype == CompareType.Equally) { return "="; }
             if (ctype == CompareType.NotEqual) { return "<>"; }

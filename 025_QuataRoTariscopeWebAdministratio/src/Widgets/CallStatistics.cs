@@ -114,7 +114,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
                     }
                     else
                     {
-                        configuration.FirstChartColor = CallStatisticsConfiguration.CallStatisticsChartColors.GetOneRandomeColor();
+                        configuration.FirstChartColor = CallStatisticsConfiguration.CallStatisticsChartColors.GetOneRandomColor();
                     }
                 }
             }

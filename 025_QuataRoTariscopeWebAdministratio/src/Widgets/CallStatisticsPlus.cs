@@ -113,7 +113,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
                     }
                     else
                     {
-                        configuration.FirstChartColor = CallStatisticsPlusConfiguration.CallStatisticsChartColors.GetOneRandomeColor();
+                        configuration.FirstChartColor = CallStatisticsPlusConfiguration.CallStatisticsChartColors.GetOneRandomColor();
                     }
                 }
             }

@@ -42,14 +42,14 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
         {
             Task<TariscopeInfo> tInfoTask = this.License.GetInfoAsync();
             tInfoTask.Wait();
-            int abonetCount;
+            int abonentCount;
             using (var cn = TariscopeSettings.Connection.GetConnection())
             {
-                abonetCount = tInfoTask.Result.IsProvider ? Abonents.Instance(cn).CalculateAmountPro() : Abonents.Instance(cn).CalculateAmount();
+                abonentCount = tInfoTask.Result.IsProvider ? Abonents.Instance(cn).CalculateAmountPro() : Abonents.Instance(cn).CalculateAmount();
             }
 
-            LicenseUsedTitle = String.Format(Resource.X1FromX2, abonetCount, tInfoTask.Result.AbonentsAmount);
-            this.Percent = abonetCount * 100 / tInfoTask.Result.AbonentsAmount;
+            LicenseUsedTitle = String.Format(Resource.X1FromX2, abonentCount, tInfoTask.Result.AbonentsAmount);
+            this.Percent = abonentCount * 100 / tInfoTask.Result.AbonentsAmount;
 
             if (Percent < 50)
             {
@@ -64,7 +64,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
                 ProgresColor = "danger";
             }
 
-            if(abonetCount > tInfoTask.Result.AbonentsAmount)
+            if(abonentCount > tInfoTask.Result.AbonentsAmount)
             {
                 Percent = 100;
             }

@@ -48,7 +48,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
         {
             var Configuration = base.Configuration as PredictedBusyConfiguration;
             var pdata = GetPrediction(Configuration.PBXID);
-            float callTime = GetTimeSincelLastCall(Configuration.PBXID);
+            float callTime = GetTimeSinceLastCall(Configuration.PBXID);
             int maxValue = pdata.Count > 0 ? pdata.Max(x => x.Value) : 0;
             if (callTime > maxValue)
             {
@@ -87,7 +87,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
             LabelsAngle = ticks.Count == 48 ? 90 : ticks.Count > 12 ? 45 : 0;
         }
 
-        private float GetTimeSincelLastCall(int PBXID = -1)
+        private float GetTimeSinceLastCall(int PBXID = -1)
         {
             string tlSql = PBXID > 0 ? $"select TOP 1 CallDateTime from Calls where PBXID={PBXID} ORDER BY ID DESC" : @"SELECT TOP 1 CallDateTime FROM Calls ORDER BY ID DESC";
             using (var cn = TariscopeSettings.Connection.GetConnection())

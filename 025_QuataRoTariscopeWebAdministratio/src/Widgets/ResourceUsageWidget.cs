@@ -61,7 +61,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
             // Get Configuration
             var Configuration = base.Configuration as ResourceUsageWidgetConfiguration;
 
-            UpdateProccessInfo();
+            UpdateProcessInfo();
             RAMUsageMB = RAMUsageMB / 1024 / 1024;
 
             if(Configuration.IsAdvance)
@@ -126,7 +126,7 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
             return 0;
         }
 
-        private void UpdateProccessInfo()
+        private void UpdateProcessInfo()
         {
             CPUUsage = 0;
             RAMUsageMB = 0;
@@ -138,8 +138,8 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Widgets
                     {
                         foreach (ManagementObject queryObj in Searcher.Get())
                         {
-                            int ProccessorTime = Convert.ToInt32(queryObj["PercentProcessorTime"]);
-                            CPUUsage += ProccessorTime > 0 ? (ProccessorTime / Environment.ProcessorCount) : 0;
+                            int ProcessorTime = Convert.ToInt32(queryObj["PercentProcessorTime"]);
+                            CPUUsage += ProcessorTime > 0 ? (ProcessorTime / Environment.ProcessorCount) : 0;
                             RAMUsageMB += Convert.ToInt32(queryObj["WorkingSetPrivate"]);
                             break;
                         }
