@@ -65,7 +65,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Tests
                 ""+1"":  { ""Code"": ""1"",  ""Names"": { ""en-US"": ""Canada"" } } } }");
             try
             {
-                var countries = new ImportFromFileManager().GetContries(file, "de-DE");
+                var countries = new ImportFromFileManager().GetCountries(file, "de-DE");
 
                 Assert.Equal(new[] { "+1", "+49", "+33" }, countries.ConvertAll(x => x.Key));
                 Assert.Equal("Deutschland", countries[1].Value);

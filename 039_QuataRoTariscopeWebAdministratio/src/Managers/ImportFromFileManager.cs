@@ -83,7 +83,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
         /// Returns code keys with names in the requested locale, falling back to en-US, sorted by
         /// that name. Duplicate keys throw.
         /// </summary>
-        public List<KeyValuePair<string, string>> GetContries(string FilePath, string Locale)
+        public List<KeyValuePair<string, string>> GetCountries(string FilePath, string Locale)
         {
             Dictionary<string, string> _countries = new Dictionary<string, string>();
 
@@ -159,7 +159,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
                             // city and provider codes.
                             this.InsertCountryIfNeed(country, _controler, cn, out _countryID);
 
-                            this.InserCountryCodes(country, _controler, _countryID);
+                            this.InsertCountryCodes(country, _controler, _countryID);
 
                             if (this.Settings.IncludeProviders)
                             {
@@ -217,7 +217,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             }
         }
 
-        private void InserCountryCodes(KeyValuePair<string, CountryModel> country, TelephoneCodes controler, int CountryID)
+        private void InsertCountryCodes(KeyValuePair<string, CountryModel> country, TelephoneCodes controler, int CountryID)
         {
             // Sorting first means that, if FindParent matches existing shorter codes, a shorter
             // city code is added before longer codes nested under it.

@@ -34,7 +34,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
         public bool UpdateCodes { get; set; }
         public static int NewCodes { get; private set; }
         public static int NewRates { get; private set; }
-        public static int NewCategpories { get; private set; }
+        public static int NewCategories { get; private set; }
         public static bool IsCompleted { get; private set; }
         public static bool IsSuccess { get; private set; }
         public static string Message { get; private set; }
@@ -234,7 +234,7 @@ namespace QuataRo.Tariscope.WebAdministration.TelephoneCodes.Managers
             Message = args.Message;
             NewCodes = args.NewCodes;
             NewRates = args.NewRates;
-            NewCategpories = args.NewCategories;
+            NewCategories = args.NewCategories;
         }
 
         private void Engine_Processing(TelephoneCodesImportProcessingEventArgs args)

@@ -353,7 +353,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             {
                 webCulture = DAL.Properties.GetProperty(connection, "WebCulture");
             }
-            List<KeyValuePair<string, string>> contries = importFromFileManager.GetContries(HttpContext.Session.GetStringV(TELEPHONES_PATH_KEY), webCulture);
+            List<KeyValuePair<string, string>> contries = importFromFileManager.GetCountries(HttpContext.Session.GetStringV(TELEPHONES_PATH_KEY), webCulture);
             return Json(new { r = contries != null, l = contries });
         }
 

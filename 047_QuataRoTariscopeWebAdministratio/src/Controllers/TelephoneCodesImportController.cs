@@ -124,7 +124,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                 msg = TelephoneCodesImportManager.Message,
                 progress = TelephoneCodesImportManager.Percent,
                 codes = TelephoneCodesImportManager.NewCodes,
-                categories = TelephoneCodesImportManager.NewCategpories,
+                categories = TelephoneCodesImportManager.NewCategories,
                 plans = TelephoneCodesImportManager.NewRates
             });
         }
