@@ -131,7 +131,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Managers
         /// <summary>
         /// The description, screenshot and authorship of a report, or null when the file is missing.
         /// </summary>
-        public ReportModel GetMethadataInfo(string ReportFile)
+        public ReportModel GetMetadataInfo(string ReportFile)
         {
             if (string.IsNullOrWhiteSpace(ReportFile) || !File.Exists(ReportFile))
                 return null;

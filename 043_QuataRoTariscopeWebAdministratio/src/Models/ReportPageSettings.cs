@@ -56,7 +56,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Models
                 {
                     return GetHeightMM();
                 }
-                return GetWidhtMM();
+                return GetWidthMM();
             }
         }
 
@@ -67,7 +67,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Models
             {
                 if (IsLandscape)
                 {
-                    return GetWidhtMM();
+                    return GetWidthMM();
                 }
                 return GetHeightMM();
             }
@@ -145,7 +145,7 @@ namespace QuataRo.Tariscope.WebAdministration.Reporting.Models
             }
         }
 
-        private double GetWidhtMM()
+        private double GetWidthMM()
         {
             // Portrait width in millimetres. A4 and any value not listed fall to the default of
             // 210.

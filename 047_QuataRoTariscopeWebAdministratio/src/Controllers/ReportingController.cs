@@ -234,7 +234,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         [HttpPost]
         public IActionResult GetReportData(string ReportFile)
         {
-            var reportModel = reportsManager.GetMethadataInfo(ReportFile);
+            var reportModel = reportsManager.GetMetadataInfo(ReportFile);
             return Json(new { success = reportModel != null, data = reportModel });
         }
 
@@ -251,7 +251,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
             string fName = SaveFileToTemp(responseFile);
 
-            var reportModel = reportsManager.GetMethadataInfo(fName);
+            var reportModel = reportsManager.GetMetadataInfo(fName);
             return Json(new { success = reportModel != null, data = reportModel });
         }
 
