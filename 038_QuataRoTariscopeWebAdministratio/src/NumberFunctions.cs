@@ -14,7 +14,7 @@ namespace QuataRo.Tariscope.WebAdministration.Share
         /// <param name="LongDistanceCode"></param>
         /// <param name="InternationalCode"></param>
         /// <returns></returns>
-        public static string NormilyzeNumber(string Telephone, string CountryCode, string AreaCode, string LongDistanceCode, string InternationalCode)
+        public static string NormalizeNumber(string Telephone, string CountryCode, string AreaCode, string LongDistanceCode, string InternationalCode)
         {
             // A leading "+" marks an already international number; only the sign is removed.
             if (Telephone.StartsWith("+"))
@@ -24,10 +24,10 @@ namespace QuataRo.Tariscope.WebAdministration.Share
             {
                 // Example: long-distance "0" and international "0" give "00", so "0044123" becomes
                 // "44123".
-                string InternationSufix = LongDistanceCode + InternationalCode;
+                string InternationalPrefix = LongDistanceCode + InternationalCode;
 
-                if (Telephone.StartsWith(InternationSufix))
-                    return Telephone.Substring(InternationSufix.Length);
+                if (Telephone.StartsWith(InternationalPrefix))
+                    return Telephone.Substring(InternationalPrefix.Length);
 
                 // A national long-distance number gets the country code in place of its prefix:
                 // country "1", "0555" becomes "1555".

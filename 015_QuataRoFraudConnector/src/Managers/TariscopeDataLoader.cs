@@ -144,7 +144,7 @@ namespace QuataRo.Fraud.Connector.Managers
                   foreach (var call in calls)
                   {
                         //Fill up source with data
-                        var destination = NumberFunctions.NormilyzeNumber(call.Destination,
+                        var destination = NumberFunctions.NormalizeNumber(call.Destination,
                                                                               call.CountryCode,
                                                                               call.AreaCode,
                                                                               call.LongDistancePrefix,

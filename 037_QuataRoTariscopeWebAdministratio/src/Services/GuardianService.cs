@@ -418,7 +418,7 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Services
                         // The destination is normalised to full form with the call's own country,
                         // area and prefix codes before its identity is derived. This keeps
                         // identities comparable with those built during maintenance.
-                        string FullDestination = NumberFunctions.NormilyzeNumber(call.Destination, call.CountryCode, call.AreaCode, call.LongDistancePrefix, call.InternationalCode);
+                        string FullDestination = NumberFunctions.NormalizeNumber(call.Destination, call.CountryCode, call.AreaCode, call.LongDistancePrefix, call.InternationalCode);
                         int CallIdentity = NumberFunctions.GetIdentity(FullDestination, call.CountryCode, call.AreaCode, Settings.GetAdditionalCodes());
                         var item = data.FirstOrDefault(x => x.DestinationIdentity == CallIdentity);
                         if (item != null)
