@@ -24,7 +24,7 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler
 
             MainUrl = _options["Main"];
             // The NBU exchange-rate address of the currency update jobs comes from the settings.
-            QuataRo.Tariscope.WebAdministrator.Exchange.NBU.NBU_EXCHANGHE_URL = _options["NBU:ExchangeUrl"] ?? QuataRo.Tariscope.WebAdministrator.Exchange.NBU.NBU_EXCHANGHE_URL;
+            QuataRo.Tariscope.WebAdministrator.Exchange.NBU.NBU_EXCHANGE_URL = _options["NBU:ExchangeUrl"] ?? QuataRo.Tariscope.WebAdministrator.Exchange.NBU.NBU_EXCHANGE_URL;
 
             Logger.Configure(TariscopeSettings.Logs.LogPath, TariscopeSettings.Logs.SchedulerLogFile, LogLevels.All);
             Logger.Status(new string('=', 25));

@@ -9,8 +9,8 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange {
     /// </summary>
     public class NBU {
         // Settings: a host may point these at another address (its settings file); the defaults are the published API.
-        public static string NBU_EXCHANGHE_URL { get; set; } = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?json";
-        public static string NBU_EXCHANGHE_BY_DATE_URL { get; set; } = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?date={0}&json";
+        public static string NBU_EXCHANGE_URL { get; set; } = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?json";
+        public static string NBU_EXCHANGE_BY_DATE_URL { get; set; } = "https://bank.gov.ua/NBUStatService/v1/statdirectory/exchange?date={0}&json";
         private readonly string MainCurrency;
         private readonly int MainCurrencyCode;
         public string Message { get; set; }
@@ -29,7 +29,7 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange {
         public bool Load() {
             try {
                 using (WebClient wc = new WebClient()) {
-                    NBUResponse = JsonConvert.DeserializeObject<Response>(wc.DownloadString(NBU_EXCHANGHE_URL));
+                    NBUResponse = JsonConvert.DeserializeObject<Response>(wc.DownloadString(NBU_EXCHANGE_URL));
                 }
                 // An empty list counts as a failed load, but Message is then left unchanged from
                 // any earlier failure.
@@ -47,7 +47,7 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange {
             try {
                 using (WebClient wc = new WebClient()) {
                     // The date goes in as yyyyMMdd, so 30 June 2020 becomes 20200630.
-                    NBUResponse = JsonConvert.DeserializeObject<Response>(wc.DownloadString(string.Format(NBU_EXCHANGHE_BY_DATE_URL, dt.ToString("yyyyMMdd"))));
+                    NBUResponse = JsonConvert.DeserializeObject<Response>(wc.DownloadString(string.Format(NBU_EXCHANGE_BY_DATE_URL, dt.ToString("yyyyMMdd"))));
                 }
                 return NBUResponse != null && NBUResponse.Count > 0;
 

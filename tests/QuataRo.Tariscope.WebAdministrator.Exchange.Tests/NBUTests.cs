@@ -47,7 +47,7 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange.Tests
         public async Task LoadsTodaysRatesInHryvnia()
         {
             var (url, request) = Serve(RATES);
-            NBU.NBU_EXCHANGHE_URL = url + "exchange?json";
+            NBU.NBU_EXCHANGE_URL = url + "exchange?json";
 
             var nbu = new NBU("UAH", 980);
 
@@ -61,7 +61,7 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange.Tests
         public async Task LoadsRatesOfADateAndConvertsToAnotherBase()
         {
             var (url, request) = Serve(RATES);
-            NBU.NBU_EXCHANGHE_BY_DATE_URL = url + "exchange?date={0}&json";
+            NBU.NBU_EXCHANGE_BY_DATE_URL = url + "exchange?date={0}&json";
 
             var nbu = new NBU("USD", 840);
 
@@ -77,7 +77,7 @@ namespace QuataRo.Tariscope.WebAdministrator.Exchange.Tests
         public void FailedLoadKeepsTheMessage()
         {
             var (url, _) = Serve("not json");
-            NBU.NBU_EXCHANGHE_BY_DATE_URL = url + "exchange?date={0}&json";
+            NBU.NBU_EXCHANGE_BY_DATE_URL = url + "exchange?date={0}&json";
 
             var nbu = new NBU("UAH", 980);
 
