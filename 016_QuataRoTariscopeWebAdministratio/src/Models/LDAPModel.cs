@@ -25,11 +25,11 @@ namespace QuataRo.Tariscope.WebAdministration.LDAP.Models
             profile.Mapping = GetStandardMapping();
         }
 
-        public LDAPModel(string ProfileNAme)
+        public LDAPModel(string ProfileName)
         {
             LoginCredentials = new LDAPLoginCredentialsModel();
-            profile = SyncronizeConfiguration.GetProfile(ProfileNAme);
-            if (ProfileNAme == "")
+            profile = SyncronizeConfiguration.GetProfile(ProfileName);
+            if (ProfileName == "")
             {
                 profile.Mapping = GetStandardMapping();
             } else
