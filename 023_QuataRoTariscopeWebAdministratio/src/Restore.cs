@@ -112,7 +112,7 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Management
 			var logPath = Path.Combine(ForcePath, DatabaseName + "_log.ldf");
 			// With ForcePath set, the data and log files are relocated to ForcePath\name.mdf and
 			// name_log.ldf.
-			var dataReplaceMent = ForcePath.Length > 0 ? "MOVE @dataName TO @dataPath,  MOVE @logName TO @logPath," : "";
+			var dataReplacement = ForcePath.Length > 0 ? "MOVE @dataName TO @dataPath,  MOVE @logName TO @logPath," : "";
 			// Every file but the last is restored WITH NORECOVERY so later differentials can still
 			// be applied; the last brings the database online.
 			var hasNext = CurrentIndex < BackupItems.Count - 1 ? "NORECOVERY," : "";
@@ -127,7 +127,7 @@ namespace QuataRo.Tariscope.WebAdministration.Database.Management
 				cmd.Parameters.AddWithValue("@logPath", logPath);
 			}
 			cmd.CommandText = $"RESTORE DATABASE @dbName FROM DISK = @filepath WITH FILE = {position}, " +
-				$"{dataReplaceMent} {hasNext} STATS = 10";
+				$"{dataReplacement} {hasNext} STATS = 10";
 			cmd.BeginExecuteReader(OnExecuteComplete, this);
 		}
 
