@@ -6,7 +6,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Integration.Managers
 {
     public static class ConnectionManager
     {
-        private const string CONNECTION_STRING_PATTENR = "Server={0};Port={1};Username={2};Password={3};Database={4}";
+        private const string CONNECTION_STRING_PATTERN = "Server={0};Port={1};Username={2};Password={3};Database={4}";
 
         /// <summary>
         /// Returns an already opened connection; the caller owns it and must dispose it.
@@ -16,7 +16,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Integration.Managers
             // The login comes from the credential store, not the settings file, so only host, port
             // and database name are saved to disk.
             var cred = CredentialsManager.GetCredentials();
-            var cs = String.Format(CONNECTION_STRING_PATTENR, settings.Host, settings.Port, cred.UserName, cred.Password, settings.DatabaseName);
+            var cs = String.Format(CONNECTION_STRING_PATTERN, settings.Host, settings.Port, cred.UserName, cred.Password, settings.DatabaseName);
 
             try
             {
@@ -36,7 +36,7 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Integration.Managers
         /// </summary>
         public static bool CheckConnection(string Host, int Port, string UserName, string Password, string DatabaseName)
         {
-            var cs = String.Format(CONNECTION_STRING_PATTENR, Host, Port, UserName, Password, DatabaseName);
+            var cs = String.Format(CONNECTION_STRING_PATTERN, Host, Port, UserName, Password, DatabaseName);
             try
             {
                 var cn = new NpgsqlConnection(cs);
