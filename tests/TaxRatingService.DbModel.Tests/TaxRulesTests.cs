@@ -18,7 +18,7 @@ public class TaxRulesTests
         try { service.GetChargedServices(false, new System.DateTime(2024, 2, 1), "BU1", "C7", "KEY"); } catch { }
         var first = new SureTaxItem { Revenue = 10.5, TransTypeCode = "010101" };
         RateService.SetZipCode(first, "12345-6789");
-        first.SetIvoiceAndCustomerNumber("42");
+        first.SetInvoiceAndCustomerNumber("42");
         var second = new SureTaxItem { Revenue = 4.5 };
         RateService.SetZipCode(second, " 54321 ");
         service.AddItem(first, 1);

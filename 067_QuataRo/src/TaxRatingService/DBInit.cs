@@ -70,7 +70,7 @@ namespace TaxRatingService
         /// <summary>
         /// The table gets its one row (ID 1) at creation, because SetCredentials only updates it.
         /// </summary>
-        public void InitializeSureTaxCreadentialsTableIfNeeded()
+        public void InitializeSureTaxCredentialsTableIfNeeded()
         {
             CreateTableIfNeeded("SureTaxCredentials",
                 "CREATE TABLE SureTaxCredentials(ID int PRIMARY KEY, BUnit nvarchar(100) NULL, Client nvarchar(100) NULL, Validation nvarchar(100) NULL, Hlink nvarchar(500) NULL); " +

@@ -26,7 +26,7 @@ namespace TaxRatingService
                     db.AddSTService(key, sheet.Cells[row, 2].Text.Trim());
                 }
             }
-            db.DeleteDuplicatesFormServices();
+            db.DeleteDuplicatesFromServices();
         }
     }
 }

@@ -181,7 +181,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Integrations
                     // the IDs of their history rows so that WriteTaxes can treat them separately.
                     var tempAb = nonP.FirstOrDefault(x => x.ID == int.Parse(historyRow[i].AbonentID));
                     if (tempAb != null) tempAb.AHIDs.Add(int.Parse(historyRow[i].ID));
-                    rq.SetIvoiceAndCustomerNumber(historyRow[i].AbonentID);
+                    rq.SetInvoiceAndCustomerNumber(historyRow[i].AbonentID);
                     rService.AddItem(rq, i + 1);
                 }
                 string request = rService.GetRequest;
@@ -254,7 +254,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.Integrations
             dbInit.InitializeSureTaxServicesTableIfNeeded();
             dbInit.InitializeSureTaxLinkTableIfNeeded();
             dbInit.InitializeSureTaxLinkViewTableIfNeeded();
-            dbInit.InitializeSureTaxCreadentialsTableIfNeeded();
+            dbInit.InitializeSureTaxCredentialsTableIfNeeded();
             db.GetCredentials(out credentials);
             
         }

@@ -184,7 +184,7 @@ namespace TaxRatingService.DbModel
             ExecuteSqlCommand(strget, Param("@stid", stid), Param("@tsid", tsid));
 
         }
-        public void DeleteDuplicatesFormServices()
+        public void DeleteDuplicatesFromServices()
         {
             // Keeps one row for each TaxKey and deletes the rest. ORDER BY (SELECT 0) gives no
             // defined order, so which of the duplicates survives is arbitrary.
@@ -269,7 +269,7 @@ namespace TaxRatingService.DbModel
         /// at 00:00:00 to the last day at 23:59:59, e.g. for February 2024 that is 20240201
         /// 00:00:00 to 20240229 23:59:59.
         /// </summary>
-        public List<AccHistoryModel> GetChargedServices(bool rechrge, DateTime month)
+        public List<AccHistoryModel> GetChargedServices(bool recharge, DateTime month)
         {
             DateTime monthBegin = new DateTime(month.Year, month.Month, 1, 0, 0, 0);
             DateTime monthEnd = new DateTime(month.Year, month.Month, DateTime.DaysInMonth(month.Year, month.Month), 23, 59, 59);
@@ -282,7 +282,7 @@ namespace TaxRatingService.DbModel
 
             // Without recharge, only rows not yet taxed (Tax = 0) are returned, so rows already
             // rated are not rated twice.
-            if (!rechrge)
+            if (!recharge)
             {
                 strget = strget + "AND Tax = 0";
             }
@@ -508,18 +508,18 @@ namespace TaxRatingService.DbModel
         /// existence check uses the same normalised text, so comma and dot forms of one rate count
         /// as a duplicate.
         /// </summary>
-        public void AddTax(string name, string code, string precentage)
+        public void AddTax(string name, string code, string percentage)
         {
-            precentage = precentage.Replace(",", ".");
-            if (IsTaxExist(code, precentage) == "true")
+            percentage = percentage.Replace(",", ".");
+            if (IsTaxExist(code, percentage) == "true")
                 return;
 
             string strget = "INSERT INTO Taxes(ShortName,FullName,Code,Percentage) values (@name,@name,@code,@percentage )";
-            ExecuteSqlCommand(strget, Param("@name", name), Param("@code", code), Param("@percentage", precentage));
+            ExecuteSqlCommand(strget, Param("@name", name), Param("@code", code), Param("@percentage", percentage));
 
         }
 
-        public string IsTaxExist(string code, string precentage)
+        public string IsTaxExist(string code, string percentage)
         {
             string strValue = "";
             string strget = "IF EXISTS(select * FROM Taxes where Code= @code AND Percentage= @percentage ) SELECT 'true'";
@@ -527,7 +527,7 @@ namespace TaxRatingService.DbModel
             using (SqlConnection conn = new SqlConnection(ConnectionString))
             {
                 conn.Open();
-                SqlDataReader reader = CreateCommand(strget, conn, Param("@code", code), Param("@percentage", precentage)).ExecuteReader();
+                SqlDataReader reader = CreateCommand(strget, conn, Param("@code", code), Param("@percentage", percentage)).ExecuteReader();
                 if (reader.HasRows)
                 {
                     while (reader.Read())
@@ -586,12 +586,12 @@ namespace TaxRatingService.DbModel
         /// Adds one tax line to a charge. Calling this again for the same AHID adds another row, so
         /// RewriteAHT must be run first when recharging.
         /// </summary>
-        public void AddToTaxHistory(string AHID, string descript, string precentage, string amount)
+        public void AddToTaxHistory(string AHID, string descript, string percentage, string amount)
         {
-            precentage = precentage.Replace(",", ".");
+            percentage = percentage.Replace(",", ".");
             amount = amount.Replace(",", ".");
             string strget = "INSERT INTO AccountHistoryTaxes(AHID,Description,Percentage,Amount) values (@ahid,@descript,@percentage,@amount )";
-            ExecuteSqlCommand(strget, Param("@ahid", AHID), Param("@descript", descript), Param("@percentage", precentage), Param("@amount", amount));
+            ExecuteSqlCommand(strget, Param("@ahid", AHID), Param("@descript", descript), Param("@percentage", percentage), Param("@amount", amount));
 
         }
         /// <summary>

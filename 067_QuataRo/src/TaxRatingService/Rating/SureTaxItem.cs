@@ -30,7 +30,7 @@ namespace TaxRatingService.Rating
         /// <summary>
         /// Each subscriber is billed on its own invoice, so both numbers are the subscriber ID.
         /// </summary>
-        public void SetIvoiceAndCustomerNumber(string AbonentID)
+        public void SetInvoiceAndCustomerNumber(string AbonentID)
         {
             InvoiceNumber = AbonentID;
             CustomerNumber = AbonentID;
