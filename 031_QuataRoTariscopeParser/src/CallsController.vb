@@ -13,8 +13,8 @@ Public Class CallsController
     Private ReadOnly _parser As ParserBase
     Private Property ExtendedFieldNames As String
 
-    Public Sub New(сonnectionString As String, parser As ParserBase)
-        Me._connectionString = сonnectionString
+    Public Sub New(connectionString As String, parser As ParserBase)
+        Me._connectionString = connectionString
         Me._parser = parser
     End Sub
 
