@@ -109,8 +109,9 @@ namespace QuataRo.Tariscope.WebAdministration.Dashboard.Managers
             {
                 return null;
             }
-            // This sets Configuration on the shared cached instance, so the value stays visible to
-            // later callers that get the same widget.
+            // A separate instance of the widget type gets the Configuration, so the shared cached
+            // instance keeps its default and is not seen by later callers.
+            wdjet = (WidgetBase)Activator.CreateInstance(wdjet.GetType());
             if (wdjet.HasConfiguration)
             {
                 wdjet.Configuration = GetConfigurationInvoke(ID, UID) as IConfiguration;
