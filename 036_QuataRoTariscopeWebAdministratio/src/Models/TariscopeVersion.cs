@@ -40,7 +40,7 @@ namespace QuataRo.Tariscope.WebAdministration.License.Models
 			}
 			return false;
 		}
-		public static bool operator <(TariscopeVersion obj1, TariscopeVersion obj2) => !(obj1 > obj2);
+		public static bool operator <(TariscopeVersion obj1, TariscopeVersion obj2) => obj2 > obj1;
 
 		public override bool Equals(object obj)
 		{
