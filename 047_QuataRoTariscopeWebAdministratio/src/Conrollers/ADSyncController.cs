@@ -25,15 +25,21 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly Managers.ADHelpManager adHelpManager;
 
         /// <summary>
-        /// Static, so this model is shared by every request and every admin session; Edit sets it
-        /// and GetChildren and GetDepartment read it.
+        /// Static, so this model is shared by every request and every admin session; Edit sets it.
+        /// GetChildren and GetDepartment read the copy kept per user in editModels.
         /// </summary>
         public static LDAPModel p_model;
         /// <summary>
-        /// Static and shared across all users: Add and AddAndImport clear it, Edit sets it, and
-        /// GetChildren and GetDepartment decide their view state from it.
+        /// Static and shared across all users: Add and AddAndImport clear it and Edit sets it;
+        /// GetChildren and GetDepartment decide their view state from editModels.
         /// </summary>
         public static bool profileEditing;
+        /// <summary>
+        /// The profile being edited, kept per user; a user with no entry is creating a profile.
+        /// </summary>
+        private static readonly ConcurrentDictionary<string, LDAPModel> editModels = new ConcurrentDictionary<string, LDAPModel>(StringComparer.Ordinal);
+
+        private string EditKey => User?.Identity?.Name ?? String.Empty;
         private bool ExportSuccess;
         /// <summary>
         /// Shared across controller instances because a new controller is created for each request,
@@ -131,6 +137,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult Add()
         {
             profileEditing = false;
+            editModels.TryRemove(EditKey, out _);
             // Reset clears state left from an earlier browse, edit or import before a new profile
             // form is shown.
             adManager.Reset();
@@ -172,6 +179,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             ViewBag.RPs = adManager.GetRatePlanes();
 
             p_model = new LDAPModel(profileName);
+            editModels[EditKey] = p_model;
             ViewBag.model = p_model;
 
             ViewBag.Editing = profileEditing; // редактирование, НЕ создание
@@ -203,6 +211,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult AddAndImport()
         {
             profileEditing = false;
+            editModels.TryRemove(EditKey, out _);
             adManager.Reset();
             ViewBag.RPs = adManager.GetRatePlanes();
 
@@ -277,20 +286,21 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public IActionResult GetChildren(string GUID, string Editing)
         {
-            if (profileEditing)
+            editModels.TryGetValue(EditKey, out LDAPModel model);
+            if (model != null)
             {
                 // These values are set only while a profile is being edited, so the children view
                 // can mark elements already chosen in that profile.
                 ViewBag.Editing = true; // редактирование, НЕ создание
-                ViewBag.p_model = p_model;
+                ViewBag.p_model = model;
             }
 
             // An empty GUID means the tree is being opened from the top, so the directory root is
             // listed.
             if (String.IsNullOrWhiteSpace(GUID))
-                return PartialView("ElementsTable", adManager.GetChildren(adManager.GetRoot(), p_model));
+                return PartialView("ElementsTable", adManager.GetChildren(adManager.GetRoot(), model));
             else
-                return PartialView("ElementsTable", adManager.GetChildren(GUID, p_model));
+                return PartialView("ElementsTable", adManager.GetChildren(GUID, model));
         }
 
         #endregion
@@ -346,11 +356,12 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public IActionResult GetDepartment()
         {
-            ViewBag.Editing = profileEditing;
+            editModels.TryGetValue(EditKey, out LDAPModel model);
+            ViewBag.Editing = model != null;
             // When editing, the profile's saved root department is preselected; -1 means no
             // department is preselected for a new profile.
-            if (profileEditing)
-                ViewBag.DepartmentID = p_model.profile.SQLRootDepartment;
+            if (model != null)
+                ViewBag.DepartmentID = model.profile.SQLRootDepartment;
             else
                 ViewBag.DepartmentID = -1;
 
