@@ -17,6 +17,7 @@ namespace NFCollector.NFClasses
     public class NFStatistic
     {
         private DataTable FlowsStats;
+        private readonly object FlowsStatsLock = new object();
         private String SqlConnectionString;
 
         /// <summary>
@@ -152,10 +153,10 @@ namespace NFCollector.NFClasses
             {
                 try
                 {
-                    // Locks the table object itself; StartNewBulkCopyThread swaps FlowsStats under
+                    // Locks a dedicated object; StartNewBulkCopyThread swaps FlowsStats under
                     // the same lock, so a row never lands in a table that is already being
                     // written.
-                    lock (FlowsStats)
+                    lock (FlowsStatsLock)
                     {
                         DataRow row = FlowsStats.NewRow();
                         UInt32 EquipmentIp = AddressHelpers.AddressToUInt(record.FlowExporter.Address);
@@ -217,9 +218,8 @@ namespace NFCollector.NFClasses
                 }
                 catch (Exception e)
                 {
-                    // Any failure discards every buffered row not yet flushed, not only the
-                    // current record.
-                    InitTable();
+                    // Any failure drops only the current record; the row is added last, so
+                    // buffered rows stay intact.
                     Logger.Exception(e);
                     return;
                 }
@@ -348,7 +348,7 @@ namespace NFCollector.NFClasses
             try
             {
                 DataTable Stored;
-                lock (FlowsStats)
+                lock (FlowsStatsLock)
                 {
                     // Stored keeps the reference to the old table while InitTable assigns a new
                     // one to FlowsStats.
