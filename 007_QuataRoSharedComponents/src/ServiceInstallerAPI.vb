@@ -101,8 +101,9 @@ Public Class ServiceInstallerAPI
                         ' registry key, which exists only once creation has succeeded. If the key
                         ' cannot be opened, the exception reaches the caller even though the
                         ' service is already registered.
-                        Dim srvKey As RegistryKey = Registry.LocalMachine.OpenSubKey(String.Format("System\CurrentControlSet\Services\{0}", svcName), True)
-                        srvKey.SetValue("Description", svcDescription)
+                        Using srvKey As RegistryKey = Registry.LocalMachine.OpenSubKey(String.Format("System\CurrentControlSet\Services\{0}", svcName), True)
+                            srvKey.SetValue("Description", svcDescription)
+                        End Using
                     End If
 
                     Return True
@@ -213,9 +214,10 @@ Public Class ServiceInstallerAPI
         Try
             ' If the key is missing, srvKey is Nothing and the resulting exception returns an
             ' empty string, like any other failure.
-            Dim srvKey As RegistryKey = Registry.LocalMachine.OpenSubKey(String.Format("System\CurrentControlSet\Services\{0}", svcName), True)
-            Dim val = srvKey.GetValue("ObjectName")
-            Return CStr(val)
+            Using srvKey As RegistryKey = Registry.LocalMachine.OpenSubKey(String.Format("System\CurrentControlSet\Services\{0}", svcName))
+                Dim val = srvKey.GetValue("ObjectName")
+                Return CStr(val)
+            End Using
         Catch
             Return String.Empty
         End Try
@@ -227,9 +229,10 @@ Public Class ServiceInstallerAPI
         Try
             ' The value is returned exactly as stored, with no unquoting or splitting of
             ' arguments.
-            Dim srvKey As RegistryKey = Registry.LocalMachine.OpenSubKey(String.Format("System\CurrentControlSet\Services\{0}", svcName), True)
-            Dim val = srvKey.GetValue("ImagePath")
-            Return CStr(val)
+            Using srvKey As RegistryKey = Registry.LocalMachine.OpenSubKey(String.Format("System\CurrentControlSet\Services\{0}", svcName))
+                Dim val = srvKey.GetValue("ImagePath")
+                Return CStr(val)
+            End Using
         Catch
             Return String.Empty
         End Try
@@ -261,6 +264,8 @@ Public Class ServiceInstallerAPI
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            scServiceController.Dispose()
         End Try
 
     End Function
@@ -274,6 +279,8 @@ Public Class ServiceInstallerAPI
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            scServiceController.Dispose()
         End Try
 
     End Function
@@ -288,6 +295,8 @@ Public Class ServiceInstallerAPI
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            scServiceController.Dispose()
         End Try
 
     End Function
