@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Text.RegularExpressions
 Imports Microsoft.Data.SqlClient
 Imports QuataRo.Shared.Extensions
 
@@ -35,7 +36,7 @@ Friend Class MigrateToUnicode
                         ' Lengths above 4000 are capped at 4000, the largest fixed nvarchar
                         ' length. For example, varchar(8000) becomes nvarchar(4000). Nullability
                         ' is restated so the alter keeps it.
-                        cmd.CommandText = $"ALTER TABLE {rw("table_schema")}.{rw("table_name")} ALTER COLUMN [{rw("column_name")}] nvarchar ({If(CInt(rw("character_maximum_length")) > 4000, 4000, rw("character_maximum_length"))}) {If(rw("is_Nullable").ToString = "YES", " NULL", " NOT NULL")}"
+                        cmd.CommandText = $"ALTER TABLE {rw("table_schema")}.{rw("table_name")} ALTER COLUMN [{rw("column_name")}] nvarchar ({If(CInt(rw("character_maximum_length")) = -1, "max", If(CInt(rw("character_maximum_length")) > 4000, 4000, rw("character_maximum_length")))}) {If(rw("is_Nullable").ToString = "YES", " NULL", " NOT NULL")}"
                         Try
                             cmd.ExecuteNonQuery()
                         Catch sqlEx As SqlException
@@ -99,7 +100,7 @@ Friend Class MigrateToUnicode
                         Try
                             If StripSpaces(strLine.Trim()).ToUpper().IsLike("CREATE PROC*") Then
                                 ' Every "CREATE " on this line is replaced, not only the first.
-                                strLine = strLine.Replace("CREATE ", "ALTER ")
+                                strLine = Regex.Replace(strLine, "CREATE ", "ALTER ", RegexOptions.IgnoreCase)
                             ElseIf String.IsNullOrEmpty(AlterText) Then
                                 Continue For
                             End If
@@ -113,7 +114,7 @@ Friend Class MigrateToUnicode
 
                 ' The second Replace undoes the doubling of names that were already nvarchar:
                 ' "nvarchar" becomes "nnvarchar", then "nvarchar" again.
-                AlterText = AlterText.Replace("varchar", "nvarchar").Replace("nnvarchar", "nvarchar")
+                AlterText = Regex.Replace(Regex.Replace(AlterText, "varchar", "nvarchar", RegexOptions.IgnoreCase), "nnvarchar", "nvarchar", RegexOptions.IgnoreCase)
                 cmd.CommandText = AlterText
                 ' A failed ALTER leaves the object with its old definition.
                 Try
