@@ -59,9 +59,10 @@ Public Class TariscopeDbUpdate
                     Try
                         cmd.ExecuteNonQuery()
                     Catch ex As Exception
-                        ' A failed batch is logged and the script goes on. The version is still
+                        ' A failed batch is logged and the upgrade stops. The version is not
                         ' advanced.
                         System.IO.File.AppendAllText(LogPath, $"Error upgrading to {vTo} at statement:{vbCrLf}{strPiece}{vbCrLf}{vbCrLf}{DateTime.Now} ----ERROR TEXT:{ex.Message}{vbCrLf}")
+                        Throw
                     End Try
 
                     strPiece = String.Empty
@@ -105,8 +106,9 @@ Public Class TariscopeDbUpdate
 
             RaiseEvent UpgradeComplete(False)
         Catch ex As Exception
-            ' UpgradeComplete is not raised on this path.
+            ' UpgradeComplete is raised with a failure flag on this path.
             System.IO.File.AppendAllText(LogPath, $"---Upgrade error {ex.Message}{vbCrLf}")
+            RaiseEvent UpgradeComplete(True)
         End Try
     End Sub
 
@@ -172,14 +174,15 @@ Public Class TariscopeDbUpdate
 
         For Each resource As String In resources
             Try
-                Dim r As ResourceReader = New ResourceReader(a.GetManifestResourceStream(resource))
-                Dim dicEnumerator = r.GetEnumerator
+                Using r As ResourceReader = New ResourceReader(a.GetManifestResourceStream(resource))
+                    Dim dicEnumerator = r.GetEnumerator
 
-                While dicEnumerator.MoveNext
-                    ' Key and value are the same name. A duplicate key throws, which skips the
-                    ' rest of that resource file.
-                    If dicEnumerator.Key.ToString.StartsWith("custom_") Then lstResources.Add(dicEnumerator.Key, dicEnumerator.Key)
-                End While
+                    While dicEnumerator.MoveNext
+                        ' Key and value are the same name. A duplicate key throws, which skips the
+                        ' rest of that resource file.
+                        If dicEnumerator.Key.ToString.StartsWith("custom_") Then lstResources.Add(dicEnumerator.Key, dicEnumerator.Key)
+                    End While
+                End Using
             Catch
 
             End Try
