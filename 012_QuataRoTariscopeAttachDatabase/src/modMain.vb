@@ -62,6 +62,7 @@ Module modMain
                                 result = pg.StartProcess()
                             End Using
                         Catch ex As Exception
+                            MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
                         Finally
                             cn.Close()
@@ -78,7 +79,7 @@ Module modMain
 
         End Using
 
-        Environment.Exit(1)
+        Environment.Exit(Environment.ExitCode)
     End Sub
 
 
