@@ -79,15 +79,17 @@ Public Class frmChooseBackupFiles
                                  ' 3101 is the server error for a restore that could not get
                                  ' exclusive access. CurrentIndex is unchanged, so accepting the
                                  ' prompt retries the same file with KillConnections on.
-                                 If DirectCast(ex, SqlException).Number = 3101 Then
+                                 If TypeOf ex Is SqlException AndAlso DirectCast(ex, SqlException).Number = 3101 Then
                                      If MessageBox.Show(My.Resources.SQLRestore.CannotLockDatabase, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = DialogResult.OK Then
                                          KillConnections = True
                                          DoRestore()
                                      Else
+                                         CloseConnection()
                                          frmUI.SetProcessingMode(False)
                                      End If
                                  Else
                                      MsgBox(String.Format(My.Resources.SQLRestore.RestoreDatabaseFailedOnFile, BackupItems(CurrentIndex), vbNewLine, ex.Message), MsgBoxStyle.Exclamation)
+                                     CloseConnection()
                                      frmUI.SetProcessingMode(False)
                                  End If
                              End Sub)
@@ -116,6 +118,7 @@ Public Class frmChooseBackupFiles
                                  addRecord.Parameters("@filename").Value = BackupItems(0)
                                  addRecord.Parameters("@result").Value = 0
                                  addRecord.ExecuteScalar()
+                                 CloseConnection()
                                  MsgBox(My.Resources.SQLRestore.DatabaseRestoreCompletedSuccessfully, MsgBoxStyle.Information)
                                  frmUI.DialogResult = DialogResult.OK
                                  frmUI.Close()
@@ -124,6 +127,12 @@ Public Class frmChooseBackupFiles
                 DoRestore()
             End If
 
+        End Sub
+
+        Private Sub CloseConnection()
+            Dim cn As SqlConnection = cmd.Connection
+            cmd.Dispose()
+            If cn IsNot Nothing Then cn.Dispose()
         End Sub
     End Class
 
@@ -155,7 +164,7 @@ Public Class frmChooseBackupFiles
         cmdOK.Enabled = lstBackupFiles.Items.Count > 0
         ' Refreshes txtDbLocation, so the "backup folder" choice follows the current first list
         ' item.
-        cmbDatabaseLocation_SelectedIndexChanged(cmbDatabaseLocation, New System.EventArgs)
+        If cmbDatabaseLocation.SelectedIndex <> 2 Then cmbDatabaseLocation_SelectedIndexChanged(cmbDatabaseLocation, New System.EventArgs)
     End Sub
 
     Public Sub SetProcessingMode(IsProcessing As Boolean)
@@ -286,12 +295,16 @@ Public Class frmChooseBackupFiles
 
     Private Sub lstBackupFiles_DragDrop(sender As Object, e As DragEventArgs) Handles lstBackupFiles.DragDrop
         Dim files As String() = CType(e.Data.GetData(DataFormats.FileDrop), String())
-        Using cn As New SqlConnection(ConnectionSettings.ConnectionString)
-            cn.Open()
-            For Each FileName In files
-                AddBackupItem(cn, FileName)
-            Next
-        End Using
+        Try
+            Using cn As New SqlConnection(ConnectionSettings.ConnectionString)
+                cn.Open()
+                For Each FileName In files
+                    AddBackupItem(cn, FileName)
+                Next
+            End Using
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
         UpdateButtonsState()
     End Sub
 
@@ -314,10 +327,11 @@ Public Class frmChooseBackupFiles
             ' Index 2 asks for a folder, index 1 uses the folder of the first backup file, and
             ' index 0 leaves the path empty.
             If cmbDatabaseLocation.SelectedIndex = 2 Then
-                Dim txtFolder As New FolderBrowserDialog With {.SelectedPath = txtDbLocation.Text, .RootFolder = Environment.SpecialFolder.MyComputer, .ShowNewFolderButton = True}
-                If txtFolder.ShowDialog = DialogResult.OK Then
-                    txtDbLocation.Text = txtFolder.SelectedPath
-                End If
+                Using txtFolder As New FolderBrowserDialog With {.SelectedPath = txtDbLocation.Text, .RootFolder = Environment.SpecialFolder.MyComputer, .ShowNewFolderButton = True}
+                    If txtFolder.ShowDialog = DialogResult.OK Then
+                        txtDbLocation.Text = txtFolder.SelectedPath
+                    End If
+                End Using
             ElseIf cmbDatabaseLocation.SelectedIndex = 1 Then
                 If lstBackupFiles.Items.Count > 0 Then
                     txtDbLocation.Text = System.IO.Path.GetDirectoryName(lstBackupFiles.Items(0).ToString)
