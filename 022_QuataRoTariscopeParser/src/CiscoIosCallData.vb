@@ -285,6 +285,7 @@ Friend Class CiscoIosCallData
                     If ThisCall IsNot Nothing Then
                         If ParentCallID > 0 Then ThisCall.CallItem.ParentCallID = ParentCallID
                         ThisCall.WriteToDatabase(DatabaseWriter, cmdSaveExtended)
+                        ThisCall = Nothing
                     End If
                 Else
                     Dim ThisPhoneCall As New CiscoIosRecord(_cdrFormat, _pbxId)
