@@ -48,7 +48,7 @@ Class CiscoIosCallLeg
         LegType = pGetType()
         LegProtocolType = pGetLegProtocolType()
         LegDirection = pGetDirection()
-        LegFeatureID = pGetFeatureID()
+        LegFeatureID = Val(pGetFeatureID())
         LegSessionDuration = GetW(CallLegField.Override_session_time)
         CLID = GetW(CallLegField.Clid)
         DNIS = GetW(CallLegField.Dnis)
