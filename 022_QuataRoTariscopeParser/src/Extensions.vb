@@ -12,10 +12,10 @@ Public Module Extensions
             If Char.IsNumber(character) OrElse (character.Equals("."c) AndAlso result.Count(Function(x) x.Equals("."c)) = 0) Then
                 result &= CStr(character)
             ElseIf Not character.Equals(" "c) Then
-                Return If(String.IsNullOrEmpty(result), 0, Convert.ToDouble(result))
+                Return If(String.IsNullOrEmpty(result) OrElse result = ".", 0, Convert.ToDouble(result, CultureInfo.InvariantCulture))
             End If
         Next
-        Return If(String.IsNullOrEmpty(result), 0, Convert.ToDouble(result))
+        Return If(String.IsNullOrEmpty(result) OrElse result = ".", 0, Convert.ToDouble(result, CultureInfo.InvariantCulture))
     End Function
 
     ''' <summary>
@@ -28,7 +28,7 @@ Public Module Extensions
         End If
 
         Dim number As Double
-        If Double.TryParse(expression.ToString(), number) Then
+        If Double.TryParse(expression.ToString(), NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture, number) Then
             Return number
         End If
 
