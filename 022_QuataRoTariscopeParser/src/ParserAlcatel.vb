@@ -72,7 +72,7 @@ Public Class ParserAlcatel : Inherits ParserTextStream
         ' AndAlso binds tighter than OrElse, so a row whose columns 1-8 trimmed match FS* is taken
         ' as a first row even when none of the pipe and numeric checks hold.
         If row.StartsWith("|") AndAlso row.Length > 35 AndAlso row.Substring(9, 1) = "|" _
-            AndAlso row.Substring(30, 1) <> "|" AndAlso IsNumeric(row.Substring(2, 7).Trim) OrElse StringExtension.IsLike(row.Substring(1, 8).Trim, "FS*") Then
+            AndAlso row.Substring(30, 1) <> "|" AndAlso IsNumeric(row.Substring(2, 7).Trim) OrElse row.Length >= 9 AndAlso StringExtension.IsLike(row.Substring(1, 8).Trim, "FS*") Then
 
             ParseFirstRowEnterprise(row)              'ENTERPRISE
 
@@ -131,10 +131,10 @@ Public Class ParserAlcatel : Inherits ParserTextStream
             Dim callDateTime = New DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day) + TimeSpan.Parse(row.Substring(45, 5) + ":00")
             _callItem.Originator = row.Substring(1, 8).Trim()
             _callItem.CallDurationSeconds = CInt(TimeSpan.Parse(row.Substring(51, 8).Trim()).TotalSeconds)
-            _callItem.CallDateTime = callDateTime.AddSeconds(_callItem.CallDurationSeconds)
+            _callItem.CallDateTime = callDateTime.AddSeconds(-_callItem.CallDurationSeconds)
             _callItem.Terminator = "0"
             _callItem.Dialnumber = row.Substring(24, 20).Trim()
-
+            DatabaseWriter.Save(_callItem)
 
         End If
 
