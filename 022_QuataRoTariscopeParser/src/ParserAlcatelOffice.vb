@@ -280,6 +280,8 @@ Public Class ParserAlcatelOffice
             DatabaseWriter.SaveAsync(item)
 
         Catch ex As Exception
+            Logger.Exception(ex)
+            OnParseError(Me, New ParserErrorEventArgs(ex.ToString, XmlCallContent.ToString))
         Finally
             ' Runs on every exit, including duplicates, unknown types and parse errors, so the
             ' next block always starts from an empty buffer.
