@@ -208,8 +208,8 @@ Public Class ParserHipath4000
         End Select
         If NewCall.CallDirection = CallDirection.Incoming Then
             NewCall.Originator = ParserCommon.FormatTrunkLeg(RouteNumber, TrunkNumber)
-            NewCall.Terminator = CallingParty
-            NewCall.CLID = CalledParty
+            NewCall.Terminator = CalledParty
+            NewCall.CLID = CallingParty
         ElseIf NewCall.CallDirection = CallDirection.Internal Then
             NewCall.Originator = CallingParty
             NewCall.Terminator = CalledParty
