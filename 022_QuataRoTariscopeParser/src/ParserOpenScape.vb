@@ -25,8 +25,7 @@ Public Class ParserOpenScape
     Public _cdrFormat As OpenScapeConfiguration
 
     ''' <summary>
-    ''' Only the parameterless constructor sets this. The other constructors leave it at zero, so
-    ''' RespectTimeZone then adds nothing. It is read once, so a later change in the local UTC
+    ''' Every constructor sets this. It is read once, so a later change in the local UTC
     ''' offset is not picked up.
     ''' </summary>
     Dim Offset As TimeSpan
@@ -36,10 +35,12 @@ Public Class ParserOpenScape
     End Sub
     Public Sub New(ConnectionString As String)
         MyBase.New(ConnectionString)
+        Offset = TimeZoneInfo.Local.GetUtcOffset(DateTime.UtcNow)
     End Sub
 
     Public Sub New(ConnectionString As String, DatabaseWriter As CallsController)
         MyBase.New(ConnectionString, DatabaseWriter)
+        Offset = TimeZoneInfo.Local.GetUtcOffset(DateTime.UtcNow)
     End Sub
 
     Public Overrides ReadOnly Property PBXName As String
