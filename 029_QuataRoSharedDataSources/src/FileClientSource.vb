@@ -10,6 +10,7 @@ Public Class FileClientSource
 
     Private _configuration As FileClientSourceSettings = Nothing
     Private tmrScanner As Timer
+    Private ReadOnly scanLock As New Object()
 
     Public Sub New()
         _configuration = New FileClientSourceSettings()
@@ -94,7 +95,14 @@ Public Class FileClientSource
     Private Sub Timer_Elapsed(state As Object)
         ' Disarm the timer first so a slow scan never overlaps the next one; the Finally block
         ' below re-arms it once, after the whole pass.
-        tmrScanner.Change(Timeout.Infinite, Timeout.Infinite)
+        Dim tmr As Timer = tmrScanner
+        If (tmr Is Nothing) Then Return
+        Try
+            tmr.Change(Timeout.Infinite, Timeout.Infinite)
+        Catch ex As ObjectDisposedException
+            Return
+        End Try
+        SyncLock scanLock
         Dim currentLastDate As Date = _configuration.LastDate
         Dim newLastDate As Date
 
@@ -105,8 +113,8 @@ Public Class FileClientSource
             ' Files go oldest-write-first, so newLastDate grows in processing order.
             Dim lstFiles = Directory.GetFiles(_configuration.FolderName, _configuration.FileMask, If(_configuration.ScanSubfolders, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)).OrderBy(Function(x) New FileInfo(x).LastWriteTime)
             For Each sFilename In lstFiles
-                ' Close sets tmrScanner to Nothing, which stops the scan between files.
-                If (tmrScanner Is Nothing) Then
+                ' Close or a reopen replaces tmrScanner, which stops the scan between files.
+                If (tmrScanner IsNot tmr) Then
                     Exit For
                 End If
                 If (_configuration.CarriageOn) Then
@@ -199,7 +207,7 @@ Public Class FileClientSource
                         Dim nData(nLen - 1) As Byte
                         Array.Copy(parsedData, i, nData, 0, nLen)
                         MyBase.OnReceiveData(Me, New DataSourceReceiveEventArgs(nData))
-                        If (tmrScanner Is Nothing) Then Exit For
+                        If (tmrScanner IsNot tmr) Then Exit For
                     Next
 
                     ' newLastDate starts at Date.MinValue, so the first processed file always sets
@@ -224,12 +232,13 @@ Public Class FileClientSource
             Try
                 ' Interval in milliseconds, for example 5 minutes gives 300000. It must fit in
                 ' Int32.
-                tmrScanner.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), Timeout.Infinite)
+                If (tmr Is tmrScanner) Then tmr.Change(CInt(_configuration.RefreshInterval.TotalMilliseconds), Timeout.Infinite)
             Catch ex As Exception
                 MyBase.OnError(Me, New DataSourceMessageEventArgs($"{ex.Message}"))
             End Try
 
         End Try
+        End SyncLock
     End Sub
 
 
