@@ -31,12 +31,24 @@ Public Class FileClientSourceSettings
     ''' untouched. The setter rebuilds the catalog keyed by Filename and throws on duplicate file
     ''' names or a null list.
     ''' </summary>
-    <XmlElement("FilesInfo")> Public Property FilesInfoList As List(Of ParserFileInfo)
+    <XmlIgnore> Public Property FilesInfoList As List(Of ParserFileInfo)
         Get
             Return FilesInfoCatalog.Select(Function(x) x.Value).ToList
         End Get
         Set(value As List(Of ParserFileInfo))
             FilesInfoCatalog = value.ToDictionary(Function(x) x.Filename, Function(x) x)
+        End Set
+    End Property
+    ''' <summary>
+    ''' Array form of FilesInfoList stored in XML under the element name FilesInfo, so that
+    ''' the read items are passed to the setter and rebuild the catalog.
+    ''' </summary>
+    <XmlElement("FilesInfo")> Public Property FilesInfoArray As ParserFileInfo()
+        Get
+            Return Me.FilesInfoList.ToArray
+        End Get
+        Set(value As ParserFileInfo())
+            Me.FilesInfoList = If(value, New ParserFileInfo() {}).ToList
         End Set
     End Property
     Public Property StreamFileInfo As Boolean
