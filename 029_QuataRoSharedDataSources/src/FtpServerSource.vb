@@ -70,8 +70,8 @@ Public Class FtpServerSource
             Return _config.ToString
         End Get
         Set(value As String)
-            ' Parsing and restarting failures are both swallowed; if parsing fails the previous
-            ' settings stay in place.
+            ' Parsing and restarting failures are both passed on to the caller; if parsing fails
+            ' the previous settings stay in place.
             Try
                 '
                 ' deserialize configuration settings
@@ -82,6 +82,7 @@ Public Class FtpServerSource
                 '
                 ApplyConfiguration()
             Catch
+                Throw
             End Try
         End Set
     End Property
@@ -298,11 +299,11 @@ Public Class FtpServerSource
 
     Private Sub Ftp_Rnto(sender As Object, e As FTP_e_Rnto)
         Logger.Debug("Move file {0} to {1}", e.SourcePath, e.TargetPath)
+        Dim session As FTP_Session = CType(sender, FTP_Session)
         Try
-            ' Both names are resolved from the root folder, not from the session's current
-            ' directory.
-            Dim sourceFilePath As String = GetFtpFullFileNamePath(_config.FolderName, e.SourcePath)
-            Dim targetFilePath As String = GetFtpFullFileNamePath(_config.FolderName, e.TargetPath)
+            ' Both names are resolved from the session's current directory.
+            Dim sourceFilePath As String = GetFtpFullFileNamePath(session.CurrentDir, e.SourcePath)
+            Dim targetFilePath As String = GetFtpFullFileNamePath(session.CurrentDir, e.TargetPath)
             '
             ' log
             '
@@ -402,7 +403,7 @@ Public Class FtpServerSource
         Try
             System.IO.File.Delete(fullFileName)
             e.Response = New FTP_t_ReplyLine(0) {}
-            e.Response(0) = New FTP_t_ReplyLine(257, "File deleted", True)
+            e.Response(0) = New FTP_t_ReplyLine(250, "File deleted", True)
         Catch ex As Exception
             Logger.Error($"Delete file error: {ex}")
             e.Response = New FTP_t_ReplyLine(0) {}
@@ -418,7 +419,7 @@ Public Class FtpServerSource
             ' Deletes recursively, so a folder is removed together with all its contents.
             System.IO.Directory.Delete(fullFileName, True)
             e.Response = New FTP_t_ReplyLine(0) {}
-            e.Response(0) = New FTP_t_ReplyLine(257, "Directory deleted", True)
+            e.Response(0) = New FTP_t_ReplyLine(250, "Directory deleted", True)
         Catch ex As Exception
             Logger.Error($"Delete directory error: {ex}")
             e.Response = New FTP_t_ReplyLine(0) {}
