@@ -71,6 +71,10 @@ Public Class RLoginClientSource
       _clientSocket.Disconnect(False)
     Catch e As Exception
     End Try
+    Try
+      _clientSocket?.Close()
+    Catch
+    End Try
     _clientSocket = Nothing
   End Sub
 
@@ -152,8 +156,9 @@ Public Class RLoginClientSource
     ' read below.
     Dim arsNew = New TCPAsyncReceiveArgs With {.Session = socketSession}
 
-    ' SocketError.Success is zero. Any other code ends the session and raises Closed.
-    If socketError <> 0 Then
+    ' SocketError.Success is zero. Any other code, or a read of zero bytes, ends the session and
+    ' raises Closed.
+    If socketError <> 0 OrElse receivedAmount = 0 Then
       Logger.Debug($"Socket closed with error: {socketError}")
       Close()
       _clientSocket = Nothing
@@ -175,7 +180,6 @@ Public Class RLoginClientSource
           Logger.Error("Authentication timeout. Assume no login required.")
           socketSession.Status = DataSourceConnectionState.Connected
           MyBase.OnConnectionChanged(Me, New DataSourceConnectionEventArgs(socketSession.Status))
-          MyBase.OnReceiveData(ars.Session, New DataSourceReceiveEventArgs(ReceivedData))
         Else
           ' Text accumulates across chunks because a prompt may arrive split. Clearing it after
           ' a match keeps the same prompt from being answered twice.
@@ -210,7 +214,9 @@ Public Class RLoginClientSource
     args.SetBuffer(DataToSend, 0, DataToSend.Length)
     AddHandler args.Completed, AddressOf AsyncSendCompleted
 
-    _clientSocket.SendAsync(args)
+    If Not _clientSocket.SendAsync(args) Then
+      AsyncSendCompleted(_clientSocket, args)
+    End If
   End Sub
 
   Private Shared Sub SendCommand(socketSession As SocketSession, text As String)
