@@ -71,12 +71,27 @@ Public Class SFtpServerSourceSettings
         End Set
     End Property
 
+    <XmlIgnore()>
     Public Property Files As List(Of SFtpServerFileDescription)
         Get
             Return FilesDictionary.Values.ToList()
         End Get
         Set(value As List(Of SFtpServerFileDescription))
             FilesDictionary = value.ToDictionary(Of String)(Function(ByVal x As SFtpServerFileDescription) x.Path)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Array form of Files stored in XML under the element name Files, so that the read items are
+    ''' passed to the setter and rebuild the dictionary.
+    ''' </summary>
+    <XmlArray("Files")>
+    Public Property FilesArray As SFtpServerFileDescription()
+        Get
+            Return Files.ToArray()
+        End Get
+        Set(value As SFtpServerFileDescription())
+            Files = If(value, New SFtpServerFileDescription() {}).ToList()
         End Set
     End Property
 
