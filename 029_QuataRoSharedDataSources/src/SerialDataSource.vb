@@ -24,11 +24,12 @@ Public Class SerialDataSource
     End Get
     Set(ByVal value As String)
       Try
-        ' If parsing throws, the previous settings stay and no error is reported.
+        ' If parsing throws, the previous settings stay. An empty value, which the base class
+        ' sets while constructing, is ignored; any other error is passed on to the caller.
         _configuration = Serializer.FromXml(Of SerialSourceSettings)(_configuration, value)
         ApplyConfiguration()
       Catch ex As Exception
-
+        If Not String.IsNullOrEmpty(value) Then Throw
       End Try
     End Set
   End Property
@@ -83,9 +84,11 @@ Public Class SerialDataSource
     _serialPort.StopBits = _configuration.StopBits
     _serialPort.Parity = _configuration.Parity
     _serialPort.Handshake = _configuration.Handshaking
-    ' DTR and RTS are always raised, whatever Handshaking says.
+    ' DTR is always raised. RTS is raised unless Handshaking already controls it.
     _serialPort.DtrEnable = True
-    _serialPort.RtsEnable = True
+    If _configuration.Handshaking <> IO.Ports.Handshake.RequestToSend AndAlso _configuration.Handshaking <> IO.Ports.Handshake.RequestToSendXOnXOff Then
+      _serialPort.RtsEnable = True
+    End If
     _serialPort.DiscardNull = _configuration.DiscardNull
     ' Zero turns off parity-error replacement, so such bytes are passed on as received.
     _serialPort.ParityReplace = 0
