@@ -41,6 +41,7 @@ Public Class SshClientSource
                 End If
                 ApplyConfiguration()
             Catch
+                Throw
             End Try
         End Set
     End Property
@@ -79,6 +80,27 @@ Public Class SshClientSource
         Try
             _client.Disconnect()
         Catch e As Exception
+        End Try
+        DisposeConnection()
+    End Sub
+
+    Private Sub DisposeConnection()
+        Try
+            If _writer IsNot Nothing Then _writer.Dispose()
+        Catch
+        End Try
+        _writer = Nothing
+        If _stream IsNot Nothing Then
+            RemoveHandler _stream.DataReceived, AddressOf ReadData
+            Try
+                _stream.Dispose()
+            Catch
+            End Try
+            _stream = Nothing
+        End If
+        Try
+            If _client IsNot Nothing Then _client.Dispose()
+        Catch
         End Try
         _client = Nothing
     End Sub
@@ -130,7 +152,7 @@ Public Class SshClientSource
             Logger.Info(String.Format("Connected to: {0}:{1}", _configuration.Host, _configuration.Port))
             OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
         Catch
-            _client = Nothing
+            DisposeConnection()
             Throw
         End Try
     End Sub
@@ -163,7 +185,7 @@ Public Class SshClientSource
                         _client.Disconnect()
                     Catch
                     End Try
-                    _client = Nothing
+                    DisposeConnection()
                 End If
             End If
 
