@@ -95,6 +95,10 @@ Public Class TCPClientSource
             _socket.Disconnect(False)
         Catch
         End Try
+        Try
+            _socket.Close()
+        Catch
+        End Try
         _socket = Nothing
 
     End Sub
@@ -161,6 +165,7 @@ Public Class TCPClientSource
             data = session.Socket.EndReceive(iar, receiveError)
         Catch ex As Exception
             receiveError = SocketError.SocketError
+            If _socket IsNot Nothing AndAlso session.Socket IsNot _socket Then Return
             If _socket IsNot Nothing Then
                 Logger.Error(ex.Message)
             End If
@@ -172,6 +177,7 @@ Public Class TCPClientSource
         Dim newTaa = New TCPAsyncReceiveArgs() With {.Session = session}
 
         If receiveError <> SocketError.Success Then
+            If _socket IsNot Nothing AndAlso session.Socket IsNot _socket Then Return
             Logger.Debug("Socket closed with error: " & receiveError)
             Me.Close()
             _socket = Nothing
@@ -216,6 +222,7 @@ Public Class TCPClientSource
                     Logger.Exception(ex)
                 End Try
             Else
+                If _socket IsNot Nothing AndAlso session.Socket IsNot _socket Then Return
                 Logger.Debug("Socket closed")
                 ' socket byl uzavren nami, nemusime vypisovat...
                 _socket = Nothing
@@ -231,7 +238,9 @@ Public Class TCPClientSource
         Dim arg = New SocketAsyncEventArgs()
         arg.SetBuffer(DataToSend, 0, DataToSend.Length)
         AddHandler arg.Completed, AddressOf AsyncSendCompleted 'handler
-        _socket.SendAsync(arg)
+        If Not _socket.SendAsync(arg) Then
+            AsyncSendCompleted(_socket, arg)
+        End If
     End Sub
 
     Private Shared Sub SendCommand(ByVal Session As SocketSession, text As String)
