@@ -30,13 +30,14 @@ Public Class TCPServerSource
         Set(value As String)
             Try
                 ' An empty or null value resets to default settings. Anything thrown while
-                ' parsing or reopening is swallowed, so a parse failure leaves the previous
+                ' parsing or reopening is caught and logged, so a parse failure leaves the previous
                 ' settings in place.
                 _configuration = If(String.IsNullOrEmpty(value), New TCPServerSourceSettings, _configuration.FromXml(value))
                 ' The server reopens only if it was already listening, so a new port takes
                 ' effect at once.
                 ApplyConfiguration()
-            Catch
+            Catch ex As Exception
+                Global.Logger.Warning(ex.Message)
             End Try
         End Set
     End Property
@@ -83,7 +84,9 @@ Public Class TCPServerSource
             _server = Nothing
             ' Once their sockets close, their pending receives fail in AsyncReceive, which
             ' removes the sessions from the list.
-            _activeClients.ForEach(Sub(x) x.Socket.Close())
+            SyncLock _activeClients
+                _activeClients.ForEach(Sub(x) x.Socket.Close())
+            End SyncLock
         End If
         ' Closed is raised even when the server was not open.
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Closed))
@@ -100,6 +103,7 @@ Public Class TCPServerSource
         OnConnectionChanged(Me, New DataSourceConnectionEventArgs(DataSourceConnectionState.Connected))
     End Sub
     Public Overrides Sub Send(DataToSend As Byte())
+        SyncLock _activeClients
         _activeClients.ForEach(Sub(x)
 
                                    ' Each client gets its own event args, but all of them
@@ -109,8 +113,9 @@ Public Class TCPServerSource
                                    AddHandler e.Completed, AddressOf AsyncSendCompleted
                                    ' Sessions still in the login or password step receive
                                    ' nothing.
-                                   If x.Status = DataSourceConnectionState.Connected Then x.Socket.SendAsync(e)
+                                   If x.Status = DataSourceConnectionState.Connected AndAlso Not x.Socket.SendAsync(e) Then AsyncSendCompleted(x.Socket, e)
                                End Sub)
+        End SyncLock
     End Sub
 
     Private Shared Sub SendCommand(Session As SocketSession, text As String)
@@ -142,15 +147,19 @@ Public Class TCPServerSource
 
     Private Sub AsyncAcceptConnection(iar As IAsyncResult)
         Dim server = CType(iar.AsyncState, Socket)
+        Dim armed = False
         Try
             Dim client = server.EndAccept(iar)
             ' The next accept is armed before this client is handled, so other clients can
             ' connect meanwhile.
             _server.BeginAccept(AddressOf AsyncAcceptConnection, _server)
+            armed = True
             If client IsNot Nothing Then
                 Global.Logger.Info($"Accepting new connection: {client.RemoteEndPoint.ToString()}")
                 Dim session As New SocketSession(client)
-                _activeClients.Add(session)
+                SyncLock _activeClients
+                    _activeClients.Add(session)
+                End SyncLock
                 Dim args As New TCPAsyncReceiveArgs With {.Session = session}
                 ' The login prompt comes first if a login is set. A password-only setup goes
                 ' straight to the password prompt, and with neither set the client is welcomed
@@ -168,6 +177,13 @@ Public Class TCPServerSource
             End If
         Catch ex As Exception
             Global.Logger.Debug(ex.Message)
+            If Not armed AndAlso server Is _server Then
+                Try
+                    server.BeginAccept(AddressOf AsyncAcceptConnection, server)
+                Catch ex2 As Exception
+                    Global.Logger.Debug(ex2.Message)
+                End Try
+            End If
         End Try
     End Sub
     Private Sub AsyncReceive(iar As IAsyncResult)
@@ -180,7 +196,10 @@ Public Class TCPServerSource
         Catch ex As Exception
             ' If EndReceive fails, for example because the socket was closed, no further
             ' receive is posted and the session is dropped.
-            _activeClients.Remove(session)
+            session.Close()
+            SyncLock _activeClients
+                _activeClients.Remove(session)
+            End SyncLock
             Return
         End Try
 
@@ -188,7 +207,9 @@ Public Class TCPServerSource
         If bytesReceived = 0 Then
             Global.Logger.Info($"Client disconnected: {session.Socket.RemoteEndPoint}")
             session.Close()
-            _activeClients.Remove(session)
+            SyncLock _activeClients
+                _activeClients.Remove(session)
+            End SyncLock
             Exit Sub
         End If
 
@@ -211,7 +232,7 @@ Public Class TCPServerSource
                         ' The login comparison ignores case, but the password comparison below
                         ' is exact. Text after the first CR in the same chunk is discarded.
                         If String.Compare(_configuration.Login, session.ReceivedString.SubstringUntil(vbCr), True) = 0 Then
-                            SendPassword(args1.Session)
+                            If _configuration.Password.IsNullOrEmpty() Then SendWelcome(args1.Session) Else SendPassword(args1.Session)
                             Exit Sub
                         Else
                             Global.Logger.Warning($"Invalid login from {session.Socket.RemoteEndPoint}")
@@ -242,6 +263,7 @@ Public Class TCPServerSource
     End Sub
     Private Sub AsyncSendCompleted(sender As Object, e As SocketAsyncEventArgs)
         OnSendComplete(sender)
+        e.Dispose()
     End Sub
 
     Private Sub ApplyConfiguration()
@@ -259,7 +281,7 @@ Public Class TCPServerSource
             If disposing Then
 
                 If _server IsNot Nothing Then
-                    _server = Nothing
+                    Close()
                 End If
             End If
             _configuration = Nothing
