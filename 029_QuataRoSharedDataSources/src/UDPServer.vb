@@ -23,10 +23,12 @@ Public Class UDPServerSource
         Set(value As String)
             Try
 
-                ' An empty value resets to the defaults. Errors are swallowed, so a parse
-                ' failure keeps the old settings.
+                ' An empty value resets to the defaults. A parse failure keeps the old settings;
+                ' a port that cannot be bound is logged.
                 _configuration = If(String.IsNullOrEmpty(value), New UDPServerSourceSettings, _configuration.FromXml(value))
                 ApplyConfiguration()
+            Catch ex As SocketException
+                Global.Logger.Status(String.Format("Could not listen on port {0}: {1}", _configuration.Port, ex.Message))
             Catch
             End Try
         End Set
@@ -67,7 +69,13 @@ Public Class UDPServerSource
     Public Overrides Sub Open()
         _server = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
         Dim endpoint As New IPEndPoint(IPAddress.Any, _configuration.Port)
-        _server.Bind(endpoint)
+        Try
+            _server.Bind(endpoint)
+        Catch
+            _server.Close()
+            _server = Nothing
+            Throw
+        End Try
         Global.Logger.Status("Listening for incoming packets on port: {0}", _configuration.Port)
 
         Dim args As New UDPAsyncReceiveArgs
@@ -84,20 +92,28 @@ Public Class UDPServerSource
     Private Sub AsyncReceive(iar As IAsyncResult)
         Dim args = CType(iar.AsyncState, UDPAsyncReceiveArgs)
         Dim BytesReceived = 0
+        Dim server = _server
+        If server Is Nothing Then Return
         Try
-            ' An exception, for example after Close, leaves the count at 0.
-            BytesReceived = _server.EndReceive(iar)
+            ' A socket error leaves the count at 0; other exceptions, for example after Close, end receiving.
+            BytesReceived = server.EndReceive(iar)
+        Catch ex As SocketException
+            Global.Logger.Status("UDP receive error: {0}", ex.Message)
         Catch
+            Return
         End Try
 
-        ' A zero count, from an error or an empty datagram, posts no new receive, so receiving
-        ' stops until the source is reopened.
-        If BytesReceived <> 0 Then
+        ' The next receive uses a new buffer, so args.data is not overwritten while it is
+        ' forwarded.
+        Try
             Dim NextArgs = New UDPAsyncReceiveArgs
-            ' The next receive uses a new buffer, so args.data is not overwritten while it is
-            ' forwarded.
-            _server.BeginReceive(NextArgs.data, 0, UDPAsyncReceiveArgs.size, SocketFlags.None, AddressOf AsyncReceive, NextArgs)
+            server.BeginReceive(NextArgs.data, 0, UDPAsyncReceiveArgs.size, SocketFlags.None, AddressOf AsyncReceive, NextArgs)
+        Catch ex As ObjectDisposedException
+            Return
+        End Try
 
+        ' A zero count, from an error or an empty datagram, forwards nothing.
+        If BytesReceived <> 0 Then
             Dim Data = args.data.Take(BytesReceived)
             ' For example, a 10-byte datagram reaches the host as 12 bytes when AddCrLf is
             ' set.
@@ -123,6 +139,7 @@ Public Class UDPServerSource
         If Not Me.disposedValue Then
             If disposing Then
                 If _server IsNot Nothing Then
+                    _server.Close()
                     _server = Nothing
                 End If
             End If
