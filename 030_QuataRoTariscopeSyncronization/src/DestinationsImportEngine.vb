@@ -46,7 +46,7 @@ Public Class DestinationsImportEngine
                                       AbonentsManager.Details (RootCode)
                                 }).ToList
 
-                If CallOfType.Count = 0 Then
+                If CallOfType.Count = 0 OrElse CallOfType (0) Is Nothing Then
                     RaiseEvent [Error] (New InvalidExpressionException)
                     Return
                 End If
@@ -135,6 +135,7 @@ Public Class DestinationsImportEngine
 
                     Dim CurrentID As Integer = 0
                     For Each CurrentCodeString In GetCodesListForString (TelCode)
+                        CurrentID = 0
                         Select Case Me.ProcessingPKField
                             Case enumCodesPrimaryKey.Code
                                 CurrentID = AbonentsManager.IDForCode (0, CurrentCodeString, Me.ProviderID)
@@ -179,9 +180,10 @@ Public Class DestinationsImportEngine
                             If DestToDate.IsDate Then CurrentItem.FromDate = CDate (DestToDate)
                             Try
                                 AbonentsManager.Save (CurrentItem)
-                            Catch
+                                ProgressUpdatedCount += 1
+                            Catch ex As Exception
+                                RaiseEvent [Error] (ex)
                             End Try
-                            ProgressUpdatedCount += 1
                         End If
                     Next
 
@@ -242,7 +244,7 @@ Public Class DestinationsImportEngine
                     Dim RangeStart = Range (0)
                     Dim RangeStop = Range (1)
                     If RangeStart.IsNumeric AndAlso RangeStop.IsNumeric Then
-                        Dim RangeLen = Math.Max (CDec (RangeStart), CDec (RangeStop)).ToString.Length
+                        Dim RangeLen = Math.Max (RangeStart.Length, RangeStop.Length)
                         RangeStart = RangeStart.PadLeft (RangeLen, "0"c)
                         RangeStop = RangeStop.PadLeft (RangeLen, "0"c)
                         For nm = Math.Min (CDec (RangeStart), CDec (RangeStop)) To Math.Max (CDec (RangeStart), CDec (RangeStop))
@@ -276,7 +278,7 @@ Public Class DestinationsImportEngine
             End Function).ToList
             Dim FullList = True
             For i = 0 To Depth * 10 - 1
-                If Not Items.Contains ((CDec (itm) + i).ToString.PadLeft (Depth, "0"c)) Then
+                If Not Items.Contains ((CDec (itm) + i).ToString.PadLeft (itm.Length, "0"c)) Then
                     FullList = False
                     Exit For
                 End If
@@ -286,7 +288,7 @@ Public Class DestinationsImportEngine
             ' Full list found
             ' Clear number elements
             For i = 0 To Depth * 10 - 1
-                Items.Remove ((CDec (itm) + i).ToString.PadLeft (Depth, "0"c))
+                Items.Remove ((CDec (itm) + i).ToString.PadLeft (itm.Length, "0"c))
             Next
             ' Clear prefix elements
             Items.Add (itm.Substring (0, itm.Length - 1))
