@@ -535,12 +535,12 @@ Public Class SubscribersImportEngine
                 Dim rangeArray As String() = number.Split("-"c)
 
                 If rangeArray.Length = 2 Then
-                    Dim startRange As Integer
-                    Dim endRange As Integer
+                    Dim startRange As Long
+                    Dim endRange As Long
 
-                    If Integer.TryParse(rangeArray(0).Trim(), startRange) AndAlso Integer.TryParse(rangeArray(1).Trim(), endRange) Then
+                    If Long.TryParse(rangeArray(0).Trim(), startRange) AndAlso Long.TryParse(rangeArray(1).Trim(), endRange) Then
                         If startRange <= endRange Then
-                            For j As Integer = startRange To endRange
+                            For j As Long = startRange To endRange
                                 result.Add(j.ToString())
                             Next
                         Else
@@ -549,8 +549,8 @@ Public Class SubscribersImportEngine
                     End If
                 End If
             Else
-                Dim singleNumber As Integer
-                If Integer.TryParse(number, singleNumber) Then
+                Dim singleNumber As Long
+                If Long.TryParse(number, singleNumber) Then
                     result.Add(singleNumber.ToString())
                 End If
             End If
