@@ -177,7 +177,9 @@ Public Class SyncronizeEngine
             For Each item As String In de.Properties.PropertyNames
                 For Each mt In contentList
                     If item.IsLike(mt) Then
-                        result.Add(de.Properties(item.ToString()).Value)
+                        For Each v In de.Properties(item.ToString())
+                            result.Add(v)
+                        Next
                     End If
                 Next
 
@@ -339,9 +341,10 @@ Public Class SyncronizeEngine
 
             If AbonentId <= 0 Then
                 Dim employeeNumber = GetStringPropertyValue(de, SyncDatabaseField.employeeNumber)
-                If employeeNumber IsNot Nothing Then
+                Dim employeeId As Integer
+                If employeeNumber IsNot Nothing AndAlso Integer.TryParse(employeeNumber, employeeId) Then
                     Dim sqlCmd = _subscriberContext.GetCustomQuery("Select * From ab_mc_Abonents where AbonentId = @AbonentId")
-                    sqlCmd.Parameters.AddWithValue("@AbonentId", employeeNumber)
+                    sqlCmd.Parameters.AddWithValue("@AbonentId", employeeId)
                     Using dr = sqlCmd.ExecuteReader
                         Dim foundAbonent = MSSQL.GetList(Of Abonent)(dr).FirstOrDefault
                         If foundAbonent IsNot Nothing Then
@@ -421,16 +424,18 @@ Public Class SyncronizeEngine
                 ' Every child that is not a department goes through subscriber processing, and the
                 ' skip rules there decide what is kept.
                 For Each item As DirectoryEntry In rootEntry.Children
-                    If _cancel Then
-                        Return
-                    End If
-                    If IsPropertyContainsValue(item, "objectClass", SyncDatabaseField.DepartmentToken) Then
-                        ' It is Department. So process it.
-                        ProcessDepartment(rootDepartment, item)
-                    Else
-                        ' It is subscriber. We need to process it this way.
-                        ProcessSubscriber(rootDepartment, item)
-                    End If
+                    Using item
+                        If _cancel Then
+                            Return
+                        End If
+                        If IsPropertyContainsValue(item, "objectClass", SyncDatabaseField.DepartmentToken) Then
+                            ' It is Department. So process it.
+                            ProcessDepartment(rootDepartment, item)
+                        Else
+                            ' It is subscriber. We need to process it this way.
+                            ProcessSubscriber(rootDepartment, item)
+                        End If
+                    End Using
                 Next
             End If
         Catch ex As Exception
@@ -449,8 +454,10 @@ Public Class SyncronizeEngine
 
                 ' Uri lowercases the scheme, but the ADSI provider name must be "LDAP" in upper
                 ' case, so it is restored before binding.
-                Dim de As New DirectoryEntry(builder.Uri.ToString.Replace("ldap:", "LDAP:"), _configuration.LDAPLogin, _configuration.LDAPPassword, _configuration.ADAuthType)
-                Dim uid As Guid = de.Guid
+                Dim uid As Guid
+                Using de As New DirectoryEntry(builder.Uri.ToString.Replace("ldap:", "LDAP:"), _configuration.LDAPLogin, _configuration.LDAPPassword, _configuration.ADAuthType)
+                    uid = de.Guid
+                End Using
                 Dim department = _departmentContext.Details(dep.Key)
                 ' A head is linked only if a subscriber with that GUID already exists under the
                 ' root node. Heads that were skipped during the walk are ignored without an error
@@ -533,13 +540,13 @@ Public Class SyncronizeEngine
 
     Private Sub UpdateSubscriberFields(itm As DirectoryEntry, lastName As String, abonent As Abonent)
         Logger.Debug("Updating subscriber fields")
-        abonent.FullName = GetStringPropertyValue(itm, SyncDatabaseField.AbonentName)
+        abonent.FullName = lastName
         abonent.PersonalCode = GetStringPropertyValue(itm, SyncDatabaseField.employeeNumber)
         abonent.EMail = GetStringPropertyValue(itm, SyncDatabaseField.Email)
         abonent.ConnectDate = GetDatePropertyValue(itm, SyncDatabaseField.CreateDate)
         abonent.Information = GetStringPropertyValue(itm, SyncDatabaseField.Info)
         abonent.Description = GetStringPropertyValue(itm, SyncDatabaseField.Description)
-        abonent.DisconnectDate = GetDatePropertyValue(itm, SyncDatabaseField.DisconnectDate)
+        abonent.DisconnectDate = If(GetObjectDatePropertyValue(itm, SyncDatabaseField.DisconnectDate), GetDatePropertyValue(itm, SyncDatabaseField.DisconnectDate))
         ' General fields and connection dates are saved in two separate calls.
         _subscriberContext.Save(abonent)
         Logger.Debug("Saved generic info, uid={0}", abonent.uid)
