@@ -233,7 +233,7 @@ Public Module modImportHelpers
     Private Function ExcelWorksheetColumns(ws As ExcelWorksheet) As Dictionary(Of String, Integer)
         Dim result As New Dictionary(Of String, Integer)
 
-        If ws Is Nothing Then Return result
+        If ws Is Nothing OrElse ws.Dimension Is Nothing Then Return result
 
         ' Add the headings to the collection, ignoring blank or existing headings.
         Dim MaxCols As Integer = ws.Dimension.End.Column
@@ -261,13 +261,15 @@ Public Module modImportHelpers
         Next
 
 
+        If ws Is Nothing OrElse ws.Dimension Is Nothing Then Return result
+
         For rowNumber = 2 To ws.Dimension.End.Row
             Dim row As DataRow = result.NewRow
 
-            ' Values are taken by position, so sheet column i fills table column i - 1.
-            For i = 1 To result.Columns.Count
-                row(i - 1) = ws.Cells(rowNumber, i).Text
-            Next i
+            ' Each table column takes its value from the sheet column its heading came from.
+            For Each col In columns
+                row(col.Key) = ws.Cells(rowNumber, col.Value).Text
+            Next
 
             result.Rows.Add(row)
 
