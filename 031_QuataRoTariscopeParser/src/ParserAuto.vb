@@ -52,6 +52,16 @@ Public Class ParserAuto
     Protected Overrides Sub OnEquipmentChanged()
         ' Builds new candidate instances on each equipment change. The base fields must already
         ' hold the connection, equipment id and ReturnCall.
+        If _parsers IsNot Nothing Then
+            For Each old As ParserBase In _parsers
+                RemoveHandler old.NewCall, AddressOf Parser_NewCall
+                Try
+                    old.Close()
+                Catch ex As Exception
+                    Logger.Debug(ex.ToString)
+                End Try
+            Next
+        End If
         _parsers = ParsersFactory.GetParsers(False).Where(Function(x) Not x.IsSupported(PbxParserFeature.CustomFormat)).ToList
         For Each p As ParserBase In _parsers
             AddHandler p.NewCall, AddressOf Parser_NewCall
