@@ -92,6 +92,7 @@ Public Class ParsersFactory
                .Select(Of iPBXModule)(Function(x)
                                           Return StringExtension.TryAction(Of iPBXModule)(Function() CType(Activator.CreateInstance(x), iPBXModule), Nothing)
                                       End Function) _
+               .Where(Function(x) x IsNot Nothing) _
                .ToList
     End Function
 
