@@ -72,8 +72,8 @@ Public Module StringExtension
         Dim sourceIndex = 0 ' index of the current char in the string
         Dim sourceMax = s.Length ' length of string to match with the pattern
         While patternIndex < patternMax
-            ' check that we are not past the end of the source string
-            If sourceIndex >= sourceMax Then Return False
+            ' check that we are not past the end of the source string; a star may still match nothing
+            If sourceIndex >= sourceMax AndAlso pattern(patternIndex) <> "*"c Then Return False
 
             ' Interlocked.Increment runs before patternIndex - 1 is evaluated, so Min picks the
             ' old index: this reads the current char, then leaves patternIndex one higher.
@@ -83,7 +83,7 @@ Public Module StringExtension
                     Dim mustNotBePresent = patternIndex < patternMax AndAlso pattern(patternIndex) = "!"c
                     If mustNotBePresent Then patternIndex += 1
                     Dim end_Index = pattern.IndexOf("]"c, patternIndex)
-                    If end_Index < 0 Then end_Index = sourceMax
+                    If end_Index < 0 Then end_Index = patternMax
                     Dim setOfChars = CharListToSet(pattern.Substring(patternIndex, end_Index - patternIndex))
                     patternIndex = end_Index + 1
                     ' apply the current char in the pattern to the current char in the string
@@ -140,7 +140,7 @@ Public Module StringExtension
                 Dim previousChar = charList(Math.Min(Threading.Interlocked.Increment(index), index - 1))
                 index += 1
                 Dim tokenChar As Char = Nothing
-                If index < charList.Length Then tokenChar = charList(Math.Min(Threading.Interlocked.Increment(index), index - 1))
+                If index < charList.Length Then tokenChar = charList(index)
                 For i As Integer = AscW(previousChar) To AscW(tokenChar)
                     result.Add(ChrW(i))
                 Next
