@@ -9,8 +9,7 @@ Public Class AbonentAccountSummary
 
 
     ''' <summary>
-    ''' Fields are read in order. If one read throws, that field and every later one stay zero,
-    ''' and the caller gets no error.
+    ''' Fields are read in order. If one read throws, the error is passed on to the caller.
     ''' </summary>
     Public Sub New(ByVal rs As SqlClient.SqlDataReader)
         Try
@@ -19,6 +18,7 @@ Public Class AbonentAccountSummary
             EndDebt = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "EndDebt")
             MonthCharge = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "MonthCharge")
         Catch
+            Throw
         End Try
     End Sub
 
