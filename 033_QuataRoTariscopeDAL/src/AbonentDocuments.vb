@@ -55,8 +55,8 @@ Public Class AbonentDocuments
             .Parameters("@attributes").Value = itm.Attributes
 
             .Parameters("@createdate").Value = itm.CreateDate
-            .Parameters("@fromdate").Value = itm.FromDate
-            .Parameters("@todate").Value = itm.ToDate
+            .Parameters("@fromdate").Value = If(CObj(itm.FromDate), CObj(DBNull.Value))
+            .Parameters("@todate").Value = If(CObj(itm.ToDate), CObj(DBNull.Value))
             .Parameters("@visibletoabonent").Value = itm.VisibleToAbonent
 
             .ExecuteNonQuery()
