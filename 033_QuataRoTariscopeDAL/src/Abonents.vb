@@ -28,6 +28,7 @@ Public Class Abonents
     Private cmdAbonentByGUID As SqlCommand = Nothing
     Private cmdAbonentSearch As SqlCommand = Nothing
     Private cmdAbonentByFullname As SqlCommand = Nothing
+    Private cmdAbonentByFullnameNew As SqlCommand = Nothing
 
     Private Shared _MinConnectDate As Date = New Date(1900, 1, 1)
     Private Shared _MaxDisconnectDate As Date = New Date(3000, 1, 1)
@@ -72,6 +73,7 @@ Public Class Abonents
         With cmdAbonentAdd
             .Parameters("@departmentid").Value = ParentDepartmentID
             .Parameters("@lastname").Value = Lastname
+            .Parameters("@abonentid").Value = DBNull.Value
             .ExecuteNonQuery()
             Return CType(.Parameters(0).Value, Integer)
         End With
@@ -151,6 +153,8 @@ Public Class Abonents
 
                 If Not String.IsNullOrWhiteSpace(itm.AccountId) Then
                     .Item("@accountId").Value = itm.AccountId
+                Else
+                    .Item("@accountId").Value = DBNull.Value
                 End If
             End With
             cmdSaveAbonent.ExecuteNonQuery()
@@ -172,6 +176,9 @@ Public Class Abonents
             cmdSaveAbonentConnection = MSSQL.NewCommand(cn, "ab_mc_abonentconnectionsave", True)
         End If
 
+        ClearParameterValues(cmdSaveAbonent)
+        ClearParameterValues(cmdSaveAbonent2)
+        ClearParameterValues(cmdSaveAbonentConnection)
         cmdSaveAbonent.Parameters("@ID").Value = ID
         cmdSaveAbonent2.Parameters("@ID").Value = ID
         cmdSaveAbonentConnection.Parameters("@ID").Value = ID
@@ -200,6 +207,12 @@ Public Class Abonents
         cmdSaveAbonent.ExecuteNonQuery()
         cmdSaveAbonent2.ExecuteNonQuery()
         cmdSaveAbonentConnection.ExecuteNonQuery()
+    End Sub
+
+    Private Shared Sub ClearParameterValues(cmd As SqlCommand)
+        For Each p As SqlParameter In cmd.Parameters
+            p.Value = Nothing
+        Next
     End Sub
 
     Public Function SaveConnectionDates(itm As Abonent) As Boolean
@@ -285,11 +298,12 @@ Public Class Abonents
 
 
     Public Function IDForFullNameNew(NodeID As Integer, Fullname As String) As Integer
-        If cmdAbonentByFullname Is Nothing Then
-            cmdAbonentByFullname = MSSQL.NewCommand(cn, "ab_mc_abonentbyname_new", True)
+        If cmdAbonentByFullnameNew Is Nothing Then
+            cmdAbonentByFullnameNew = MSSQL.NewCommand(cn, "ab_mc_abonentbyname_new", True)
         End If
-        With cmdAbonentByFullname
+        With cmdAbonentByFullnameNew
             .Parameters("@nodeid").Value = NodeID
+            .Parameters("@rootdepartment").Value = DBNull.Value
             .Parameters("@name").Value = DALHelper.ValidateParameter(Fullname)
 
             .ExecuteNonQuery()
@@ -298,10 +312,10 @@ Public Class Abonents
     End Function
 
     Public Function IDForFullNameNew(NodeID As Integer, RootDepartment As Integer, Fullname As String) As Integer
-        If cmdAbonentByFullname Is Nothing Then
-            cmdAbonentByFullname = MSSQL.NewCommand(cn, "ab_mc_abonentbyname_new", True)
+        If cmdAbonentByFullnameNew Is Nothing Then
+            cmdAbonentByFullnameNew = MSSQL.NewCommand(cn, "ab_mc_abonentbyname_new", True)
         End If
-        With cmdAbonentByFullname
+        With cmdAbonentByFullnameNew
             .Parameters("@nodeid").Value = NodeID
             .Parameters("@rootdepartment").Value = RootDepartment
             .Parameters("@name").Value = DALHelper.ValidateParameter(Fullname)
@@ -654,7 +668,9 @@ Public Class Abonents
             cmdSetPassword.Parameters.AddWithValue("@id", ID)
             cmdSetPassword.Parameters.AddWithValue("@password", PasswordHash)
             cmdSetPassword.ExecuteNonQuery()
-        Catch
+        Catch ex As Exception
+            Logger.Exception(ex)
+            Throw
         End Try
 
     End Sub
