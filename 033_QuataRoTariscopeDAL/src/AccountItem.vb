@@ -52,7 +52,7 @@ Public Class AccountItem : Inherits EntityBase
     Friend Overrides Sub Read(ByVal rs As System.Data.IDataRecord)
         MyBase.Read(rs)
         AbonentID = DataReader.GetInt32Value(rs, "AbonentID")
-        ' NULL is kept as Nothing here and for InvoiceDate. The other columns are read into
+        ' NULL is kept as Nothing here, for InvoiceDate and for ServiceID2. The other columns are read into
         ' non-nullable types.
         ServiceID = DataReader.GetNullableInt32(rs, "ServiceID")
         RecDate = DataReader.GetDate(rs, "RecDate")
@@ -70,7 +70,7 @@ Public Class AccountItem : Inherits EntityBase
         Me.PaymentType = CType(DataReader.GetInt32Value(rs, "PaymentType"), DAL.PaymentType)
         Me.ServiceName = DataReader.GetStringValue(rs, "ServiceName")
         Me.ServiceCode = DataReader.GetStringValue(rs, "ServiceCode")
-        Me.ServiceID2 = DataReader.GetInt32Value(rs, "ServiceID2")
+        Me.ServiceID2 = DataReader.GetNullableInt32(rs, "ServiceID2")
         Me.ServicePeriod = CType(DataReader.GetInt32Value(rs, "ServicePeriod"), ServicePeriodEnum)
         Me.Tax = DataReader.GetDecimalValue(rs, "Tax")
     End Sub
