@@ -124,7 +124,7 @@ Public Class ApiUsers
         Const deleteAll = "delete from ApiUsersClaims where ApiUserID={0}"
         MSSQL.NewQuery(cn, String.Format(deleteAll, UserID), 30).ExecuteNonQuery()
 
-        If Claims.Count > 0 Then
+        If Claims IsNot Nothing AndAlso Claims.Count > 0 Then
             Dim lst As New List(Of String)
             Dim values As New List(Of String)
             For Each Claim In Claims
