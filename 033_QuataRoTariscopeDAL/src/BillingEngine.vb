@@ -33,8 +33,8 @@ Public Class BillingEngine
     End Function
 
     ''' <summary>
-    ''' Returns Nothing when the procedure reports abonent id 0 or throws, so "not found" and a
-    ''' database error look the same to callers.
+    ''' Returns Nothing when the procedure reports abonent id 0 or a null id. Errors from the
+    ''' procedure propagate to the caller.
     ''' </summary>
     Public Function GetAbonent(dn As String, callDateTime As DateTime, pbxId As Integer) As DAL.Abonent
         Dim cmd As SqlCommand = MSSQL.NewCommand(cn, "[ab_engine_getabonent]", True)
@@ -47,8 +47,8 @@ Public Class BillingEngine
         cmd.Parameters("@abonentid").Value = 0
         cmd.Parameters("@abonentplaneid").Value = 0
         Dim AbonentId As Integer
+        cmd.ExecuteNonQuery()
         Try
-            cmd.ExecuteNonQuery()
             ' A DBNull output fails this conversion and is caught below, so it also yields 0.
             AbonentId = cmd.Parameters("@abonentid").Value
         Catch ex As Exception
@@ -62,7 +62,7 @@ Public Class BillingEngine
 
     ''' <summary>
     ''' Classifies one call through ab_engine_actualizecall and returns the ids the procedure writes
-    ''' back. Procedure errors are swallowed, so on failure the result holds the seeded zeros.
+    ''' back. Procedure errors propagate to the caller.
     ''' </summary>
     Public Function GetActualizeInfo(direction As CallDirection,
                                      dn As String,
@@ -106,8 +106,7 @@ Public Class BillingEngine
             cmd.Parameters("@clid").Value = otherParty
         End If
         cmd.Parameters("@accesscode").Value = String.Empty
-        ' These in/out parameters are seeded with 0 so that untouched or failed outputs read back
-        ' as 0.
+        ' These in/out parameters are seeded with 0 so that untouched outputs read back as 0.
         cmd.Parameters("@calltype").Value = 0
         cmd.Parameters("@fromabonentid").Value = 0
         cmd.Parameters("@toabonentid").Value = 0
@@ -121,6 +120,7 @@ Public Class BillingEngine
         Try
             cmd.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         End Try
         ' Every id except CallType goes through ValidateDbValue, which maps DBNull to 0.
         Return New CallActualizeInfo With {
