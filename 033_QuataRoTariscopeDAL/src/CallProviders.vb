@@ -39,8 +39,11 @@ Public Class CallProviders
             .Parameters("@id").Value = ID
             Using rs As SqlDataReader = .ExecuteReader()
                 ' Only the first row of the result is read.
-                rs.Read()
-                Details = New CallProvider(rs)
+                If rs.Read() Then
+                    Details = New CallProvider(rs)
+                Else
+                    Details = Nothing
+                End If
             End Using
         End With
     End Function
