@@ -45,9 +45,9 @@ Public Class CurrencyNames
     End Function
 
     Public Function GetMainCurrencyName() As String
-        ' Details returns Nothing when no row matches, so this throws NullReferenceException when
-        ' there is no such currency, including when GetMainCurrency returned 0.
-        Return Details(GetMainCurrency).Name
+        ' Details returns Nothing when no row matches, so this returns Nothing when there is no
+        ' such currency, including when GetMainCurrency returned 0.
+        Return Details(GetMainCurrency)?.Name
     End Function
 
     Public Function SetMainCurrency(ID As Integer) As Integer
