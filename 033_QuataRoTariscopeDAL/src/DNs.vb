@@ -254,10 +254,10 @@ Public Class DNs
 
   Public Function Save1(ByVal itm As DN) As Boolean
     ' Inserts with the item's own dates and does not copy the new ID back to itm.
-    If cmdSave Is Nothing Then
-      cmdSave = MSSQL.NewCommand(cn, "ab_mc_dnadd", True)
+    If cmdAdd Is Nothing Then
+      cmdAdd = MSSQL.NewCommand(cn, "ab_mc_dnadd", True)
     End If
-    With cmdSave
+    With cmdAdd
       .Parameters("@abonentid").Value = itm.AbonentID
       .Parameters("@dn").Value = itm.fc
       .Parameters("@description").Value = itm.Description
