@@ -37,8 +37,7 @@ Public Class DatabasePermissions
 
     Public Function PermissionsOfUser(user As DatabaseUser, PermissionType As enumPermissionType) As List(Of Int32)
         Dim l As New List(Of Int32)
-        ' On any error the IDs read so far are returned, possibly none, and no exception reaches
-        ' the caller.
+        ' On any error the exception reaches the caller, and no partial list is returned.
         Try
             Dim q = MSSQL.NewCommand(cn, "ab_mc_permissionlist", True)
             Try
@@ -59,7 +58,7 @@ Public Class DatabasePermissions
             End Using
             q = Nothing
         Catch
-
+            Throw
         End Try
         Return l
     End Function
