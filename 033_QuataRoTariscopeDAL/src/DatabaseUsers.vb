@@ -13,7 +13,7 @@ Public Class DatabaseUsers
         Using rs = q.ExecuteReader
             While rs.Read
                 If Not already.Contains(rs("LoginName").ToString) Then
-                    l.Add(New DatabaseUser With {.Login = rs("LoginName").ToString, .Username = rs("UserName").ToString, .UserID = CInt(rs("UserID")), .SID = rs("SID").ToString})
+                    l.Add(New DatabaseUser With {.Login = rs("LoginName").ToString, .Username = rs("UserName").ToString, .UserID = CInt(rs("UserID")), .SID = SidText(rs("SID"))})
                     already.Add(rs("LoginName").ToString)
                 End If
             End While
@@ -27,10 +27,15 @@ Public Class DatabaseUsers
             While rs.Read
                 ' The first row is returned and any further role rows are ignored. Nothing is
                 ' returned when there is no row.
-                Return New DatabaseUser With {.Login = rs("LoginName").ToString, .Username = rs("UserName").ToString, .UserID = CInt(rs("UserID")), .SID = rs("SID").ToString}
+                Return New DatabaseUser With {.Login = rs("LoginName").ToString, .Username = rs("UserName").ToString, .UserID = CInt(rs("UserID")), .SID = SidText(rs("SID"))}
             End While
         End Using
         Return Nothing
+    End Function
+    Private Shared Function SidText(value As Object) As String
+        Dim b = TryCast(value, Byte())
+        If b Is Nothing Then Return value.ToString
+        Return "0x" & BitConverter.ToString(b).Replace("-", "")
     End Function
     Public Function SavePassword(user As DatabaseUser) As Boolean
         Try
@@ -72,8 +77,8 @@ Public Class DatabaseUsers
         Try
             q.ExecuteNonQuery()
         Catch ex As SqlException
-            ' Only this one error code is ignored. Any other SqlException goes back to the caller.
-            If ex.ErrorCode = -2146232060 Then
+            ' Only the errors for an existing login or user are ignored. Any other SqlException goes back to the caller.
+            If ex.Number = 15025 OrElse ex.Number = 15023 Then
                 'user already present in db
             Else
                 Throw ex
