@@ -16,8 +16,8 @@ Public Class Departments
 
     ''' <summary>
     ''' Tries the root procedure first and falls back to the list procedure on any exception.
-    ''' The same list is kept across both attempts, so rows read before a failure remain in the
-    ''' result.
+    ''' Rows read before a failure are dropped before the fallback runs, so only the fallback's
+    ''' rows are in the result.
     ''' </summary>
     Public Function Load(ParentNodeID As Integer, IsNode As Boolean) As List(Of Department)
         Dim list = New List(Of Department)
@@ -34,6 +34,7 @@ Public Class Departments
             End Using
             Return list
         Catch
+            list.Clear()
             Try
                 Dim cmd = MSSQL.NewCommand(cn, "ab_mc_departmentlist", True)
                 cmd.Parameters("@nodeid").Value = ParentNodeID
@@ -108,7 +109,7 @@ Public Class Departments
     End Function
 
     ''' <summary>
-    ''' A NULL LastName makes GetString throw. The Catch then returns an empty list for the
+    ''' A NULL LastName is skipped. Any other error makes the Catch return an empty list for the
     ''' whole department.
     ''' </summary>
     Public Function LoadHeadAbonents(DepartmentID As Integer) As List(Of String)
@@ -119,7 +120,7 @@ Public Class Departments
 
             Using rs = cmd.ExecuteReader
                 While rs.Read
-                    lst.Add(rs.GetString(0))
+                    If Not rs.IsDBNull(0) Then lst.Add(rs.GetString(0))
                 End While
             End Using
 
@@ -131,7 +132,7 @@ Public Class Departments
 
     ''' <summary>
     ''' Checks before inserting, so calling again with the same pair adds no second row. Errors
-    ''' are ignored.
+    ''' are passed to the caller.
     ''' </summary>
     Public Sub AddHeadSubscriber(DepartmentID As Integer, SubscriberID As Integer)
         Try
@@ -156,12 +157,13 @@ Public Class Departments
             cmd2.Parameters.AddWithValue("@subscriberID", SubscriberID)
             cmd2.ExecuteNonQuery()
         Catch
+            Throw
         End Try
     End Sub
 
     ''' <summary>
     ''' Deletes only the first matching row. Any further rows for the same pair remain. Errors
-    ''' are ignored.
+    ''' are passed to the caller.
     ''' </summary>
     Public Sub RemoveHeadSubscriber(DepartmentID As Integer, SubscriberID As Integer)
         Try
@@ -182,6 +184,7 @@ Public Class Departments
                 cmd2.ExecuteNonQuery()
             End If
         Catch
+            Throw
         End Try
     End Sub
 
