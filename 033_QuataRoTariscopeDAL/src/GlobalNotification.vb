@@ -34,7 +34,7 @@ Imports QuataRo.Shared.Components.DAL
         ' Type must be stored as a byte; DirectCast throws on any other column type or on NULL.
         Type = CType(DirectCast(rs("Type"), Byte), GlobalNotificationType)
         Data = DataReader.GetStringValue(rs, "Data")
-        Resolved = DirectCast(rs("Type"), Byte) = 1
+        Resolved = Convert.ToBoolean(rs("Resolved"))
     End Sub
 
 End Class
