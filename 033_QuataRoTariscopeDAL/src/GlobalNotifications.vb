@@ -21,8 +21,8 @@ Public Class GlobalNotifications
   End Function
 
   ''' <summary>
-  ''' Any error is swallowed, so the list may be empty or hold only the rows read before the
-  ''' failure.
+  ''' Any error is passed on to the caller, so a returned list always holds every row that was
+  ''' read.
   ''' </summary>
   Public Function Load() As List(Of GlobalNotification)
     Dim List As New List(Of GlobalNotification)
@@ -35,14 +35,15 @@ Public Class GlobalNotifications
         End Using
       End With
     Catch
+      Throw
     End Try
     Return List
   End Function
 
   Public Function Details(ByVal ID As Integer) As GlobalNotification
     Try
-      ' Returns the first row only. Nothing stands for both a missing ID and any error, so callers
-      ' cannot tell them apart.
+      ' Returns the first row only. Nothing stands for a missing ID, and any error is passed on to
+      ' the caller.
       With MSSQL.NewCommand(cn, "ab_mc_notificationdetails", True)
         .Parameters("@id").Value = ID
         Using rs As SqlDataReader = .ExecuteReader
@@ -52,6 +53,7 @@ Public Class GlobalNotifications
         End Using
       End With
     Catch
+      Throw
     End Try
     Return Nothing
   End Function
@@ -85,6 +87,7 @@ Public Class GlobalNotifications
         End Using
       End With
     Catch
+      Throw
     End Try
     Return List
   End Function
