@@ -30,6 +30,7 @@ Imports QuataRo.Shared.Components.DAL
         MyBase.Read(rs)
         Network = DataReader.GetStringValue(rs, "Network")
         Mask = DataReader.GetStringValue(rs, "Mask")
+        IPFrom = DataReader.GetInt64Value(rs, "IPFrom")
         IPTo = DataReader.GetInt64Value(rs, "IPTo")
         Description = DataReader.GetStringValue(rs, "Description")
         ProviderID = DataReader.GetInt32Value(rs, "ProviderID")
