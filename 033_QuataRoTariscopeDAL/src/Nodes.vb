@@ -38,8 +38,8 @@ Public Class Nodes
   ''' <returns>Node instance</returns>
   ''' <remarks></remarks>
   Public Function Details(ID As Integer) As Node
-    ' Any exception ends in Nothing, just like a missing row. Callers cannot tell a failed read
-    ' from an unknown ID.
+    ' A missing row ends in Nothing. Any exception is passed on to the caller, so a failed read
+    ' is not mistaken for an unknown ID.
     Try
       Dim cmd = MSSQL.NewCommand(cn, "ab_mc_nodedetails", True)
       cmd.Parameters.Item("@id").Value = ID
@@ -51,6 +51,7 @@ Public Class Nodes
         End If
       End Using
     Catch
+      Throw
     End Try
 
     Return Nothing
