@@ -71,8 +71,7 @@ Public Class Properties
 
     Public Shared Function List(ByVal cn As SqlConnection) As List(Of DbProperty)
         Dim lst As New List(Of DbProperty)
-        ' Errors are swallowed. The list holds whatever rows were read before a failure, so an
-        ' empty list can mean no settings or a failed query.
+        ' Errors are passed on to the caller, so an empty list means there are no settings.
         Try
             Dim cmd As SqlCommand = MSSQL.NewCommand(cn, "ab_mc_propertydetails", True)
             Using rs As SqlDataReader = cmd.ExecuteReader
@@ -81,6 +80,7 @@ Public Class Properties
                 End While
             End Using
         Catch
+            Throw
         End Try
 
         Return lst
