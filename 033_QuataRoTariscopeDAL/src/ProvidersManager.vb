@@ -47,8 +47,8 @@ Public Class ProvidersManager
     "(Select CallProvider.OutgoingProviderID From CallProvider Where Id = @id))))))"
 
     ''' <summary>
-    ''' Only categories used by the provider's telephones are exported. Telephones and IP
-    ''' networks must use one of these or category 1, or their lookup fails on import.
+    ''' Selects the categories used by the provider's telephones. Export adds the categories
+    ''' of the exported IP networks. Other categories, except category 1, fail on import.
     ''' </summary>
     Private ReadOnly sqlCategoriesCommand As String =
          "select  * from Categories" & vbCrLf &
@@ -138,11 +138,10 @@ Public Class ProvidersManager
     Private TelephoneMapping As Dictionary(Of Integer, Integer)
     Private DALTelephones As Telephones
     ''' <summary>
-    ''' Shared, so every ProvidersManager instance reads and writes the same value. Import
-    ''' returns whatever was last stored here, including when an import fails before or after
-    ''' AddProviders has run.
+    ''' Per instance. Set by AddProviders and cleared when an import starts or fails, so Import
+    ''' returns 0 unless the import completes.
     ''' </summary>
-    Private Shared _callProviderID As Integer
+    Private _callProviderID As Integer
 
     Public Event ImportStatusChanged As EventHandler(Of ImportStatusEventArgs)
     Private Sub OnImportStatusChanged(e As ImportStatusEventArgs)
@@ -188,6 +187,12 @@ Public Class ProvidersManager
 
         da.SelectCommand = GetSqlComand(cn, sqlCategoriesCommand, CallProviderID)
         da.Fill(ds, TableCategories)
+        For Each categoryId As Integer In ds.Tables(TableIPNetworks).Rows.Cast(Of DataRow)().Where(Function(r) r("CategoryID") IsNot DBNull.Value).Select(Function(r) CInt(r("CategoryID"))).Distinct().ToList()
+            If ds.Tables(TableCategories).Select($"ID = {categoryId}").Length = 0 Then
+                da.SelectCommand = GetSqlComand(cn, "select * from Categories Where Id = @id", categoryId)
+                da.Fill(ds, TableCategories)
+            End If
+        Next
 
         da.SelectCommand = GetSqlComand(cn, sqlCurrencyCommand, CallProviderID)
         da.Fill(ds, TableCurrencyNames)
@@ -222,11 +227,12 @@ Public Class ProvidersManager
     ''' <summary>
     ''' The order matters. Providers come first because date modifiers, tarifs, telephones and
     ''' IP networks translate ProviderID through their map. Currencies, planes and categories
-    ''' come before tarif settings and telephones. Settings come before modifiers and stages.
+    ''' come before tarif settings and telephones. Tarifs come before modifiers and stages.
     ''' Telephones come before tarif telephones and descriptions. Any lookup of an unmapped
     ''' source ID throws KeyNotFoundException, which ends the import through the Catch.
     ''' </summary>
     Public Function Import(cn As SqlConnection, ds As DataSet) As Integer
+        _callProviderID = 0
         Try
             Dim ProviderMapping As New Dictionary(Of Integer, Integer)
             Dim vdt As DataTable = ds.Tables(TableProvider)
@@ -253,10 +259,10 @@ Public Class ProvidersManager
             Dim TarifSettingsMapping = BuildTarifSettingsMapping(ds, cn, TarifsMapping, PlanesMapping, CurrencyMapping)
 
             ' create tarif modifiers
-            BuildTarifModifiers(ds, cn, TarifSettingsMapping)
+            BuildTarifModifiers(ds, cn, TarifsMapping)
 
             ' create tarif stages
-            BuildTarifStages(ds, cn, TarifSettingsMapping)
+            BuildTarifStages(ds, cn, TarifsMapping)
 
             OnImportStatusChanged(New ImportStatusEventArgs(ImportStatus.Telephones))
 
@@ -271,6 +277,7 @@ Public Class ProvidersManager
             ' create IPNetworks
             BuildIPNetworks(ds, cn, ProviderMapping, CategoriesMapping)
         Catch ex As Exception
+            _callProviderID = 0
             ' Runs on the same connection the DAL objects were built with, so it acts on
             ' whatever transaction is open on cn. If this statement throws, that exception
             ' leaves Import, ImportError is not raised, and the Finally block still reports
@@ -291,8 +298,8 @@ Public Class ProvidersManager
         Dim CurrencyMapping As New Dictionary(Of Integer, Integer)
         Dim currNames As DataTable = ds.Tables(TableCurrencyNames)
         For Each drCurr As DataRow In currNames.Rows
-            ' Currencies are matched by Code, not by name. A currency whose insert fails stays
-            ' unmapped, and any tarif setting that uses it then aborts the import.
+            ' Currencies are matched by Code, not by name. A currency whose insert fails
+            ' aborts the import.
             If ExistingCurrencyCodes.ContainsKey(drCurr("Code").ToString) Then
                 CurrencyMapping.Add(drCurr("ID"), ExistingCurrencyCodes(drCurr("Code").ToString))
             Else
@@ -300,6 +307,7 @@ Public Class ProvidersManager
                     Dim newId As Integer = AddCurrencyName(drCurr, cn)
                     CurrencyMapping.Add(drCurr("ID"), newId)
                 Catch
+                    Throw
                 End Try
             End If
         Next
@@ -394,8 +402,8 @@ Public Class ProvidersManager
                 End Try
             End If
 
-            ' Rows with ID 1 or lower are never inserted. Failures while inserting are
-            ' swallowed, so that tarif ID stays unmapped and later lookups of it throw.
+            ' Rows with ID 1 or lower are never inserted. A failure while inserting aborts
+            ' the import.
             If CInt(dr("ID")) > 1 Then
                 Try
                     CurrentTarifID = New TariScope.DAL.Tarifs(cn).Add(dr("Name"), ProviderMapping(dr.GetInt32("ProviderID")))
@@ -404,6 +412,7 @@ Public Class ProvidersManager
                     Catch
                     End Try
                 Catch ex As Exception
+                    Throw
                 End Try
             End If
         Next
@@ -643,7 +652,7 @@ Public Class ProvidersManager
     End Sub
 
 #Region "getting IDs for existing database entities like currency names, planes, categories etc"
-    Private Shared Function AddProviders(ds As DataSet, cn As SqlConnection) As Dictionary(Of Integer, Integer)
+    Private Function AddProviders(ds As DataSet, cn As SqlConnection) As Dictionary(Of Integer, Integer)
         Dim providersMapping As New Dictionary(Of Integer, Integer)
 
         ' Takes the name from the first exported call provider row and throws if that table is
