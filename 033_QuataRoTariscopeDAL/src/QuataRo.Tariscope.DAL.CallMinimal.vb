@@ -82,9 +82,9 @@ Public Class CallMinimal
 
         Me.CategoryID = DataReader.GetInt32Value(rs, "CategoryID")
         ' Which column fills LineUsed depends on the call type. Outgoing calls read Originator,
-        ' and types other than incoming or outgoing read Terminator.
+        ' and all other types, incoming included, read Terminator.
         If CallType = EnumCallType.Incoming Then
-            Me.LineUsed = DataReader.GetStringValue(rs, "-")
+            Me.LineUsed = DataReader.GetStringValue(rs, "Terminator")
         ElseIf Me.CallType = EnumCallType.Outgoing Then
             Me.LineUsed = DataReader.GetStringValue(rs, "Originator")
 
