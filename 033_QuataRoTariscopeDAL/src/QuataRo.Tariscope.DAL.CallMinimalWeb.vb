@@ -90,10 +90,10 @@ Public Class CallMinimalWeb
         Me.Cost = DataReader.GetDecimalValue(rs, "Cost")
 
         Me.CategoryID = DataReader.GetInt32Value(rs, "CategoryID")
-        ' Outgoing calls read Originator, and types other than incoming or outgoing read
+        ' Outgoing calls read Originator, and all other types, incoming included, read
         ' Terminator.
         If CallType = EnumCallType.Incoming Then
-            Me.LineUsed = DataReader.GetStringValue(rs, "-")
+            Me.LineUsed = DataReader.GetStringValue(rs, "Terminator")
         ElseIf Me.CallType = EnumCallType.Outgoing Then
             Me.LineUsed = DataReader.GetStringValue(rs, "Originator")
 
