@@ -51,6 +51,7 @@ Public Class RemotePCs
         Using cmd As SqlCommand = MSSQL.NewCommand(cn, "ab_mc_remotepc_delete", True)
             cmd.Parameters("@id").Value = ID
             Using rs As SqlDataReader = cmd.ExecuteReader
+                rs.Close()
                 Return CInt(cmd.Parameters(0).Value) > 0
             End Using
         End Using
@@ -66,7 +67,7 @@ Public Class RemotePCs
             cmd.Parameters("@name").Value = PC.Name
             cmd.Parameters("@description").Value = PC.Description
             ' Port may be Nothing when the computer has no port set.
-            cmd.Parameters("@port").Value = PC.Port
+            cmd.Parameters("@port").Value = If(PC.Port Is Nothing, DBNull.Value, CObj(PC.Port))
             cmd.Parameters("@observers").Value = PC.ObserversCached
             cmd.Parameters("@host").Value = PC.Host
             cmd.Parameters("@login").Value = PC.Login
@@ -74,6 +75,7 @@ Public Class RemotePCs
             cmd.Parameters("@loginreq").Value = PC.LoginRequest
             cmd.Parameters("@passreq").Value = PC.PasswordRequest
             Using rs As SqlDataReader = cmd.ExecuteReader
+                rs.Close()
                 Return CInt(cmd.Parameters(0).Value)
             End Using
 
