@@ -12,7 +12,7 @@ Public Class Services
         ' If the command has no @includeauto parameter, the lookup throws and the list loads
         ' without it.
         Try
-        cm.Parameters("@includeauto").Value = True
+        cm.Parameters("@includeauto").Value = IncludeAuto
         Catch
         End Try
 
