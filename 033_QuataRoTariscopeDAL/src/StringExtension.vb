@@ -33,17 +33,17 @@ Module StringExtension
         Dim patt As Integer = 0
 
         While patt < pattern.Length
-            ' The match fails as soon as the input runs out while pattern characters remain.
-            If expr >= s.Length Then Return False
+            ' The match fails as soon as the input runs out while pattern characters other than a star remain.
+            If expr >= s.Length AndAlso pattern(patt) <> "*"c Then Return False
 
-            Select Case pattern(Math.Max(Threading.Interlocked.Increment(patt), patt - 1))
+            Select Case pattern(Threading.Interlocked.Increment(patt) - 1)
                 Case "["c
                     ' A leading ! inside brackets inverts the test, so the character must not be
                     ' in the set.
                     Dim negate As Boolean = patt < pattern.Length AndAlso pattern(patt) = "!"c
                     If negate Then patt += 1
                     Dim lastchar As Integer = pattern.IndexOf("]"c, patt)
-                    If lastchar < 0 Then lastchar = s.Length
+                    If lastchar < 0 Then lastchar = pattern.Length
 
                     Dim charList As HashSet(Of Char) = CharListToSet(pattern.Substring(patt, lastchar - patt))
                     patt = lastchar + 1
@@ -83,11 +83,11 @@ Module StringExtension
 
         For i As Integer = 0 To charList.Length - 1
             If i + 1 < charList.Length AndAlso charList(i + 1) = "-"c Then
-                Dim firstChar As Char = charList(Math.Max(Threading.Interlocked.Increment(i), i - 1))
+                Dim firstChar As Char = charList(i)
                 i += 1
                 Dim lastChar As Char = Chr(0)
-                If i < charList.Length Then lastChar = _
-                    charList(Math.Max(Threading.Interlocked.Increment(i), i - 1))
+                If i + 1 < charList.Length Then lastChar = _
+                    charList(Threading.Interlocked.Increment(i))
 
                 For c As Integer = AscW(firstChar) To AscW(lastChar)
                     charSet.Add(ChrW(c))
@@ -143,7 +143,7 @@ Module StringExtension
     <Extension()>
     Public Function AppendCombineOr(ByVal a As System.Text.StringBuilder, Text2 As String) As System.Text.StringBuilder
         If a Is Nothing Then Return Nothing
-        If a.Length > 0 AndAlso Not Text2.IsNullOrEmpty Then
+        If a.Length > 0 AndAlso Not Text2.IsNullOrWhitespace Then
             a.Append(" OR ")
         End If
         a.Append(Text2.AddBraces)
