@@ -121,7 +121,7 @@ Public Class TelephoneCodes
     End Function
     Public Function ClearTelephonesCache() As Integer
         Using c As SqlCommand = MSSQL.NewQuery(cn, "DELETE FROM TelephoneCodesCache", 30)
-            ClearTelephonesCache = Convert.ToInt32(c.ExecuteScalar)
+            ClearTelephonesCache = c.ExecuteNonQuery()
         End Using
     End Function
     ''' <summary>
@@ -130,7 +130,7 @@ Public Class TelephoneCodes
     Public Function ClearTelephonesCache(ByVal DT As DateTime) As Integer
         ' The yyyyMMdd form keeps the date from depending on the server's language or date-format
         ' settings.
-        Using c As SqlCommand = MSSQL.NewQuery(cn, "DELETE FROM TelephoneCodesCache WHERE OriginDate < '" & DT.ToString("yyyyMMdd HH:mm:ss") & "'", 30)
+        Using c As SqlCommand = MSSQL.NewQuery(cn, "DELETE FROM TelephoneCodesCache WHERE OriginDate < '" & DT.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'", 30)
             ClearTelephonesCache = Convert.ToInt32(c.ExecuteScalar)
         End Using
     End Function
