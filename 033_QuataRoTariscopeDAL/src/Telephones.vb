@@ -20,6 +20,7 @@ Public Class Telephones
     ''' connection is used to create it.
     ''' </summary>
     Private Shared cmdGetChilds As SqlCommand = Nothing
+    Private Shared ReadOnly getChildsLock As New Object
 
     Public Property Languege As String = Nothing
 
@@ -90,20 +91,22 @@ Public Class Telephones
 
     Public Function GetChilds(ParentID As Integer) As List(Of TelephoneCode)
         Dim result As New List(Of TelephoneCode)
-        If cmdGetChilds Is Nothing Then
-            cmdGetChilds = MSSQL.NewCommand(cn, "ab_mc_telephonesgetchilds", True)
-        End If
-        ' Rebinds the shared command to this instance's connection. Otherwise it would run on
-        ' the connection of whichever instance created it.
-        cmdGetChilds.Connection = cn
-        With cmdGetChilds
-            .Parameters("@parentid").Value = ParentID
-            Using rd = .ExecuteReader
-                While rd.Read
-                    result.Add(New TelephoneCode(rd))
-                End While
-            End Using
-        End With
+        SyncLock getChildsLock
+            If cmdGetChilds Is Nothing Then
+                cmdGetChilds = MSSQL.NewCommand(cn, "ab_mc_telephonesgetchilds", True)
+            End If
+            ' Rebinds the shared command to this instance's connection. Otherwise it would run on
+            ' the connection of whichever instance created it.
+            cmdGetChilds.Connection = cn
+            With cmdGetChilds
+                .Parameters("@parentid").Value = ParentID
+                Using rd = .ExecuteReader
+                    While rd.Read
+                        result.Add(New TelephoneCode(rd))
+                    End While
+                End Using
+            End With
+        End SyncLock
         Return result
     End Function
 
@@ -244,13 +247,10 @@ Public Class Telephones
         Try
 
             Dim telephoneGuid = Guid.NewGuid()
-            ' cmdAdd is shared by all three Add overloads. Any parameter an overload does not
-            ' set keeps the value the last Add on this instance left there. This overload
-            ' leaves @categoryid, @calltype, @latitude, @longitude, @fromdate, @todate and
-            ' @adddescription untouched.
-            If cmdAdd Is Nothing Then
-                cmdAdd = MSSQL.NewCommand(cn, "ab_mc_telephoneadd", True)
-            End If
+            ' cmdAdd is shared by all three Add overloads. This overload builds it fresh, so
+            ' @categoryid, @calltype, @latitude, @longitude, @fromdate, @todate and
+            ' @adddescription keep the values NewCommand created them with.
+            cmdAdd = MSSQL.NewCommand(cn, "ab_mc_telephoneadd", True)
             With cmdAdd
                 .Parameters("@language").Value = Languege
                 .Parameters("@providerid").Value = providerId
@@ -272,11 +272,9 @@ Public Class Telephones
 
             Dim telephoneGuid = Guid.NewGuid()
 
-            If cmdAdd Is Nothing Then
-                cmdAdd = MSSQL.NewCommand(cn, "ab_mc_telephoneadd", True)
-            End If
-            ' This overload does not set @language or @adddescription, so both keep their
-            ' earlier values.
+            cmdAdd = MSSQL.NewCommand(cn, "ab_mc_telephoneadd", True)
+            ' This overload does not set @language or @adddescription, so both keep the
+            ' values NewCommand created them with.
             With cmdAdd
                 .Parameters("@providerid").Value = ProviderID
                 .Parameters("@code").Value = Code
@@ -465,8 +463,9 @@ Public Class TelephoneCode
         Latitude = QuataRo.Shared.Components.DAL.DataReader.GetDoubleValue(rs, "Latitude")
         Longitude = QuataRo.Shared.Components.DAL.DataReader.GetDoubleValue(rs, "Longitude")
         ExtendedInfo = QuataRo.Shared.Components.DAL.DataReader.GetStringValue(rs, "ExtendedInfo")
-        ' A NULL FromDate becomes Date's default value, not Abonents.MinConnectDate.
-        FromDate = QuataRo.Shared.Components.DAL.DataReader.GetNullableDate(rs, "FromDate").GetValueOrDefault
+        ' A NULL FromDate keeps the current value, which for a new instance is
+        ' Abonents.MinConnectDate.
+        FromDate = QuataRo.Shared.Components.DAL.DataReader.GetNullableDate(rs, "FromDate").GetValueOrDefault(FromDate)
         ' A NULL ToDate keeps the current value, which for a new instance is
         ' Abonents.MaxDisconnectDate.
         ToDate = QuataRo.Shared.Components.DAL.DataReader.GetNullableDate(rs, "ToDate").GetValueOrDefault(ToDate)
