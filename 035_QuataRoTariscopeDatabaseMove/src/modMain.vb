@@ -52,7 +52,7 @@ Module modMain
 
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
