@@ -39,6 +39,7 @@ Public Class RichTextBoxFinder
             .optUp.Checked = (DefaultDirection = SearchDirectionHint.Up)
             .optDown.Checked = (DefaultDirection = SearchDirectionHint.Down)
             .optStartLastFound.Enabled = False
+            FirstSearch = True
             .optStartCurrent.Checked = True
             .Show(parentForm)
         End With
