@@ -81,7 +81,10 @@ Friend Class SQLConnectionHelper
 	End Function
 
 	Public Shared Function EnumerateLocalServers() As List(Of String)
-		Dim instances() As String = CType(Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server").GetValue("InstalledInstances"), String())
+		Dim instances() As String
+		Using key As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server")
+			instances = CType(key.GetValue("InstalledInstances"), String())
+		End Using
 		Dim servers As List(Of String) = New List(Of String)
 		If instances.Length > 0 Then
 			For Each i As String In instances
