@@ -67,15 +67,16 @@ Public Class LimitingProfileController
         Catch
         End Try
         Try
-            Dim ProfileRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(ObserverProfilePath)
+            Using ProfileRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(ObserverProfilePath)
+            End Using
         Catch
         End Try
     End Sub
 
     ''' <summary>
     ''' Registry value names come first, then XML files whose base name is not listed yet, so a
-    ''' name present in both is listed once. If the registry key is missing, the exception is
-    ''' swallowed before any file is read, and the list comes back empty.
+    ''' name present in both is listed once. If the registry key is missing, only the files are
+    ''' listed.
     ''' </summary>
     Public Function Enumerate() As List(Of LimitingServiceProfile)
         Dim retval As New List(Of LimitingServiceProfile)
@@ -86,9 +87,13 @@ Public Class LimitingProfileController
         Catch
         End Try
         Try
-            For Each s As String In Registry.LocalMachine.OpenSubKey(ObserverProfilePath, False).GetValueNames()
-                retval.Add(New LimitingServiceProfile(s))
-            Next
+            Using ProfileRegKey As RegistryKey = Registry.LocalMachine.OpenSubKey(ObserverProfilePath, False)
+                If ProfileRegKey IsNot Nothing Then
+                    For Each s As String In ProfileRegKey.GetValueNames()
+                        retval.Add(New LimitingServiceProfile(s))
+                    Next
+                End If
+            End Using
             For Each s In Directory.GetFiles(ConfigPath, "*" & ProfileExtension)
                 Dim LSP As New LimitingServiceProfile(Path.GetFileNameWithoutExtension(s))
                 If Not retval.Exists(Function(p) p.Name = LSP.Name) Then
@@ -244,9 +249,16 @@ Public Class LimitingProfileController
                     Else
                         Dim ProfileFileName = GetProfileFile(ProfileName)
                         Dim NewProfileFileName = GetProfileFile(NewProfileName)
-                        ' If this throws, the catch returns False after the service was
-                        ' already uninstalled, and it is not reinstalled.
-                        File.Move(ProfileFileName, NewProfileFileName)
+                        ' If this throws, the service is installed again under the old
+                        ' name and False is returned.
+                        Try
+                            File.Move(ProfileFileName, NewProfileFileName)
+                        Catch
+                            If IsInstalled Then
+                                InstallService(ProfileName)
+                            End If
+                            Throw
+                        End Try
                     End If
                     If IsInstalled Then
                         InstallService(NewProfileName)
