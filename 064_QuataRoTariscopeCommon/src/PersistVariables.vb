@@ -15,7 +15,9 @@ Public Class PersistVariables
             Else
                 CurKey = Registry.CurrentUser
             End If
-            Return CStr(CurKey.OpenSubKey(RegKeyPath, False).GetValue(Key, DefaultValue, RegistryValueOptions.None))
+            Using SubKey As RegistryKey = CurKey.OpenSubKey(RegKeyPath, False)
+                Return CStr(SubKey.GetValue(Key, DefaultValue, RegistryValueOptions.None))
+            End Using
         Catch ex As Exception
             Return DefaultValue
         End Try
@@ -32,7 +34,9 @@ Public Class PersistVariables
         Else
             CurKey = Registry.CurrentUser
         End If
-        CurKey.CreateSubKey(RegKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree).SetValue(Key, Value)
+        Using SubKey As RegistryKey = CurKey.CreateSubKey(RegKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree)
+            SubKey.SetValue(Key, Value)
+        End Using
     End Sub
 
 End Class
