@@ -41,10 +41,15 @@ Public Class StringEncoder
             Dim pwdder As New Rfc2898DeriveBytes(Passphrase, salt)
             Dim csimgfile As New CryptoStream(mstr, aesAlgorithm.CreateDecryptor(pwdder.GetBytes(aesAlgorithm.KeySize / 8), pwdder.GetBytes(aesAlgorithm.BlockSize / 8)), CryptoStreamMode.Read)
             Dim bytesClearFile(bytesEncFile.Length) As Byte
-            csimgfile.Read(bytesClearFile, 0, bytesEncFile.Length)
+            Dim totalRead As Integer = 0
+            Dim bytesRead As Integer = csimgfile.Read(bytesClearFile, 0, bytesEncFile.Length)
+            Do While bytesRead > 0
+                totalRead += bytesRead
+                bytesRead = csimgfile.Read(bytesClearFile, totalRead, bytesEncFile.Length - totalRead)
+            Loop
             csimgfile.Close()
             mstr.Close()
-            Return Encoding.UTF8.GetString(bytesClearFile)
+            Return Encoding.UTF8.GetString(bytesClearFile, 0, totalRead)
         Catch excepTarget As TargetInvocationException
             Return EncryptedString
         End Try
