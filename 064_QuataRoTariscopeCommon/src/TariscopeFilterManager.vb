@@ -94,12 +94,13 @@ Public Class TariscopeFilterManager
         Return String.Empty
     End Function
     ''' <summary>
-    ''' Existence is checked against the custom filter, as in the overload above.
+    ''' The first view type whose standard filter file exists for the given culture wins.
     ''' </summary>
     Public Shared Function GetFilter(name As String, culture As String) As String
         For Each ViewType As TariscopeViewType In [Enum].GetValues(GetType(TariscopeViewType))
-            If TariscopeFilters.Instance(ViewType.ToString).Exists(name) Then
-                Return New TariscopeFilterManager(ViewType.ToString, culture).Read(New FilterInfo() With {.Name = name}).Filter.Filter
+            Dim manager As New TariscopeFilterManager(ViewType.ToString, culture)
+            If File.Exists(manager.GetStandardFullPath(name)) Then
+                Return manager.Read(New StandardFilterInfo() With {.Name = name}).Filter.Filter
             End If
         Next
         Return String.Empty
