@@ -40,18 +40,20 @@ Public Class TariscopeViewManager
         End Try
     End Sub
     ''' <summary>
-    ''' Reads the view, deletes the file, then saves it at the new location. The RelativePath
-    ''' stored in the XML is updated to newPath\Name. If Save fails, the old file is already
-    ''' gone.
+    ''' Reads the view, saves it at the new location, then deletes the old file. The RelativePath
+    ''' stored in the XML is updated to newPath\Name. If Save fails, the old file is kept.
     ''' </summary>
     Public Overridable Sub Move(newPath As String) Implements ITariscopeViewManager.Move
         Try
             Dim view As FilterGridView = Read()
-            Delete()
+            Dim oldFile As String = GetFullPath(_fileInfo.Path, _fileInfo.Name)
             view.RelativePath = Path.Combine(newPath, _fileInfo.Name)
             _fileInfo.Path = newPath
             TryCast(_fileInfo, ViewInfo).View = view
             Save()
+            If Not String.Equals(Path.GetFullPath(oldFile), Path.GetFullPath(GetFullPath(_fileInfo.Path, _fileInfo.Name)), StringComparison.OrdinalIgnoreCase) Then
+                File.Delete(oldFile)
+            End If
         Catch ex As Exception
             Logger.Exception(ex)
             Throw
