@@ -26,8 +26,9 @@ Public Class DataArchive
         Dim SqlCmdIPV4Traffic As XElement = <a>
                              SELECT * FROM IPv4Traffic WHERE {0}
                     </a>
+        Dim TempFolder As String = Nothing
         Try
-            Dim TempFolder = Path.GetTempFileName()
+            TempFolder = Path.GetTempFileName()
             If File.Exists(TempFolder) Then File.Delete(TempFolder)
             If Not Directory.Exists(TempFolder) Then Directory.CreateDirectory(TempFolder)
 
@@ -76,6 +77,10 @@ Public Class DataArchive
             IsError = True
             ErrorMessage = ex.ToString
         Finally
+            Try
+                If TempFolder IsNot Nothing AndAlso Directory.Exists(TempFolder) Then Directory.Delete(TempFolder, True)
+            Catch
+            End Try
             If Not IsError Then
                 RaiseEvent Complete(True, String.Format(My.Resources.Info.Done, ErrorMessage))
             Else
