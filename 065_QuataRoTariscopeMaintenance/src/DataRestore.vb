@@ -37,6 +37,10 @@ Public Class DataRestore
     ''' Counts only the call inserts that succeeded. It is shown in the status text.
     ''' </summary>
     Private _parsedRecords As Integer
+    ''' <summary>
+    ''' Counts the insert workers of the current group that have not exited yet.
+    ''' </summary>
+    Private _liveWorkers As Integer
 #End Region
 
     ''' <summary>
@@ -46,7 +50,9 @@ Public Class DataRestore
     Private Sub InsertCallWorker()
         Dim m_are As New AutoResetEvent(False)
         Try
-            _runningWorkers.Add(m_are)
+            SyncLock _runningWorkers
+                _runningWorkers.Add(m_are)
+            End SyncLock
             Using m_conn As New SqlConnection(ConnectionString)
                 m_conn.Open()
                 Dim m_cmd As SqlCommand = Nothing
@@ -82,6 +88,7 @@ Public Class DataRestore
             End Using
         Catch
         End Try
+        Threading.Interlocked.Decrement(_liveWorkers)
         m_are.Set()
     End Sub
 
@@ -91,6 +98,7 @@ Public Class DataRestore
         Dim m_errorText As String = ""
         Dim params As New Dictionary(Of String, Integer) 'Коллекция параметров для ускорения мепинга
         Dim m_csvValue As String
+        Dim m_unpackPath As String = Nothing
         _runningWorkers = New List(Of AutoResetEvent)
         _parsedRecords = 0
 
@@ -100,7 +108,7 @@ Public Class DataRestore
                 Using m_unpacker As IUnpacker = UnpackerFactory.GetUnpacker(Enums.ArchiveType.TariscopeArch)
                     ' GetTempFileName creates a file, so that file is deleted and a directory with
                     ' the same unique name is made in its place.
-                    Dim m_unpackPath As String = IO.Path.GetTempFileName
+                    m_unpackPath = IO.Path.GetTempFileName
                     If IO.File.Exists(m_unpackPath) Then IO.File.Delete(m_unpackPath)
                     If Not IO.Directory.Exists(m_unpackPath) Then IO.Directory.CreateDirectory(m_unpackPath)
                     m_unpacker.Unpack(Filename, m_unpackPath)
@@ -125,6 +133,7 @@ Public Class DataRestore
                             m_insertCallThresholds.Add(New Threading.Thread(AddressOf InsertCallWorker) With {.IsBackground = True})
                             m_insertCallThresholds.Add(New Threading.Thread(AddressOf InsertCallWorker) With {.IsBackground = True})
                             m_insertCallThresholds.Add(New Threading.Thread(AddressOf InsertCallWorker) With {.IsBackground = True})
+                            _liveWorkers = m_insertCallThresholds.Count
                             m_insertCallThresholds.ForEach(Sub(x) x.Start())
 
                             RaiseEvent StatusChange(My.Resources.Info.ArchiveRestoringDataFromArchive)
@@ -229,6 +238,12 @@ Public Class DataRestore
                                 End Using
                             End Using
                             While _preparedCommands.Count > 0 AndAlso m_canceled = False
+                                ' Nothing drains the queue once every worker has exited.
+                                If Threading.Volatile.Read(_liveWorkers) <= 0 Then
+                                    m_canceled = True
+                                    m_errorText = "All insert workers stopped before the queue was empty."
+                                    Exit While
+                                End If
                                 Threading.Thread.Sleep(1)
                             End While
                             ' An empty queue can still have inserts in progress. Clearing the
@@ -239,6 +254,7 @@ Public Class DataRestore
                             ' Blocks until the workers signal their exit, so every insert for this
                             ' file is finished before the next file starts.
                             WaitHandle.WaitAll(_runningWorkers.ToArray)
+                            _runningWorkers.Clear()
                             Continue For
                         ElseIf m_file.Name = "IPv4Traffic.csv" Then
                             'Рестор IPv4Traffic
@@ -272,7 +288,7 @@ Public Class DataRestore
 
                                         ' With the internal transaction, each WriteToServer call
                                         ' is committed or rolled back as one unit.
-                                        Dim m_bcp As New SqlBulkCopy(conn, SqlBulkCopyOptions.FireTriggers Or SqlBulkCopyOptions.UseInternalTransaction, Nothing)
+                                        Using m_bcp As New SqlBulkCopy(conn, SqlBulkCopyOptions.FireTriggers Or SqlBulkCopyOptions.UseInternalTransaction, Nothing)
                                         m_bcp.DestinationTableName = "IPv4Traffic"
 
                                         Do While m_csvFile.ReadNextRecord()
@@ -321,12 +337,15 @@ Public Class DataRestore
                                             m_dt.Rows.Add(m_row)
                                             Try
                                                 ' Rows are sent in batches of 1001. The table is
-                                                ' cleared after each successful write.
+                                                ' cleared after each write.
                                                 If m_dt.Rows.Count > 1000 Then
                                                     m_bcp.WriteToServer(m_dt)
                                                     m_dt.Rows.Clear()
                                                 End If
-                                            Catch
+                                            Catch ex As Exception
+                                                m_dt.Rows.Clear()
+                                                m_errorText = ex.Message
+                                                RaiseEvent StatusChange(ex.Message)
                                             End Try
                                         Loop
 
@@ -334,6 +353,7 @@ Public Class DataRestore
                                         If m_dt.Rows.Count > 0 Then
                                             m_bcp.WriteToServer(m_dt)
                                         End If
+                                        End Using
                                     End Using
                                 End Using
                             End Using
@@ -342,12 +362,17 @@ Public Class DataRestore
                 End Using
             End Using
         Catch ex As Exception
+            m_canceled = True
+            m_errorText = ex.Message
             RaiseEvent StatusChange(ex.Message)
         Finally
             ' Also stops any workers still running if an exception ended the restore early.
             _preparedCommands = Nothing
-            ' The success flag depends only on m_canceled. An exception caught above is reported
-            ' only through StatusChange.
+            Try
+                If m_unpackPath IsNot Nothing AndAlso IO.Directory.Exists(m_unpackPath) Then IO.Directory.Delete(m_unpackPath, True)
+            Catch
+            End Try
+            ' The success flag depends only on m_canceled. An exception caught above sets it.
             If m_canceled = False Then
                 RaiseEvent Complete(True, String.Format(My.Resources.Info.Done, m_errorText))
             Else
