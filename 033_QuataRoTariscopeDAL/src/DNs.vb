@@ -222,8 +222,8 @@ Public Class DNs
         .Parameters("@id").Value = itm.ID
         .Parameters("@dn").Value = itm.fc
         .Parameters("@description").Value = itm.Description
-        .Parameters("@fromdate").Value = itm.FromDate
-        .Parameters("@todate").Value = itm.ToDate
+        .Parameters("@fromdate").Value = DALHelper.ValidateParameter(itm.FromDate)
+        .Parameters("@todate").Value = DALHelper.ValidateParameter(itm.ToDate)
         .Parameters("@abonentplaneid").Value = itm.AbonentPlaneID
         .Parameters("@pbxid").Value = itm.PbxId
         .Parameters("@extensiontype").Value = itm.NumberType
@@ -261,8 +261,8 @@ Public Class DNs
       .Parameters("@abonentid").Value = itm.AbonentID
       .Parameters("@dn").Value = itm.fc
       .Parameters("@description").Value = itm.Description
-      .Parameters("@fromdate").Value = itm.FromDate
-      .Parameters("@todate").Value = itm.ToDate
+      .Parameters("@fromdate").Value = DALHelper.ValidateParameter(itm.FromDate)
+      .Parameters("@todate").Value = DALHelper.ValidateParameter(itm.ToDate)
       .Parameters("@abonentplaneid").Value = If(itm.AbonentPlaneID = 0, DBNull.Value, CType(itm.AbonentPlaneID, Object))
       .Parameters("@pbxid").Value = itm.PbxId
       .Parameters("@extensiontype").Value = itm.NumberType
