@@ -87,6 +87,17 @@ Public Class DalTests
     End Sub
 
     <Fact>
+    Public Sub GlobalNotification_reads_Resolved_from_its_own_column()
+        Dim cols = {"ID", "Type", "Data", "Resolved"}
+        Dim watchdog As New GlobalNotification(Row(cols, New Dictionary(Of String, Object) From {
+            {"ID", 1}, {"Type", CByte(GlobalNotificationType.Watchdog)}, {"Resolved", True}}))
+        Dim holiday As New GlobalNotification(Row(cols, New Dictionary(Of String, Object) From {
+            {"ID", 2}, {"Type", CByte(GlobalNotificationType.Holiday)}, {"Resolved", False}}))
+        Assert.True(watchdog.Resolved)
+        Assert.False(holiday.Resolved)
+    End Sub
+
+    <Fact>
     Public Sub EntityController_delete_of_unsaved_id_reports_false_without_database()
         ' No connection: an ID of zero or below must not reach the database.
         Dim c As New EntityController(Of TarifModifier)("tarifmodifier", Nothing)
