@@ -184,7 +184,7 @@ Public Module StringExtension
     Public Function AppendCombineOr(TextBuilder1 As System.Text.StringBuilder, Text2 As String) As System.Text.StringBuilder
         If TextBuilder1 Is Nothing Then Return Nothing
 
-        If TextBuilder1.Length > 0 AndAlso Not Text2.IsNullOrEmpty Then
+        If TextBuilder1.Length > 0 AndAlso Not Text2.IsNullOrWhitespace Then
             TextBuilder1.Append(" OR ")
         End If
         ' Each OR operand is wrapped in parentheses so it stays a single group.
