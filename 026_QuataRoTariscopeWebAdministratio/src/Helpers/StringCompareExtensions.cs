@@ -14,9 +14,9 @@ namespace QuataRo.Tariscope.WebAdministration.TCX.Helpers
             int p = 0;
             for (int i=0; i<s2.Length;i++)
             {
-                // Running past the end of s while pattern characters remain means no match, even
-                // if only a '*' is left.
-                if (p >= s.Length)
+                // Running past the end of s while pattern characters other than a '*' remain
+                // means no match.
+                if (p >= s.Length && s2[i] != '*')
                 {
                     good = false;
                     break;
