@@ -131,7 +131,7 @@ Public Class TelephoneCodes
         ' The yyyyMMdd form keeps the date from depending on the server's language or date-format
         ' settings.
         Using c As SqlCommand = MSSQL.NewQuery(cn, "DELETE FROM TelephoneCodesCache WHERE OriginDate < '" & DT.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'", 30)
-            ClearTelephonesCache = Convert.ToInt32(c.ExecuteScalar)
+            ClearTelephonesCache = c.ExecuteNonQuery()
         End Using
     End Function
 
