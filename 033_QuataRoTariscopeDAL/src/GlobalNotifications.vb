@@ -60,8 +60,8 @@ Public Class GlobalNotifications
 
   Public Function FirstUnresolved(ByVal Type As GlobalNotificationType) As GlobalNotification
     Try
-      ' Returns the first row the procedure yields, or Nothing when there is none or an error
-      ' occurs.
+      ' Returns the first row the procedure yields, or Nothing when there is none. Any error is
+      ' passed on to the caller.
       With MSSQL.NewCommand(cn, "ab_mc_notificationdetailswithtype", True)
         .Parameters("@type").Value = Type
         Using rs As SqlDataReader = .ExecuteReader
@@ -71,6 +71,7 @@ Public Class GlobalNotifications
         End Using
       End With
     Catch
+      Throw
     End Try
     Return Nothing
   End Function
