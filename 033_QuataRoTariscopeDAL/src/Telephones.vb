@@ -30,8 +30,7 @@ Public Class Telephones
 
     Public Function GetCountryList(ProviderID As Long) As List(Of CodeInfo)
         Dim result As New List(Of CodeInfo)
-        ' Any failure is swallowed. The caller gets the rows read so far, possibly none, and
-        ' cannot tell a failure from an empty result.
+        ' Any failure is passed on to the caller, so a returned list holds every row.
         Try
             Dim cmd = MSSQL.NewCommand(cn, "ab_mc_getcountrylist", True)
             cmd.Parameters("@providerid").Value = ProviderID
@@ -44,13 +43,14 @@ Public Class Telephones
                 End While
             End Using
         Catch
+            Throw
         End Try
         Return result
     End Function
 
     Public Function GetRegionList(ProviderID As Integer, CountryCode As String) As List(Of CodeInfo)
         Dim result As New List(Of CodeInfo)
-        ' Same error handling as GetCountryList: partial or empty list, no error raised.
+        ' Same error handling as GetCountryList: any failure is passed on to the caller.
         Try
             Dim cmd = MSSQL.NewCommand(cn, "ab_mc_getregionlist", True)
             cmd.Parameters("@providerid").Value = ProviderID
@@ -64,6 +64,7 @@ Public Class Telephones
                 End While
             End Using
         Catch
+            Throw
         End Try
         Return result
     End Function
