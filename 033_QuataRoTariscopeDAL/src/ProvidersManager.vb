@@ -330,13 +330,13 @@ Public Class ProvidersManager
                     Continue For
                 End Try
             End If
-            ' A failed insert is swallowed and leaves the plane unmapped. A tarif setting that
-            ' uses it then throws in BuildTarifSettingsMapping.
+            ' A failed insert aborts the import.
             If CInt(dr("ID")) > 1 Then
                 Try
                     Dim CurrentPlaneID As Integer = New TariScope.DAL.Planes(cn).Add(dr("Name").ToString())
                     PlanesMapping.Add(dr("ID"), CurrentPlaneID)
                 Catch
+                    Throw
                 End Try
             End If
         Next
@@ -363,6 +363,7 @@ Public Class ProvidersManager
                     Dim CurrentCategoryID As Integer = New TariScope.DAL.Categories(cn).Add(dr("Name"), dr("Description"), CategoryType.Custom)
                     CategoriesMapping.Add(dr("ID"), CurrentCategoryID)
                 Catch
+                    Throw
                 End Try
             End If
         Next
