@@ -3,8 +3,8 @@ Imports QuataRo.Tariscope.Common
 Imports QuataRo.Tariscope.DAL
 
 ' Jobs of the DAL that run without SQL Server: entity mapping from a data record, the
-' controller's guard, the billing fallback, route rules with their resource texts, and the
-' provider import's error path.
+' controller's guard, the billing fallback, route rules with their resource texts, the
+' provider import's error path, and reads that fail.
 Public Class DalTests
 
     ''' <summary>
@@ -153,6 +153,38 @@ Public Class DalTests
         Assert.ThrowsAny(Of InvalidOperationException)(Function() pm.Import(New SqlConnection(), New DataSet()))
         Assert.Equal({ImportStatus.Finished}, statuses)
         Assert.Empty(errors)
+    End Sub
+
+    <Fact>
+    Public Sub IPNetwork_and_TelephoneCode_rows_keep_their_bounds()
+        Dim net As New IPNetwork(Row({"ID", "Network", "Mask", "Description", "ProviderID", "CategoryID", "TarifID"},
+            New Dictionary(Of String, Object) From {{"IPFrom", 167772160L}, {"IPTo", 167772415L}}))
+        Assert.Equal(167772160L, net.IPFrom)
+        Assert.Equal(167772415L, net.IPTo)
+
+        ' NULL dates keep the open bounds of a new code.
+        Dim code As New TelephoneCode(Row({"ID", "Code", "Description", "ProviderID", "ParentID", "CallType", "ParentName",
+                                           "ChildCount", "Latitude", "Longitude", "ExtendedInfo", "FromDate", "ToDate",
+                                           "TelephoneGuid", "TarifID"},
+            New Dictionary(Of String, Object) From {{"CategoryID", 1}}))
+        Assert.Equal(Abonents.MinConnectDate, code.FromDate)
+        Assert.Equal(Abonents.MaxDisconnectDate, code.ToDate)
+    End Sub
+
+    <Fact>
+    Public Sub Reads_that_fail_pass_the_error_on()
+        ' A closed connection makes every read fail; the caller must get the error, not an
+        ' empty list or Nothing.
+        Dim cn As New SqlConnection()
+        Dim notifications As New GlobalNotifications(cn)
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() notifications.Load())
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() notifications.Details(1))
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() notifications.FirstUnresolved(GlobalNotificationType.Watchdog))
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() notifications.AllUnresolved(GlobalNotificationType.Watchdog))
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() Nodes.Instance(cn).Details(1))
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() Properties.List(cn))
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() Telephones.Instance(cn).GetCountryList(1))
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() Telephones.Instance(cn).GetRegionList(1, "7"))
     End Sub
 
     <Fact>
