@@ -142,6 +142,7 @@ Public Class RLoginClientSource
       receivedAmount = socketSession.Socket.EndReceive(iar, socketError)
     Catch ex As Exception
       socketError = SocketError.SocketError
+      If _clientSocket IsNot Nothing AndAlso socketSession.Socket IsNot _clientSocket Then Return
       ' A receive that fails after Close has cleared the socket is expected, so it is not
       ' logged.
       If _clientSocket IsNot Nothing Then
@@ -159,6 +160,7 @@ Public Class RLoginClientSource
     ' SocketError.Success is zero. Any other code, or a read of zero bytes, ends the session and
     ' raises Closed.
     If socketError <> 0 OrElse receivedAmount = 0 Then
+      If _clientSocket IsNot Nothing AndAlso socketSession.Socket IsNot _clientSocket Then Return
       Logger.Debug($"Socket closed with error: {socketError}")
       Close()
       _clientSocket = Nothing
