@@ -23,10 +23,11 @@ Public Class FileClientSource
         End Get
         Set(value As String)
             Try
-                ' Any exception is swallowed. If parsing fails, the previous settings stay.
+                ' Any exception reaches the caller. If parsing fails, the previous settings stay.
                 _configuration = If(Not String.IsNullOrEmpty(value), Serializer.FromXml(Of FileClientSourceSettings)(_configuration, value), New FileClientSourceSettings())
                 ApplyConfiguration()
             Catch
+                Throw
             End Try
         End Set
     End Property
