@@ -46,7 +46,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
                 ' settings take effect on the next scan.
                 Me.ApplyConfiguration()
             Catch ex As Exception
-
+                Throw
             End Try
         End Set
     End Property
