@@ -85,6 +85,7 @@ Public Class SftpClientSource
 
                 ApplyConfiguration()
             Catch 'value was invalid
+                Throw
             End Try
         End Set
     End Property
