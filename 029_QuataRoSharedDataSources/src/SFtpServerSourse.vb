@@ -78,6 +78,7 @@ Public Class SFtpServerSourse
 
                 ApplyConfiguration()
             Catch 'value was invalid
+                Throw
             End Try
         End Set
     End Property
