@@ -24,11 +24,11 @@ Public Class MySqlClientSource
         End Get
         Set(value As String)
             Try
-                ' Parsing or restart errors are swallowed.
+                ' Parsing or restart errors are passed on to the caller.
                 _configuration = If(Not String.IsNullOrEmpty(value), Extensions.Serializer.FromXml(Of MySqlClientSourceSettings)(_configuration, value), New MySqlClientSourceSettings())
                 ApplyConfiguration()
             Catch
-                ' Do nothing
+                Throw
             End Try
         End Set
     End Property
