@@ -29,7 +29,7 @@ Public Class MsSqlClientSource
             Try
 
                 If Not String.IsNullOrEmpty(value) Then
-                    ' Parsing or restart errors are swallowed; the caller gets no signal.
+                    ' Parsing or restart errors are passed on to the caller.
                     _configuration = Extensions.Serializer.FromXml(Of MsSqlClientSourceSettings)(_configuration, value)
                 Else
                     _configuration = New MsSqlClientSourceSettings()
@@ -37,7 +37,7 @@ Public Class MsSqlClientSource
 
                 ApplyConfiguration()
             Catch
-                ' Do nothing
+                Throw
             End Try
         End Set
     End Property
