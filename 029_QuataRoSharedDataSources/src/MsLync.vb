@@ -23,12 +23,12 @@ Public Class MsLync
         Set(value As String)
             Try
                 ' A null or empty value resets to defaults; otherwise the XML is applied over the
-                ' current settings. Any exception, from parsing or from the restart, is swallowed,
-                ' so the caller gets no signal.
+                ' current settings. Any exception, from parsing or from the restart, is passed on to
+                ' the caller.
                 _configuration = If(Not String.IsNullOrEmpty(value), Extensions.Serializer.FromXml(Of MsLyncSettings)(_configuration, value), New MsLyncSettings)
                 ApplyConfiguration()
             Catch
-                ' Do nothing or inform if not requested from op 
+                Throw
             End Try
         End Set
     End Property
