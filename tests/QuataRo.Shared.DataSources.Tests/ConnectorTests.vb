@@ -3,7 +3,9 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
+Imports System.Threading
 Imports QuataRo.Shared.DataSources
+Imports QuataRo.Shared.Extensions
 
 Public Class ConnectorTests
 
@@ -173,6 +175,62 @@ Public Class ConnectorTests
         Finally
             source.Close()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub UdpServer_KeepsReceivingAfterAnEmptyDatagram()
+        Dim port As Integer
+        Using probe As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            port = CType(probe.Client.LocalEndPoint, IPEndPoint).Port
+        End Using
+        Dim source As New UDPServerSource With {
+            .Configuration = New UDPServerSourceSettings With {.Port = port}.ToString()
+        }
+        Dim received As New Receiver(source)
+        source.Open()
+        Try
+            Using sender As New UdpClient()
+                sender.Send(New Byte() {}, 0, "127.0.0.1", port)
+                sender.Send(Encoding.UTF8.GetBytes("after empty"), "127.0.0.1", port)
+                Assert.Equal("after empty" & vbCrLf, received.WaitFor(vbCrLf))
+            End Using
+        Finally
+            source.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RLoginClient_ClosesWhenTheHostEndsTheSession()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        Dim source As New RLoginClientSource With {
+            .Configuration = New RLoginClientSourceSettings With {.Host = "127.0.0.1", .Port = port, .Login = "", .Password = ""}.ToString()
+        }
+        Dim closed As New ManualResetEventSlim()
+        AddHandler source.ConnectionChanged, Sub(s, e) If e.NewState = DataSourceConnectionState.Closed Then closed.Set()
+        Try
+            source.Open()
+            listener.AcceptTcpClient().Close()
+            Assert.True(closed.Wait(10000))
+            Assert.False(source.IsOpened())
+        Finally
+            source.Close()
+            listener.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FileSettings_KeepStoredFileEntriesThroughXml()
+        Dim fileSettings As New FileClientSourceSettings With {.SavePositions = True}
+        fileSettings.FilesInfoCatalog.Add("/cdr/a.cdr", New ParserFileInfo With {.Filename = "/cdr/a.cdr", .FileSize = 120})
+        Dim fileBack = New FileClientSourceSettings().FromXml(fileSettings.ToString())
+        Assert.Equal(120, fileBack.FilesInfoCatalog("/cdr/a.cdr").FileSize)
+
+        Dim sftpSettings As New SFtpServerSourceSettings()
+        sftpSettings.FilesDictionary.Add("/cdr/b.cdr", New SFtpServerFileDescription With {.Path = "/cdr/b.cdr", .Size = 64})
+        Dim sftpBack = New SFtpServerSourceSettings().FromXml(sftpSettings.ToString())
+        Assert.Equal(64, sftpBack.FilesDictionary("/cdr/b.cdr").Size)
     End Sub
 
 End Class
