@@ -46,6 +46,37 @@ Public Class ParserTests
     End Sub
 
     <Fact>
+    Public Sub Alcatel_OneRowLayoutIsSavedWithItsStartBeforeThePrintedTime_AndAShortRowIsSkipped()
+        Dim p As New ParserAlcatel()
+        Dim writer = Prepare(p)
+        Dim errs = Errors(p)
+        ' Extension 2001 dialled 5551234; the call ended at 10:30 and lasted 2 min 30 s.
+        Dim row = FixedRow(0, "|2001", 9, "|", 24, "5551234", 45, "10:30", 51, "00:02:30")
+
+        Feed(p, row & vbCrLf & "AB" & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal(Date.Today.Add(New TimeSpan(10, 27, 30)), c.CallDateTime)
+        Assert.Equal(150, c.CallDurationSeconds)
+        Assert.Equal("2001", c.Originator)
+        Assert.Equal("5551234", c.Dialnumber)
+        Assert.Empty(errs)
+    End Sub
+
+    <Fact>
+    Public Sub Val_TakesThePointAsDecimalSeparatorInEveryCulture()
+        Dim saved = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(2.5, Parser.Extensions.Val("2.5"))
+            Assert.Equal(2.5, Parser.Extensions.Val(CObj("2.5")))
+            Assert.Equal(0, Parser.Extensions.Val("."))
+        Finally
+            Globalization.CultureInfo.CurrentCulture = saved
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OpenScape_V3RowGivesAnIncomingCallThatStartedBeforeThePrintedTime_AndReportsABadOrigin()
         Dim p As New ParserOpenScape()
         Dim writer = Prepare(p)
