@@ -65,6 +65,32 @@ Public Class SubscriberImportFileTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub XlsxColumnsFollowTheirHeadings_AndAnEmptySheetGivesAnEmptyTable()
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Try
+            Using package As New ExcelPackage(New FileInfo(file))
+                Dim ws = package.Workbook.Worksheets.Add("Subscribers")
+                ws.Cells("A1:C2").Value = New Object(,) {{"Surname", "Surname", "Phones"}, {"Smith", "Jones", "101"}}
+                package.Workbook.Worksheets.Add("Empty")
+                package.Save()
+            End Using
+
+            Dim row = modImportHelpers.GetDataTable(modImportHelpers.ImportFileType.Excel2007, file, "Subscribers", 0).Rows(0)
+            Assert.Equal("Smith", CStr(row("Surname")))
+            Assert.Equal("101", CStr(row("Phones")))
+            Assert.Equal({""}, modImportHelpers.GetColumns(modImportHelpers.ImportFileType.Excel2007, file, "Empty"))
+            Assert.Equal(0, modImportHelpers.GetDataTable(modImportHelpers.ImportFileType.Excel2007, file, "Empty", 0).Rows.Count)
+        Finally
+            If IO.File.Exists(file) Then IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NumberListKeepsFullPhoneNumbers()
+        Assert.Equal({"380441234567", "101", "102"}, New SubscribersImportEngine("").ParseDnList("380441234567, 101-102"))
+    End Sub
+
     ''' <summary>
     ''' CSV files are read through the OLE DB text driver, which exists on Windows only; elsewhere
     ''' the read fails with PlatformNotSupportedException.
