@@ -28,10 +28,10 @@ Public Class TariscopeDbUpdateTests
 
     ''' <summary>
     ''' As the web server's start calls it. The stand-in holds no procedures, so reading the
-    ''' version fails: Start logs why and raises neither event.
+    ''' version fails: Start logs why and reports a failed completion.
     ''' </summary>
     <Fact>
-    Public Sub StartLogsTheErrorAndRaisesNoEventWhenTheVersionCannotBeRead()
+    Public Sub StartLogsTheErrorAndReportsAFailedCompletionWhenTheVersionCannotBeRead()
         Dim log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "tsdbupgrade.log")
         Dim before = If(File.Exists(log), New FileInfo(log).Length, 0L)
         Dim events As New List(Of String)
@@ -45,7 +45,7 @@ Public Class TariscopeDbUpdateTests
             update.Start()
         End Using
 
-        Assert.Empty(events)
+        Assert.Equal({"complete True"}, events)
         Dim added As String
         Using stream As New FileStream(log, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             stream.Position = before
