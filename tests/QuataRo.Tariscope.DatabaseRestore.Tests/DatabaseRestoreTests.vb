@@ -82,4 +82,20 @@ Public Class DatabaseRestoreTests
         Assert.Contains($" MOVE N'Tariscope' TO N'{q(Path.Combine(folder, "Tari]scope.mdf"))}',  MOVE N'Tariscope_log' TO N'{q(Path.Combine(folder, "Tari]scope_log.ldf"))}',", sql)
         Assert.DoesNotContain("NORECOVERY", sql)
     End Sub
+
+    <Fact>
+    Public Sub RestoreThatFailsWithNoServerError_ShowsTheErrorAndEndsProcessing()
+        Using frm As New frmChooseBackupFiles(), closer As New Timer With {.Interval = 300}
+            Dim handle = frm.Handle
+            Dim state As New frmChooseBackupFiles.RestoreStateClass(New SqlCommand("", New SqlConnection()), frm)
+            state.BackupItems.Add("C:\bk\full.bak:1")
+            frm.SetProcessingMode(True)
+            ' Closes the error message once it is shown.
+            AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot frm).ToList().ForEach(Sub(f) f.Close())
+            closer.Start()
+            ' A result that the command did not begin: EndExecuteReader fails with no server error.
+            GetType(frmChooseBackupFiles.RestoreStateClass).GetMethod("OnExecuteComplete", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(state, {Threading.Tasks.Task.CompletedTask})
+            Assert.True(frm.pnlProcessControl.Enabled)
+        End Using
+    End Sub
 End Class
