@@ -44,4 +44,25 @@ Public Class ViewFilterFilesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ViewIsKeptWhenItCannotBeMovedAndLeavesItsFolderWhenMoved()
+        Dim folder As New FolderInfo() With {.Name = "test-" & Guid.NewGuid().ToString("N"), .Path = ""}
+        Dim folderManager = TariscopeViews.Instance(folder, "en-US")
+        folderManager.Save()
+        Try
+            TariscopeViews.Instance(New FolderInfo() With {.Name = "Sub", .Path = folder.Name}, "en-US").Save()
+            TariscopeViews.Instance(New ViewInfo() With {.Name = "Daily", .Path = folder.Name, .View = New FilterGridView() With {.Name = "Daily"}}, "en-US").Save()
+            Dim daily = Function(p As String) TariscopeViews.Instance(New ViewInfo() With {.Name = "Daily", .Path = p}, "en-US")
+
+            Assert.ThrowsAny(Of Exception)(Sub() daily(folder.Name).Move(IO.Path.Combine(folder.Name, "Missing")))
+            Assert.True(daily(folder.Name).Exist())
+
+            daily(folder.Name).Move(IO.Path.Combine(folder.Name, "Sub"))
+            Assert.False(daily(folder.Name).Exist())
+            Assert.Equal("Daily", daily(IO.Path.Combine(folder.Name, "Sub")).Read().Name)
+        Finally
+            folderManager.Delete()
+        End Try
+    End Sub
+
 End Class
