@@ -42,7 +42,7 @@ Public Class ArchiveFileTests
 
     ''' <summary>
     ''' The stand-in holds no procedures, so the restore stops where it asks the server for the
-    ''' parameters of the call procedure, reports why and still completes.
+    ''' parameters of the call procedure, reports why and completes as failed.
     ''' </summary>
     <Fact>
     Public Sub RestoreUnpacksTheCallFileAndAsksForTheCallProcedure()
@@ -68,7 +68,7 @@ Public Class ArchiveFileTests
                 Assert.Equal(Info.GetString("ArchiveReadingFromDatabase"), status(0))
                 Assert.Equal(Info.GetString("ArchiveRestoringDataFromArchive"), status(1))
                 Assert.Contains("ab_archive_addcall", status(2))
-                Assert.Equal(Tuple.Create(True, String.Format(Info.GetString("Done"), "")), completed)
+                Assert.Equal(Tuple.Create(False, status(2)), completed)
             End Using
         Finally
             Directory.Delete(work, True)
@@ -89,4 +89,5 @@ Public Class ArchiveFileTests
         Assert.NotEmpty(job.ErrorMessage)
         Assert.False(File.Exists(job.Filename))
     End Sub
+
 End Class
