@@ -90,4 +90,23 @@ Public Class ArchiveFileTests
         Assert.False(File.Exists(job.Filename))
     End Sub
 
+    <Fact>
+    Public Sub ArchiveAndRestoreLeaveNoTemporaryFolder()
+        Dim work = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Dim temp = Path.Combine(work, "temp")
+        Directory.CreateDirectory(temp)
+        Dim oldTemp = Environment.GetEnvironmentVariable("TMPDIR")
+        Try
+            Using server As New SqlServerStandIn()
+                Environment.SetEnvironmentVariable("TMPDIR", temp)
+                Dim archive = Path.Combine(work, "calls.tar")
+                Assert.True(New DataArchive() With {.ConnectionString = server.ConnectionString, .FilterText = "1 = 1", .Filename = archive}.Start())
+                Call New DataRestore() With {.ConnectionString = server.ConnectionString, .Filename = archive}.Start()
+                Assert.Empty(Directory.GetFileSystemEntries(temp))
+            End Using
+        Finally
+            Environment.SetEnvironmentVariable("TMPDIR", oldTemp)
+            Directory.Delete(work, True)
+        End Try
+    End Sub
 End Class
