@@ -122,6 +122,32 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         }
 
         [Fact]
+        public void DirectorySync_OneAdminEditingAProfile_LeavesAnotherAdminCreatingOne()
+        {
+            Directory.CreateDirectory(Syncronization.SyncronizeConfiguration.ConfigurationFolder);
+            new Syncronization.SyncronizeConfiguration().SaveProfile("WebAdminJobs Edited");
+            try
+            {
+                using var editor = new WebServer(standIn, "admin");
+                var edit = editor.Controller<ADSyncController>("Edit");
+                edit.Edit("WebAdminJobs Edited");
+                using var creator = new WebServer(standIn, "admin");
+                creator.HttpContext.User = new System.Security.Claims.ClaimsPrincipal(new System.Security.Claims.ClaimsIdentity(
+                    new[] { new System.Security.Claims.Claim(System.Security.Claims.ClaimTypes.Name, "creator@example.com") }, "Identity.Application"));
+                var departments = creator.Controller<ADSyncController>("GetDepartment");
+
+                departments.GetDepartment();
+
+                Assert.False((bool)departments.ViewBag.Editing);
+                Assert.Equal(-1, (int)departments.ViewBag.DepartmentID);
+            }
+            finally
+            {
+                File.Delete(Syncronization.SyncronizeConfiguration.GetProfilePath("WebAdminJobs Edited"));
+            }
+        }
+
+        [Fact]
         public async Task ObserversExport_WritesTheListAsCsvForDownload()
         {
             using var web = new WebServer(standIn, "admin");
