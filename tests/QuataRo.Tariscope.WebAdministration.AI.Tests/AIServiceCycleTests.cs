@@ -81,9 +81,25 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Tests
             Assert.Equal("finance@example.com", mail.Address);
             Assert.Equal("Forecast", mail.Subject);
             Assert.Equal("Abnormal: No abnormal abonents", mail.Body);
-            for (int i = 0; i < 50 && JsonConvert.DeserializeObject<PredictionProfile>(File.ReadAllText(file)).ActionDay < DateTime.Now; i++)
+            for (int i = 0; i < 50 && ActionDay(file) < DateTime.Now; i++)
                 System.Threading.Thread.Sleep(100);
-            Assert.Equal(DateTime.Now.AddMonths(1).Date, JsonConvert.DeserializeObject<PredictionProfile>(File.ReadAllText(file)).ActionDay.Date);
+            Assert.Equal(DateTime.Now.AddMonths(1).Date, ActionDay(file).Date);
+        }
+
+        /// <summary>
+        /// The saved profile's next run. The service saves by deleting the file and writing it
+        /// anew, so a read in between finds no whole profile yet.
+        /// </summary>
+        private static DateTime ActionDay(string file)
+        {
+            try
+            {
+                return JsonConvert.DeserializeObject<PredictionProfile>(File.ReadAllText(file))?.ActionDay ?? DateTime.MinValue;
+            }
+            catch (Exception e) when (e is IOException || e is JsonException)
+            {
+                return DateTime.MinValue;
+            }
         }
 
         [Fact]
