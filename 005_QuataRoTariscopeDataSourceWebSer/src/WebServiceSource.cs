@@ -48,17 +48,13 @@ namespace QuataRo.Tariscope.DataSource.WebServicesOXO
             }
             set
             {
-                try
-                {
-                    // A blank value resets to defaults. Any exception is passed on to the caller;
-                    // an unparsable value leaves the previous settings in place and skips the
-                    // restart.
-                    configuration = string.IsNullOrWhiteSpace(value) ? new WebServiceSourceSettings() : Serializer.FromXml(configuration, value);
-                    // Restarts only if already open, so new settings take effect at once; a closed
-                    // source just stores them.
-                    ApplyConfiguration();
-                }
-                catch { throw; }
+                // A blank value resets to defaults. Any exception is passed on to the caller;
+                // an unparsable value leaves the previous settings in place and skips the
+                // restart.
+                configuration = string.IsNullOrWhiteSpace(value) ? new WebServiceSourceSettings() : Serializer.FromXml(configuration, value);
+                // Restarts only if already open, so new settings take effect at once; a closed
+                // source just stores them.
+                ApplyConfiguration();
             }
         }
 

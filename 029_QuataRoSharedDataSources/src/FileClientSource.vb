@@ -22,13 +22,9 @@ Public Class FileClientSource
             Return _configuration.ToString
         End Get
         Set(value As String)
-            Try
-                ' Any exception reaches the caller. If parsing fails, the previous settings stay.
-                _configuration = If(Not String.IsNullOrEmpty(value), Serializer.FromXml(Of FileClientSourceSettings)(_configuration, value), New FileClientSourceSettings())
-                ApplyConfiguration()
-            Catch
-                Throw
-            End Try
+            ' Any exception reaches the caller. If parsing fails, the previous settings stay.
+            _configuration = If(Not String.IsNullOrEmpty(value), Serializer.FromXml(Of FileClientSourceSettings)(_configuration, value), New FileClientSourceSettings())
+            ApplyConfiguration()
         End Set
     End Property
 

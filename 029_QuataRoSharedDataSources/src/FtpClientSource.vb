@@ -36,18 +36,14 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
             Return _configuration.ToString
         End Get
         Set(value As String)
-            Try
-                If Not String.IsNullOrEmpty(value) Then
-                    _configuration = Serializer.FromXml(Of FtpClientSourceSettings)(_configuration, value)
-                Else
-                    _configuration = New FtpClientSourceSettings
-                End If
-                ' Restarts the scanner only when it is running, so new server and interval
-                ' settings take effect on the next scan.
-                Me.ApplyConfiguration()
-            Catch ex As Exception
-                Throw
-            End Try
+            If Not String.IsNullOrEmpty(value) Then
+                _configuration = Serializer.FromXml(Of FtpClientSourceSettings)(_configuration, value)
+            Else
+                _configuration = New FtpClientSourceSettings
+            End If
+            ' Restarts the scanner only when it is running, so new server and interval
+            ' settings take effect on the next scan.
+            Me.ApplyConfiguration()
         End Set
     End Property
 

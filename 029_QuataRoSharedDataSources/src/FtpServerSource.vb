@@ -72,18 +72,14 @@ Public Class FtpServerSource
         Set(value As String)
             ' Parsing and restarting failures are both passed on to the caller; if parsing fails
             ' the previous settings stay in place.
-            Try
-                '
-                ' deserialize configuration settings
-                '
-                _config = If(String.IsNullOrEmpty(value), New FtpServerSourceSettings, QuataRo.Shared.Extensions.Serializer.FromXml(Of FtpServerSourceSettings)(_config, value))
-                '
-                ' apply configuration
-                '
-                ApplyConfiguration()
-            Catch
-                Throw
-            End Try
+            '
+            ' deserialize configuration settings
+            '
+            _config = If(String.IsNullOrEmpty(value), New FtpServerSourceSettings, QuataRo.Shared.Extensions.Serializer.FromXml(Of FtpServerSourceSettings)(_config, value))
+            '
+            ' apply configuration
+            '
+            ApplyConfiguration()
         End Set
     End Property
 

@@ -21,15 +21,11 @@ Public Class MsLync
             Return _configuration.ToString()
         End Get
         Set(value As String)
-            Try
-                ' A null or empty value resets to defaults; otherwise the XML is applied over the
-                ' current settings. Any exception, from parsing or from the restart, is passed on to
-                ' the caller.
-                _configuration = If(Not String.IsNullOrEmpty(value), Extensions.Serializer.FromXml(Of MsLyncSettings)(_configuration, value), New MsLyncSettings)
-                ApplyConfiguration()
-            Catch
-                Throw
-            End Try
+            ' A null or empty value resets to defaults; otherwise the XML is applied over the
+            ' current settings. Any exception, from parsing or from the restart, is passed on to
+            ' the caller.
+            _configuration = If(Not String.IsNullOrEmpty(value), Extensions.Serializer.FromXml(Of MsLyncSettings)(_configuration, value), New MsLyncSettings)
+            ApplyConfiguration()
         End Set
     End Property
 

@@ -26,19 +26,15 @@ Public Class MsSqlClientSource
             Return _configuration.ToString()
         End Get
         Set(value As String)
-            Try
 
-                If Not String.IsNullOrEmpty(value) Then
-                    ' Parsing or restart errors are passed on to the caller.
-                    _configuration = Extensions.Serializer.FromXml(Of MsSqlClientSourceSettings)(_configuration, value)
-                Else
-                    _configuration = New MsSqlClientSourceSettings()
-                End If
+            If Not String.IsNullOrEmpty(value) Then
+                ' Parsing or restart errors are passed on to the caller.
+                _configuration = Extensions.Serializer.FromXml(Of MsSqlClientSourceSettings)(_configuration, value)
+            Else
+                _configuration = New MsSqlClientSourceSettings()
+            End If
 
-                ApplyConfiguration()
-            Catch
-                Throw
-            End Try
+            ApplyConfiguration()
         End Set
     End Property
 

@@ -23,13 +23,9 @@ Public Class MySqlClientSource
             Return _configuration.ToString()
         End Get
         Set(value As String)
-            Try
-                ' Parsing or restart errors are passed on to the caller.
-                _configuration = If(Not String.IsNullOrEmpty(value), Extensions.Serializer.FromXml(Of MySqlClientSourceSettings)(_configuration, value), New MySqlClientSourceSettings())
-                ApplyConfiguration()
-            Catch
-                Throw
-            End Try
+            ' Parsing or restart errors are passed on to the caller.
+            _configuration = If(Not String.IsNullOrEmpty(value), Extensions.Serializer.FromXml(Of MySqlClientSourceSettings)(_configuration, value), New MySqlClientSourceSettings())
+            ApplyConfiguration()
         End Set
     End Property
 

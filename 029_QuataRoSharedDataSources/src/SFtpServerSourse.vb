@@ -69,17 +69,13 @@ Public Class SFtpServerSourse
             Return _config.ToString()
         End Get
         Set(ByVal value As String)
-            Try
-                If Not String.IsNullOrEmpty(value) Then
-                    _config = Serializer.FromXml(_config, value)
-                Else
-                    _config = New SFtpServerSourceSettings()
-                End If
+            If Not String.IsNullOrEmpty(value) Then
+                _config = Serializer.FromXml(_config, value)
+            Else
+                _config = New SFtpServerSourceSettings()
+            End If
 
-                ApplyConfiguration()
-            Catch 'value was invalid
-                Throw
-            End Try
+            ApplyConfiguration()
         End Set
     End Property
 

@@ -76,17 +76,13 @@ Public Class SftpClientSource
             Return _configuration.ToString()
         End Get
         Set(ByVal value As String)
-            Try
-                If Not String.IsNullOrEmpty(value) Then
-                    _configuration = Serializer.FromXml(_configuration, value)
-                Else
-                    _configuration = New SftpClientSourceSettings()
-                End If
+            If Not String.IsNullOrEmpty(value) Then
+                _configuration = Serializer.FromXml(_configuration, value)
+            Else
+                _configuration = New SftpClientSourceSettings()
+            End If
 
-                ApplyConfiguration()
-            Catch 'value was invalid
-                Throw
-            End Try
+            ApplyConfiguration()
         End Set
     End Property
 

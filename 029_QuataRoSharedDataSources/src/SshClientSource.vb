@@ -33,16 +33,12 @@ Public Class SshClientSource
             Return _configuration.ToString()
         End Get
         Set(ByVal value As String)
-            Try
-                If Not String.IsNullOrEmpty(value) Then
-                    _configuration = Serializer.FromXml(Of SSHClientSourceSettings)(_configuration, value)
-                Else
-                    _configuration = New SSHClientSourceSettings()
-                End If
-                ApplyConfiguration()
-            Catch
-                Throw
-            End Try
+            If Not String.IsNullOrEmpty(value) Then
+                _configuration = Serializer.FromXml(Of SSHClientSourceSettings)(_configuration, value)
+            Else
+                _configuration = New SSHClientSourceSettings()
+            End If
+            ApplyConfiguration()
         End Set
     End Property
 

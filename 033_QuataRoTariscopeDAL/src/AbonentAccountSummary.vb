@@ -12,14 +12,10 @@ Public Class AbonentAccountSummary
     ''' Fields are read in order. If one read throws, the error is passed on to the caller.
     ''' </summary>
     Public Sub New(ByVal rs As SqlClient.SqlDataReader)
-        Try
-            Payment = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "Payment")
-            Debt = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "Debt")
-            EndDebt = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "EndDebt")
-            MonthCharge = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "MonthCharge")
-        Catch
-            Throw
-        End Try
+        Payment = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "Payment")
+        Debt = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "Debt")
+        EndDebt = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "EndDebt")
+        MonthCharge = QuataRo.Shared.Components.DAL.DataReader.GetDecimalValue(rs, "MonthCharge")
     End Sub
 
     Public Sub New()

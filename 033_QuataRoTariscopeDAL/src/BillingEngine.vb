@@ -117,11 +117,7 @@ Public Class BillingEngine
         cmd.Parameters("@totelephoneid").Value = 0
         cmd.Parameters("@tozoneid").Value = 0
         cmd.Parameters("@categoryid").Value = 0
-        Try
-            cmd.ExecuteNonQuery()
-        Catch ex As Exception
-            Throw
-        End Try
+        cmd.ExecuteNonQuery()
         ' Every id except CallType goes through ValidateDbValue, which maps DBNull to 0.
         Return New CallActualizeInfo With {
             .CallDirection = direction,

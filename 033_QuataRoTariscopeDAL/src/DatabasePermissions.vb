@@ -38,28 +38,24 @@ Public Class DatabasePermissions
     Public Function PermissionsOfUser(user As DatabaseUser, PermissionType As enumPermissionType) As List(Of Int32)
         Dim l As New List(Of Int32)
         ' On any error the exception reaches the caller, and no partial list is returned.
+        Dim q = MSSQL.NewCommand(cn, "ab_mc_permissionlist", True)
         Try
-            Dim q = MSSQL.NewCommand(cn, "ab_mc_permissionlist", True)
-            Try
-                ' An empty user name is sent as NULL instead of ''. If the parameter cannot be
-                ' set, the query still runs without it.
-                q.Parameters("@username").Value = If(user.Username.Length > 0, CType(user.Username, Object), DBNull.Value)
-            Catch ex As Exception
+            ' An empty user name is sent as NULL instead of ''. If the parameter cannot be
+            ' set, the query still runs without it.
+            q.Parameters("@username").Value = If(user.Username.Length > 0, CType(user.Username, Object), DBNull.Value)
+        Catch ex As Exception
 
-            End Try
-            Using rs = q.ExecuteReader(CommandBehavior.SingleResult)
-                While rs.Read
-                    ' Rows are filtered again by user name and type here, so rows for other users
-                    ' or types never reach the list.
-                    If rs("UserName").ToString = user.Username And CInt(rs("Type")) = PermissionType Then
-                        l.Add(CInt(rs("ObjectID")))
-                    End If
-                End While
-            End Using
-            q = Nothing
-        Catch
-            Throw
         End Try
+        Using rs = q.ExecuteReader(CommandBehavior.SingleResult)
+            While rs.Read
+                ' Rows are filtered again by user name and type here, so rows for other users
+                ' or types never reach the list.
+                If rs("UserName").ToString = user.Username And CInt(rs("Type")) = PermissionType Then
+                    l.Add(CInt(rs("ObjectID")))
+                End If
+            End While
+        End Using
+        q = Nothing
         Return l
     End Function
 

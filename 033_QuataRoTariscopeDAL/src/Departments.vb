@@ -135,30 +135,26 @@ Public Class Departments
     ''' are passed to the caller.
     ''' </summary>
     Public Sub AddHeadSubscriber(DepartmentID As Integer, SubscriberID As Integer)
-        Try
-            Dim lst = New List(Of Integer)
-            Dim cmd As New SqlCommand("SELECT * FROM dbo.DepartmentHeads WHERE DepartmentID=@departmentID AND SubscriberID=@subscriberID", cn)
-            cmd.Parameters.AddWithValue("@departmentID", DepartmentID)
-            cmd.Parameters.AddWithValue("@subscriberID", SubscriberID)
+        Dim lst = New List(Of Integer)
+        Dim cmd As New SqlCommand("SELECT * FROM dbo.DepartmentHeads WHERE DepartmentID=@departmentID AND SubscriberID=@subscriberID", cn)
+        cmd.Parameters.AddWithValue("@departmentID", DepartmentID)
+        cmd.Parameters.AddWithValue("@subscriberID", SubscriberID)
 
-            Using rs = cmd.ExecuteReader
-                While rs.Read
-                    lst.Add(rs.GetInt32(0))
-                End While
-            End Using
+        Using rs = cmd.ExecuteReader
+            While rs.Read
+                lst.Add(rs.GetInt32(0))
+            End While
+        End Using
 
-            ' Only the count matters here; the IDs read are not used.
-            If lst.Count > 0 Then
-                Return
-            End If
+        ' Only the count matters here; the IDs read are not used.
+        If lst.Count > 0 Then
+            Return
+        End If
 
-            Dim cmd2 As New SqlCommand("INSERT INTO dbo.DepartmentHeads(DepartmentID,SubscriberID) VALUES (@departmentID,@subscriberID)", cn)
-            cmd2.Parameters.AddWithValue("@departmentID", DepartmentID)
-            cmd2.Parameters.AddWithValue("@subscriberID", SubscriberID)
-            cmd2.ExecuteNonQuery()
-        Catch
-            Throw
-        End Try
+        Dim cmd2 As New SqlCommand("INSERT INTO dbo.DepartmentHeads(DepartmentID,SubscriberID) VALUES (@departmentID,@subscriberID)", cn)
+        cmd2.Parameters.AddWithValue("@departmentID", DepartmentID)
+        cmd2.Parameters.AddWithValue("@subscriberID", SubscriberID)
+        cmd2.ExecuteNonQuery()
     End Sub
 
     ''' <summary>
@@ -166,26 +162,22 @@ Public Class Departments
     ''' are passed to the caller.
     ''' </summary>
     Public Sub RemoveHeadSubscriber(DepartmentID As Integer, SubscriberID As Integer)
-        Try
-            Dim lst = New List(Of Integer)
-            Dim cmd As New SqlCommand("SELECT ID FROM dbo.DepartmentHeads WHERE DepartmentID=@departmentID AND SubscriberID=@subscriberID", cn)
-            cmd.Parameters.AddWithValue("@departmentID", DepartmentID)
-            cmd.Parameters.AddWithValue("@subscriberID", SubscriberID)
+        Dim lst = New List(Of Integer)
+        Dim cmd As New SqlCommand("SELECT ID FROM dbo.DepartmentHeads WHERE DepartmentID=@departmentID AND SubscriberID=@subscriberID", cn)
+        cmd.Parameters.AddWithValue("@departmentID", DepartmentID)
+        cmd.Parameters.AddWithValue("@subscriberID", SubscriberID)
 
-            Using rs = cmd.ExecuteReader
-                While rs.Read
-                    lst.Add(rs.GetInt32(0))
-                End While
-            End Using
+        Using rs = cmd.ExecuteReader
+            While rs.Read
+                lst.Add(rs.GetInt32(0))
+            End While
+        End Using
 
-            If lst.Count > 0 Then
-                Dim cmd2 As New SqlCommand("DELETE FROM dbo.DepartmentHeads WHERE ID=@ID", cn)
-                cmd2.Parameters.AddWithValue("@ID", lst(0))
-                cmd2.ExecuteNonQuery()
-            End If
-        Catch
-            Throw
-        End Try
+        If lst.Count > 0 Then
+            Dim cmd2 As New SqlCommand("DELETE FROM dbo.DepartmentHeads WHERE ID=@ID", cn)
+            cmd2.Parameters.AddWithValue("@ID", lst(0))
+            cmd2.ExecuteNonQuery()
+        End If
     End Sub
 
     Public Function Details(ID As Integer) As Department

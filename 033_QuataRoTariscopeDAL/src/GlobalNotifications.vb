@@ -26,70 +26,54 @@ Public Class GlobalNotifications
   ''' </summary>
   Public Function Load() As List(Of GlobalNotification)
     Dim List As New List(Of GlobalNotification)
-    Try
-      With MSSQL.NewQuery(cn, "select * from GlobalNotifications", 30)
-        Using rs As SqlDataReader = .ExecuteReader
-          While rs.Read
-            List.Add(New GlobalNotification(CType(rs, IDataRecord)))
-          End While
-        End Using
-      End With
-    Catch
-      Throw
-    End Try
+    With MSSQL.NewQuery(cn, "select * from GlobalNotifications", 30)
+      Using rs As SqlDataReader = .ExecuteReader
+        While rs.Read
+          List.Add(New GlobalNotification(CType(rs, IDataRecord)))
+        End While
+      End Using
+    End With
     Return List
   End Function
 
   Public Function Details(ByVal ID As Integer) As GlobalNotification
-    Try
-      ' Returns the first row only. Nothing stands for a missing ID, and any error is passed on to
-      ' the caller.
-      With MSSQL.NewCommand(cn, "ab_mc_notificationdetails", True)
-        .Parameters("@id").Value = ID
-        Using rs As SqlDataReader = .ExecuteReader
-          While rs.Read
-            Return New GlobalNotification(CType(rs, IDataRecord))
-          End While
-        End Using
-      End With
-    Catch
-      Throw
-    End Try
+    ' Returns the first row only. Nothing stands for a missing ID, and any error is passed on to
+    ' the caller.
+    With MSSQL.NewCommand(cn, "ab_mc_notificationdetails", True)
+      .Parameters("@id").Value = ID
+      Using rs As SqlDataReader = .ExecuteReader
+        While rs.Read
+          Return New GlobalNotification(CType(rs, IDataRecord))
+        End While
+      End Using
+    End With
     Return Nothing
   End Function
 
   Public Function FirstUnresolved(ByVal Type As GlobalNotificationType) As GlobalNotification
-    Try
-      ' Returns the first row the procedure yields, or Nothing when there is none. Any error is
-      ' passed on to the caller.
-      With MSSQL.NewCommand(cn, "ab_mc_notificationdetailswithtype", True)
-        .Parameters("@type").Value = Type
-        Using rs As SqlDataReader = .ExecuteReader
-          While rs.Read
-            Return New GlobalNotification(CType(rs, IDataRecord))
-          End While
-        End Using
-      End With
-    Catch
-      Throw
-    End Try
+    ' Returns the first row the procedure yields, or Nothing when there is none. Any error is
+    ' passed on to the caller.
+    With MSSQL.NewCommand(cn, "ab_mc_notificationdetailswithtype", True)
+      .Parameters("@type").Value = Type
+      Using rs As SqlDataReader = .ExecuteReader
+        While rs.Read
+          Return New GlobalNotification(CType(rs, IDataRecord))
+        End While
+      End Using
+    End With
     Return Nothing
   End Function
 
   Public Function AllUnresolved(ByVal Type As GlobalNotificationType) As List(Of GlobalNotification)
     Dim List As New List(Of GlobalNotification)
-    Try
-      With MSSQL.NewCommand(cn, "ab_mc_notificationswithtype", True)
-        .Parameters("@type").Value = Type
-        Using rs As SqlDataReader = .ExecuteReader
-          While rs.Read
-            List.Add(New GlobalNotification(CType(rs, IDataRecord)))
-          End While
-        End Using
-      End With
-    Catch
-      Throw
-    End Try
+    With MSSQL.NewCommand(cn, "ab_mc_notificationswithtype", True)
+      .Parameters("@type").Value = Type
+      Using rs As SqlDataReader = .ExecuteReader
+        While rs.Read
+          List.Add(New GlobalNotification(CType(rs, IDataRecord)))
+        End While
+      End Using
+    End With
     Return List
   End Function
 

@@ -40,19 +40,15 @@ Public Class Nodes
   Public Function Details(ID As Integer) As Node
     ' A missing row ends in Nothing. Any exception is passed on to the caller, so a failed read
     ' is not mistaken for an unknown ID.
-    Try
-      Dim cmd = MSSQL.NewCommand(cn, "ab_mc_nodedetails", True)
-      cmd.Parameters.Item("@id").Value = ID
+    Dim cmd = MSSQL.NewCommand(cn, "ab_mc_nodedetails", True)
+    cmd.Parameters.Item("@id").Value = ID
 
-      Using rs As SqlDataReader = cmd.ExecuteReader
-        ' Only the first row is used.
-        If rs.Read Then
-          Return New Node(rs)
-        End If
-      End Using
-    Catch
-      Throw
-    End Try
+    Using rs As SqlDataReader = cmd.ExecuteReader
+      ' Only the first row is used.
+      If rs.Read Then
+        Return New Node(rs)
+      End If
+    End Using
 
     Return Nothing
   End Function

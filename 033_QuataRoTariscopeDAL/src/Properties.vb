@@ -72,16 +72,12 @@ Public Class Properties
     Public Shared Function List(ByVal cn As SqlConnection) As List(Of DbProperty)
         Dim lst As New List(Of DbProperty)
         ' Errors are passed on to the caller, so an empty list means there are no settings.
-        Try
-            Dim cmd As SqlCommand = MSSQL.NewCommand(cn, "ab_mc_propertydetails", True)
-            Using rs As SqlDataReader = cmd.ExecuteReader
-                While rs.Read
-                    lst.Add(New DbProperty(rs))
-                End While
-            End Using
-        Catch
-            Throw
-        End Try
+        Dim cmd As SqlCommand = MSSQL.NewCommand(cn, "ab_mc_propertydetails", True)
+        Using rs As SqlDataReader = cmd.ExecuteReader
+            While rs.Read
+                lst.Add(New DbProperty(rs))
+            End While
+        End Using
 
         Return lst
     End Function

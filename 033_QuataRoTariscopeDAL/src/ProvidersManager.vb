@@ -303,12 +303,8 @@ Public Class ProvidersManager
             If ExistingCurrencyCodes.ContainsKey(drCurr("Code").ToString) Then
                 CurrencyMapping.Add(drCurr("ID"), ExistingCurrencyCodes(drCurr("Code").ToString))
             Else
-                Try
-                    Dim newId As Integer = AddCurrencyName(drCurr, cn)
-                    CurrencyMapping.Add(drCurr("ID"), newId)
-                Catch
-                    Throw
-                End Try
+                Dim newId As Integer = AddCurrencyName(drCurr, cn)
+                CurrencyMapping.Add(drCurr("ID"), newId)
             End If
         Next
         Return CurrencyMapping
@@ -332,12 +328,8 @@ Public Class ProvidersManager
             End If
             ' A failed insert aborts the import.
             If CInt(dr("ID")) > 1 Then
-                Try
-                    Dim CurrentPlaneID As Integer = New TariScope.DAL.Planes(cn).Add(dr("Name").ToString())
-                    PlanesMapping.Add(dr("ID"), CurrentPlaneID)
-                Catch
-                    Throw
-                End Try
+                Dim CurrentPlaneID As Integer = New TariScope.DAL.Planes(cn).Add(dr("Name").ToString())
+                PlanesMapping.Add(dr("ID"), CurrentPlaneID)
             End If
         Next
         Return PlanesMapping
@@ -359,12 +351,8 @@ Public Class ProvidersManager
                 End Try
             End If
             If CInt(dr("ID")) > 1 Then
-                Try
-                    Dim CurrentCategoryID As Integer = New TariScope.DAL.Categories(cn).Add(dr("Name"), dr("Description"), CategoryType.Custom)
-                    CategoriesMapping.Add(dr("ID"), CurrentCategoryID)
-                Catch
-                    Throw
-                End Try
+                Dim CurrentCategoryID As Integer = New TariScope.DAL.Categories(cn).Add(dr("Name"), dr("Description"), CategoryType.Custom)
+                CategoriesMapping.Add(dr("ID"), CurrentCategoryID)
             End If
         Next
         Return CategoriesMapping
@@ -406,14 +394,10 @@ Public Class ProvidersManager
             ' Rows with ID 1 or lower are never inserted. A failure while inserting aborts
             ' the import.
             If CInt(dr("ID")) > 1 Then
+                CurrentTarifID = New TariScope.DAL.Tarifs(cn).Add(dr("Name"), ProviderMapping(dr.GetInt32("ProviderID")))
                 Try
-                    CurrentTarifID = New TariScope.DAL.Tarifs(cn).Add(dr("Name"), ProviderMapping(dr.GetInt32("ProviderID")))
-                    Try
-                        TarifsMapping.Add(dr("ID"), CurrentTarifID)
-                    Catch
-                    End Try
-                Catch ex As Exception
-                    Throw
+                    TarifsMapping.Add(dr("ID"), CurrentTarifID)
+                Catch
                 End Try
             End If
         Next

@@ -31,41 +31,33 @@ Public Class Telephones
     Public Function GetCountryList(ProviderID As Long) As List(Of CodeInfo)
         Dim result As New List(Of CodeInfo)
         ' Any failure is passed on to the caller, so a returned list holds every row.
-        Try
-            Dim cmd = MSSQL.NewCommand(cn, "ab_mc_getcountrylist", True)
-            cmd.Parameters("@providerid").Value = ProviderID
-            Using rs = cmd.ExecuteReader
-                While rs.Read
-                    result.Add(New CodeInfo() With {
-                        .Code = rs("Code").ToString,
-                        .Name = rs("Description").ToString.Trim
-                    })
-                End While
-            End Using
-        Catch
-            Throw
-        End Try
+        Dim cmd = MSSQL.NewCommand(cn, "ab_mc_getcountrylist", True)
+        cmd.Parameters("@providerid").Value = ProviderID
+        Using rs = cmd.ExecuteReader
+            While rs.Read
+                result.Add(New CodeInfo() With {
+                    .Code = rs("Code").ToString,
+                    .Name = rs("Description").ToString.Trim
+                })
+            End While
+        End Using
         Return result
     End Function
 
     Public Function GetRegionList(ProviderID As Integer, CountryCode As String) As List(Of CodeInfo)
         Dim result As New List(Of CodeInfo)
         ' Same error handling as GetCountryList: any failure is passed on to the caller.
-        Try
-            Dim cmd = MSSQL.NewCommand(cn, "ab_mc_getregionlist", True)
-            cmd.Parameters("@providerid").Value = ProviderID
-            cmd.Parameters("@countrycode").Value = CountryCode
-            Using rd = cmd.ExecuteReader
-                While rd.Read
-                    result.Add(New CodeInfo() With {
-                        .Code = rd("Code").ToString.Substring(CountryCode.Length),
-                        .Name = rd("Description").ToString.Trim
-                    })
-                End While
-            End Using
-        Catch
-            Throw
-        End Try
+        Dim cmd = MSSQL.NewCommand(cn, "ab_mc_getregionlist", True)
+        cmd.Parameters("@providerid").Value = ProviderID
+        cmd.Parameters("@countrycode").Value = CountryCode
+        Using rd = cmd.ExecuteReader
+            While rd.Read
+                result.Add(New CodeInfo() With {
+                    .Code = rd("Code").ToString.Substring(CountryCode.Length),
+                    .Name = rd("Description").ToString.Trim
+                })
+            End While
+        End Using
         Return result
     End Function
 
