@@ -67,8 +67,7 @@ Public Class LimitingProfileController
         Catch
         End Try
         Try
-            Using ProfileRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(ObserverProfilePath)
-            End Using
+            Registry.LocalMachine.CreateSubKey(ObserverProfilePath)?.Dispose()
         Catch
         End Try
     End Sub
