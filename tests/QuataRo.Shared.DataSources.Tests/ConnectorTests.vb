@@ -157,28 +157,7 @@ Public Class ConnectorTests
     End Sub
 
     <Fact>
-    Public Sub UdpServer_DeliversEachDatagramWithLineEnd()
-        Dim port As Integer
-        Using probe As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-            port = CType(probe.Client.LocalEndPoint, IPEndPoint).Port
-        End Using
-        Dim source As New UDPServerSource With {
-            .Configuration = New UDPServerSourceSettings With {.Port = port}.ToString()
-        }
-        Dim received As New Receiver(source)
-        source.Open()
-        Try
-            Using sender As New UdpClient()
-                sender.Send(Encoding.UTF8.GetBytes("syslog line"), "127.0.0.1", port)
-                Assert.Equal("syslog line" & vbCrLf, received.WaitFor(vbCrLf))
-            End Using
-        Finally
-            source.Close()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub UdpServer_KeepsReceivingAfterAnEmptyDatagram()
+    Public Sub UdpServer_DeliversEachDatagramWithLineEnd_AlsoAfterAnEmptyOne()
         Dim port As Integer
         Using probe As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
             port = CType(probe.Client.LocalEndPoint, IPEndPoint).Port
@@ -191,8 +170,8 @@ Public Class ConnectorTests
         Try
             Using sender As New UdpClient()
                 sender.Send(New Byte() {}, 0, "127.0.0.1", port)
-                sender.Send(Encoding.UTF8.GetBytes("after empty"), "127.0.0.1", port)
-                Assert.Equal("after empty" & vbCrLf, received.WaitFor(vbCrLf))
+                sender.Send(Encoding.UTF8.GetBytes("syslog line"), "127.0.0.1", port)
+                Assert.Equal("syslog line" & vbCrLf, received.WaitFor(vbCrLf))
             End Using
         Finally
             source.Close()
