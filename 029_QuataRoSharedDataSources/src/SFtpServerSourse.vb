@@ -142,7 +142,7 @@ Public Class SFtpServerSourse
     ''' </summary>
     Public Overrides Sub Open()
         _sftpServer = New SftpServer()
-        Dim publicKey = SshKey.Generate(SshKeyAlgorithm.RSA, 1024)
+        Dim publicKey = SshKey.Generate(SshKeyAlgorithm.RSA, 2048)
         Dim publicKeyPath = SshKey.Generate(SshKeyAlgorithm.DSS, 1024)
 
         _sftpServer.Keys.Add(publicKey)
