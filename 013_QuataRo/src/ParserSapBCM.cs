@@ -177,7 +177,7 @@ public class ParserSapBCM : ParserTextStream
             case StringTypesEnum.Outgoing:
                 // This returns before the buffer checks, so the opening line is not appended
                 // twice.
-                notCompletedString += 1;
+                notCompletedString = 1;
                 notFullString = row;
                 return;
                 
@@ -191,7 +191,7 @@ public class ParserSapBCM : ParserTextStream
 
             case StringTypesEnum.DTMF:
                 notCompleteStringDTMF = row;
-                notCompleteDTMF += 1;
+                notCompleteDTMF = 1;
                 return;
                 
             case StringTypesEnum.Disconnect:

@@ -230,6 +230,31 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void SapBcm_OutgoingEventStartingOnTheThirdLineOfAnotherIsStillHandled()
+        {
+            var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };
+            var errors = new List<ParserErrorEventArgs>();
+            var writer = Prepare(p, errors);
+            string rows = "2024-03-15 10:00:00.000 SipBridge< CALL_OUT {B1};IP=10.0.0.9;\r\n"
+                        + ";BillAs=2001;BNumber=5551234;CALL_ID=B1;\r\n"
+                        + "2024-03-15 10:00:05.000 SipBridge< CALL_OUT {B2};IP=10.0.0.9;\r\n"
+                        + ";BillAs=2002;BNumber=5554321;CALL_ID=B2;\r\n"
+                        + "\r\n"
+                        + "2024-03-15 10:01:05.000 CALL_DISCONNECT {B2};CAUSE=16;\r\n"
+                        + "2024-03-15 10:02:00.000 SipBridge< CALL_OUT {B3};IP=10.0.0.9;\r\n"
+                        + ";BillAs=2003;BNumber=5550000;CALL_ID=B3;\r\n"
+                        + "\r\n"
+                        + "2024-03-15 10:02:30.000 CALL_DISCONNECT {B3};CAUSE=16;\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
+
+            Assert.Empty(errors);
+            Assert.Equal(new[] { "B2", "B3" }, writer.Saved.Select(c => c.ProjectCode));
+            Assert.Equal(new[] { "5554321", "5550000" }, writer.Saved.Select(c => c.Dialnumber));
+            Assert.Equal(new[] { 60, 30 }, writer.Saved.Select(c => c.CallDurationSeconds));
+        }
+
+        [Fact]
         public void Sbc_BatchOfTwoAccountingStartPacketsIsReadToItsEnd()
         {
             var p = new QuataRo.Tariscope.Parser.Parsers.ParserSBC { ConnectionString = StandInConnectionString() };
