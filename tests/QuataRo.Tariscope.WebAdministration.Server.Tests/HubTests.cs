@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
@@ -7,6 +8,7 @@ using Grpc.Net.Client;
 using QuataRo.Tariscope.WebAdministration.Server.Hub;
 using QuataRo.Tariscope.WebAdministration.Server.Services;
 using QuataRo.Tariscope.WebAdministration.Server.Streamer;
+using QuataRo.Tariscope.WebAdministration.Settings;
 using Xunit;
 
 namespace QuataRo.Tariscope.WebAdministration.Server.Tests
@@ -102,6 +104,27 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Tests
             subscriber.Unsubscribe();
             await subscription.WaitAsync(TimeSpan.FromSeconds(10));
             Assert.Throws<Exception>(() => server.MainServer.PostServiceEvent<int>("Observer.Events", EventType.NewCall));
+        }
+
+        [Fact]
+        public async Task UploadedLogLandsInTheServersRemoteLogFolder()
+        {
+            // An observer on another machine names the file by its own remote log folder.
+            string sent = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), "Remote", "Observer.Upload.log");
+            string kept = Path.Combine(TariscopeSettings.Logs.ObserversRemoteLogPath, "Observer.Upload.log");
+            File.Delete(kept);
+
+            var client = new Hub.Hub.HubClient(server.Channel);
+            using (var upload = client.UploadLog())
+            {
+                await upload.RequestStream.WriteAsync(new LogUploadRequest { FileName = sent, Content = Google.Protobuf.ByteString.CopyFromUtf8("started") });
+                await upload.RequestStream.CompleteAsync();
+                Assert.True((await upload.ResponseAsync).Success);
+            }
+
+            Assert.Equal("started", File.ReadAllText(kept));
+            Assert.False(File.Exists(sent));
+            File.Delete(kept);
         }
 
         [Fact]

@@ -90,6 +90,10 @@ namespace QuataRo.Tariscope.WebAdministration.Server.Hub
 
                 if (!string.IsNullOrWhiteSpace(fileName))
                 {
+                    // The client names the file by its own remote log path; only the name is kept,
+                    // in this server's remote log folder, where the log pages read it.
+                    fileName = Path.Combine(TariscopeSettings.Logs.ObserversRemoteLogPath, Path.GetFileName(fileName));
+
                     if (File.Exists(fileName))
                         File.Delete(fileName);
 
