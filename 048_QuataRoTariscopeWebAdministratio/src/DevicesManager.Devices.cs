@@ -326,11 +326,14 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
 
         /// <summary>
         /// Stores the configuration posted as JSON as the device's XML configuration, in the form
-        /// the parser reads back.
+        /// the parser reads back. The 3CX page never shows the stored password, so an empty one
+        /// keeps it.
         /// </summary>
         public void SaveConfigurationGeneric<T>(int ID, string Json)
         {
             T configuration = JsonConvert.DeserializeObject<T>(Json);
+            if (configuration is TCXConfiguration tcx && string.IsNullOrEmpty(tcx.Password))
+                tcx.Password = GetConfigurationGeneric<TCXConfiguration>(ID).Password;
             using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
             {
                 PBXs.Instance(connection).SetConfiguration(ID, configuration.ToXml());

@@ -75,6 +75,17 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             }
         }
 
+        [Fact]
+        public async Task TCXConfigurationView_SendsNoStoredPassword()
+        {
+            var model = new TCXConfiguration { FQDN = "pbx.example.invalid", Username = "tariscope", Password = "Stored-3cx-pass" };
+            var html = await Render("Devices", new { ID = 3 }, "~/Views/Devices/Configurations/TCXConfiguration.cshtml", model, x => x["ParserName"] = "3CX Phone System");
+
+            Assert.Contains("value=\"tariscope\"", html);
+            Assert.Contains("id=\"Password\"", html);
+            Assert.DoesNotContain("Stored-3cx-pass", html);
+        }
+
         /// <summary>
         /// The data sources the observer page offers, with those whose plug-ins are named among the
         /// stored data source types.

@@ -684,7 +684,7 @@ WriteLiteral(@"
 #line hidden
 WriteLiteral("</label>\r\n                                        ");
 #line 298 "C:\OneDrive\Разработки\TariscopeComplex\repo\WebAdministration.Views\Views\Devices\Configurations\TCXConfiguration.cshtml"
-                                   Write(Html.TextBoxFor(model => model.Password, new { @class = "form-control input-sm", placeholder = Resource.JobUserPassPlaceholder, style = "margin-top: 15px;", type = "password" }));
+                                   Write(Html.PasswordFor(model => model.Password, new { @class = "form-control input-sm", placeholder = Resource.JobUserPassPlaceholder, style = "margin-top: 15px;", type = "password" }));
 
 #line default
 #line hidden
