@@ -2,10 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
+using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
 using Microsoft.Extensions.DependencyInjection;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Nodes;
 using Xunit;
@@ -48,6 +50,20 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.True(subscribers.SaveDepartmentHeads(5, "7,8,"));
 
             web.Sent("INSERT INTO DepartmentHeads(DepartmentID, SubscriberID) VALUES (5, 7),(5, 8);");
+        }
+
+        [Fact]
+        public async Task Subscribers_AUserAllowedNoDepartment_ChangesNoSubscriber()
+        {
+            using var web = new WebServer(standIn);
+            var users = web.Services.GetRequiredService<UserManager<TariscopeUser>>();
+            var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "nodepartment@example.com", Email = "nodepartment@example.com", AllowedDepartments = "{}" };
+            Assert.True((await users.CreateAsync(user)).Succeeded);
+
+            var deleted = web.Controller<SubscribersController>("DeleteAbonent").DeleteAbonent("9");
+
+            Assert.Equal(403, Assert.IsType<StatusCodeResult>(deleted).StatusCode);
+            Assert.False(web.Asked("ab_mc_abonentdelete"));
         }
 
         [Fact]

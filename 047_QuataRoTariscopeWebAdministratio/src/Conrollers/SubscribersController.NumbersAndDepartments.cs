@@ -370,10 +370,14 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             }
         }
 
+        // An abonent is managed through its department; one that the database does not hold is in none.
+        private bool CanManageAbonents(IEnumerable<int> IDs) => IDs.Select(ID => subscribersManager.GetAbonent(ID)?.DepartmentID ?? 0).Distinct().All(CanManageDepartment);
+
         [Route("Subscribers/DeleteAbonent")]
         [HttpPost]
         public IActionResult DeleteAbonent(string IDs)
         {
+            if (!CanManageAbonents(subscribersManager.IDsToList(IDs))) return new StatusCodeResult(Status403Forbidden);
             bool result = subscribersManager.DeleteAbonent(IDs);
 
             if (result)
