@@ -60,10 +60,11 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "nodepartment@example.com", Email = "nodepartment@example.com", AllowedDepartments = "{}" };
             Assert.True((await users.CreateAsync(user)).Succeeded);
 
+            var saved = await web.Controller<SubscribersController>("Save").Save(9, "{\"\\\"FullName\\\"\":\"Smith\"}");
             var deleted = web.Controller<SubscribersController>("DeleteAbonent").DeleteAbonent("9");
 
-            Assert.Equal(403, Assert.IsType<StatusCodeResult>(deleted).StatusCode);
-            Assert.False(web.Asked("ab_mc_abonentdelete"));
+            Assert.All(new[] { saved, deleted }, x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
+            Assert.False(web.Asked("ab_mc_abonentsave") || web.Asked("ab_mc_abonentdelete"));
         }
 
         [Fact]

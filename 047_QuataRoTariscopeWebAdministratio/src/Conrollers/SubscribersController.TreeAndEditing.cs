@@ -140,6 +140,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public async Task<IActionResult> Save(int ID, string fields)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             Dictionary<string, object> Fields = JsonConvert.DeserializeObject<Dictionary<string, object>>(fields, new JsonSerializerSettings()
             {
                 DateFormatString = String.Concat(CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern, " ", CultureInfo.CurrentCulture.DateTimeFormat.ShortTimePattern)
