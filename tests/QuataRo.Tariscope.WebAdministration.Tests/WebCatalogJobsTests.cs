@@ -61,9 +61,10 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.True((await users.CreateAsync(user)).Succeeded);
 
             var saved = await web.Controller<SubscribersController>("Save").Save(9, "{\"\\\"FullName\\\"\":\"Smith\"}");
+            var savedMany = web.Controller<SubscribersController>("SaveMulti").SaveMulti("9", "{\"\\\"FullName\\\"\":\"Smith\"}");
             var deleted = web.Controller<SubscribersController>("DeleteAbonent").DeleteAbonent("9");
 
-            Assert.All(new[] { saved, deleted }, x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
+            Assert.All(new[] { saved, savedMany, deleted }, x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
             Assert.False(web.Asked("ab_mc_abonentsave") || web.Asked("ab_mc_abonentdelete"));
         }
 

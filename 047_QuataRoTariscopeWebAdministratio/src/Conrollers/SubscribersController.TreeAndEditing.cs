@@ -210,6 +210,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             });
 
             List<int> selectedIDs = subscribersManager.IDsToList(IDs);
+            if (!CanManageAbonents(selectedIDs)) return StatusCode(403);
 
             #region plan
 
