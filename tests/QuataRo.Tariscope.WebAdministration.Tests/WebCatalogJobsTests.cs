@@ -62,10 +62,12 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
 
             var saved = await web.Controller<SubscribersController>("Save").Save(9, "{\"\\\"FullName\\\"\":\"Smith\"}");
             var savedMany = web.Controller<SubscribersController>("SaveMulti").SaveMulti("9", "{\"\\\"FullName\\\"\":\"Smith\"}");
+            var moved = web.Controller<SubscribersController>("MoveAbonent").MoveAbonent(5, "9");
             var deleted = web.Controller<SubscribersController>("DeleteAbonent").DeleteAbonent("9");
 
-            Assert.All(new[] { saved, savedMany, deleted }, x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
+            Assert.All(new[] { saved, savedMany, moved, deleted }, x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
             Assert.False(web.Asked("ab_mc_abonentsave") || web.Asked("ab_mc_abonentdelete"));
+            Assert.DoesNotContain(web.Sql, x => x.Text == "ab_mc_abonentmoveto");
         }
 
         [Fact]

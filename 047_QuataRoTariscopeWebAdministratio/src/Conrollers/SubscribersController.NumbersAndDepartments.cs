@@ -420,6 +420,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult MoveAbonent(int DepartmentID, string IDs)
         {
+            if (!CanManageDepartment(DepartmentID) || !CanManageAbonents(subscribersManager.IDsToList(IDs))) return new StatusCodeResult(Status403Forbidden);
             subscribersManager.MoveAbonent(IDs, DepartmentID);
             LogHelper.WriteStatus(User, this, $"Abonents (ids: {IDs}) were moving to the department (id: {DepartmentID}).");
             return Json(new { success = true });
