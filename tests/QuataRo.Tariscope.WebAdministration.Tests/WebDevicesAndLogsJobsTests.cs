@@ -51,6 +51,24 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         }
 
         [Fact]
+        public async Task Devices_AUserAllowedOneDevice_ChangesNoConfigurationOfAnother()
+        {
+            using var web = new WebServer(standIn);
+            var users = web.Services.GetRequiredService<UserManager<TariscopeUser>>();
+            var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "device3@example.com", Email = "device3@example.com", AllowedDevices = "{\"3\":true}" };
+            Assert.True((await users.CreateAsync(user)).Succeeded);
+            var file = new MemoryStream(System.Text.Encoding.UTF8.GetBytes("<FileFormat />"));
+            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues> { ["model"] = "{}" },
+                new FormFileCollection { new FormFile(file, 0, file.Length, "config.xml", "config.xml") });
+
+            var saved = await web.Controller<DevicesController>("SaveConfiguration").SaveConfiguration(4, "Avaya Definity");
+            var uploaded = await web.Controller<DevicesController>("UploadConfig").UploadConfig(4);
+
+            Assert.All(new[] { saved, uploaded }, x => Assert.Equal("AccessDenied", Assert.IsType<RedirectToActionResult>(x).ActionName));
+            Assert.False(web.Asked("ab_mc_pbxsaveconfiguration"));
+        }
+
+        [Fact]
         public void DeviceWizard_WithNoNodes_StartsAtTheCompanyStep()
         {
             using var web = new WebServer(standIn, "admin");

@@ -131,6 +131,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [RequestFormSizeLimit(valueCountLimit: 1)]
         public async Task<IActionResult> UploadConfig(int ID)
         {
+            if (!await IsDeviceAllowed(ID)) return RedirectToAction("AccessDenied", "Account");
             try
             {
                 var fileData = Request.Form.Files[0];
@@ -296,10 +297,20 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             }
         }
 
+        // The per-device rule of the device pages: an admin, or a user whose allowed devices hold this one.
+        private async Task<bool> IsDeviceAllowed(int DeviceID)
+        {
+            TariscopeUser user = await userManager.GetUserAsync(User);
+            if (await userManager.IsInRoleAsync(user, "admin")) return true;
+            Dictionary<Int32, Boolean> devicesRules = JsonConvert.DeserializeObject<Dictionary<Int32, Boolean>>(user.AllowedDevices ?? "");
+            return devicesRules != null && devicesRules.ContainsKey(DeviceID) && devicesRules[DeviceID];
+        }
+
         [Route("Devices/SaveConfiguration/{ID:int}")]
         [HttpPost]
-        public IActionResult SaveConfiguration(int ID, string Name)
+        public async Task<IActionResult> SaveConfiguration(int ID, string Name)
         {
+            if (!await IsDeviceAllowed(ID)) return RedirectToAction("AccessDenied", "Account");
             Type parser = DevicesManager.GET_PBX_CONFIG_TYPE(Name);
             if (parser == typeof(DevicesManager))
             {
