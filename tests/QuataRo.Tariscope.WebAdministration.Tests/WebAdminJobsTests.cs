@@ -162,5 +162,29 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.Matches(@"^Export_observers_\d+\.csv$", file.FileDownloadName);
             Assert.False(File.Exists((string)json["pathtofile"]));
         }
+
+        [Fact]
+        public void ObserverScript_IsSavedInTheScriptsFolder_AndNowhereElse()
+        {
+            string script = Path.Combine(Settings.TariscopeSettings.Paths.ObserverScripts, "WebAdminJobs.cs");
+            string other = Path.Combine(Path.GetTempPath(), "WebAdminJobs.cs");
+            Directory.CreateDirectory(Settings.TariscopeSettings.Paths.ObserverScripts);
+            File.WriteAllText(other, "// kept");
+            try
+            {
+                using var web = new WebServer(standIn, "admin");
+                var observers = web.Controller<ObserversController>("SaveScript");
+
+                Assert.Equal("{\"success\":true}", WebServer.Json(observers.SaveScript(script, "// saved")));
+                Assert.Equal("{\"success\":false}", WebServer.Json(observers.SaveScript(other, "// saved")));
+                Assert.Equal("// saved", File.ReadAllText(script));
+                Assert.Equal("// kept", File.ReadAllText(other));
+            }
+            finally
+            {
+                File.Delete(script);
+                File.Delete(other);
+            }
+        }
     }
 }

@@ -18,6 +18,7 @@ using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.WebAdministration.Models.Observers;
 using QuataRo.Tariscope.WebAdministration.Resources;
 using QuataRo.Tariscope.WebAdministration.Server.Services;
+using QuataRo.Tariscope.WebAdministration.Settings;
 using QuataRo.Tariscope.WebAdministration.Observer.Managers;
 using System;
 using System.Collections.Generic;
@@ -342,6 +343,8 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult SaveScript(string path, [FromForm] string code)
         {
+            if (!IsInScriptsFolder(path))
+                return Json(new { success = false });
             using (StreamWriter outputFile = System.IO.File.CreateText(path))
                 outputFile.Write(code);
             LogHelper.WriteStatus(User, this, $"Observer script - '{path}' was editing.");
@@ -560,6 +563,17 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 System.IO.File.Delete(probe);
             var folder = Path.GetDirectoryName(Path.GetFullPath(probe)) ?? "";
             return folder.EndsWith(Path.DirectorySeparatorChar) ? folder : folder + Path.DirectorySeparatorChar;
+        }
+
+        [NonAction]
+        private static bool IsInScriptsFolder(string path)
+        {
+            if (string.IsNullOrWhiteSpace(path))
+                return false;
+            var root = Path.GetFullPath(TariscopeSettings.Paths.ObserverScripts);
+            if (!root.EndsWith(Path.DirectorySeparatorChar))
+                root += Path.DirectorySeparatorChar;
+            return Path.GetFullPath(path).StartsWith(root, OperatingSystem.IsWindows() ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal);
         }
 
         [NonAction]
