@@ -186,5 +186,28 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
                 File.Delete(other);
             }
         }
+
+        [Fact]
+        public void ObserverScriptEditor_OpensAScriptOfTheScriptsFolder_AndNoOtherFile()
+        {
+            string script = Path.Combine(Settings.TariscopeSettings.Paths.ObserverScripts, "WebAdminJobsEditor.cs");
+            string other = Path.Combine(Path.GetTempPath(), "WebAdminJobsEditor.cs");
+            Directory.CreateDirectory(Settings.TariscopeSettings.Paths.ObserverScripts);
+            File.WriteAllText(script, "// script");
+            File.WriteAllText(other, "// other");
+            try
+            {
+                using var web = new WebServer(standIn, "admin");
+                var observers = web.Controller<ObserversController>("GetEditor");
+
+                Assert.Equal("// script", Assert.IsType<PartialViewResult>(observers.GetEditor(script)).Model);
+                Assert.Equal(404, Assert.IsType<StatusCodeResult>(observers.GetEditor(other)).StatusCode);
+            }
+            finally
+            {
+                File.Delete(script);
+                File.Delete(other);
+            }
+        }
     }
 }

@@ -327,7 +327,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [Route("Observers/GetEditor")]
         public IActionResult GetEditor(string path)
         {
-            if (System.IO.File.Exists(path))
+            if (IsInScriptsFolder(path) && System.IO.File.Exists(path))
             {
                 var text = System.IO.File.ReadAllText(path);
                 if (path.EndsWith("cs"))
