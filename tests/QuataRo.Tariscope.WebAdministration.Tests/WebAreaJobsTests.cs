@@ -73,6 +73,48 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.Equal("", view.ViewData["ActiveOnly"]);
         }
 
+        /// <summary>
+        /// The chat and issue list downloads hand out the file that the session's own export wrote;
+        /// another file of the temp folder is neither sent nor deleted.
+        /// </summary>
+        [Fact]
+        public void IssueDownloads_LeaveATempFileThatNoExportOfTheSessionWrote()
+        {
+            using var web = new WebServer(standIn, "admin");
+            web.HttpContext.Items["User"] = new Abonent { ID = 12 };
+            string file = System.IO.Path.Combine(Managers.Managers.TempPathManager.GetTempPath(), "WebAreaJobs.xlsx");
+            System.IO.File.WriteAllText(file, "kept");
+            try
+            {
+                Assert.Null(web.Controller<PersonalAreaIssuesController>("DownloadExportChat").DownloadExportChat(file, "xlsx"));
+                Assert.Null(web.Controller<IssueController>("DownloadExportChat").DownloadExportChat(file, "xlsx"));
+                Assert.Null(web.Controller<IssueController>("DownloadExport").DownloadExport(file, "xlsx"));
+                Assert.Equal("kept", System.IO.File.ReadAllText(file));
+            }
+            finally
+            {
+                System.IO.File.Delete(file);
+            }
+        }
+
+        /// <summary>
+        /// A new issue takes as attachment only the file that the session uploaded; the path of
+        /// another temp file is dropped before the issue is added (by a procedure the stand-in
+        /// lacks, so the request stops there).
+        /// </summary>
+        [Fact]
+        public void PersonalAreaIssues_NewIssue_TakesNoTempFileThatTheSessionDidNotUpload()
+        {
+            using var web = new WebServer(standIn);
+            web.HttpContext.Items["User"] = new Abonent { ID = 12 };
+            var model = new IssuesCreateModel { AttachmentPath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "WebAreaJobs.txt"), Message = "Line", IssueTypeID = 3 };
+
+            var e = Assert.Throws<InvalidOperationException>(() => web.Controller<PersonalAreaIssuesController>("Create").Create(model));
+
+            Assert.Contains("'ab_mc_issueadd'", e.Message);
+            Assert.Null(model.AttachmentPath);
+        }
+
         [Fact]
         public void Reports_PageFormat_ComesFromTheSavedSettings()
         {

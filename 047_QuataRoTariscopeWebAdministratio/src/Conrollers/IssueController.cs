@@ -17,6 +17,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly Managers.IssueStoreDataManager issueStoreDataManager;
         private readonly Managers.IssueChatManager issueChatManager;
         private bool ExportSuccess = false, ExportSuccessChat = false;
+        private const string EXPORT_FILE_KEY = "TariscopeIssueExportFile";
 
 
         public IssueController(UserManager<TariscopeUser> userManager, Managers.IssueStoreDataManager issueStoreDataManager, Managers.IssueManager issueManager, Managers.IssueChatManager issueChatManager)
@@ -237,6 +238,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                    this, 
                    "Export issues to " + type + "."
                 );
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                         
                 return Json(new { Success = ExportSuccess, ErrorMessage = ExportFilePath });
             }
@@ -250,7 +252,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type, string filename = "Export_issue")
         {  
-            if(!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if(!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {  
                 var bytes = System.IO.File.ReadAllBytes(file);
 
@@ -302,6 +304,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                    this, 
                    $"Export chat (id: {ID}) to {type}."
                 );
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                         
                 return Json(new { Success = ExportSuccessChat, ErrorMessage = ExportFilePath });
             }
@@ -315,7 +318,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExportChat(string file, string type, string filename = "Export_chat")
         {  
-            if(!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if(!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {  
                 var bytes = System.IO.File.ReadAllBytes(file);
 

@@ -26,6 +26,8 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
 
         private readonly AbonentIssueManager abonentIssueManager;
         private readonly IssueChatManager issueChatManager;
+        private const string EXPORT_FILE_KEY = "TariscopePersonalAreaIssuesExportFile";
+        private const string UPLOAD_FILE_KEY = "TariscopePersonalAreaIssuesUploadFile";
 
         #endregion Private
 
@@ -67,6 +69,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         [HttpPost]
         public IActionResult Create(IssuesCreateModel model)
         {
+            if (model.AttachmentPath != HttpContext.Session.GetString(UPLOAD_FILE_KEY)) model.AttachmentPath = null;
             int issueId = abonentIssueManager.CreateIssue(User.ID, model);
             LogHelper.WriteStatus(User, this, "Create a new issue");
             return RedirectToAction("Chat", new { ID = issueId });
@@ -117,6 +120,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                 {
                     await file.CopyToAsync(fileStream);
                 }
+                HttpContext.Session.SetString(UPLOAD_FILE_KEY, FilePath);
                 return Json(new
                 {
                     success = true,
@@ -452,6 +456,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
                 }
                 await e.Save(issueChatManager.Format, issueChatManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, $"Export chat (id: {ID}) to {type}.");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccessChat, filepath = ExportFilePath });
             }
             catch (Exception e)
@@ -463,7 +468,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         [HttpGet]
         public FileResult DownloadExportChat(string file, string type, string filename = "Export_chat")
         {
-            if (!string.IsNullOrWhiteSpace(file) && IsExportFile(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsExportFile(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] fileBytes = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file))
