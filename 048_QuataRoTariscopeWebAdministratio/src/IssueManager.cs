@@ -132,7 +132,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                     html.Append("<div class=\"issue-message-text\">").Append(WebUtility.HtmlEncode(message.Message ?? "")).Append("</div>");
                     if (message.AttachmentID.HasValue)
                     {
-                        html.Append("<a class=\"issue-message-attachment\" href=\"/Issue/GetAttachment/").Append(message.AttachmentID.Value).Append("\">")
+                        html.Append("<a class=\"issue-message-attachment\" href=\"/Issue/GetAttachment/").Append(ID).Append('/').Append(message.AttachmentID.Value).Append("\">")
                             .Append(WebUtility.HtmlEncode((message.AttachmentName ?? "") + (message.AttachmentType ?? "")))
                             .Append("</a>");
                     }
@@ -225,13 +225,15 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
         }
 
         /// <summary>
-        /// The attachment with its content; an empty, unread one when there is none.
+        /// The attachment of one of the issue's messages, with its content; an empty, unread one
+        /// when the issue has none of that number.
         /// </summary>
-        public IssueAttachment LoadAttachment(int ID)
+        public IssueAttachment LoadAttachment(int IssueID, int ID)
         {
             using (SqlConnection conn = TariscopeSettings.Connection.GetConnection())
             {
-                return Issues.Instance(conn).GetAttachment(ID, true) ?? new IssueAttachment();
+                var dal = Issues.Instance(conn);
+                return (dal.LoadMessages(IssueID, -1).Any(m => m.AttachmentID == ID) ? dal.GetAttachment(ID, true) : null) ?? new IssueAttachment();
             }
         }
 

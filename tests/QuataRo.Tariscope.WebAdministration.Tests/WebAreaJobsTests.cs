@@ -4,6 +4,9 @@ using System.Linq;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
+using Microsoft.AspNetCore.Mvc.Controllers;
+using Microsoft.AspNetCore.Mvc.Filters;
+using Microsoft.AspNetCore.Mvc.Infrastructure;
 using Microsoft.Extensions.DependencyInjection;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Models.PersonalArea;
@@ -54,6 +57,31 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             var e = await Assert.ThrowsAsync<InvalidOperationException>(() => issues.SearchIssues("12"));
 
             Assert.Contains("'ab_mc_issueloadforuser'", e.Message);
+            await users.DeleteAsync(user);
+        }
+
+        /// <summary>
+        /// The attachment action runs the issue access check of the chat actions: for a manager who
+        /// is no admin it asks for the issue's type manager (a procedure the stand-in lacks, so the
+        /// request stops there) before the attachment is read.
+        /// </summary>
+        [Fact]
+        public async Task Issues_Attachment_GoesThroughTheIssueAccessCheck()
+        {
+            using var web = new WebServer(standIn, "issuemanager");
+            var users = web.Services.GetRequiredService<UserManager<TariscopeUser>>();
+            var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "manager@example.com", Email = "manager@example.com" };
+            Assert.True((await users.CreateAsync(user)).Succeeded);
+            var issues = web.Controller<IssueController>("GetAttachment");
+            var action = web.Services.GetRequiredService<IActionDescriptorCollectionProvider>().ActionDescriptors.Items
+                .OfType<ControllerActionDescriptor>().Single(a => a.ControllerName == "Issue" && a.ActionName == "GetAttachment");
+            var access = (IAsyncActionFilter)action.FilterDescriptors.Select(f => f.Filter).OfType<ServiceFilterAttribute>()
+                .Single(f => f.ServiceType == typeof(Filters.AccessIssue)).CreateInstance(web.Services);
+            var context = new ActionExecutingContext(issues.ControllerContext, new List<IFilterMetadata>(), new Dictionary<string, object> { ["ID"] = 7, ["AttachmentID"] = 3 }, issues);
+
+            var e = await Assert.ThrowsAsync<InvalidOperationException>(() => access.OnActionExecutionAsync(context, () => throw new Xunit.Sdk.XunitException("the attachment was read")));
+
+            Assert.Contains("'ab_mc_issuedetails'", e.Message);
             await users.DeleteAsync(user);
         }
 

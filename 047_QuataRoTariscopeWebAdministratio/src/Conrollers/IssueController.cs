@@ -177,11 +177,12 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         }
 
 
-        [Route("Issue/GetAttachment/{ID:int}")]
+        [Microsoft.AspNetCore.Mvc.ServiceFilter(typeof(Filters.AccessIssue))]
+        [Route("Issue/GetAttachment/{ID:int}/{AttachmentID:int}")]
         [HttpGet]
-        public ActionResult GetAttachment(int ID) 
+        public ActionResult GetAttachment(int ID, int AttachmentID) 
         {
-            var attachment = issueManager.LoadAttachment(ID);
+            var attachment = issueManager.LoadAttachment(ID, AttachmentID);
 
             if(!attachment.Readed)
                 return NotFound();
@@ -266,6 +267,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         }
 
 
+        [Microsoft.AspNetCore.Mvc.ServiceFilter(typeof(Filters.AccessIssue))]
         [HttpPost]
         public async System.Threading.Tasks.Task <IActionResult> ExportChat(int ID, string type)
         {
