@@ -41,6 +41,17 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
                 + "Wrong status code: PaymentRequired\"}", json);
         }
 
+        [Fact]
+        public void PersonalAreaPhonebook_Entry_IsLookedUpInTheSubscribersOwnPhonebook()
+        {
+            using var web = new WebServer(standIn);
+            web.HttpContext.Items["User"] = new Abonent { ID = 12 };
+
+            web.Controller<PersonalAreaPhonebookController>("Get").Get(5);
+
+            Assert.Equal(new[] { "userId=12", "id=5" }, web.Sql.Single(x => x.Text.Contains("FROM PhoneBook")).Parameters);
+        }
+
         /// <summary>
         /// The list is the signed-in user's issues, read (with the active-only choice) by a stored
         /// procedure the stand-in lacks, so the list stops there.

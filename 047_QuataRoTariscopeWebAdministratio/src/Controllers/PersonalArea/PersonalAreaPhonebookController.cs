@@ -47,7 +47,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers.PersonalArea
         [HttpPost]
         public JsonResult Get(int ID)
         {
-            NumberNameModel number = this.phoneBookManager.GetNumber(ID);
+            NumberNameModel number = this.phoneBookManager.GetNumber(this.User.ID, ID);
             return this.Json((object)new
             {
                 IsSuccess = true,

@@ -107,13 +107,14 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.Managers.PersonalArea
             return model;
         }
 
-        public NumberNameModel GetNumber(int ID)
+        public NumberNameModel GetNumber(int UserID, int ID)
         {
             NumberNameModel model =null;
             using (var connection = TariscopeSettings.Connection.GetConnection())
             {
-                using (var command = MSSQL.NewQuery(connection, "SELECT * FROM PhoneBook WHERE ID=@id"))
+                using (var command = MSSQL.NewQuery(connection, "SELECT * FROM PhoneBook WHERE AbonentID=@userId and ID=@id"))
                 {
+                    command.Parameters.AddWithValue("@userId", UserID);
                     command.Parameters.AddWithValue("@id", ID);
                     using (var reader = command.ExecuteReader())
                     {
