@@ -2,9 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Identity;
 using Microsoft.AspNetCore.Mvc;
 using Microsoft.Extensions.DependencyInjection;
+using Microsoft.Extensions.Primitives;
 using QuataRo.Tariscope.WebAdministration.Conrollers;
 using QuataRo.Tariscope.WebAdministration.Controllers;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
@@ -64,8 +66,32 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             var savedMany = web.Controller<SubscribersController>("SaveMulti").SaveMulti("9", "{\"\\\"FullName\\\"\":\"Smith\"}");
             var moved = web.Controller<SubscribersController>("MoveAbonent").MoveAbonent(5, "9");
             var deleted = web.Controller<SubscribersController>("DeleteAbonent").DeleteAbonent("9");
+            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues> { ["from"] = "2024-01-01", ["plan"] = "2", ["fromdt"] = "2024-01-01", ["todt"] = "2024-12-31", ["date"] = "2024-01-01", ["connectdate"] = "2024-01-01" });
+            var changed = new List<IActionResult>
+            {
+                web.Controller<SubscribersController>("ManagePublic").ManagePublic(5, true),
+                await web.Controller<SubscribersController>("GeneratePassword").GeneratePassword("9", false),
+                await web.Controller<SubscribersController>("GeneratePassword").GeneratePassword("5", true),
+                web.Controller<SubscribersController>("Disconnect").Disconnect(9),
+                web.Controller<SubscribersController>("AddAbonentPlan").AddAbonentPlan(9),
+                web.Controller<SubscribersController>("DNtransfer").DNtransfer("100", "1", "10", DateTime.Today, 9, "", ""),
+                web.Controller<SubscribersController>("AddDN").AddDN(1, 9, "100", "", true, true, 0),
+                web.Controller<SubscribersController>("AddRestriction").AddRestriction(9, 0, 0, 10m, false, ""),
+                web.Controller<SubscribersController>("ClearDebit").ClearDebit(5, true),
+                web.Controller<SubscribersController>("SwitchRestrictStatus").SwitchRestrictStatus(9, false),
+                web.Controller<SubscribersController>("SaveDatesMulti").SaveDatesMulti("9"),
+                web.Controller<SubscribersController>("SaveDates").SaveDates(9),
+                web.Controller<SubscribersController>("CreateLinked").CreateLinked(9, false),
+                await web.Controller<SubscribersController>("UploadDocument").UploadDocument(9),
+                await web.Controller<SubscribersController>("UploadDocumentWithSettings").UploadDocumentWithSettings(9),
+                await web.Controller<SubscribersController>("UpdateDocumentWithSettings").UpdateDocumentWithSettings(9, 1),
+                web.Controller<SubscribersController>("AssignService").AssignService(9, 1, 1, 10m, true, true, ""),
+                web.Controller<SubscribersController>("SaveContact").SaveContact(0, 9, "100", "phone", ""),
+                web.Controller<SubscribersController>("SaveAuxID").SaveAuxID(0, 9, 1, "100", "", ""),
+                web.Controller<SubscribersController>("AddAddress").AddAddress(9),
+            };
 
-            Assert.All(new[] { saved, savedMany, moved, deleted }, x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
+            Assert.All(changed.Concat(new[] { saved, savedMany, moved, deleted }), x => Assert.Equal(403, Assert.IsType<StatusCodeResult>(x).StatusCode));
             Assert.False(web.Asked("ab_mc_abonentsave") || web.Asked("ab_mc_abonentdelete"));
             Assert.DoesNotContain(web.Sql, x => x.Text == "ab_mc_abonentmoveto");
         }

@@ -44,6 +44,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult SaveDatesMulti(string IDs)
         {
             var array = subscribersManager.IDsToList(IDs);
+            if (!CanManageAbonents(array)) return StatusCode(403);
             foreach (var id in array)
             {
                 DateTime? connectDate = null,
@@ -85,6 +86,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult SaveDates(int ID)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             DateTime? connectDate = null,
                 disconnectDate = null,
                 contractDate = null,
@@ -244,6 +246,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult CreateLinked(int ID, bool TransferBalance)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             var date = DateTime.Parse(Request.Form["date"]);
             var id = subscribersManager.CreateCopy(ID, date, TransferBalance);
 
@@ -334,6 +337,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public async Task<IActionResult> UploadDocument(int ID)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             string FilePath = string.Empty;
             try
             {
@@ -369,6 +373,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public async Task<IActionResult> UploadDocumentWithSettings(int ID)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             try
             {
                 var file = Request.Form.Files[0];
@@ -441,6 +446,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public async Task<IActionResult> UpdateDocumentWithSettings(int AbonentID, int ID)
         {
+            if (!CanManageAbonents(new[] { AbonentID })) return StatusCode(403);
             try
             {
                 var item = new AbonentDocument
@@ -505,6 +511,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         public IActionResult AssignService(int AbonentID, int ServiceID, int DNID, decimal Amount,
             bool From, bool To, string Description)
         {
+            if (!CanManageAbonents(new[] { AbonentID })) return StatusCode(403);
             Description = Description ?? "";
             var datefrom = DateTime.Parse(Request.Form["fromdt"]);
             var dateTo = DateTime.Parse(Request.Form["todt"]);

@@ -106,6 +106,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 		[HttpPost, Route("Subscribers/AddRestriction/{ID:int}/{Type:int}/{CategoryID:int}/{Credit:decimal}")]
 		public IActionResult AddRestriction(int ID, int Type, int CategoryID, decimal Credit, bool IsDepartment, string RestrctionClass)
 		{
+			if (!(IsDepartment ? CanManageDepartment(ID) : CanManageAbonents(new[] { ID }))) return StatusCode(403);
 			var success = subscribersManager.AddCredit(ID, IsDepartment, CategoryID, Credit, Type, RestrctionClass);
 
 			if (success)
@@ -119,6 +120,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 		[HttpPost, Route("Subscribers/ClearDebit/{ID:int}")]
 		public IActionResult ClearDebit(int ID, bool IsDepartment)
 		{
+			if (!(IsDepartment ? CanManageDepartment(ID) : CanManageAbonents(new[] { ID }))) return StatusCode(403);
 			subscribersManager.ManualClearDebit(ID, IsDepartment);
 			LogHelper.WriteStatus(User, this, $"Cleared debit for {(IsDepartment ? "department" : "abonent")} (id: {ID})");
 
@@ -128,6 +130,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 		[HttpPost, Route("Subscribers/SwitchRestrictStatus/{ID:int}")]
 		public IActionResult SwitchRestrictStatus(int ID, bool IsDepartment)
 		{
+			if (!(IsDepartment ? CanManageDepartment(ID) : CanManageAbonents(new[] { ID }))) return StatusCode(403);
             subscribersManager.SwitchRestrictStatus(ID, HttpContext.Session.GetInt(NODE_ID_KEY), IsDepartment);
 			LogHelper.WriteStatus(User, this, $"Restricted status was switching for {(IsDepartment ? "department" : "abonent")} (id: {ID})");
 

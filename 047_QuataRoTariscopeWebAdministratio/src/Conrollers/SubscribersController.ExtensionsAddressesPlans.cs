@@ -86,6 +86,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult AddAddress(int ID)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             // Missing form fields are passed on as empty StringValues. The address is saved before
             // the status log is written, so a failure in the manager leaves no log entry.
             subscribersManager.AddAbonentAddress(

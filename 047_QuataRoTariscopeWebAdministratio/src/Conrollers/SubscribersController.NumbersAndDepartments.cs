@@ -29,6 +29,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult AddAbonentPlan(int AbonentID)
         {
+            if (!CanManageAbonents(new[] { AbonentID })) return new StatusCodeResult(Status403Forbidden);
             bool result = false;
 
             DateTime from = DateTime.Parse(Request.Form["from"]);
@@ -157,6 +158,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult DNtransfer(string extensions, string extensionIDs, string accountID, DateTime transdate, int subscriberID, string commentA, string commentB)
         {
+            if (!CanManageAbonents(new[] { subscriberID })) return new StatusCodeResult(Status403Forbidden);
             subscribersManager.DNsTransfer(extensions, extensionIDs, accountID, subscriberID, transdate, commentA, commentB);
             LogHelper.WriteStatus(User, this, $"The extensions {extensions} were transfered from subscriber with ID = {subscriberID} to subscriber with ID = {accountID} from {transdate}.");
             return Json(new { success = true });
@@ -195,6 +197,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult AddDN(int PBXID, int AbonentID, string DN, string Description, bool FromEnable, bool ToEnable, int Type)
         {
+            if (!CanManageAbonents(new[] { AbonentID })) return new StatusCodeResult(Status403Forbidden);
             bool result = false;
             if (DN.Contains('-'))
             {

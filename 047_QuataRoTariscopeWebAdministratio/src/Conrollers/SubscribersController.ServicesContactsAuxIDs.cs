@@ -197,12 +197,13 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult SaveContact(int ID, int AbonentID, string Contact, string Type, string Description)
         {
+            if (!CanManageAbonents(new[] { AbonentID })) return StatusCode(403);
             // A missing description is stored as an empty string rather than passed on as null.
             Description = Description ?? "";
             var result = false;
 
-            // A positive ID means an existing contact is edited and AbonentID is ignored; zero or
-            // a negative ID creates a new contact for AbonentID.
+            // A positive ID means an existing contact is edited and AbonentID only names whose rights
+            // are checked; zero or a negative ID creates a new contact for AbonentID.
             if (ID > 0)
             {
                 result = subscribersManager.EditContact(ID, Contact, Type, Description);
@@ -296,11 +297,12 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult SaveAuxID(int ID, int AbonentID, int PBXID, string AuxID, string Type, string Description)
         {
+            if (!CanManageAbonents(new[] { AbonentID })) return StatusCode(403);
             Description = Description ?? "";
             var result = false;
 
-            // As with contacts, a positive ID edits the existing aux ID and AbonentID is not used;
-            // otherwise a new aux ID is added for AbonentID on exchange PBXID.
+            // As with contacts, a positive ID edits the existing aux ID and AbonentID is used only
+            // for the rights check; otherwise a new aux ID is added for AbonentID on exchange PBXID.
             if (ID > 0)
             {
                 result = subscribersManager.EditAux(ID, PBXID, AuxID, Type, Description);

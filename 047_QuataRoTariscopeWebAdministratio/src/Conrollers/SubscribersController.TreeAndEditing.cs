@@ -118,6 +118,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult ManagePublic(int DepratmentID, bool State)
         {
+            if (!CanManageDepartment(DepratmentID)) return StatusCode(403);
             subscribersManager.UpdatePublic(DepratmentID, State);
 
             LogHelper.WriteStatus(User, this, $"Updated the public status for all abonents in the department (id: {DepratmentID})");
@@ -129,6 +130,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public async Task<IActionResult> GeneratePassword(string Ids, bool IsDepartment)
         {
+            if (!(IsDepartment ? CanManageDepartment(int.Parse(Ids)) : CanManageAbonents(subscribersManager.IDsToList(Ids)))) return StatusCode(403);
             int passwordChangedAbonentCount = IsDepartment ? await subscribersManager.GeneratePasswordAndSend(int.Parse(Ids)) : await subscribersManager.GeneratePasswordAndSend(subscribersManager.IDsToList(Ids));
 
             LogHelper.WriteStatus(User, this, $"Generated and sended the {passwordChangedAbonentCount} passwords for the abonents");
@@ -145,6 +147,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
             {
                 DateFormatString = String.Concat(CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern, " ", CultureInfo.CurrentCulture.DateTimeFormat.ShortTimePattern)
             });
+            if (Fields.Any(x => x.Key.Replace("\"", "") == Abonents.DepartmentIDField && !CanManageDepartment(Convert.ToInt32(x.Value)))) return StatusCode(403);
 
             List<string> Errors = new List<string>();
 
@@ -190,6 +193,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpPost]
         public IActionResult Disconnect(int ID)
         {
+            if (!CanManageAbonents(new[] { ID })) return StatusCode(403);
             subscribersManager.SaveDates(ID, null, DateTime.Now.AddSeconds(-30), null, null);
 
             LogHelper.WriteStatus(User, this, $"Abonent (id: {ID}) disconnected.");
@@ -211,6 +215,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
             List<int> selectedIDs = subscribersManager.IDsToList(IDs);
             if (!CanManageAbonents(selectedIDs)) return StatusCode(403);
+            if (Fields.Any(x => x.Key.Replace("\"", "") == Abonents.DepartmentIDField && !CanManageDepartment(Convert.ToInt32(x.Value)))) return StatusCode(403);
 
             #region plan
 
