@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Identity;
@@ -58,13 +59,27 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             var user = new TariscopeUser { Id = users.GetUserId(web.HttpContext.User), UserName = "device3@example.com", Email = "device3@example.com", AllowedDevices = "{\"3\":true}" };
             Assert.True((await users.CreateAsync(user)).Succeeded);
             var file = new MemoryStream(System.Text.Encoding.UTF8.GetBytes("<FileFormat />"));
-            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues> { ["model"] = "{}" },
+            web.HttpContext.Request.Form = new FormCollection(new Dictionary<string, StringValues> { ["model"] = "{}", ["fromenabled"] = "false", ["toenabled"] = "false", ["lenghtenabled"] = "false", ["save"] = "false", ["ismask"] = "false", ["name"] = "City", ["code"] = "8", ["replace"] = "", ["provider"] = "1", ["direction"] = "0" },
                 new FormFileCollection { new FormFile(file, 0, file.Length, "config.xml", "config.xml") });
 
             var saved = await web.Controller<DevicesController>("SaveConfiguration").SaveConfiguration(4, "Avaya Definity");
             var uploaded = await web.Controller<DevicesController>("UploadConfig").UploadConfig(4);
+            var changed = new[]
+            {
+                await web.Controller<DevicesController>("Save").Save(new PBX { ID = 4, NodeID = 7, Name = "PBX 4" }),
+                await web.Controller<DevicesController>("DNPlansAdd").DNPlansAdd(4, 0, "Numbers", "100", "199"),
+                await web.Controller<DevicesController>("DNPlansEdit").DNPlansEdit(1, 4, 0, "Numbers", "100", "199"),
+                await web.Controller<DevicesController>("PrefixesAdd").PrefixesAdd(4),
+                await web.Controller<DevicesController>("RestrictionClassesAddClass").RestrictionClassesAddClass(4, 1, "Local", "1"),
+                await web.Controller<DevicesController>("RestrictionClassesEditClass").RestrictionClassesEditClass(4, 1, "Local", "1"),
+                await web.Controller<DevicesController>("RestrictionClassesSetCategories").RestrictionClassesSetCategories(4, 1, "1,2"),
+                await web.Controller<DevicesController>("RoutesGatewaysSearch").RoutesGatewaysSearch(4),
+                await web.Controller<DevicesController>("RoutesGatewaysAddRoute").RoutesGatewaysAddRoute(4, 1, 1, 1, "", ""),
+                await web.Controller<DevicesController>("RoutesGatewaysAddTrunk").RoutesGatewaysAddTrunk(1, 4, 1, 1, 1, "", ""),
+                await web.Controller<DevicesController>("RoutesGatewaysAddGateway").RoutesGatewaysAddGateway(4, 1, 1, "10.0.0.1", "", ""),
+            };
 
-            Assert.All(new[] { saved, uploaded }, x => Assert.Equal("AccessDenied", Assert.IsType<RedirectToActionResult>(x).ActionName));
+            Assert.All(changed.Concat(new[] { saved, uploaded }), x => Assert.Equal("AccessDenied", Assert.IsType<RedirectToActionResult>(x).ActionName));
             Assert.False(web.Asked("ab_mc_pbxsaveconfiguration"));
         }
 

@@ -112,8 +112,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         /// <param name="model"></param>
         /// <returns></returns>
         [HttpPost]
-        public IActionResult Save(PBX model)
+        public async Task<IActionResult> Save(PBX model)
         {
+            if (!await IsDeviceAllowed(model.ID)) return RedirectToAction("AccessDenied", "Account");
             bool result = devicesManager.SavePBX(model);
             if (result)
                 LogHelper.WriteStatus(User, this, String.Format("PBX (id: {0}) settings updated.", model.ID));
@@ -474,8 +475,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/DNPlans/Add/{DeviceID:int}/{Type:int}")]
         [HttpPost]
-        public IActionResult DNPlansAdd(int DeviceID, int Type, string Name, string From, string To)
+        public async Task<IActionResult> DNPlansAdd(int DeviceID, int Type, string Name, string From, string To)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             int ID = devicesManager.AddDNRange(DeviceID, Type, Name, From, To);
             LogHelper.WriteStatus(User, this, String.Format("Added a new DN Range (id: {0}).", ID));
             return Json(new { Success = true });
@@ -490,8 +492,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/DNPlans/Edit/{ID:int}/{DeviceID:int}/{Type:int}")]
         [HttpPost]
-        public IActionResult DNPlansEdit(int ID, int DeviceID, int Type, string Name, string From, string To)
+        public async Task<IActionResult> DNPlansEdit(int ID, int DeviceID, int Type, string Name, string From, string To)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             bool result = devicesManager.EditDNRange(ID, DeviceID, Type, Name, From, To);
             if (result)
                 LogHelper.WriteStatus(User, this, String.Format("DN Range (id: {0}) was editing.", ID));
@@ -544,8 +547,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/Prefixes/Add/{ID:int}")]
         [HttpPost]
-        public IActionResult PrefixesAdd(int ID)
+        public async Task<IActionResult> PrefixesAdd(int ID)
         {
+            if (!await IsDeviceAllowed(ID)) return RedirectToAction("AccessDenied", "Account");
             DateTime? From = null;
             DateTime? To = null;
             Int32? Lenght = null;
@@ -670,8 +674,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RestrictionClasses/Class/Add/{DeviceID:int}/{GroupID:int}")]
         [HttpPost]
-        public IActionResult RestrictionClassesAddClass(int DeviceID, int GroupID, string Name, string Class)
+        public async Task<IActionResult> RestrictionClassesAddClass(int DeviceID, int GroupID, string Name, string Class)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             var result = devicesManager.AddRestricitonClass(DeviceID, GroupID, Name, Class);
             LogHelper.WriteStatus(User, this, String.Format("Added a new restriction class (id: {0}).", result));
             return Json(new { Success = true });
@@ -688,8 +693,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RestrictionClasses/Class/Edit/{DeviceID:int}/{ID:int}")]
         [HttpPost]
-        public IActionResult RestrictionClassesEditClass(int DeviceID, int ID, string Name, string Class)
+        public async Task<IActionResult> RestrictionClassesEditClass(int DeviceID, int ID, string Name, string Class)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             bool result = devicesManager.EditRestrictionClass(DeviceID, ID, Name, Class);
             LogHelper.WriteStatus(User, this, String.Format("Restriction class (id: {0}) was editing.", ID));
             return Json(new { Success = result });
@@ -704,8 +710,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RestrictionClasses/Class/SetCategories/{DeviceID:int}/{ID:int}")]
         [HttpPost]
-        public IActionResult RestrictionClassesSetCategories(int DeviceID, int ID, string Categories)
+        public async Task<IActionResult> RestrictionClassesSetCategories(int DeviceID, int ID, string Categories)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             devicesManager.SaveCategoriesForClass(DeviceID, ID, Categories);
             LogHelper.WriteStatus(User, this, String.Format("Categories for restriction class (id: {0}) was updating.", ID));
             return Json(new { Success = true });
@@ -767,8 +774,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RoutesGateways/Search/{DeviceID:int}")]
         [HttpPost]
-        public IActionResult RoutesGatewaysSearch(int DeviceID)
+        public async Task<IActionResult> RoutesGatewaysSearch(int DeviceID)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             devicesManager.DetectRoutes(DeviceID);
             LogHelper.WriteStatus(User, this, String.Format("Routes and gateways for PBX (id: {0}) updated.", DeviceID));
             return Json(new { Success = true });
@@ -776,8 +784,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RoutesGateways/Route/Add/{DeviceID:int}/{Provider1:int}/{Provider2:int}")]
         [HttpPost]
-        public IActionResult RoutesGatewaysAddRoute(int DeviceID, int Provider1, int Provider2, int Route, string AccessCode, string Description)
+        public async Task<IActionResult> RoutesGatewaysAddRoute(int DeviceID, int Provider1, int Provider2, int Route, string AccessCode, string Description)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             int ID = devicesManager.AddRoute(DeviceID, Route, Provider1, Provider2, AccessCode, Description);
             LogHelper.WriteStatus(User, this, String.Format("Added a new route (id: {0}).", ID));
             return Json(new { Success = true });
@@ -785,8 +794,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RoutesGateways/Trunk/Add/{RouteID:int}/{DeviceID:int}/{Provider1:int}/{Provider2:int}")]
         [HttpPost]
-        public IActionResult RoutesGatewaysAddTrunk(int RouteID, int DeviceID, int Provider1, int Provider2, int Route, string AccessCode, string Description)
+        public async Task<IActionResult> RoutesGatewaysAddTrunk(int RouteID, int DeviceID, int Provider1, int Provider2, int Route, string AccessCode, string Description)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             int ID = devicesManager.AddTrunk(DeviceID, RouteID, Route, Provider1, Provider2, AccessCode, Description);
             LogHelper.WriteStatus(User, this, String.Format("Added a new trunk (id: {0}).", ID));
             return Json(new { Success = true });
@@ -794,8 +804,9 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
         [Route("Devices/RoutesGateways/Gateway/Add/{DeviceID:int}/{Provider1:int}/{Provider2:int}")]
         [HttpPost]
-        public IActionResult RoutesGatewaysAddGateway(int DeviceID, int Provider1, int Provider2, string Route, string AccessCode, string Description)
+        public async Task<IActionResult> RoutesGatewaysAddGateway(int DeviceID, int Provider1, int Provider2, string Route, string AccessCode, string Description)
         {
+            if (!await IsDeviceAllowed(DeviceID)) return RedirectToAction("AccessDenied", "Account");
             int ID = devicesManager.AddGateway(DeviceID, Route, Provider1, Provider2, AccessCode, Description);
             LogHelper.WriteStatus(User, this, String.Format("Added a new gateway (id: {0}).", ID));
             return Json(new { Success = true });
