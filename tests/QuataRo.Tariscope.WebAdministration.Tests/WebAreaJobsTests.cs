@@ -137,6 +137,31 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         }
 
         /// <summary>
+        /// The export downloads of the other screens hand out, as the issue downloads do, only the
+        /// file that the session's own export wrote; another file of the temp folder is neither
+        /// sent nor deleted.
+        /// </summary>
+        [Fact]
+        public void ExportDownloads_LeaveATempFileThatNoExportOfTheSessionWrote()
+        {
+            using var web = new WebServer(standIn, "admin");
+            string file = System.IO.Path.Combine(Managers.Managers.TempPathManager.GetTempPath(), "WebAreaJobs.xlsx");
+            System.IO.File.WriteAllText(file, "kept");
+            try
+            {
+                Assert.Null(web.Controller<ObserversController>("DownloadExport").DownloadExport(file, "xlsx"));
+                Assert.Null(web.Controller<TariscopeViewDataController>("DownloadExport").DownloadExport(file, "xlsx"));
+                Assert.Null(web.Controller<DamagedDaysController>("DownloadExport").DownloadExport(file, "xlsx"));
+                Assert.Null(web.Controller<SQLPanelController>("DownloadExport").DownloadExport(file));
+                Assert.Equal("kept", System.IO.File.ReadAllText(file));
+            }
+            finally
+            {
+                System.IO.File.Delete(file);
+            }
+        }
+
+        /// <summary>
         /// A new issue takes as attachment only the file that the session uploaded; the path of
         /// another temp file is dropped before the issue is added (by a procedure the stand-in
         /// lacks, so the request stops there).

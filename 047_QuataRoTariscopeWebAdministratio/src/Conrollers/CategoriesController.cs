@@ -1,4 +1,5 @@
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Shared.Export;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
@@ -20,6 +21,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         #region Private field
         private readonly CategoriesManager categoriesManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeCategoriesExportFile";
 
         #endregion
 
@@ -168,6 +170,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 await exportManager.Save(categoriesManager.Format, categoriesManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, $"Export categories to {type}.");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 // ExportSuccess is set by the ExportResult handler during Save; if Save never
                 // raises the event it stays false, the field's default.
                 return Json(new { Success = ExportSuccess, filePath = ExportFilePath });
@@ -185,7 +188,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 #pragma warning disable CA1416 // This call site is reachable on all platforms. 'FileResult.FileResult(byte[], string?)' is unsupported on: 'ios', 'maccatalyst', 'tvos'
             // The path comes from the client, so it is read only when its directory equals the
             // export temp folder; any other path yields a null result.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // Bytes are read into memory before the file is deleted, so each export can be
                 // downloaded once; a second request for the same path fails to read.

@@ -1,3 +1,4 @@
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Filters;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
@@ -24,6 +25,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         /// controller's own flag.
         /// </summary>
         private new bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeCurrencyRatesExportFile";
 
         public CurrencyRatesController(CurrencyRatesManager currencyRatesManager)
         {
@@ -302,6 +304,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 await tefm.Save(this.currencyRatesManager.Format, this.currencyRatesManager, ExportFilePath);
 
                 LogHelper.WriteStatus(this.User, this, $"Export currency rates to {type}.");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { status = this.ExportSuccess, filePath = ExportFilePath });
             }
             catch (Exception e)
@@ -313,7 +316,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file) && IsInTempFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInTempFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The bytes are read before the file is deleted, so each export file can be
                 // downloaded only once and is gone afterwards.

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
 using QuataRo.Tariscope.WebAdministration.Export;
@@ -26,6 +27,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
 
         private bool ExportSuccess = false;
+        private const string EXPORT_FILE_KEY = "TariscopeCustomerServicesBundlesExportFile";
 
         private readonly CustomerServicesBundlesManager customerServicesBundlesManager;
 
@@ -303,6 +305,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 await tariscopeExportFileManager.Save(customerServicesBundlesManager.Format, customerServicesBundlesManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "Services export to " + type + ".");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 // ExportSuccess starts false, so if the result event never fires the export is
                 // reported as failed.
                 return Json(new { success = ExportSuccess, filePath = ExportFilePath });
@@ -320,7 +323,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The bytes are read into memory before the delete, so the file can be removed and
                 // still be sent in the response.

@@ -24,6 +24,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
     public class CustomerServicesController : BaseManagementController
     {
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeCustomerServicesExportFile";
 
         private readonly CustomerServicesManager customerServicesManager;
         private readonly CurrencyRatesManager currencyRatesManager;
@@ -398,6 +399,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 LogHelper.WriteStatus(User, this, "Services export to " + type + ".");
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception)
@@ -409,7 +411,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] fileBytes = System.IO.File.ReadAllBytes(file);
 

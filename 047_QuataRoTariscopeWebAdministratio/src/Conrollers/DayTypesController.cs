@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Shared.Export;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
@@ -19,6 +20,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly DayTypesManager dayTypesManager;
         private readonly ProvidersManager providersManager;
         private bool ExportSuccess = false;
+        private const string EXPORT_FILE_KEY = "TariscopeDayTypesExportFile";
 
         public DayTypesController(DayTypesManager dayTypesManager, ProvidersManager providersManager)
         {
@@ -184,6 +186,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 }
                 await fl.Save(dayTypesManager.Format, dayTypesManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "Export Day types to " + type + ".");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 // ExportSuccess is set only by the ExportResult handler during Save; if the event
                 // never fires, the response reports false even when Save completed.
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
@@ -199,7 +202,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             // Only files that resolve inside the temp export folder are served; any other path, or
             // an empty one, yields no file.
-            if (!string.IsNullOrWhiteSpace(file) && IsInTempFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInTempFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // Bytes are read into memory before deletion so the file can be removed while
                 // still being returned; the temp file is single-use and a second download of the

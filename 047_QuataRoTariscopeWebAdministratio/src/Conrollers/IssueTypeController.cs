@@ -1,5 +1,6 @@
 using Microsoft.AspNetCore.Authorization;
 using Microsoft.AspNetCore.Identity;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using System;
 using System.Collections.Generic;
@@ -20,6 +21,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly IssueTypeStoreDataManager issueTypeStoreDataManager;
 
         private readonly IssueManager issueManager;
+        private const string EXPORT_FILE_KEY = "TariscopeIssueTypeExportFile";
 
         public IssueTypeController(UserManager<TariscopeUser> userManager,
                                    IssueTypeStoreDataManager issueTypeStoreDataManager,
@@ -269,6 +271,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 await exportManager.Save(exto, issueTypeStoreDataManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, ("Export issues types to " + type + "."));
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new {result = exportSuccess, path = ExportFilePath});
 
                 #endregion Export Settings
@@ -286,7 +289,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         {
             // The client sends back the path returned by Export; only files under the export
             // folder are read, which keeps this action from serving arbitrary files.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The bytes are read into memory before deletion so the file can be removed while
                 // the response is still returned; each export can be downloaded only once.

@@ -42,6 +42,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private const string SELECTED_DEVICE_KEY = "selected_device_for_configure_observer";
         private const string LAST_LOG_SIZE_KEY = "LastLogSize_OBS";
         private const string XML_EXTENSION = ".xml";
+        private const string EXPORT_FILE_KEY = "TariscopeObserversExportFile";
 
         public object ExportSuccess { get; private set; }
 
@@ -529,6 +530,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 await exportProcessor.Save(observerServerManager.Format, observerServerManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, $"Export observers list to {type}.");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, pathtofile = ExportFilePath });
             }
             catch (Exception e)
@@ -540,7 +542,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 var exportFolder = GetExportFolder(type);
                 var fullPath = Path.GetFullPath(file);

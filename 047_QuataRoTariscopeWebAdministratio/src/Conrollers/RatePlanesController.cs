@@ -1,4 +1,5 @@
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using System;
 using System.Threading.Tasks;
@@ -19,6 +20,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
     {
         private readonly RatePlanesManager ratePlansManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeRatePlanesExportFile";
 
         public RatePlanesController(RatePlanesManager ratePlansManager) => this.ratePlansManager = ratePlansManager;
 
@@ -246,6 +248,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 LogHelper.WriteStatus(User, this, "Export rate planes to " + type + ".");
                 // The log line is written even when the event reported failure; only an exception
                 // skips it.
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { d = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception ex)
@@ -257,7 +260,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // Rebuilds the export directory from a fresh temp name for the same type, so only
                 // files inside that directory can be served; any other path returns null.

@@ -12,6 +12,7 @@ using QuataRo.Tariscope.WebAdministration.Models;
 
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Filters;
 
@@ -23,6 +24,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         // статические переменные для сохранения и загрузки в сессии - объект модификаторов и ключ сессии
         private const string RATE_STORE_KEY = "storing_rate_key";
         private const string LAST_USED_ID_KEY = "LastUserServiceRateID";
+        private const string EXPORT_FILE_KEY = "TariscopeServiceRateExportFile";
 
         private readonly ServiceRatesManager serviceRatesManager;
 
@@ -764,6 +766,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 await TEFM.Save(serviceRatesManager.Format, serviceRatesManager, ExportFilePath);
 
                 LogHelper.WriteStatus(User, this, "Export service-rates to " + type + ".");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, path = ExportFilePath });
             }
             catch (Exception ex)
@@ -782,7 +785,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] outByteList = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file)) System.IO.File.Delete(file);

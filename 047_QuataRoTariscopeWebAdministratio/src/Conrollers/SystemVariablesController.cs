@@ -1,4 +1,5 @@
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Shared.Export;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
@@ -19,6 +20,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
     {
         private readonly SystemVariablesManager systemVariablesManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeSystemVariablesExportFile";
 
         public SystemVariablesController(SystemVariablesManager systemVariablesManager)
         {
@@ -210,6 +212,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 await exporter.Save( systemVariablesManager.Format,  systemVariablesManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "Export system variables to " + type + ".");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 // ExportSuccess is set by the ExportResult handler while Save runs; if the event
                 // is never raised it keeps its default of false.
                 return Json(new { Succes = ExportSuccess, ExportFilePath = ExportFilePath });
@@ -224,7 +227,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type, string filename = "Export_tariscope_system_variables")
         {
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The path is normalized before reading so that ".." segments cannot escape the
                 // folder that IsInExportFolder just checked.

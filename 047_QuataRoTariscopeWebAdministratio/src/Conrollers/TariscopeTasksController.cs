@@ -28,6 +28,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly IHttpContextAccessor accessor;
         private readonly UserManager<TariscopeUser> userManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeTasksExportFile";
 
         public TariscopeTasksController(TariscopeTasksManager tariscopeTasksManager, IHttpContextAccessor accessor, UserManager<TariscopeUser> userManager)
         {
@@ -523,6 +524,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
 
                 LogHelper.WriteStatus(User, this, $"Export tasks to {type}.");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new
                 {
                     result = ExportSuccess,
@@ -543,7 +545,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type, string filename = "Export_tariscope_tasks")
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 var exportFolder = Path.GetDirectoryName(Path.GetFullPath(TempPathManager.GetTempFileName(type)));
                 if (!IsInsideFolder(file, exportFolder)) return null;

@@ -1,5 +1,6 @@
 using Microsoft.AspNetCore.Authorization;
 using Microsoft.AspNetCore.Identity;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Export;
 using QuataRo.Shared.Extensions;
@@ -30,6 +31,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
     public class TariscopeViewDataController : BaseManagementController
     {
         private const string FILTERS_STACK_KEY = "TariscopeViewDataFiltersStack";
+        private const string EXPORT_FILE_KEY = "TariscopeViewDataExportFile";
         private const int FIRST_GROUP_SIZE = 1000;
         private readonly TariscopeViewsManager tariscopeViewsManager;
         private readonly TariscopeViewDataManager tariscopeViewDataManager;
@@ -826,6 +828,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
                 }
                 await manager.Save(tariscopeViewDataManager.Format, tariscopeViewDataManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, $"Export the opened view - '{Name}' to {type}");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new
                 {
                     Successful = ExportSuccess,
@@ -848,7 +851,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] export;
                 FileResult result;

@@ -1,5 +1,6 @@
 using Microsoft.AspNetCore.Authorization;
 using Microsoft.AspNetCore.Identity;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using Newtonsoft.Json;
 using QuataRo.Shared.Extensions;
@@ -31,6 +32,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         private readonly UserManager<TariscopeUser> userManager;
         private readonly TariscopeViewsManager tariscopeViewsManager;
         private readonly LicenseService licenseService;
+        private const string EXPORT_FILE_KEY = "TariscopeViewsExportFile";
 
         public TariscopeViewsController(TariscopeViewsManager tariscopeViewsManager, UserManager<TariscopeUser> userManager, LicenseService licenseService)
         {
@@ -835,6 +837,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 await manager.Save(tariscopeViewsManager.Format, tariscopeViewsManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "An export of view to " + type + ".");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { ok = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception ex)
@@ -847,7 +850,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
         [HttpGet]
         public FileResult DownloadExport(string file, string type)
         {
-            if (!string.IsNullOrWhiteSpace(file))
+            if (!string.IsNullOrWhiteSpace(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] result;
                 try

@@ -7,6 +7,7 @@ using QuataRo.Tariscope.WebAdministration.Managers;
 using QuataRo.Tariscope.WebAdministration.Managers.Managers;
 using QuataRo.Tariscope.WebAdministration.Models;
 using QuataRo.Tariscope.WebAdministration.Helpers;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Export;
 using QuataRo.Tariscope.WebAdministration.Filters;
@@ -21,6 +22,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
     {
         private readonly TaxesManager taxesManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeTaxExportFile";
 
         /// <summary>
         /// The injected manager holds per-request sort state read from cookies; export builds its
@@ -164,6 +166,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
                 await exportManager.Save(td.Format, (ITariscopeExportTable)td, ExportFilePath);
                 LogHelper.WriteStatus(User, this, "Export taxes to " + type);
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception e) { return Json(new { success = false, message = e.Message, trace = e.StackTrace }); }
@@ -175,7 +178,7 @@ namespace QuataRo.Tariscope.WebAdministration.Conrollers
 
             // The path comes from the client, so it is only read if it resolves inside the export
             // folder for that type.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] fileBytes = System.IO.File.ReadAllBytes(file);
                 if (System.IO.File.Exists(file))

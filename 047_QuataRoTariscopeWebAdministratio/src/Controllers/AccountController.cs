@@ -37,6 +37,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         private readonly AbonentUsersManager abonentUsersManager;
         private readonly UsersManager usersManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeUsersExportFile";
 
         /// <summary>
         /// The roles behind EditUserModel's Role_ flags.
@@ -211,6 +212,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
                 LogHelper.WriteStatus(User, this, $"Export users to {type}");
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { Success = ExportSuccess, File = ExportFilePath });
             }
             catch (Exception ex)
@@ -226,7 +228,8 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         public FileResult DownloadExport(string file, string type)
         {
             if (!string.IsNullOrWhiteSpace(file)
-                && Path.GetDirectoryName(Path.GetFullPath(file)) == Path.GetDirectoryName(Path.GetFullPath(TempPathManager.GetTempFileName(type))))
+                && Path.GetDirectoryName(Path.GetFullPath(file)) == Path.GetDirectoryName(Path.GetFullPath(TempPathManager.GetTempFileName(type)))
+                && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 byte[] fileBytes = System.IO.File.ReadAllBytes(file);
                 System.IO.File.Delete(file);

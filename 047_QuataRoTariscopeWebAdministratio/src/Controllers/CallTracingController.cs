@@ -1,3 +1,4 @@
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
 using QuataRo.Tariscope.WebAdministration.Export;
@@ -27,6 +28,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         private readonly CommunicationNodesManager communicationNodesManager;
         private readonly CallsManager callsManager;
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeCallTracingExportFile";
 
         public CallTracingController(CallsManager callsManager, CommunicationNodesManager communicationNodesManager)
         {
@@ -112,6 +114,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                     "Export call trasing to " + type + "."
                 );
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { Success = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception e)
@@ -124,7 +127,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             // The file path is supplied by the client, so only files whose folder equals the temp
             // export folder for that type are served.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The file is read fully before it is deleted, so a second download of the same
                 // path finds nothing.

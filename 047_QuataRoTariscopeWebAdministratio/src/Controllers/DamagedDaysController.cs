@@ -39,6 +39,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         /// never raises ExportResult, so the response then reports failure.
         /// </summary>
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeDamagedDaysExportFile";
         public DamagedDaysController(DamagedDaysManager damagedDaysManager, DevicesManager devicesManager, UserManager<TariscopeUser> userManager)
         {
             this.damagedDaysManager = damagedDaysManager;
@@ -173,6 +174,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
                 LogHelper.WriteStatus(User, this, "Export damaged days to " + type);
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 // The client gets a server file path and passes it back to DownloadExport to fetch
                 // the result.
                 return Json(new { success = ExportSuccess, file = ExportFilePath });
@@ -189,7 +191,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             // Only files in the same folder that TempPathManager uses for this type are served.
             // Any other path, or an empty one, gets a null result.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The bytes are read before the file is deleted, so each export can be downloaded
                 // only once.

@@ -140,6 +140,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         /// ExportResult, so a save that never reports counts as a failure.
         /// </summary>
         private bool ExportSuccess;
+        private const string EXPORT_FILE_KEY = "TariscopeDayTypesServicesExportFile";
         [Route("Service/DayTypes/Export/{Year:int}")]
         [HttpPost]
         public async Task<IActionResult> Export(int Year, string type)
@@ -185,6 +186,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
                     "Export Serivce Day types to " + type + "."
                 );
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { Success = ExportSuccess, file = ExportFilePath });
             }
             catch (Exception e)
@@ -198,7 +200,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             // The path comes from the client, so it is only read if its folder matches the temp
             // export folder for that type.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The bytes are read into memory before the file is deleted, so each export can be
                 // downloaded only once.

@@ -37,6 +37,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         private const string REPORT_MARGIN_BOTTOM_KEY = "report_default_type_margin_bottom_key";
         private const string REPORT_PAGE_FORMAT_KEY = "report_default_page_format_key";
         private const string REPORT_FILTER_VARIABLE_NAME = "Filter";
+        private const string EXPORT_FILE_KEY = "TariscopeReportingExportFile";
 
         #endregion
 
@@ -531,6 +532,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
                 await _tariscopeExportFileManager.Save(reportingStoreDataManager.Format, reportingStoreDataManager, ExportFilePath);
                 LogHelper.WriteStatus(User, this, $"Export reports to {type}.");
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 return Json(new { success = ExportSuccess, url = ExportFilePath });
             }
             catch (Exception ex)
@@ -542,7 +544,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         [HttpGet]
         public FileResult DownloadExport(string @file, string type, string filename = "Export_tariscope_reports")
         {
-            if (!string.IsNullOrWhiteSpace(@file))
+            if (!string.IsNullOrWhiteSpace(@file) && @file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 string exportFolder = Path.GetDirectoryName(Managers.Managers.TempPathManager.GetTempFileName(type));
 

@@ -1,6 +1,7 @@
 using System.Linq;
 using System.Threading.Tasks;
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using Newtonsoft.Json;
 using QuataRo.Tariscope.WebAdministration.Controllers.Base;
@@ -19,6 +20,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
     public class SQLPanelController : BaseManagementController
     {
         private readonly SQLManager sQLManager;
+        private const string EXPORT_FILE_KEY = "TariscopeSQLPanelExportFile";
 
         public SQLPanelController(SQLManager sQLManager)
         {
@@ -70,6 +72,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
             exportFilePath = exportFilePath + ".txt";
             await manager.Save(ExportTo.Csv, sQLManager, exportFilePath);
             LogHelper.WriteStatus(User, this, "Export SQL query result to CSV.");
+            HttpContext.Session.SetString(EXPORT_FILE_KEY, exportFilePath);
             return Json(new { Succeed = true, File = exportFilePath });
         }
 
@@ -77,7 +80,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         [HttpGet]
         public FileResult DownloadExport(string file)
         {
-            if (!string.IsNullOrEmpty(file))
+            if (!string.IsNullOrEmpty(file) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 if (!IsInsideExportFolder(file))
                     return null;

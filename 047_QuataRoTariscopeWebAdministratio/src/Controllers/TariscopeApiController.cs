@@ -1,4 +1,5 @@
 using Microsoft.AspNetCore.Authorization;
+using Microsoft.AspNetCore.Http;
 using Microsoft.AspNetCore.Mvc;
 using Microsoft.Extensions.Configuration;
 using QuataRo.Tariscope.Common;
@@ -24,6 +25,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
     public class TariscopeApiController : BaseManagementController
     {
 	    private readonly ApiUsersManager apiUsersManager;
+        private const string EXPORT_FILE_KEY = "TariscopeApiUsersExportFile";
     	/// <summary>
     	/// This is set by the export event handler during Save and read afterwards; it is per
     	/// request because a controller instance serves one request.
@@ -245,6 +247,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
 
                 LogHelper.WriteStatus(User, this, $"Export api users to {type}");
 
+                HttpContext.Session.SetString(EXPORT_FILE_KEY, ExportFilePath);
                 // The client gets the full server path and sends it back to DownloadExport to
                 // fetch the file.
                 return Json(new { Success = ExportSuccess, File = ExportFilePath });
@@ -261,7 +264,7 @@ namespace QuataRo.Tariscope.WebAdministration.Controllers
         {
             // The path comes from the client, so it is accepted only if it resolves to the export
             // temp folder.
-            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type))
+            if (!string.IsNullOrWhiteSpace(file) && IsInExportFolder(file, type) && file == HttpContext.Session.GetString(EXPORT_FILE_KEY))
             {
                 // The file is read into memory first so it can be deleted before the response is
                 // sent, which makes each export downloadable once.
