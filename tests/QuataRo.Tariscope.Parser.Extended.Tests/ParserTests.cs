@@ -207,6 +207,48 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal("2001", c.Terminator);
             Assert.Equal("5551234", c.CLID);
         }
+        // A stored call in the stand-in that a later leg finds as its parent by its auth code.
+        private static void StoreCall(long id, long parentCallId, string authCode)
+        {
+            using (var cn = new SqlConnection(StandInConnectionString()))
+            {
+                cn.Open();
+                var cmd = new SqlCommand("INSERT INTO [Calls] ([ID], [ParentCallId], [AuthCode], [ProjectCode]) VALUES (@id, @parent, @auth, @auth)", cn);
+                cmd.Parameters.AddWithValue("@id", id);
+                cmd.Parameters.AddWithValue("@parent", parentCallId);
+                cmd.Parameters.AddWithValue("@auth", authCode);
+                cmd.ExecuteNonQuery();
+            }
+        }
+
+        // An extended (207-character) inbound row: trunk 0123, party field, CLID, project and auth codes.
+        private static string MitelExtendedInboundRow(string party, string clid, string projectCode, string authCode)
+        {
+            var row = new StringBuilder(" 03/15 10:00:00".PadRight(19) + "00:02:30".PadRight(9) + "T0123".PadRight(8) + "0005 ");
+            row.Append(party.PadRight(25)).Append(' ', 113 - 66).Append(clid.PadRight(40)).Append(projectCode.PadRight(11)).Append(authCode);
+            return row.ToString().PadRight(207);
+        }
+
+        [Fact]
+        public void MitelSX2000_TransferLegWithAnAuthCodeAndOnePartyKeepsItsClid()
+        {
+            var p = new ParserMitelSX2000 { ConnectionString = StandInConnectionString() };
+            var writer = new RecordingCallsController(p);
+            p.DatabaseWriter = writer;
+            // The equipment setup loads the numbering plan through a stored procedure; the
+            // extended rows need only the text buffer and the default settings.
+            typeof(ParserTextStream).GetField("_internalBuffer", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new StringBuilder());
+            typeof(ParserMitelSX2000).GetField("_config", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new MitelParserConfiguration());
+            StoreCall(9001, 41, "PC900101");
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(MitelExtendedInboundRow("2001", "5551234", "PC900101", "AC900101") + "\r\n"));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(41L, c.ParentCallID);
+            Assert.Equal("2001", c.Terminator);
+            Assert.Equal("5551234", c.CLID);
+        }
+
         [Fact]
         public void SapBcm_DisconnectEventClosesTheIncomingCallOfTheSameId_AndARowWithoutATimestampIsReported()
         {

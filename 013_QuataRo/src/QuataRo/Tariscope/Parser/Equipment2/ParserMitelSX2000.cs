@@ -529,7 +529,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                                 {
                                     if (call.CLID.Length > 4)
                                     {
-                                        call.CLID = ExtraLong.Substring(0, indexOfSpan).Trim();
+                                        // With no space the party field names no originator,
+                                        // so the CLID the row carries stays.
                                     }
                                     else
                                     { // external records already have the a clid
