@@ -207,6 +207,22 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal("2001", c.Terminator);
             Assert.Equal("5551234", c.CLID);
         }
+        [Fact]
+        public void OpenScapeBusiness_PipeSeparatedIncomingRowTakesTheLineAsTerminatorAndTheNumberAsClid()
+        {
+            var p = new QuataRo.Tariscope.Parser.Equipment.ParserOpenScapeBussinesV1();
+            var writer = Prepare(p, new List<ParserErrorEventArgs>());
+            string rows = "Date|Time|CO|Line|Ring|Duration|Number|Charges|Type|Card|Id|Unit|Att|DNIS\r\n"
+                        + "15.03.24|10:02:40|12|2001|00:10|00:02:30|5551234||31|||||\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(CallDirection.Incoming, c.CallDirection);
+            Assert.Equal("2001", c.Terminator);
+            Assert.Equal("5551234", c.CLID);
+        }
+
         // A stored call in the stand-in that a later leg finds as its parent by its auth code.
         private static void StoreCall(long id, long parentCallId, string authCode)
         {

@@ -245,8 +245,8 @@ namespace QuataRo.Tariscope.Parser.Equipment
                         // On the delimited path, the trunk leg is built from the CO field and the
                         // first three characters of the number.
                         newCall.Originator = ParserCommon.FormatTrunkLeg(Fields[2], Fields[6].Length > 3 ? Fields[6].Substring(0, 3) : Fields[6]);
-                        newCall.Terminator = Fields[6];//number
-                        newCall.CLID = Fields[3];//trunk
+                        newCall.Terminator = Fields[3];//trunk
+                        newCall.CLID = Fields[6];//number
                         if (Fields.Length > 13)
                             newCall.DNIS = Fields[13];
                     }
