@@ -223,6 +223,20 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal("5551234", c.CLID);
         }
 
+        [Fact]
+        public void SiemensHiPath_TransferLegLinksToTheLatestCallOnItsRoute()
+        {
+            var p = new QuataRo.Tariscope.Parser.Equipment.ParserSiemensHiPath();
+            var writer = Prepare(p, new List<ParserErrorEventArgs>());
+            static string Row(string time, string code) => ("15.03.24" + time + "  1  2001" + "00:05" + "00:02:30" + "5551234".PadRight(25)).PadRight(74) + code;
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(Row("10:00:00", "1 ") + "\r\n" + Row("11:00:00", "1 ") + "\r\n" + Row("11:03:00", "5 ") + "\r\n"));
+
+            Assert.Equal(3, writer.Saved.Count);
+            Assert.Equal(RecordTypeEnum.Transfer, writer.Saved[2].RecordType);
+            Assert.Equal(2L, writer.Saved[2].ParentCallID);
+        }
+
         // A stored call in the stand-in that a later leg finds as its parent by its auth code.
         private static void StoreCall(long id, long parentCallId, string authCode)
         {

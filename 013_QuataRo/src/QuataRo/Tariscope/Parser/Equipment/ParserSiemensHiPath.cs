@@ -31,7 +31,7 @@ namespace QuataRo.Tariscope.Parser.Equipment
         }
         
         /// <summary>
-        /// Maps a route to the ID of the first saved non-Common2 call on that route. Common2
+        /// Maps a route to the ID of the latest saved non-transfer call on that route. Transfer
         /// records later look up their parent here. The map is recreated only when the equipment
         /// changes, and ParseRow reads it without a null check.
         /// </summary>
@@ -239,13 +239,13 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
             DatabaseWriter.Save(newCall);
             
-            // Only the first parent per route is kept. Later parent records on the same route do
-            // not replace it, so follow-on legs always link to that first call.
-            if (newCall.RecordType != RecordTypeEnum.Transfer && !_recordsCache.ContainsKey(route))
+            // Each parent record replaces the previous one on its route, so follow-on legs link to
+            // the latest call.
+            if (newCall.RecordType != RecordTypeEnum.Transfer)
             {
                 // newCall.ID is read after Save, so Save has to populate the ID for the link to
                 // mean anything.
-                _recordsCache.Add(route, newCall.ID);
+                _recordsCache[route] = newCall.ID;
             }
 
         }
@@ -297,9 +297,9 @@ namespace QuataRo.Tariscope.Parser.Equipment
             newCall.AuthCode = fields[9];
 
             DatabaseWriter.Save(newCall);
-            if (newCall.RecordType != RecordTypeEnum.Transfer && !_recordsCache.ContainsKey(route))
+            if (newCall.RecordType != RecordTypeEnum.Transfer)
             {
-                _recordsCache.Add(route, newCall.ID);
+                _recordsCache[route] = newCall.ID;
             }
         }
 
@@ -342,9 +342,9 @@ namespace QuataRo.Tariscope.Parser.Equipment
 
             DatabaseWriter.Save(newCall);
 
-            if (newCall.RecordType != RecordTypeEnum.Transfer && !_recordsCache.ContainsKey(route))
+            if (newCall.RecordType != RecordTypeEnum.Transfer)
             {
-                _recordsCache.Add(route, newCall.ID);
+                _recordsCache[route] = newCall.ID;
             }
         }
 
