@@ -280,6 +280,24 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void MitelSX2000_TransferLegWithoutAnAuthCodeAndOnePartyIsLinkedToItsParent()
+        {
+            var p = new ParserMitelSX2000 { ConnectionString = StandInConnectionString() };
+            var writer = new RecordingCallsController(p);
+            p.DatabaseWriter = writer;
+            typeof(ParserTextStream).GetField("_internalBuffer", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new StringBuilder());
+            typeof(ParserMitelSX2000).GetField("_config", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new MitelParserConfiguration());
+            StoreCall(9002, 42, "PC900201");
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(MitelExtendedInboundRow("2001", "5551234", "PC900201", "") + "\r\n"));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(42L, c.ParentCallID);
+            Assert.Equal("2001", c.Terminator);
+            Assert.Equal("5551234", c.CLID);
+        }
+
+        [Fact]
         public void SapBcm_DisconnectEventClosesTheIncomingCallOfTheSameId_AndARowWithoutATimestampIsReported()
         {
             var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };

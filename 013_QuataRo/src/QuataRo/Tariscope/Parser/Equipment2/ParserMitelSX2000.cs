@@ -442,9 +442,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                             if (iinIdentifier > 0)
                             {
                                 call.OriginatorAux = ExtraLong;
-                                // IsSameRecord reads OriginatorAux before the first space and
-                                // needs a space in it. A value without a space throws and the
-                                // catch drops the row.
+                                // IsSameRecord reads OriginatorAux before the first space, and
+                                // a value without a space as the terminator alone.
                                 if (IsSameRecord(call, iinIdentifier, ConnectionString))
                                 {
                                     // A row matching its parent by time and duration, or by
@@ -699,11 +698,11 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             string DialnumberOrTerminator = string.Empty;
             string TerminatorOrClid = string.Empty;
             string OriginatorOrDialnumber = string.Empty;
-            // OriginatorAux holds "originator terminator" for the leg. Its halves are compared
-            // with the stored parent's parties.
+            // OriginatorAux holds "originator terminator" for the leg, or the terminator alone.
+            // Its halves are compared with the stored parent's parties.
             int indexOfSpan = call.OriginatorAux.IndexOf(" ");
             byte parentCallDirection = 0;
-            string parentOriginator = call.OriginatorAux.Substring(0, indexOfSpan).Trim();
+            string parentOriginator = call.OriginatorAux.Substring(0, Math.Max(indexOfSpan, 0)).Trim();
             string parentTerminator = call.OriginatorAux.Substring(indexOfSpan + 1).Trim();
             string query = "SELECT Top(1) CallDateTime, CallSeconds, CLID, Terminator, Originator, Dialnumber, CallDirection FROM viCalls WHERE ID = '" + parentID.ToString() + "'";
             using (SqlConnection readerConnection = new SqlConnection(connectionString))
