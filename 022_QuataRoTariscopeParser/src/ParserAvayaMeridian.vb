@@ -755,6 +755,7 @@ Public Class ParserAvayaMeridian
 				Else
 					' When both sides are internal numbers, the E record is neither linked nor
 					' saved.
+					Call ClearResults()
 					Exit Sub
 				End If
 				If transferedFromCall IsNot Nothing Then

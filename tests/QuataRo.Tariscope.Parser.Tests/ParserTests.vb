@@ -187,6 +187,33 @@ Public Class ParserTests
     End Sub
 
     <Fact>
+    Public Sub AvayaMeridian_AnERecordBetweenTwoExtensionsLeavesNothingToTheNextCall()
+        Dim p As New ParserAvayaMeridian()
+        Dim writer As New RecordingCallsController(p)
+        p.DatabaseWriter = writer
+        SetField(p, "_internalBuffer", New StringBuilder())
+        SetField(p, "_cdrFormat", New MeridianConfiguration With {.SaveAllFields = False, .SkipDRecords = True})
+        For Each codes In {"Authorization", "ProjectCodes"}
+            SetField(p, codes, Activator.CreateInstance(GetType(ParserAvayaMeridian).GetField(codes, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).FieldType))
+        Next
+        p.CustomCommand({"SETYEAR", "2024"})
+
+        ' An E record between extensions 2001 and 2002 with a calling number is not saved.
+        Feed(p, FixedRow(0, "E", 2, "001", 6, "00", 9, "DN2001", 17, "DN2002", 25, "03/15", 31, "09:50", 37, "00:01:00") & vbCrLf)
+        Feed(p, FixedRow(9, "001", 17, "002", 24, "5559876XXXXXXXXX") & vbCrLf)
+        Feed(p, FixedRow(0, " & 0:05", 39, "000") & vbCrLf)
+        Feed(p, FixedRow(0, "N", 2, "002", 6, "00", 9, "DN2001", 17, "T001002", 25, "03/15", 31, "10:00", 37, "00:02:30", 46, "5551234") & vbCrLf)
+        Feed(p, "         00001 000000" & vbCrLf)
+        Feed(p, FixedRow(0, " & 0:10", 39, "000") & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal("2001", c.Originator)
+        Assert.Equal("L001002", c.Terminator)
+        Assert.Equal("5551234", c.Dialnumber)
+        Assert.Equal("", c.CLID)
+    End Sub
+
+    <Fact>
     Public Sub ParserAuto_KeepsTheCandidateThatRecognisesTheRecords()
         Dim openScape As New ParserOpenScape()
         Prepare(openScape)
