@@ -8,7 +8,7 @@ Imports System.Globalization
 Imports VBExtensions = QuataRo.Shared.Extensions.Extensions
 
 ''' <summary>
-''' Parses space-separated printer lines one token at a time. Records of the Other direction are
+''' Parses space-separated printer lines one token at a time. Records of the Transit direction are
 ''' paired through _recordsCache before they are saved.
 ''' </summary>
 Public Class ParserPanasonic
@@ -143,7 +143,7 @@ Public Class ParserPanasonic
                 End If
             ElseIf f.IsLike("T#*") Then
                 If Leg1.IsNullOrEmpty Then
-                    CallItem.CallDirection = CallDirection.Unknown
+                    CallItem.CallDirection = CallDirection.Transit
                     Leg1 = f.Substring(1)
                 Else
                     Leg2 = f.Substring(1)
@@ -156,8 +156,8 @@ Public Class ParserPanasonic
                 Leg2 = f
             ElseIf f.IsLike("<I>*") OrElse f = RECORD_INCOMING1 OrElse f.IsLike("<D>*") OrElse f.IsLike("*<I>") OrElse f = RECORD_INCOMING2 Then
                 ' A "T" leg seen before the incoming mark swaps the two legs and keeps the
-                ' direction Other.
-                If CallItem.CallDirection = CallDirection.Unknown Then
+                ' direction Transit.
+                If CallItem.CallDirection = CallDirection.Transit Then
                     Dim t As String = Leg1
                     Leg1 = Leg2
                     Leg2 = t
@@ -249,7 +249,7 @@ Public Class ParserPanasonic
             CallItem.Originator = If(AlternateCalledNr.IsNullOrWhitespace, Leg1, AlternateCalledNr)
             CallItem.Terminator = CalledNumber
             CallItem.Dialnumber = CalledNumber
-        ElseIf CallItem.CallDirection = CallDirection.Unknown Then
+        ElseIf CallItem.CallDirection = CallDirection.Transit Then
             Dim trunk As String = If(Leg1.IsNullOrWhitespace, Leg2, Leg1)
             Dim tord As String = If(AlternateCalledNr.IsNullOrWhitespace, "000000", AlternateCalledNr)
             ' The last three characters of each are joined. For example, trunk "12" and "000000"
@@ -260,7 +260,7 @@ Public Class ParserPanasonic
             CallItem.Originator = ParserCommon.FormatTrunkLeg(CInt(trunk.Substring(indexTrunk) & tord.Substring(indexTord)))
             CallItem.Terminator = ParserCommon.FormatTrunkLeg(0)
             CallItem.Dialnumber = CalledNumber
-            ' The key depends only on duration. The first Other record with a given duration is
+            ' The key depends only on duration. The first Transit record with a given duration is
             ' cached and not saved. The next one with the same duration takes fields from it,
             ' removes it and is saved.
             Dim TerminatorKey As String = GetKeyForCache(CallItem.CallDurationSeconds)

@@ -214,6 +214,22 @@ Public Class ParserTests
     End Sub
 
     <Fact>
+    Public Sub Panasonic_TwoOutgoingCallsOfTheSameDurationAreSavedApart_AndTheTwoTrunkLegsOfATransitCallMakeOne()
+        Dim p As New ParserPanasonic()
+        Dim writer = Prepare(p)
+
+        Feed(p, "15/03/24 10:00AM 101 01 5551234 00:00'00""" & vbCrLf &
+                "15/03/24 10:05AM 102 02 5559876 00:00'00""" & vbCrLf &
+                "15/03/24 10:10AM T01 5551234 00:01'30""" & vbCrLf &
+                "15/03/24 10:10AM T02 <I>5559876 00:01'30""" & vbCrLf)
+
+        Assert.Equal(3, writer.Saved.Count)
+        Assert.Equal({"101", "L000001", "5551234"}, {writer.Saved(0).Originator, writer.Saved(0).Terminator, writer.Saved(0).Dialnumber})
+        Assert.Equal({"102", "L000002", "5559876"}, {writer.Saved(1).Originator, writer.Saved(1).Terminator, writer.Saved(1).Dialnumber})
+        Assert.Equal({"L002000", "L001234", "5551234", "5559876"}, {writer.Saved(2).Originator, writer.Saved(2).Terminator, writer.Saved(2).Dialnumber, writer.Saved(2).CLID})
+    End Sub
+
+    <Fact>
     Public Sub ParserAuto_KeepsTheCandidateThatRecognisesTheRecords()
         Dim openScape As New ParserOpenScape()
         Prepare(openScape)
