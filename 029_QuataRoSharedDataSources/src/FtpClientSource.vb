@@ -184,7 +184,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
                                     Dim oStream As Stream = New MemoryStream
                                     Dim bw As BinaryWriter = Nothing
                                     If Not _configuration.DontStoreLocal Then
-                                        oStream = File.OpenWrite(GetLocalFilePath(_configuration.FolderName, item.Name))
+                                        oStream = File.Create(GetLocalFilePath(_configuration.FolderName, item.Name))
                                         bw = New BinaryWriter(oStream)
                                     End If
                                     Using oStream

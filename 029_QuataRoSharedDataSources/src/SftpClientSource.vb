@@ -310,7 +310,7 @@ Public Class SftpClientSource
                                     Dim stream As Stream = New MemoryStream()
                                     Dim writer As BinaryWriter = Nothing
                                     If Not _configuration.DontStoreLocal Then
-                                        stream = File.OpenWrite(localPath)
+                                        stream = File.Create(localPath)
                                         writer = New BinaryWriter(stream)
                                     End If
                                     Using stream

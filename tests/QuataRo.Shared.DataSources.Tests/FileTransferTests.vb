@@ -33,6 +33,12 @@ Public Class FileTransferTests
         Return chunks
     End Function
 
+    Private Shared Function ScanEnds(source As StreamDataSource) As BlockingCollection(Of Boolean)
+        Dim saved As New BlockingCollection(Of Boolean)
+        AddHandler source.SaveConfiguration, Sub(s, e) saved.Add(True)
+        Return saved
+    End Function
+
     Private Shared Function WaitFor(chunks As BlockingCollection(Of Byte()), expected As String) As String
         Dim text As New StringBuilder
         Dim deadline = DateTime.UtcNow.AddSeconds(15)
@@ -72,9 +78,43 @@ Public Class FileTransferTests
             Assert.Equal("100;200;35" & vbCrLf, WaitFor(serverData, vbCrLf))
             Assert.Equal("100;200;35" & vbCrLf, File.ReadAllText(Path.Combine(root, "calls.cdr")))
 
+            ' An older and longer copy of the file is stored already; the fetched file replaces it whole.
+            File.WriteAllText(Path.Combine(local, "calls.cdr"), "100;200;35" & vbCrLf & "101;201;60" & vbCrLf)
+            Dim saved = ScanEnds(client)
             client.Open()
             Assert.Equal("100;200;35" & vbCrLf, WaitFor(clientData, vbCrLf))
-            Assert.True(File.Exists(Path.Combine(local, "calls.cdr")))
+            Assert.True(saved.TryTake(Nothing, 15000), "the scan did not finish")
+            Assert.Equal("100;200;35" & vbCrLf, File.ReadAllText(Path.Combine(local, "calls.cdr")))
+        Finally
+            client.Close()
+            server.Close()
+            Directory.Delete(root, True)
+            Directory.Delete(local, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SftpClient_FetchesFilesOverAnOlderLocalCopy()
+        Dim root = NewFolder()
+        Dim local = NewFolder()
+        Dim port = FreePort()
+        File.WriteAllText(Path.Combine(root, "calls.cdr"), "102;202;15" & vbCrLf)
+        File.WriteAllText(Path.Combine(local, "calls.cdr"), "100;200;35" & vbCrLf & "101;201;60" & vbCrLf)
+        Dim server As New SFtpServerSourse With {
+            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.cdr"}.ToString()
+        }
+        server.Open()
+        Dim client As New SftpClientSource With {
+            .Configuration = New SftpClientSourceSettings With {
+                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/", .FileMask = "*.cdr", .FolderName = local}.ToString()
+        }
+        Dim data = Collect(client)
+        Dim saved = ScanEnds(client)
+        Try
+            client.Open()
+            Assert.Equal("102;202;15" & vbCrLf, WaitFor(data, vbCrLf))
+            Assert.True(saved.TryTake(Nothing, 15000), "the scan did not finish")
+            Assert.Equal("102;202;15" & vbCrLf, File.ReadAllText(Path.Combine(local, "calls.cdr")))
         Finally
             client.Close()
             server.Close()
