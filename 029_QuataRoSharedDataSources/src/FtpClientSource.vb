@@ -153,9 +153,8 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
                             ms.Position = 0
                             If _configuration.Decompress7Zip Then
                                 Try
-                                    ' Errors in this branch are only logged. The remote file is
-                                    ' still deleted when configured and still counts toward
-                                    ' LastDate.
+                                    ' Errors in this branch are logged and end the scan, so the
+                                    ' remote file is kept and the next scan sees it again.
                                     Dim outputFileName As String = GetLocalFilePath(_configuration.FolderName, item.Name)
                                     Using unpacker As IUnpacker = UnpackerFactory.GetUnpacker(_configuration.ArchiveType)
                                         ' The unpacker works on file paths, so the archive is
@@ -175,6 +174,7 @@ Public Class FtpClientSource : Inherits StreamDataSource : Implements IDisposabl
                                     End If
                                 Catch ex As Exception
                                     Logger.Exception(ex)
+                                    Throw
                                 End Try
                             Else
                                 Using br As New BinaryReader(ms)

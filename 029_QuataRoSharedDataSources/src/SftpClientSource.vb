@@ -303,6 +303,7 @@ Public Class SftpClientSource
                                     End If
                                 Catch ex As Exception
                                     Logger.Exception(ex)
+                                    Throw
                                 End Try
                             Else
                                 ' read file data and write down

@@ -5,6 +5,7 @@ Imports System.Net.Sockets
 Imports System.Text
 Imports FluentFTP
 Imports QuataRo.Shared.DataSources
+Imports QuataRo.Shared.Extensions
 Imports Renci.SshNet
 
 ''' <summary>
@@ -94,6 +95,36 @@ Public Class FileTransferTests
     End Sub
 
     <Fact>
+    Public Sub FtpClient_KeepsAnArchiveThatCannotBeUnpacked()
+        Dim root = NewFolder()
+        Dim local = NewFolder()
+        Dim port = FreePort()
+        File.WriteAllText(Path.Combine(root, "calls.zip"), "100;200;35" & vbCrLf)
+        Dim server As New FtpServerSource With {
+            .Configuration = New FtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret"}.ToString()
+        }
+        server.Open()
+        Dim client As New FtpClientSource With {
+            .Configuration = New FtpClientSourceSettings With {
+                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .Passive = True, .RemoteFolder = "/",
+                .FileMask = "*.zip", .FolderName = local, .Decompress7Zip = True, .DeleteFile = True}.ToString()
+        }
+        Dim saved = ScanEnds(client)
+        Try
+            client.Open()
+            Assert.True(saved.TryTake(Nothing, 15000), "the scan did not finish")
+            ' Not a zip archive: the file stays on the server and the next scan tries it again.
+            Assert.True(File.Exists(Path.Combine(root, "calls.zip")))
+            Assert.Equal(New Date(1900, 1, 1), New FtpClientSourceSettings().FromXml(client.Configuration).LastDate)
+        Finally
+            client.Close()
+            server.Close()
+            Directory.Delete(root, True)
+            Directory.Delete(local, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SftpClient_FetchesFilesOverAnOlderLocalCopy()
         Dim root = NewFolder()
         Dim local = NewFolder()
@@ -115,6 +146,36 @@ Public Class FileTransferTests
             Assert.Equal("102;202;15" & vbCrLf, WaitFor(data, vbCrLf))
             Assert.True(saved.TryTake(Nothing, 15000), "the scan did not finish")
             Assert.Equal("102;202;15" & vbCrLf, File.ReadAllText(Path.Combine(local, "calls.cdr")))
+        Finally
+            client.Close()
+            server.Close()
+            Directory.Delete(root, True)
+            Directory.Delete(local, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SftpClient_KeepsAnArchiveThatCannotBeUnpacked()
+        Dim root = NewFolder()
+        Dim local = NewFolder()
+        Dim port = FreePort()
+        File.WriteAllText(Path.Combine(root, "calls.zip"), "102;202;15" & vbCrLf)
+        Dim server As New SFtpServerSourse With {
+            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.zip"}.ToString()
+        }
+        server.Open()
+        Dim client As New SftpClientSource With {
+            .Configuration = New SftpClientSourceSettings With {
+                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/",
+                .FileMask = "*.zip", .FolderName = local, .Decompress7Zip = True, .DeleteFile = True}.ToString()
+        }
+        Dim saved = ScanEnds(client)
+        Try
+            client.Open()
+            Assert.True(saved.TryTake(Nothing, 15000), "the scan did not finish")
+            ' Not a zip archive: the file stays on the server and the next scan tries it again.
+            Assert.True(File.Exists(Path.Combine(root, "calls.zip")))
+            Assert.Equal(New Date(1900, 1, 1), New SftpClientSourceSettings().FromXml(client.Configuration).LastDate)
         Finally
             client.Close()
             server.Close()
