@@ -289,20 +289,22 @@ Public Class SFtpServerSourse
         Dim startPosition As Long
 
         Dim fullPath As String = pathFile.ToString()
-        Dim changedSize As Long = New IO.FileInfo(fullPath).Length
-
-        ' Set changedSize as 0, if a file was overwritten 
-        If _config.FilesDictionary.ContainsKey(fullPath) Then
-            previousSize = _config.FilesDictionary(fullPath).Size
-
-            If previousSize > changedSize Then
-                startPosition = 0
-            Else
-                startPosition = previousSize
-            End If
-        End If
+        Dim changedSize As Long
 
         Try
+            changedSize = New IO.FileInfo(fullPath).Length
+
+            ' Set changedSize as 0, if a file was overwritten 
+            If _config.FilesDictionary.ContainsKey(fullPath) Then
+                previousSize = _config.FilesDictionary(fullPath).Size
+
+                If previousSize > changedSize Then
+                    startPosition = 0
+                Else
+                    startPosition = previousSize
+                End If
+            End If
+
             Logger.Debug($"Reading updated data content from file: {pathFile}")
             ReadFile(fullPath, startPosition)
         Catch ex As Exception

@@ -207,4 +207,34 @@ Public Class FileTransferTests
             Directory.Delete(root, True)
         End Try
     End Sub
+
+
+    <Fact>
+    Public Sub SftpServer_GoesOnAfterAnUploadIsDeletedAtOnce()
+        Dim root = NewFolder()
+        Dim port = FreePort()
+        Dim server As New SFtpServerSourse With {
+            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.cdr"}.ToString()
+        }
+        Dim data = Collect(server)
+        server.Open()
+        Try
+            Using sftp As New SftpClient("127.0.0.1", port, "pbx", "secret")
+                sftp.Connect()
+                Using ms As New MemoryStream(Encoding.UTF8.GetBytes("101;201;60" & vbCrLf))
+                    sftp.UploadFile(ms, "/calls.cdr")
+                End Using
+                ' Deleted before the server reads the change, two seconds after it.
+                sftp.DeleteFile("/calls.cdr")
+                Threading.Thread.Sleep(3000)
+                Using ms As New MemoryStream(Encoding.UTF8.GetBytes("102;202;15" & vbCrLf))
+                    sftp.UploadFile(ms, "/more.cdr")
+                End Using
+            End Using
+            Assert.Contains("102;202;15", WaitFor(data, "102;202;15"))
+        Finally
+            server.Close()
+            Directory.Delete(root, True)
+        End Try
+    End Sub
 End Class
