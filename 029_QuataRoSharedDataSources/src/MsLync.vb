@@ -137,8 +137,9 @@ Public Class MsLync
                         ' Process all rows
                         While SqlMyReader.Read()
 
-                            ' For each row: format it, send it, then move the working date to that
-                            ' row's DateFieldName value, which must convert with CDate.
+                            ' For each row: format it, send it, then move the working date up to that
+                            ' row's DateFieldName value, which must convert with CDate. The query sets
+                            ' no order, so the date only moves forward.
                             rowFound += 1
                             For r As Integer = 0 To SqlMyReader.FieldCount - 1
                                 ' Dates use the invariant culture so output does not depend on the
@@ -155,7 +156,9 @@ Public Class MsLync
                             OnReceiveData(Me, New DataSourceReceiveEventArgs(System.Text.Encoding.Default.GetBytes(XLine.ToString())))
 
                             ' Update last date 
-                            actualLastDate = CDate(SqlMyReader(_configuration.DateFieldName))
+                            If CDate(SqlMyReader(_configuration.DateFieldName)) > actualLastDate Then
+                                actualLastDate = CDate(SqlMyReader(_configuration.DateFieldName))
+                            End If
                             ' Clearing the buffer means later rows go out without the header.
                             XLine.Length = 0
 

@@ -192,7 +192,7 @@ namespace SqlServer
         }
 
         // The value of the types that rows are kept in: integers, bit, uniqueidentifier, date,
-        // datetime2, datetimeoffset and character strings; other types are left null.
+        // datetime, datetime2, datetimeoffset and character strings; other types are left null.
         private static void Decode(RpcParameter parameter, byte[] v)
         {
             byte type = parameter.TypeInfo[0];
@@ -215,6 +215,13 @@ namespace SqlServer
                 case 0x28:
                     parameter.Type = typeof(DateTime);
                     if (v != null) parameter.Value = new DateTime(Days(v, 0) * TimeSpan.TicksPerDay);
+                    break;
+                case 0x6F: // datetime (days and 1/300 s since 1900) or smalldatetime (days and minutes)
+                    parameter.Type = typeof(DateTime);
+                    if (v != null)
+                        parameter.Value = v.Length == 4
+                            ? new DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(v, 0)).AddMinutes(BitConverter.ToUInt16(v, 2))
+                            : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(v, 0)).AddTicks(BitConverter.ToUInt32(v, 4) * TimeSpan.TicksPerSecond / 300);
                     break;
                 case 0x2A:
                     parameter.Type = typeof(DateTime);
