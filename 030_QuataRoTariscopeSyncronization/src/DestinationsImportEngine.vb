@@ -177,7 +177,7 @@ Public Class DestinationsImportEngine
                             If DestLatitude.IsNumeric Then CurrentItem.Latitude = CDbl (DestLatitude)
                             If DestLongitude.IsNumeric Then CurrentItem.Longitude = CDbl (DestLongitude)
                             If DestFromDate.IsDate Then CurrentItem.FromDate = CDate (DestFromDate)
-                            If DestToDate.IsDate Then CurrentItem.FromDate = CDate (DestToDate)
+                            If DestToDate.IsDate Then CurrentItem.ToDate = CDate (DestToDate)
                             Try
                                 AbonentsManager.Save (CurrentItem)
                                 ProgressUpdatedCount += 1
