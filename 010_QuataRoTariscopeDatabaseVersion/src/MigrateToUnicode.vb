@@ -55,6 +55,7 @@ Friend Class MigrateToUnicode
             End Using
 
         Catch
+            Throw
         End Try
     End Sub
 

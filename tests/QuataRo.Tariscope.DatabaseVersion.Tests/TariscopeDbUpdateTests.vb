@@ -54,4 +54,21 @@ Public Class TariscopeDbUpdateTests
         Assert.StartsWith("---Upgrade error ", added)
         Assert.Contains("ab_getproperty", added)
     End Sub
+
+    ''' <summary>
+    ''' The Unicode step of the upgrade from 094 passes its errors on, here a server it cannot reach,
+    ''' so that the upgrade's Start logs them and reports a failed completion.
+    ''' </summary>
+    <Fact>
+    Public Sub UnicodeMigrationPassesOnAServerItCannotReach()
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim migration = Activator.CreateInstance(GetType(TariscopeDbUpdate).Assembly.GetType("QuataRo.Tariscope.DatabaseVersion.MigrateToUnicode"), True)
+        migration.GetType().GetField("ConnectionString").SetValue(migration, $"Data Source=127.0.0.1,{port};User ID=sa;Password=x;Encrypt=False;Connect Timeout=2")
+
+        Dim ex = Assert.Throws(Of TargetInvocationException)(Sub() migration.GetType().GetMethod("Start").Invoke(migration, Nothing))
+        Assert.IsType(Of SqlException)(ex.InnerException)
+    End Sub
 End Class
