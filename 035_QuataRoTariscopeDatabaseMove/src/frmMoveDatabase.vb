@@ -124,6 +124,8 @@ Public Class frmMoveDatabase
                             ' cancelling only restores the form.
                             Throw New Exception(String.Empty)
                         End If
+                    Else
+                        Throw
                     End If
                 End Try
                 cmd.CommandText = MoveFiles(files)

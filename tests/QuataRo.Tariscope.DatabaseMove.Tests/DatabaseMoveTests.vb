@@ -43,6 +43,44 @@ Public Class DatabaseMoveTests
         Assert.True(File.Exists(files(0)))
     End Sub
 
+    ''' <summary>
+    ''' A detach that fails with an error other than the single-user one is shown, and no file is
+    ''' moved or attached.
+    ''' </summary>
+    <Fact>
+    Public Sub DetachThatFails_StopsBeforeTheFilesAreAttached()
+        Dim statuses As New List(Of String)
+        Dim server As New SqlServerStandIn()
+        Dim stopped = False
+        Using cn As New SqlConnection(server.ConnectionString), frm As New frmMoveDatabase(), closer As New Timer With {.Interval = 300}
+            cn.Open()
+            Dim handle = frm.Handle
+            AddHandler frm.lblProgress.TextChanged, Sub()
+                                                        statuses.Add(frm.lblProgress.Text)
+                                                        ' The server goes away once the files are listed, so the detach fails.
+                                                        If frm.lblProgress.Text = QuataRo.Tariscope.DatabaseMove.My.Resources.SQLRestore.DetachingDatabase Then
+                                                            server.Dispose()
+                                                            stopped = True
+                                                        End If
+                                                    End Sub
+            ' Closes the error message once it is shown.
+            AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot frm).ToList().ForEach(Sub(f) f.Close())
+            closer.Start()
+            frm.SetProcessingMode(True)
+            Dim mover As New frmMoveDatabase.MoveDatabaseClass(New SqlCommand("", cn), frm) With {.DatabaseName = "Sales", .DirectoryName = target}
+            mover.DoRestore()
+            Dim until = Date.Now.AddSeconds(30)
+            Do Until frm.pnlProcessControl.Enabled OrElse Date.Now > until
+                Application.DoEvents()
+                Threading.Thread.Sleep(10)
+            Loop
+            Assert.True(frm.pnlProcessControl.Enabled)
+        End Using
+        If Not stopped Then server.Dispose()
+        Assert.Contains(QuataRo.Tariscope.DatabaseMove.My.Resources.SQLRestore.DetachingDatabase, statuses)
+        Assert.DoesNotContain(String.Format(QuataRo.Tariscope.DatabaseMove.My.Resources.SQLRestore.AttachingDatabase, "Sales"), statuses)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(Path.GetDirectoryName(source), True)
     End Sub
