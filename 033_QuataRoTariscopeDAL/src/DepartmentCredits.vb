@@ -13,10 +13,10 @@ Public Class DepartmentCredits
     End Sub
     Private cmdAdd As SqlCommand = Nothing
     ''' <summary>
-    ''' ParentItem must not be Nothing; only its ID is used.
+    ''' ParentItem must not be Nothing; the credits of its department are returned.
     ''' </summary>
     Public Function Load(ParentItem As Abonent) As List(Of AbonentCredit)
-        Return Load(ParentItem.ID)
+        Return Load(ParentItem.DepartmentID)
     End Function
 
     Public Function Load(DepartmentID As Integer) As List(Of AbonentCredit)

@@ -4,7 +4,8 @@ Imports QuataRo.Tariscope.DAL
 
 ' Jobs of the DAL that run without SQL Server: entity mapping from a data record, the
 ' controller's guard, the billing fallback, route rules with their resource texts, the
-' provider import's error path, and reads that fail.
+' provider import's error path, and reads that fail; and, against the SQL Server stand-in, the
+' parameters that a read sends.
 Public Class DalTests
 
     ''' <summary>
@@ -185,6 +186,49 @@ Public Class DalTests
         Assert.ThrowsAny(Of InvalidOperationException)(Function() Properties.List(cn))
         Assert.ThrowsAny(Of InvalidOperationException)(Function() Telephones.Instance(cn).GetCountryList(1))
         Assert.ThrowsAny(Of InvalidOperationException)(Function() Telephones.Instance(cn).GetRegionList(1, "7"))
+    End Sub
+
+    Private NotInheritable Class Observer(Of T)
+        Implements IObserver(Of T)
+        Private ReadOnly handler As Action(Of T)
+        Sub New(handler As Action(Of T))
+            Me.handler = handler
+        End Sub
+        Public Sub OnNext(value As T) Implements IObserver(Of T).OnNext
+            handler(value)
+        End Sub
+        Public Sub OnError(e As Exception) Implements IObserver(Of T).OnError
+        End Sub
+        Public Sub OnCompleted() Implements IObserver(Of T).OnCompleted
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub DepartmentCredits_of_an_abonent_are_those_of_its_department()
+        ' The parameters of each command that SqlClient sends.
+        Dim sent As New List(Of String)
+        Dim subscriptions As New List(Of IDisposable)
+        subscriptions.Add(DiagnosticListener.AllListeners.Subscribe(New Observer(Of DiagnosticListener)(
+            Sub(l)
+                If l.Name <> "SqlClientDiagnosticListener" Then Return
+                subscriptions.Add(l.Subscribe(New Observer(Of KeyValuePair(Of String, Object))(
+                    Sub(e)
+                        If e.Key <> "Microsoft.Data.SqlClient.WriteCommandBefore" Then Return
+                        Dim cmd = CType(e.Value.GetType().GetProperty("Command").GetValue(e.Value), SqlCommand)
+                        SyncLock sent
+                            sent.AddRange(cmd.Parameters.Cast(Of SqlParameter)().Select(Function(p) $"{cmd.CommandText} {p.ParameterName}={p.Value}"))
+                        End SyncLock
+                    End Sub)))
+            End Sub)))
+        Try
+            Using server As New SqlServerStandIn(), cn As New SqlConnection(server.ConnectionString)
+                cn.Open()
+                Assert.Empty(DepartmentCredits.Instance(cn).Load(New Abonent With {.ID = 3, .DepartmentID = 9}))
+            End Using
+        Finally
+            subscriptions.ForEach(Sub(s) s.Dispose())
+        End Try
+        Assert.Contains("ab_mc_departmentcreditdetails @departmentid=9", sent)
     End Sub
 
     <Fact>
