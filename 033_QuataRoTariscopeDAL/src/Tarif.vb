@@ -765,13 +765,13 @@ Public Class TarifSettingMulti
         End Get
     End Property
 
-    Private _MinimumCost As Integer?
+    Private _MinimumCost As Decimal?
     ''' <summary>
     ''' Minimum amount
     ''' </summary>
     ''' <returns></returns>
-    Public Property MinimumCost() As Integer?
-        Set(ByVal value As Integer?)
+    Public Property MinimumCost() As Decimal?
+        Set(ByVal value As Decimal?)
             _MinimumCost = value
         End Set
         Get

@@ -88,6 +88,13 @@ Public Class DalTests
     End Sub
 
     <Fact>
+    Public Sub TarifSettingMulti_keeps_a_fractional_minimum_cost()
+        ' As TarifSetting does: half a currency unit stays half a unit.
+        Dim setting As New TarifSettingMulti With {.MinimumCost = 0.5D}
+        Assert.Equal(0.5, CDbl(setting.MinimumCost))
+    End Sub
+
+    <Fact>
     Public Sub GlobalNotification_reads_Resolved_from_its_own_column()
         Dim cols = {"ID", "Type", "Data", "Resolved"}
         Dim watchdog As New GlobalNotification(Row(cols, New Dictionary(Of String, Object) From {
