@@ -178,8 +178,7 @@ Public Class TarifSettings
                 .Parameters("@accountsdns").Value = itm.AccountsDNs
                 .Parameters("@minimumduration").Value = itm.MinimumDuration
                 .Parameters("@minimumcost").Value = itm.MinimumCost
-                ' @minimumcost and @stages are assigned only in this overload, not in the
-                ' TarifSettingMulti one.
+                ' @stages is assigned only in this overload, not in the TarifSettingMulti one.
                 .Parameters("@stages").Value = itm.Stages
             End With
 
@@ -215,6 +214,7 @@ Public Class TarifSettings
             c.Parameters("@accountsdescription").Value = itm.AccountsDescription
             c.Parameters("@accountsdns").Value = itm.AccountsDNs
             c.Parameters("@minimumduration").Value = itm.MinimumDuration
+            c.Parameters("@minimumcost").Value = itm.MinimumCost
             c.ExecuteNonQuery()
             Return CInt(c.Parameters(0).Value) > 0
 
