@@ -240,7 +240,6 @@ public class FilterViewField
             {
                 // Text, date, binary and other non-numeric types fall back to Min, which works
                 // where averaging does not.
-                case SqlDbType.BigInt:
                 case SqlDbType.Bit:
                 case SqlDbType.Char:
                 case SqlDbType.DateTime:

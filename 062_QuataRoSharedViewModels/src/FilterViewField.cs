@@ -138,7 +138,6 @@ namespace QuataRo.Shared.ViewModels
             {
                 switch (DataType)
                 {
-                    case SqlDbType.BigInt:
                     case SqlDbType.Bit:
                     case SqlDbType.Char:
                     case SqlDbType.DateTime:

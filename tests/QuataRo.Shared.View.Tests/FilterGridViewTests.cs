@@ -39,6 +39,7 @@ public class FilterGridViewTests
 
     [Theory]
     [InlineData(SqlDbType.Int, "", GroupFunction.Avg)]
+    [InlineData(SqlDbType.BigInt, "", GroupFunction.Avg)]
     [InlineData(SqlDbType.NVarChar, "", GroupFunction.Min)]
     [InlineData(SqlDbType.Int, "image/png", GroupFunction.Count)]
     public void GroupFunction_FollowsTheColumnTypeUnlessSet(SqlDbType type, string contentType, GroupFunction expected)

@@ -42,4 +42,10 @@ public class SqlBuilderTests
 
         Assert.Equal("SELECT  (ID) AS ID, AVG (Calls.Cost) AS Cost FROM Calls WHERE (PBXID = 1) AND (Cost > 0)  GROUP BY ID ORDER BY ID", view.GetSql());
     }
+
+    [Fact]
+    public void GroupFunction_AveragesBigIntColumns()
+    {
+        Assert.Equal(GroupFunction.Avg, FilterViewField.Create("Bytes").SetDataType(SqlDbType.BigInt).GetGroupFunction());
+    }
 }
