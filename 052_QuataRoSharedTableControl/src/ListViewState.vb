@@ -306,14 +306,14 @@ Public Class ListViewState
             Case MnuExportHTML
                 sfd = New SaveFileDialog With {.Filter = "HTML (*.html)|*.html"}
                 If sfd.ShowDialog() = DialogResult.OK Then
-                    ExportToCsv(lv, sfd.FileName, "export")
+                    ExportToHtml(lv, sfd.FileName, "export")
                 End If
                 Exit Select
 
             Case MnuExportCSV
                 sfd = New SaveFileDialog With {.Filter = "CSV (*.csv)|*.csv"}
                 If sfd.ShowDialog() = DialogResult.OK Then
-                    ExportToHtml(lv, sfd.FileName, "export")
+                    ExportToCsv(lv, sfd.FileName, "export")
                 End If
                 Exit Select
 
