@@ -17,8 +17,10 @@ using Microsoft.Extensions.Options;
 using OfficeOpenXml;
 using QuataRo.Tariscope.DAL;
 using QuataRo.Tariscope.WebAdministration.Controllers;
+using QuataRo.Tariscope.WebAdministration.Database;
 using QuataRo.Tariscope.WebAdministration.Database.Context;
 using QuataRo.Tariscope.WebAdministration.Export;
+using QuataRo.Tariscope.WebAdministration.Helpers;
 using QuataRo.Tariscope.WebAdministration.License.Services;
 using QuataRo.Tariscope.WebAdministration.Middlewares;
 using QuataRo.Tariscope.WebAdministration.Models;
@@ -168,6 +170,29 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.Same(model, view.Model);
             Assert.False(controller.ModelState.IsValid);
             Assert.False(httpContext.Response.Headers.ContainsKey("Set-Cookie"));
+        }
+
+        [Fact]
+        public void UseDatabase_TakesTheLockoutTimeFromItsOwnSetting()
+        {
+            var services = new ServiceCollection();
+            services.AddLogging();
+            services.AddDbContext<TariscopeDatabaseContext>(x => x.UseInMemoryDatabase("lockout"));
+            services.AddIdentity<TariscopeUser, IdentityRole>().AddEntityFrameworkStores<TariscopeDatabaseContext>();
+            using var provider = services.BuildServiceProvider();
+            using var scope = provider.CreateScope();
+            var db = scope.ServiceProvider.GetRequiredService<TariscopeDatabaseContext>();
+            db.Settings.Add(new TariscopeDatabaseSettings { Key = "Version", Value = "206" });
+            db.Settings.Add(new TariscopeDatabaseSettings { Key = "WebAdmin_LockoutCount", Value = "4" });
+            db.Settings.Add(new TariscopeDatabaseSettings { Key = "WebAdmin_LockoutMinutes", Value = "10" });
+            db.Settings.Add(new TariscopeDatabaseSettings { Key = "WebAdmin_TempFolder", Value = Path.GetTempPath() });
+            db.SaveChanges();
+            var identityOptions = Options.Create(new IdentityOptions());
+
+            new Microsoft.AspNetCore.Builder.ApplicationBuilder(provider).UseDatabase(db, identityOptions);
+
+            Assert.Equal(4, identityOptions.Value.Lockout.MaxFailedAccessAttempts);
+            Assert.Equal(TimeSpan.FromMinutes(10), identityOptions.Value.Lockout.DefaultLockoutTimeSpan);
         }
     }
 }

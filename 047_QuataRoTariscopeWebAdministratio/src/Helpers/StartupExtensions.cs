@@ -466,9 +466,7 @@ namespace QuataRo.Tariscope.WebAdministration.Helpers
             else
                 identityOptions.Value.Lockout.MaxFailedAccessAttempts = 3;
 
-            // The lockout time is parsed from the same setting as the attempt count, so a value of
-            // "5" gives 5 attempts and a 5-minute lockout.
-            if (int.TryParse(db.Settings.Find("WebAdmin_LockoutCount").Value, out int lockoutMinutes))
+            if (int.TryParse(db.Settings.Find("WebAdmin_LockoutMinutes").Value, out int lockoutMinutes))
                 identityOptions.Value.Lockout.DefaultLockoutTimeSpan = new TimeSpan(0, lockoutMinutes, 0);
             else
                 identityOptions.Value.Lockout.DefaultLockoutTimeSpan = new TimeSpan(0, 3, 0);
