@@ -84,6 +84,41 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
         }
 
         [Fact]
+        public void TCXWorkers_ReloadedDuringARun_TheRunEndsWithoutErrorAndSkipsTheDisposedWorkers()
+        {
+            var service = new HostedServices.TCXBackgroundWorkersHostedService();
+            var workers = (List<TCX.Interfaces.IBackgroundWorker>)typeof(HostedServices.TCXBackgroundWorkersHostedService).GetField("Workers", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            var second = new Worker();
+            workers.Add(new Worker { Work = HostedServices.TCXBackgroundWorkersHostedService.LoadWorkers });
+            workers.Add(second);
+            var errors = new List<string>();
+            Logger.EventAddedHandler onEvent = (level, text) => { if (level <= LogLevels.Error) errors.Add(text); };
+            Logger.Instance.EventAdded += onEvent;
+            try
+            {
+                typeof(HostedServices.TCXBackgroundWorkersHostedService).GetMethod("DoWork", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(service, new object[] { null });
+            }
+            finally
+            {
+                Logger.Instance.EventAdded -= onEvent;
+            }
+
+            Assert.Empty(errors);
+            Assert.False(second.Ran);
+        }
+
+        private sealed class Worker : TCX.Interfaces.IBackgroundWorker
+        {
+            public Action Work = () => { };
+            public bool Ran;
+            public TCX.TCXConnection Connection { get; set; }
+            public int DeviceID { get; set; }
+            public Task<int> DoWork() { Ran = true; Work(); return Task.FromResult(0); }
+            public string GetLogInformation(int i) => null;
+            public void Dispose() { }
+        }
+
+        [Fact]
         public void TaxService_Page_PreparesItsExemptionTables()
         {
             using var web = new WebServer(standIn, "admin");

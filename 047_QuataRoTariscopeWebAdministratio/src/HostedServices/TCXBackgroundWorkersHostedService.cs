@@ -146,16 +146,31 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
         }
 
         /// <summary>
-        /// async void: exceptions are caught and logged here, and the loop does not take lockObj
-        /// while LoadWorkers can change the list.
+        /// async void: exceptions are caught and logged here. The loop runs over a copy of the list
+        /// taken under lockObj, and skips a worker that LoadWorkers has disposed since.
         /// </summary>
         private async void DoWork(object State)
         {
             try
             {
-                foreach (var worker in Workers)
+                IBackgroundWorker[] workers;
+                lock (lockObj)
                 {
-                    var Task = worker.DoWork();
+                    workers = Workers.ToArray();
+                }
+
+                foreach (var worker in workers)
+                {
+                    Task<int> Task;
+                    lock (lockObj)
+                    {
+                        if (!Workers.Contains(worker))
+                        {
+                            continue;
+                        }
+
+                        Task = worker.DoWork();
+                    }
 
                     // Workers run one after another, each awaited before the next.
                     var Result = await Task;
