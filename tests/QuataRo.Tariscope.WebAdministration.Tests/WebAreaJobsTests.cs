@@ -214,5 +214,24 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.Equal(34523, profile.TCPPort);
             Assert.Equal(true, view.ViewData["Editable"]);
         }
+
+        [Fact]
+        public void AIGroups_TableShownTwice_EachShowingGivesItsConnectionBack()
+        {
+            using var web = new WebServer(standIn, "admin");
+            var grouping = web.Controller<AIGroupingController>("GroupsTable");
+            string connection = Settings.TariscopeSettings.Connection.ConnectionString;
+            // One pooled connection only, so a connection kept open stops the next showing.
+            Settings.TariscopeSettings.Connection.ConnectionString = standIn.ConnectionString + ";Max Pool Size=1;Connect Timeout=3;Application Name=" + Guid.NewGuid();
+            try
+            {
+                web.Partial(grouping, grouping.GroupsTable(), "GroupsTable");
+                Assert.Empty(Assert.IsType<List<AI.Engine.DAL.SmartGroup>>(((PartialViewResult)grouping.GroupsTable()).Model));
+            }
+            finally
+            {
+                Settings.TariscopeSettings.Connection.ConnectionString = connection;
+            }
+        }
     }
 }

@@ -8,13 +8,14 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine.DAL
     /// <summary>
     /// Інтерфейс для роботи з групами абонетів та кластеризованими абонентами по платежам.
     /// </summary>
-    public class SmartGroups
+    public class SmartGroups : IDisposable
     {
         /// <summary>
-        /// When an instance is built from a string, this class opens and holds the connection and
-        /// never disposes it.
+        /// When an instance is built from a string, this class opens and holds the connection
+        /// until it is disposed.
         /// </summary>
         private readonly SqlConnection cn;
+        private readonly bool ownsConnection;
         /// <summary>
         /// Конструктор для створення нового класу SmartGroup з вказаним з'єднанням.
         /// </summary>
@@ -36,9 +37,19 @@ namespace QuataRo.Tariscope.WebAdministration.AI.Engine.DAL
         }
         private SmartGroups(string cn)
         {
-            // Opening this connection is left to MSSQL.GetConnection, and it lives as long as this
-            // object.
+            // Opening this connection is left to MSSQL.GetConnection, and Dispose closes it.
             this.cn = MSSQL.GetConnection(cn);
+            ownsConnection = true;
+        }
+        /// <summary>
+        /// Closes the connection opened from a string; a connection passed in stays with its owner.
+        /// </summary>
+        public void Dispose()
+        {
+            if (ownsConnection)
+            {
+                cn.Dispose();
+            }
         }
 
         /// <summary>

@@ -110,7 +110,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.AI
 			using (var connection = QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.GetConnection()) 
 			{
 				QuataRo.Tariscope.DAL.Properties.SetProperty(connection, "AIGROUPINDEX", NumberOfClusters.ToString(), "AIGROUPINDEX");
-				SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString).ClearGroups();
+				using var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
+				groups.ClearGroups();
 			}
 
 			// One group is created per cluster value, and each subscriber's monthly charges from
@@ -119,7 +120,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.AI
 			{		
 				using (var connection = QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.GetConnection())
 				{	
-					var dal = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
+					using var dal = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
 					SmartGroup group = new SmartGroup() { Name = "", GroupIndex = item.Key };
 					// The group is saved first to get its ID for the subscriber links, then saved
 					// again once the total charge is known.
@@ -148,17 +149,19 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.AI
 
 		public void ClearGrouping() 
 		{
-			SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString).ClearGroups();
+			using var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
+			groups.ClearGroups();
 		}
 
 		public List<SmartGroup> LoadGroups()
 		{
-			return SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString).Load();
+			using var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
+			return groups.Load();
 		}
 
 		public List<GroupedAbonent> LoadAbonentsForGroup(int GroupId)
 		{
-			var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
+			using var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
 			using (var connection = QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.GetConnection())
 			{
 				var rec = groups.LoadAbonents(GroupId);
@@ -179,7 +182,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers.AI
 		/// </summary>
 		public int RenameGroup(int GroupId, string NewName)
 		{
-			var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
+			using var groups = SmartGroups.Instance(QuataRo.Tariscope.WebAdministration.Settings.TariscopeSettings.Connection.ConnectionString);
 			var group = groups.Details(GroupId);
 			if (group.ID > 0)
 			{
