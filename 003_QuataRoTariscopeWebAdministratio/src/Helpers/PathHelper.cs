@@ -49,13 +49,6 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
         internal static string ProcessTemplate(string PathPart, bool IsFileName, int AbonentId, string ConnectionString, string AbonentIDs = null)
         {
             var date = DateTime.Now;
-            PathPart = PathPart
-                .Replace("%d", date.Day.ToString("00"))
-                .Replace("%m", date.Month.ToString("00"))
-                .Replace("%y", date.Year.ToString("00"))
-                .Replace("%h", date.Hour.ToString("00"))
-                .Replace("%M", date.Minute.ToString("00"))
-                .Replace("%s", date.Second.ToString("00"));
 
             if (!String.IsNullOrWhiteSpace(AbonentIDs))
             {
@@ -75,8 +68,8 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
                             if (rs.HasRows && rs.Read())
                             {
                                 // Each column becomes "%" plus its lowercase name and runs before
-                                // the short codes, so a code like "%a" cannot break a longer
-                                // column name that starts with the same letter.
+                                // the short and date codes, so a code like "%a" or "%d" cannot
+                                // break a longer column name that starts with the same letter.
                                 foreach (var name in Enumerable.Range(0, rs.FieldCount).Select(x => rs.GetName(x).ToLower()))
                                 {
                                     PathPart = PathPart.Replace($"%{name}", rs.GetValue(name).ToString());
@@ -98,6 +91,14 @@ namespace QuataRo.Tariscope.WebAdministration.Scheduler.Helpers
                     Logger.Exception(e);
                 }
             }
+
+            PathPart = PathPart
+                .Replace("%d", date.Day.ToString("00"))
+                .Replace("%m", date.Month.ToString("00"))
+                .Replace("%y", date.Year.ToString("00"))
+                .Replace("%h", date.Hour.ToString("00"))
+                .Replace("%M", date.Minute.ToString("00"))
+                .Replace("%s", date.Second.ToString("00"));
 
             var invalidChars = IsFileName ? Path.GetInvalidFileNameChars() : Path.GetInvalidPathChars();
             foreach (var c in invalidChars)
