@@ -208,7 +208,6 @@ Public Class FileTransferTests
         End Try
     End Sub
 
-
     <Fact>
     Public Sub SftpServer_GoesOnAfterAnUploadIsDeletedAtOnce()
         Dim root = NewFolder()

@@ -259,16 +259,22 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             return row.ToString().PadRight(207);
         }
 
+        // The equipment setup loads the numbering plan through a stored procedure; the extended
+        // rows need only the text buffer and the default settings.
+        private static RecordingCallsController PrepareMitel(ParserMitelSX2000 p)
+        {
+            var writer = new RecordingCallsController(p);
+            p.DatabaseWriter = writer;
+            typeof(ParserTextStream).GetField("_internalBuffer", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new StringBuilder());
+            typeof(ParserMitelSX2000).GetField("_config", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new MitelParserConfiguration());
+            return writer;
+        }
+
         [Fact]
         public void MitelSX2000_TransferLegWithAnAuthCodeAndOnePartyKeepsItsClid()
         {
             var p = new ParserMitelSX2000 { ConnectionString = StandInConnectionString() };
-            var writer = new RecordingCallsController(p);
-            p.DatabaseWriter = writer;
-            // The equipment setup loads the numbering plan through a stored procedure; the
-            // extended rows need only the text buffer and the default settings.
-            typeof(ParserTextStream).GetField("_internalBuffer", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new StringBuilder());
-            typeof(ParserMitelSX2000).GetField("_config", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new MitelParserConfiguration());
+            var writer = PrepareMitel(p);
             StoreCall(9001, 41, "PC900101");
 
             p.ParseBlock(Encoding.ASCII.GetBytes(MitelExtendedInboundRow("2001", "5551234", "PC900101", "AC900101") + "\r\n"));
@@ -283,10 +289,7 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         public void MitelSX2000_TransferLegWithoutAnAuthCodeAndOnePartyIsLinkedToItsParent()
         {
             var p = new ParserMitelSX2000 { ConnectionString = StandInConnectionString() };
-            var writer = new RecordingCallsController(p);
-            p.DatabaseWriter = writer;
-            typeof(ParserTextStream).GetField("_internalBuffer", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new StringBuilder());
-            typeof(ParserMitelSX2000).GetField("_config", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(p, new MitelParserConfiguration());
+            var writer = PrepareMitel(p);
             StoreCall(9002, 42, "PC900201");
 
             p.ParseBlock(Encoding.ASCII.GetBytes(MitelExtendedInboundRow("2001", "5551234", "PC900201", "") + "\r\n"));

@@ -159,18 +159,23 @@ Public Class ParserTests
         Assert.Equal("5551234", c.CLID)
     End Sub
 
-    <Fact>
-    Public Sub AvayaMeridian_ThreeRowRecordGivesOneCallFromTheExtensionToTheTrunk()
-        Dim p As New ParserAvayaMeridian()
+    ' The equipment setup reads the details table schema, so the parser's state is set here directly.
+    Private Shared Function PrepareMeridian(p As ParserAvayaMeridian) As RecordingCallsController
         Dim writer As New RecordingCallsController(p)
         p.DatabaseWriter = writer
-        ' The equipment setup reads the details table schema, so its state is set here directly.
         SetField(p, "_internalBuffer", New StringBuilder())
         SetField(p, "_cdrFormat", New MeridianConfiguration With {.SaveAllFields = False, .SkipDRecords = True})
         For Each codes In {"Authorization", "ProjectCodes"}
             SetField(p, codes, Activator.CreateInstance(GetType(ParserAvayaMeridian).GetField(codes, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).FieldType))
         Next
         p.CustomCommand({"SETYEAR", "2024"})
+        Return writer
+    End Function
+
+    <Fact>
+    Public Sub AvayaMeridian_ThreeRowRecordGivesOneCallFromTheExtensionToTheTrunk()
+        Dim p As New ParserAvayaMeridian()
+        Dim writer = PrepareMeridian(p)
 
         Feed(p, FixedRow(0, "N", 2, "001", 6, "00", 9, "DN2001", 17, "T001002", 25, "03/15", 31, "10:00", 37, "00:02:30", 46, "5551234") & vbCrLf)
         Feed(p, "         00001 000000" & vbCrLf)
@@ -189,14 +194,7 @@ Public Class ParserTests
     <Fact>
     Public Sub AvayaMeridian_AnERecordBetweenTwoExtensionsLeavesNothingToTheNextCall()
         Dim p As New ParserAvayaMeridian()
-        Dim writer As New RecordingCallsController(p)
-        p.DatabaseWriter = writer
-        SetField(p, "_internalBuffer", New StringBuilder())
-        SetField(p, "_cdrFormat", New MeridianConfiguration With {.SaveAllFields = False, .SkipDRecords = True})
-        For Each codes In {"Authorization", "ProjectCodes"}
-            SetField(p, codes, Activator.CreateInstance(GetType(ParserAvayaMeridian).GetField(codes, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).FieldType))
-        Next
-        p.CustomCommand({"SETYEAR", "2024"})
+        Dim writer = PrepareMeridian(p)
 
         ' An E record between extensions 2001 and 2002 with a calling number is not saved.
         Feed(p, FixedRow(0, "E", 2, "001", 6, "00", 9, "DN2001", 17, "DN2002", 25, "03/15", 31, "09:50", 37, "00:01:00") & vbCrLf)
