@@ -424,11 +424,22 @@ namespace QuataRo.FlowCollector.Aggregator
                 catch (Exception wexp)
                 {
                     Logger.Exception(wexp);
+                    // The failed batch goes back into the buffer, so the next flush sends it again.
+                    lock (BufferLock)
+                        foreach (KeyValuePair<AggregatorKey, FlowRecord> item in Dictionary)
+                        {
+                            if (BufferedFlows.TryGetValue(item.Key, out FlowRecord r))
+                            {
+                                AggregateProcessor.TryAggregateField(r.Fields, item.Value.Fields, TemplateType.OUT_BYTES, AggregationType.Sum);
+                                AggregateProcessor.TryAggregateField(r.Fields, item.Value.Fields, TemplateType.IN_BYTES, AggregationType.Sum);
+                                AggregateProcessor.TryAggregateField(r.Fields, item.Value.Fields, TemplateType.IN_PERMANENT_BYTES, AggregationType.Sum);
+                            }
+                            else
+                                BufferedFlows.Add(item.Key, item.Value);
+                        }
                 }
                 finally
                 {
-                    // The buffer is cleared even on failure, so a failed upload loses those
-                    // records.
                     Dictionary.Clear();
                 }
         }
