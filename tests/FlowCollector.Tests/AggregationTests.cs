@@ -95,6 +95,15 @@ namespace FlowCollector.Tests
         }
 
         [Fact]
+        public void StandaloneAggregatorWhoseOptionsDoNotParseStartsAndStops()
+        {
+            var aggregator = new StandaloneAggregator(new FlowsStorage(), new ManualResetEvent(false)) { Configuration = new FlowCollectorConfig { AggregatorSpecialOptions = string.Empty } };
+
+            Assert.True(aggregator.Start());
+            Assert.True(aggregator.Stop());
+        }
+
+        [Fact]
         public void AddressesAreClassifiedByTheNetworkRangesOfTheirEquipment()
         {
             var aggregator = Tariscope(null);

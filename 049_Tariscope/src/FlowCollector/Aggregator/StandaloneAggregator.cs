@@ -137,7 +137,8 @@ namespace FlowCollector.Aggregator
                 try
                 {
                     // If the options fail to parse or a field name is not a TemplateType, the
-                    // whole list falls back to the IPv4 and IPv6 source and destination addresses.
+                    // whole list falls back to the IPv4 and IPv6 source and destination addresses,
+                    // and options that did not parse take their defaults.
                     _standaloneAggregatorConfiguration = Serializer.FromXml<StandaloneAggregatorConfiguration>(
                         _standaloneAggregatorConfiguration, Configuration.AggregatorSpecialOptions);
                     foreach (String fieldname in _standaloneAggregatorConfiguration.AggregateKeyFields)
@@ -147,6 +148,8 @@ namespace FlowCollector.Aggregator
                 }
                 catch
                 {
+                    if (_standaloneAggregatorConfiguration == null)
+                        _standaloneAggregatorConfiguration = new StandaloneAggregatorConfiguration();
                     AggregateKeyFields.AddRange(new List<TemplateType> 
 					{
 						TemplateType.IPV6_SRC_ADDR,
