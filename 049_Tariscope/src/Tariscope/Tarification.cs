@@ -510,7 +510,10 @@ namespace Tariscope
                                 {
                                     
                                 }
-                                catch (SqlException)
+                                // A deadlock (1205), a timeout (-2) or a lost connection (class 20 and up)
+                                // keeps the entry for the next pass; another SQL error counts as the
+                                // service being gone.
+                                catch (SqlException errSql) when (errSql.Class < 20 && errSql.Number != 1205 && errSql.Number != -2)
                                 {
                                     Debug.WriteLine("исключение !Уже нет ключа " + int.Parse(keys[0]).ToString() + " - " + int.Parse(keys[1]).ToString());
                                     keysToDelete.Add(new KeyValuePair<int, int>(int.Parse(keys[0]), int.Parse(keys[1])));
