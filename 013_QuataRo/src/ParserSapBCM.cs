@@ -524,9 +524,17 @@ public class ParserSapBCM : ParserTextStream
                     if (bitrixCalls[i].RawData.ToString() == "Join")
                     {
                         // A join marks when the previous leg was answered, so the gap becomes that
-                        // leg's ring time. The loop then stops at this point.
-                        bitrixCalls[i - 1].RingTimeSeconds = (int)(bitrixCalls[i].CallDateTime - bitrixCalls[i - 1].CallDateTime).TotalSeconds;
+                        // leg's ring time. A join with no leg before it marks none, and when no leg
+                        // is left the inbound record is saved alone. The loop then stops at this point.
+                        if (i > 0)
+                        {
+                            bitrixCalls[i - 1].RingTimeSeconds = (int)(bitrixCalls[i].CallDateTime - bitrixCalls[i - 1].CallDateTime).TotalSeconds;
+                        }
                         bitrixCalls.RemoveAt(i);
+                        if (bitrixCalls.Count == 0)
+                        {
+                            DatabaseWriter.Save(incomingCall);
+                        }
                         break;
                     }
 
