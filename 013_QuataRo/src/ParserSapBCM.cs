@@ -543,7 +543,7 @@ public class ParserSapBCM : ParserTextStream
                         // For outbound, reject, outbound, the next leg takes the rejected leg's
                         // originator. The text prefix is 19 characters, read back later with
                         // Substring(19).
-                        if (bitrixCalls[i - 1].CallDirection == CallDirection.Outgoing && i + 1 < bitrixCalls.Count && bitrixCalls[i + 1].CallDirection == CallDirection.Outgoing)
+                        if (i > 0 && bitrixCalls[i - 1].CallDirection == CallDirection.Outgoing && i + 1 < bitrixCalls.Count && bitrixCalls[i + 1].CallDirection == CallDirection.Outgoing)
                         {
                             bitrixCalls[i + 1].RawData = "OriginatorOverride " + bitrixCalls[i - 1].Originator;
                         }
@@ -552,13 +552,21 @@ public class ParserSapBCM : ParserTextStream
                         {
                             last = true;
                         }
-                        // Assumes a leg precedes the reject. A reject sorted first would index -1.
-                        bitrixCalls[i - 1].TerminateReason = EnumTerminateReason.NonSelectedUserClearing;
+                        // A reject sorted first has no leg before it, and the inbound record keeps
+                        // the disconnect's cause.
+                        if (i > 0)
+                        {
+                            bitrixCalls[i - 1].TerminateReason = EnumTerminateReason.NonSelectedUserClearing;
+                        }
                         // After RemoveAt, index i already holds the next item, and the code below
-                        // continues with it.
+                        // continues with it. When no leg is left, the inbound record is saved alone.
                         bitrixCalls.RemoveAt(i);
                         if (last)
                         {
+                            if (bitrixCalls.Count == 0)
+                            {
+                                DatabaseWriter.Save(incomingCall);
+                            }
                             break;
                         }
                     }

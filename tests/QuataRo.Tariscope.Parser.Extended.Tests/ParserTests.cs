@@ -366,6 +366,24 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void SapBcm_IncomingCallRejectedBeforeAnyLegIsSaved()
+        {
+            var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };
+            var errors = new List<ParserErrorEventArgs>();
+            var writer = Prepare(p, errors);
+            string rows = "2024-03-15 10:00:00.000 SipBridge> CALL_COMING {R1};IP=10.0.0.9;CALLER=5551234;CALLED=2001;\r\n"
+                        + "2024-03-15 10:00:05.000 CALL_REJECTED {R1};\r\n"
+                        + "2024-03-15 10:00:20.000 CALL_DISCONNECT {R1};CAUSE=21;\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
+
+            Assert.Empty(errors);
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(CallDirection.Incoming, c.CallDirection);
+            Assert.Equal(20, c.CallDurationSeconds);
+        }
+
+        [Fact]
         public void Sbc_BatchOfTwoAccountingStartPacketsIsReadToItsEnd()
         {
             var p = new QuataRo.Tariscope.Parser.Parsers.ParserSBC { ConnectionString = StandInConnectionString() };
