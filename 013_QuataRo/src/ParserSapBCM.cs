@@ -525,7 +525,8 @@ public class ParserSapBCM : ParserTextStream
                     {
                         // A join marks when the previous leg was answered, so the gap becomes that
                         // leg's ring time. A join with no leg before it marks none, and when no leg
-                        // is left the inbound record is saved alone. The loop then stops at this point.
+                        // is left the inbound record is saved alone. The loop then goes on with the
+                        // item that follows the join, now at the same index.
                         if (i > 0)
                         {
                             bitrixCalls[i - 1].RingTimeSeconds = (int)(bitrixCalls[i].CallDateTime - bitrixCalls[i - 1].CallDateTime).TotalSeconds;
@@ -535,7 +536,8 @@ public class ParserSapBCM : ParserTextStream
                         {
                             DatabaseWriter.Save(incomingCall);
                         }
-                        break;
+                        i--;
+                        continue;
                     }
 
                     if (bitrixCalls[i].RawData.ToString() == "Reject")
@@ -595,8 +597,8 @@ public class ParserSapBCM : ParserTextStream
                 else
                 {
                     // A leg lasts until the next one starts, for example legs at 10:00:05 and
-                    // 10:00:20 give 15 seconds.
-                    bitrixCalls[i - 1].CallDurationSeconds = (int)(bitrixCalls[i].CallDateTime - bitrixCalls[i - 1].CallDateTime).TotalSeconds;
+                    // 10:00:20 give 15 seconds, less the ring time a join gave it.
+                    bitrixCalls[i - 1].CallDurationSeconds = (int)(bitrixCalls[i].CallDateTime - bitrixCalls[i - 1].CallDateTime).TotalSeconds - bitrixCalls[i - 1].RingTimeSeconds;
                     bitrixCalls[i].Originator = bitrixCalls[i - 1].Terminator;
                     if (bitrixCalls[i].RawData is { } && bitrixCalls[i].RawData.ToString().Contains("OriginatorOverride"))
                     {

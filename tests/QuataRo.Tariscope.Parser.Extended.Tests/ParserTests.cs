@@ -384,6 +384,28 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void SapBcm_LegsAfterAJoinAreLinkedAndTheAnsweredLegGetsItsTalkTime()
+        {
+            var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };
+            var errors = new List<ParserErrorEventArgs>();
+            var writer = Prepare(p, errors);
+            string rows = "2024-03-15 10:00:00.000 SipBridge> CALL_COMING {T1};IP=10.0.0.9;CALLER=5551234;CALLED=2001;\r\n"
+                        + "2024-03-15 10:00:05.000 CALL_INFO {T1};ADDR=3001;\r\n"
+                        + "2024-03-15 10:00:15.000 doJoin T1\r\n"
+                        + "2024-03-15 10:01:15.000 SipBridge INTERNAL_TRANSFER_COMPLETE {T1};ADDR=3002;\r\n"
+                        + "2024-03-15 10:02:15.000 CALL_DISCONNECT {T1};CAUSE=16;\r\n";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
+
+            Assert.Empty(errors);
+            Assert.Equal(new[] { "2001", "3001", "3002" }, writer.Saved.Select(c => c.Terminator));
+            Assert.Equal(new[] { "2001", "3001" }, writer.Saved.Skip(1).Select(c => c.Originator));
+            Assert.Equal(new long?[] { 1, 1 }, writer.Saved.Skip(1).Select(c => c.ParentCallID));
+            Assert.Equal(new[] { 5, 60, 60 }, writer.Saved.Select(c => c.CallDurationSeconds));
+            Assert.Equal(10, writer.Saved[1].RingTimeSeconds);
+        }
+
+        [Fact]
         public void Sbc_BatchOfTwoAccountingStartPacketsIsReadToItsEnd()
         {
             var p = new QuataRo.Tariscope.Parser.Parsers.ParserSBC { ConnectionString = StandInConnectionString() };
