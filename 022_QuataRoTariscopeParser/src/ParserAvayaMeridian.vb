@@ -630,12 +630,12 @@ Public Class ParserAvayaMeridian
 
 		Dim trunkPair As String = _currentCall.Originator & _currentCall.Terminator
 		If _currentCall.RecType = "A" Then
-			' Dictionary.Add throws if this pair already has a pending authorisation code.
-			Authorization.Add(trunkPair, New CodeInfo With {
+			' A repeated authorisation code for the same pair replaces the pending one.
+			Authorization(trunkPair) = New CodeInfo With {
 				.AuxID = _currentCall.OrigAuxID,
 				.DN = _currentCall.Originator,
 				.Code = _currentCall.Dialnumber
-				})
+				}
 			Call ClearResults()
 		ElseIf _currentCall.RecType = "C" Then
 			' A repeated project code for the same pair replaces the pending one.

@@ -212,6 +212,21 @@ Public Class ParserTests
     End Sub
 
     <Fact>
+    Public Sub AvayaMeridian_ASecondAuthorisationCodeForTheSamePairGoesToTheNextCall()
+        Dim p As New ParserAvayaMeridian()
+        Dim writer = PrepareMeridian(p)
+
+        ' Single-row records: two codes for 2001 to trunk 1/2 before its call.
+        Feed(p, FixedRow(0, "A", 2, "001", 6, "00", 9, "DN2001", 17, "T001002", 25, "03/15", 31, "09:59", 37, "11112222") & vbCrLf)
+        Feed(p, FixedRow(0, "A", 2, "002", 6, "00", 9, "DN2001", 17, "T001002", 25, "03/15", 31, "10:00", 37, "33334444") & vbCrLf)
+        Feed(p, FixedRow(0, "N", 2, "003", 6, "00", 9, "DN2001", 17, "T001002", 25, "03/15", 31, "10:00", 37, "00:02:30", 46, "5551234") & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal("5551234", c.Dialnumber)
+        Assert.Equal("33334444", c.AuthCode)
+    End Sub
+
+    <Fact>
     Public Sub Panasonic_TwoOutgoingCallsOfTheSameDurationAreSavedApart_AndTheTwoTrunkLegsOfATransitCallMakeOne()
         Dim p As New ParserPanasonic()
         Dim writer = Prepare(p)
