@@ -436,7 +436,7 @@ Public Class ParserAvayaMeridian
 						_currentCall.DigitType = "C"
 						' With digit type C, the remainder is a calling number, so no dialled
 						' number is stored.
-						_currentCall.CLID = value.Substring(2)
+						_currentCall.CLID = value.Substring(2).Trim()
 						value = String.Empty
 					Case "E "
 						_currentCall.DigitType = "E"

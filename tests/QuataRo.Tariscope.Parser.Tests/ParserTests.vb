@@ -227,6 +227,19 @@ Public Class ParserTests
     End Sub
 
     <Fact>
+    Public Sub AvayaMeridian_DigitTypeCGivesTheCallingNumber()
+        Dim p As New ParserAvayaMeridian()
+        Dim writer = PrepareMeridian(p)
+
+        Feed(p, FixedRow(0, "N", 2, "001", 6, "00", 9, "T001002", 17, "DN2001", 25, "03/15", 31, "10:00", 37, "00:02:30", 46, "C 5551234") & vbCrLf)
+        Feed(p, "         00001 000000" & vbCrLf)
+        Feed(p, FixedRow(0, " & 0:10", 39, "000") & vbCrLf)
+
+        Dim c = Assert.Single(writer.Saved)
+        Assert.Equal({"L001002", "2001", "", "5551234"}, {c.Originator, c.Terminator, c.Dialnumber, c.CLID})
+    End Sub
+
+    <Fact>
     Public Sub Panasonic_TwoOutgoingCallsOfTheSameDurationAreSavedApart_AndTheTwoTrunkLegsOfATransitCallMakeOne()
         Dim p As New ParserPanasonic()
         Dim writer = Prepare(p)
