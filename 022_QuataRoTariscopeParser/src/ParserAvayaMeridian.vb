@@ -396,7 +396,7 @@ Public Class ParserAvayaMeridian
 					Else
 						value = row.Substring(58)
 					End If
-					If value.StartsWith("A") OrElse value.StartsWith("C") OrElse value.StartsWith("E") Then
+					If value.StartsWith("A") OrElse value.StartsWith("E") Then
 						_currentCall.DigitType = value.Substring(0, 1)
 						value = value.Substring(2)
 					End If

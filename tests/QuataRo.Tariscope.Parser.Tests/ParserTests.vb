@@ -235,8 +235,15 @@ Public Class ParserTests
         Feed(p, "         00001 000000" & vbCrLf)
         Feed(p, FixedRow(0, " & 0:10", 39, "000") & vbCrLf)
 
-        Dim c = Assert.Single(writer.Saved)
-        Assert.Equal({"L001002", "2001", "", "5551234"}, {c.Originator, c.Terminator, c.Dialnumber, c.CLID})
+        ' The same call in the shifted layout, with an empty aux ID column.
+        Feed(p, FixedRow(0, "N", 2, "002", 6, "00", 9, "T001002", 17, "DN2001", 37, "03/15", 43, "10:05", 49, "00:02:30", 58, "C 5551234") & vbCrLf)
+        Feed(p, "         00001 000000" & vbCrLf)
+        Feed(p, FixedRow(0, " & 0:10", 39, "000") & vbCrLf)
+
+        Assert.Equal(2, writer.Saved.Count)
+        For Each c In writer.Saved
+            Assert.Equal({"L001002", "2001", "", "5551234"}, {c.Originator, c.Terminator, c.Dialnumber, c.CLID})
+        Next
     End Sub
 
     <Fact>
