@@ -185,6 +185,13 @@ Public Class SFtpServerSourse
                     _sftpServer = Nothing
                 End If
 
+                ' stop the pending file reads, which would run after the settings are gone.
+                SyncLock _timersDictionary
+                    For Each timer As Threading.Timer In _timersDictionary.Values
+                        timer.Dispose()
+                    Next
+                End SyncLock
+
                 ' set large fields to null.
             End If
         End If

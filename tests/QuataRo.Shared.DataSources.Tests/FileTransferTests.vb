@@ -202,6 +202,11 @@ Public Class FileTransferTests
                 Assert.Contains("calls.cdr", sftp.ListDirectory("/").Select(Function(x) x.Name))
             End Using
             Assert.EndsWith("101;201;60" & vbCrLf, WaitFor(data, vbCrLf))
+            ' Disposed while the next change waits to be read, two seconds after it: that read must not run.
+            File.AppendAllText(Path.Combine(root, "calls.cdr"), "102;202;15" & vbCrLf)
+            Threading.Thread.Sleep(500)
+            server.Dispose()
+            Threading.Thread.Sleep(3000)
         Finally
             server.Close()
             Directory.Delete(root, True)
