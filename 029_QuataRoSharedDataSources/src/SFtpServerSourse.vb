@@ -66,7 +66,9 @@ Public Class SFtpServerSourse
     ''' </remarks>
     Public Overrides Property Configuration() As String
         Get
-            Return _config.ToString()
+            SyncLock _config.FilesDictionary
+                Return _config.ToString()
+            End SyncLock
         End Get
         Set(ByVal value As String)
             If Not String.IsNullOrEmpty(value) Then
@@ -302,15 +304,17 @@ Public Class SFtpServerSourse
             changedSize = New IO.FileInfo(fullPath).Length
 
             ' Set changedSize as 0, if a file was overwritten 
-            If _config.FilesDictionary.ContainsKey(fullPath) Then
-                previousSize = _config.FilesDictionary(fullPath).Size
+            SyncLock _config.FilesDictionary
+                If _config.FilesDictionary.ContainsKey(fullPath) Then
+                    previousSize = _config.FilesDictionary(fullPath).Size
 
-                If previousSize > changedSize Then
-                    startPosition = 0
-                Else
-                    startPosition = previousSize
+                    If previousSize > changedSize Then
+                        startPosition = 0
+                    Else
+                        startPosition = previousSize
+                    End If
                 End If
-            End If
+            End SyncLock
 
             Logger.Debug($"Reading updated data content from file: {pathFile}")
             ReadFile(fullPath, startPosition)
@@ -323,10 +327,12 @@ Public Class SFtpServerSourse
             _timersDictionary.Remove(fullPath)
 
             Logger.Debug($"File: {pathFile}; Size {changedSize}")
-            _config.FilesDictionary(fullPath) = New SFtpServerFileDescription() With {
-                .Path = fullPath,
-                .Size = changedSize
-            }
+            SyncLock _config.FilesDictionary
+                _config.FilesDictionary(fullPath) = New SFtpServerFileDescription() With {
+                    .Path = fullPath,
+                    .Size = changedSize
+                }
+            End SyncLock
         End SyncLock
     End Sub
 
