@@ -296,6 +296,7 @@ Public Class SftpClientSource
                                         Dim source = Path.GetTempFileName()
                                         File.WriteAllBytes(source, ms.ToArray())
                                         unpaker.Unpack(source, modify)
+                                        File.Delete(source)
                                     End Using
                                     OnReceiveData(Me, New DataSourceReceiveEventArgs(File.ReadAllBytes(modify)))
                                     If _configuration.DontStoreLocal Then

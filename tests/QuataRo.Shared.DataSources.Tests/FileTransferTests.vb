@@ -185,6 +185,43 @@ Public Class FileTransferTests
     End Sub
 
     <Fact>
+    Public Sub SftpClient_UnpacksArchivesAndDropsTheirTempCopies()
+        Dim root = NewFolder()
+        Dim local = NewFolder()
+        Dim port = FreePort()
+        Using archive = Compression.ZipFile.Open(Path.Combine(root, "calls.zip"), Compression.ZipArchiveMode.Create)
+            Using writer As New StreamWriter(archive.CreateEntry("calls.cdr").Open())
+                writer.Write("102;202;15;" & Guid.NewGuid().ToString() & vbCrLf)
+            End Using
+        End Using
+        Dim bytes = File.ReadAllBytes(Path.Combine(root, "calls.zip"))
+        Dim server As New SFtpServerSourse With {
+            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.zip"}.ToString()
+        }
+        server.Open()
+        Dim client As New SftpClientSource With {
+            .Configuration = New SftpClientSourceSettings With {
+                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/",
+                .FileMask = "*.zip", .FolderName = local, .Decompress7Zip = True}.ToString()
+        }
+        Dim data = Collect(client)
+        Dim saved = ScanEnds(client)
+        Try
+            client.Open()
+            Assert.StartsWith("102;202;15;", WaitFor(data, vbCrLf))
+            Assert.True(saved.TryTake(Nothing, 15000), "the scan did not finish")
+            ' The archive is written to a temp file to be unpacked; that copy is gone after the scan.
+            Assert.DoesNotContain(Directory.GetFiles(Path.GetTempPath(), "*.tmp"),
+                                  Function(f) New FileInfo(f).Length = bytes.Length AndAlso File.ReadAllBytes(f).SequenceEqual(bytes))
+        Finally
+            client.Close()
+            server.Close()
+            Directory.Delete(root, True)
+            Directory.Delete(local, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SftpServer_DeliversUploadedFiles()
         Dim root = NewFolder()
         Dim port = FreePort()
