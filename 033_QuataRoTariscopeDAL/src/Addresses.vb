@@ -111,8 +111,7 @@ Public Class Addresses
     End Function
 
     ''' <summary>
-    ''' Any error ends the call silently. Unlike Update, no result tells the caller whether the row
-    ''' was added.
+    ''' An error is passed on to the caller, as the row was not added.
     ''' </summary>
     Public Sub AddAbonentAddress(ByVal AbonentID As Integer, ByVal itm As Address)
         Try
@@ -133,6 +132,7 @@ Public Class Addresses
                 End With
             End Using
         Catch
+            Throw
         End Try
     End Sub
 

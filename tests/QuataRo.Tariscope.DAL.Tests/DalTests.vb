@@ -195,6 +195,12 @@ Public Class DalTests
         Assert.ThrowsAny(Of InvalidOperationException)(Function() Telephones.Instance(cn).GetRegionList(1, "7"))
     End Sub
 
+    <Fact>
+    Public Sub Address_add_that_fails_passes_the_error_on()
+        ' Nothing is stored, so the caller must not go on as if the address were saved.
+        Assert.ThrowsAny(Of InvalidOperationException)(Sub() Addresses.Instance(New SqlConnection()).AddAbonentAddress(1, New Address With {.Name = "AD"}))
+    End Sub
+
     Private NotInheritable Class Observer(Of T)
         Implements IObserver(Of T)
         Private ReadOnly handler As Action(Of T)
