@@ -514,10 +514,9 @@ Public Class SyncronizeEngine
                 ' Number must be added
                 Dim PlanID As Integer? = Nothing
                 For Each dnPlan In _nodeDnPlans
-                    ' Plan ranges are compared as text, not as numbers. With a range "100" to
-                    ' "199", "1050" falls inside, and "20" falls outside. The first matching plan
-                    ' wins; if none matches, the number is added with no plan.
-                    If dn >= dnPlan.FromStr AndAlso dn <= dnPlan.ToStr Then
+                    ' Plan ranges are compared as numbers, as FilterNumbers does. The first
+                    ' matching plan wins; if none matches, the number is added with no plan.
+                    If DatabaseModelExtensions.IsNumeric(dn) AndAlso CLng(dn) >= dnPlan.FromDN AndAlso CLng(dn) <= dnPlan.ToDN Then
                         PlanID = dnPlan.PBXID
                         Exit For
                     End If
