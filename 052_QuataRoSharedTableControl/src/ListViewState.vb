@@ -344,7 +344,8 @@ Public Class ListViewState
                     For i As Integer = 0 To ListView1.Items.Count - 1
                         Dim oItem As OLVListItem = CType(ListView1.Items(i), OLVListItem)
                         s.Write("<Row>" & vbCrLf)
-                        For Each si As ListViewItem.ListViewSubItem In oItem.SubItems
+                        For Each clm As OLVColumn In ListView1.ColumnsInDisplayOrder
+                            Dim si As ListViewItem.ListViewSubItem = oItem.SubItems(clm.Index)
                             Dim buff As String = System.Security.SecurityElement.Escape(si.Text)
                             ' An empty cell is written as a CDATA space, so no Cell element is
                             ' ever empty.

@@ -62,4 +62,20 @@ Public Class ListViewStateTests
             File.Delete(path)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ExportToCsv_ReorderedColumns_KeepEachCellUnderItsHeader()
+        Dim path As String = IO.Path.GetTempFileName()
+        Try
+            Using lv = NewList()
+                lv.GetColumn(1).DisplayIndex = 0
+                ListViewState.ExportToCsv(lv, path, "sheet")
+            End Using
+            Dim doc = XDocument.Load(path)
+            Assert.Equal({"Size & weight", "Name"}, doc.Root.Descendants("Header").Select(Function(h) h.Value).ToArray())
+            Assert.Equal({"1", "a<b"}, doc.Root.Elements("Row").ElementAt(1).Elements("Cell").Select(Function(c) c.Value.Trim()).ToArray())
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
 End Class
