@@ -107,6 +107,20 @@ namespace QuataRo.Tariscope.WebAdministration.Tests
             Assert.False(second.Ran);
         }
 
+        [Fact]
+        public void TCXWorkers_TickDuringARun_IsSkipped()
+        {
+            var service = new HostedServices.TCXBackgroundWorkersHostedService();
+            var workers = (List<TCX.Interfaces.IBackgroundWorker>)typeof(HostedServices.TCXBackgroundWorkersHostedService).GetField("Workers", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            var doWork = typeof(HostedServices.TCXBackgroundWorkersHostedService).GetMethod("DoWork", BindingFlags.NonPublic | BindingFlags.Instance);
+            var runs = 0;
+            workers.Add(new Worker { Work = () => { if (++runs == 1) doWork.Invoke(service, new object[] { null }); } });
+
+            doWork.Invoke(service, new object[] { null });
+
+            Assert.Equal(1, runs);
+        }
+
         private sealed class Worker : TCX.Interfaces.IBackgroundWorker
         {
             public Action Work = () => { };

@@ -26,6 +26,7 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
         private const int REQUEST_INTERVAL = 2;
 
         private static Timer timer;
+        private static int running;
         private static readonly List<IBackgroundWorker> Workers;
         private static readonly object lockObj;
 
@@ -43,8 +44,8 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
 
         public Task StartAsync(CancellationToken cancellationToken)
         {
-            // Periodic timer with no pause, so a new tick can start while the previous one is
-            // still running.
+            // Periodic timer; DoWork skips a tick that comes while the previous round is still
+            // running.
             timer = new Timer(DoWork, null, TimeSpan.Zero, TimeSpan.FromSeconds(REQUEST_INTERVAL));
 
             return Task.CompletedTask;
@@ -147,10 +148,16 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
 
         /// <summary>
         /// async void: exceptions are caught and logged here. The loop runs over a copy of the list
-        /// taken under lockObj, and skips a worker that LoadWorkers has disposed since.
+        /// taken under lockObj, and skips a worker that LoadWorkers has disposed since. A tick that
+        /// comes while a round is still running is skipped, so no worker runs twice at once.
         /// </summary>
         private async void DoWork(object State)
         {
+            if (Interlocked.Exchange(ref running, 1) == 1)
+            {
+                return;
+            }
+
             try
             {
                 IBackgroundWorker[] workers;
@@ -185,6 +192,10 @@ namespace QuataRo.Tariscope.WebAdministration.HostedServices
             catch (Exception ex)
             {
                 Logger.Exception(ex);
+            }
+            finally
+            {
+                running = 0;
             }
         }
     }
