@@ -21,11 +21,9 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             fullname = string.Empty;
         }
         /// <summary>
-        /// Inserts the subscriber and then the first plan history row on one connection, without a
-        /// transaction. If the second insert fails, the subscriber stays in the table without a
-        /// history row. All errors are swallowed, so a failure shows only as id 0 or the echoed
-        /// fields. The returned object is new, and the instance this method is called on is not
-        /// changed.
+        /// Inserts the subscriber and then the first plan history row on one connection, in one
+        /// transaction. If either insert fails, neither row stays and the returned id is 0. The
+        /// returned object is new, and the instance this method is called on is not changed.
         /// </summary>
         public SubscriberResponse CreateSubscriber(string fullname, int departmentid, int subscribertype, string connectiondate, string contractnumber, string contractdate, string accountnumber, string personalcode, string edrpou, string taxcode, string bankcode, string bankname, string bankaccount, int rateplanid, int nodeid)
         {
@@ -35,10 +33,11 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
             try
             {
                 using (SqlConnection connection = TariscopeSettings.Connection.GetConnection())
+                using (SqlTransaction transaction = connection.BeginTransaction())
                 {
                     // DisconnectDate is fixed at 3000-01-01 as an open end. The appended SELECT
                     // SCOPE_IDENTITY() result gives the ID of this insert.
-                    SqlCommand CreateQuery = new SqlCommand("INSERT INTO Abonents (FullName, DepartmentID, AbonentType, ConnectDate, ContractID, ContractDate, AccountId, PersonalCode, Code, TaxCode, BankMFO, BankName, BankAccount, AbonentPlaneID, DisconnectDate, NodeID) VALUES (@fullname, @departmentid, @subscribertype, @connectiondate, @contractnumber, @contractdate, @accountnumber, @personalcode, @edrpou, @taxcode, @bankcode, @bankname, @bankaccount, @rateplanid, '3000-01-01', @nodeid)SELECT SCOPE_IDENTITY()", connection);
+                    SqlCommand CreateQuery = new SqlCommand("INSERT INTO Abonents (FullName, DepartmentID, AbonentType, ConnectDate, ContractID, ContractDate, AccountId, PersonalCode, Code, TaxCode, BankMFO, BankName, BankAccount, AbonentPlaneID, DisconnectDate, NodeID) VALUES (@fullname, @departmentid, @subscribertype, @connectiondate, @contractnumber, @contractdate, @accountnumber, @personalcode, @edrpou, @taxcode, @bankcode, @bankname, @bankaccount, @rateplanid, '3000-01-01', @nodeid)SELECT SCOPE_IDENTITY()", connection, transaction);
                     CreateQuery.Parameters.AddWithValue("@fullname", fullname);
                     CreateQuery.Parameters.AddWithValue("@departmentid", departmentid);
                     CreateQuery.Parameters.AddWithValue("@subscribertype", subscribertype);
@@ -63,16 +62,17 @@ namespace QuataRo.Tariscope.WebAdministration.Models.Api
                         }
                     }
                     // The plan history starts on the contract date, not the connection date.
-                    SqlCommand CreateQuery_rateplanHistory = new SqlCommand("INSERT INTO AbonentPlansHistory (AbonentId, AbonentPlaneID, FromDate) VALUES (@subscriberid, @rateplanid, @contractdate)", connection);
+                    SqlCommand CreateQuery_rateplanHistory = new SqlCommand("INSERT INTO AbonentPlansHistory (AbonentId, AbonentPlaneID, FromDate) VALUES (@subscriberid, @rateplanid, @contractdate)", connection, transaction);
                     CreateQuery_rateplanHistory.Parameters.AddWithValue("@subscriberid", Abonent.id);
                     CreateQuery_rateplanHistory.Parameters.AddWithValue("@rateplanid", rateplanid);
                     CreateQuery_rateplanHistory.Parameters.AddWithValue("@contractdate", contractdate);
                     CreateQuery_rateplanHistory.ExecuteNonQuery();
+                    transaction.Commit();
                 }
             }
             catch
             {
-
+                Abonent.id = 0;
             }
             return Abonent;
         }
