@@ -73,8 +73,8 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 try
                 {
                     // A scenario that fails to parse, or a failure partway through charging, is
-                    // logged and swallowed. Abonents charged before the failure stay charged, so
-                    // calling this again can charge them twice.
+                    // logged and passed on to the caller. Abonents charged before the failure
+                    // stay charged.
                     var scenario = JsonConvert.DeserializeObject<WorkOrderChargeServiceScenario>(order.EndActionScenario);
 
                     foreach (var item in addresses)
@@ -87,6 +87,7 @@ namespace QuataRo.Tariscope.WebAdministration.Managers
                 catch (Exception ex)
                 {
                     Logger.Exception(ex);
+                    throw;
                 }
             }
         }
