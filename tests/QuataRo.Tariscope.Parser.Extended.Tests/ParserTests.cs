@@ -237,6 +237,25 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal(2L, writer.Saved[2].ParentCallID);
         }
 
+        [Fact]
+        public void Mediant800_RingTimeRunsFromSetupToConnect_OrToReleaseWhenUnanswered()
+        {
+            var p = new QuataRo.Tariscope.Parser.Mediant.ParserMediant { ConnectionString = StandInConnectionString() };
+            var writer = Prepare(p, new List<ParserErrorEventArgs>());
+            static string Row(string connect)
+            {
+                var row = new StringBuilder(new string(' ', 921));
+                foreach (var (at, text) in new[] { (38, "CALL_END"), (212, "5421001"), (296, "5551234"), (380, "60"),
+                    (451, "10:00:00.000 UTC Fri Mar 15 2024"), (487, connect), (523, "10:01:07.000 UTC Fri Mar 15 2024") })
+                    row.Remove(at, text.Length).Insert(at, text);
+                return row.ToString();
+            }
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(Row("10:00:07.000 UTC Fri Mar 15 2024") + "\r\n" + Row("") + "\r\n"));
+
+            Assert.Equal(new[] { 7, 67 }, writer.Saved.Select(c => c.RingTimeSeconds));
+        }
+
         // A stored call in the stand-in that a later leg finds as its parent by its auth code.
         private static void StoreCall(long id, long parentCallId, string authCode)
         {

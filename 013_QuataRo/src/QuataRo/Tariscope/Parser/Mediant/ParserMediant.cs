@@ -196,7 +196,9 @@ namespace QuataRo.Tariscope.Parser.Mediant
                 call.CallDirection = ch.Direction;
                 call.CallDurationSeconds = ch.DurationSeconds;
                 call.CallDateTime = ch.ReleaseTime;
-                call.RingTimeSeconds = (int)(ch.ReleaseTime - ch.ConnectTime).TotalSeconds;
+                call.RingTimeSeconds = ch.ConnectTime == DateTime.MinValue
+                    ? (int)(ch.ReleaseTime - ch.SetupTime).TotalSeconds
+                    : (int)(ch.ConnectTime - ch.SetupTime).TotalSeconds;
 
                 switch (call.CallDirection)
                 {
