@@ -320,6 +320,17 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void MitelSX2000_ExtendedRowInThe12PmHourStaysOnItsDay()
+        {
+            var p = new ParserMitelSX2000 { ConnectionString = StandInConnectionString() };
+            var writer = PrepareMitel(p);
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(MitelExtendedInboundRow("2001", "5551234", "PC900301", "").Remove(7, 9).Insert(7, "12:30:00p") + "\r\n"));
+
+            Assert.Equal(new TimeSpan(12, 30, 0), Assert.Single(writer.Saved).CallDateTime.TimeOfDay);
+        }
+
+        [Fact]
         public void SapBcm_DisconnectEventClosesTheIncomingCallOfTheSameId_AndARowWithoutATimestampIsReported()
         {
             var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };

@@ -341,9 +341,10 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                 Int16 hours = Convert.ToInt16(row.Substring(7, 2));
                 Int16 minutes = Convert.ToInt16(row.Substring(10, 2));
                 Int16 seconds = Convert.ToInt16(row.Substring(13, 2));
-                // The hour is a 12-hour value that is shifted by the "p" flag below. An hour over
-                // 23 or a bad date throws, and the row is dropped by the catch.
-                DateTime CallTime = new DateTime(year, month, day, hours, minutes, seconds);
+                // The hour is a 12-hour value that is shifted by the "p" flag below, so hour 12 is
+                // taken as 0, as the standard rows' "hh" parse does. An hour over 23 or a bad date
+                // throws, and the row is dropped by the catch.
+                DateTime CallTime = new DateTime(year, month, day, hours == 12 ? 0 : hours, minutes, seconds);
                 if (row.Substring(15, 1).Equals("p", StringComparison.OrdinalIgnoreCase))
                 {
                     CallTime = CallTime.AddHours(12);
