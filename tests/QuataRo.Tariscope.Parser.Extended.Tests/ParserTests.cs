@@ -238,6 +238,18 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void Dk2000_ConferenceLegLinksToTheConferenceItOverlaps_NotToAnEarlierOneOfTheSameParty()
+        {
+            var p = new ParserDK2000();
+            var writer = Prepare(p, new List<ParserErrorEventArgs>());
+            static string Row(string time, string duration) => ("I 240315 " + time + "  U2001  U3001").PadRight(53) + duration.PadLeft(6) + new string(' ', 15) + "C";
+
+            p.ParseBlock(Encoding.ASCII.GetBytes(string.Concat(new[] { Row("100000", "60"), Row("100030", "30"), Row("150000", "60") }.Select(r => r.PadRight(105) + "\r\n"))));
+
+            Assert.Equal(new long?[] { null, 1, null }, writer.Saved.Select(c => c.ParentCallID));
+        }
+
+        [Fact]
         public void Mediant800_RingTimeRunsFromSetupToConnect_OrToReleaseWhenUnanswered()
         {
             var p = new QuataRo.Tariscope.Parser.Mediant.ParserMediant { ConnectionString = StandInConnectionString() };

@@ -63,7 +63,8 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
         /// <summary>
         /// These dictionaries live as long as the parser instance. An on-hook entry is removed once
-        /// its hook-flash leg uses it, and a repeated on-hook key replaces the stored call.
+        /// its hook-flash leg uses it, and a repeated on-hook key replaces the stored call. A
+        /// conference entry is replaced by the first leg of a later conference under its key.
         /// </summary>
         private Dictionary<string, CallItem> callsOnHook = new Dictionary<string, CallItem>();
         private Dictionary<string, CallItem> callsConference = new Dictionary<string, CallItem>();
@@ -187,17 +188,21 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                     // as part of the later "O" leg's duration.
                     callsOnHook[IdentityKey(newCall)] = newCall;
                 }
-                else if (callIsConference && callsConference.ContainsKey(IdentityKey(newCall)))
+                else if (callIsConference && callsConference.ContainsKey(IdentityKey(newCall))
+                    && newCall.CallDateTime <= callsConference[IdentityKey(newCall)].CallDateTime.AddSeconds(callsConference[IdentityKey(newCall)].CallDurationSeconds))
                 {
-                    // Later conference legs point to the first leg saved under the same key. This
-                    // relies on Save having assigned that first call's ID.
+                    // Later conference legs that start before the first leg saved under the same
+                    // key has ended point to it. This relies on Save having assigned that first
+                    // call's ID.
                     newCall.ParentCallID = callsConference[IdentityKey(newCall)].ID;
                     DatabaseWriter.Save(newCall);
                 }
-                else if (callIsConference && !callsConference.ContainsKey(IdentityKey(newCall)))
+                else if (callIsConference)
                 {
+                    // A first leg, or one that starts after the stored first leg ended, begins a
+                    // conference.
                     DatabaseWriter.Save(newCall);
-                    callsConference.Add(IdentityKey(newCall), newCall);
+                    callsConference[IdentityKey(newCall)] = newCall;
                 }
                 else
                 {
