@@ -332,6 +332,22 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
         }
 
         [Fact]
+        public void MitelSX2000_ExtendedDigitRowTakesItsPartiesAndFlagsFromTheExtendedColumns()
+        {
+            var p = new ParserMitelSX2000();
+            var writer = PrepareMitel(p);
+            typeof(ParserMitelSX2000).GetField("_fields", BindingFlags.NonPublic | BindingFlags.Instance)
+                .SetValue(p, typeof(ParserMitelSX2000).GetMethod("GetSmdrFieldsExtended", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null));
+
+            p.ParseBlock(Encoding.ASCII.GetBytes((" 03/15 10:00".PadRight(16) + "00:02:30 2001234".PadRight(22) + "5551234").PadRight(64) + "I 3001234".PadRight(76) + "\r\n"));
+
+            var c = Assert.Single(writer.Saved);
+            Assert.Equal(CallDirection.Outgoing, c.CallDirection);
+            Assert.Equal("2001234", c.Originator);
+            Assert.Equal("3001234", c.Terminator);
+        }
+
+        [Fact]
         public void MitelSX2000_ExtendedRowInThe12PmHourStaysOnItsDay()
         {
             var p = new ParserMitelSX2000 { ConnectionString = StandInConnectionString() };

@@ -178,36 +178,40 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             long iinIdentifier = 0;
             string valueClid = string.Empty;
             string valueTerminator = string.Empty;
+            // Parties are read from the columns of the configured layout; partyWidth is a party
+            // field with the space after it (5, or 8 with the extended digit length).
+            int dialed = _fields[RecordField.DigitsDialedOnTrunk].Position;
+            int partyWidth = _fields[RecordField.CalledParty].Length + 1;
             switch (call.CallDirection)
             {
                 case CallDirection.Incoming:
                     call.Originator = "L000000";
 
-                    call.Terminator = row.Substring(61, 4).Trim();
+                    call.Terminator = GetField(row, RecordField.CalledParty);
 
                     if (call.Terminator.Length == 0)
                     {
-                        string concat = row.Substring(33, 25);
+                        string concat = row.Substring(dialed, 25);
                         int indexOf = concat.IndexOf(" ");
-                        // Ringing inbound rows carry no called party at 61, so the terminator is
-                        // taken as the up to five characters after the first space of the
-                        // 25-character field at 33. Because the space itself is included before
-                        // Trim, a row with no space in that field throws here.
-                        call.Terminator = concat.Substring(indexOf, 5).Trim();
+                        // Ringing inbound rows carry no called party, so the terminator is taken
+                        // as the up to partyWidth characters from the first space of the
+                        // 25-character start of the dialed digits. Because the space itself is
+                        // included before Trim, a row with no space in that field throws here.
+                        call.Terminator = concat.Substring(indexOf, partyWidth).Trim();
                     }
-                    call.CLID = row.Substring(33, 25);
+                    call.CLID = row.Substring(dialed, 25);
 
                     if (call.CLID.Contains(" "))
                     {
                         call.CLID = call.CLID.Substring(0, call.CLID.IndexOf(" "));
                     }
 
-                    if (row.Substring(59, 1) == "B")
+                    if (GetField(row, RecordField.CallCompletionStatus) == "B")
                     {
                         call.TerminateReason = EnumTerminateReason.UserBusy;
                     }
 
-                    string Transfer = row.Substring(67, 4).Trim();
+                    string Transfer = GetField(row, RecordField.ThirdParty);
 
                     if (Transfer.Length > 0)
                     {
@@ -228,16 +232,16 @@ namespace QuataRo.Tariscope.Parser.Equipment2
              
                     break;
                 case CallDirection.Outgoing:
-                    call.Originator = row.Substring(23, 4).Trim();
+                    call.Originator = GetField(row, RecordField.CallingParty);
 
-                    call.Terminator = row.Substring(61, 4).Trim();
+                    call.Terminator = GetField(row, RecordField.CalledParty);
 
                     if (call.Terminator.Length == 0)
                     {
-                        call.Terminator = row.Substring(33, 4).Trim();
+                        call.Terminator = row.Substring(dialed, partyWidth - 1).Trim();
                     }
 
-                    if (row.Substring(59, 1) == "B")
+                    if (GetField(row, RecordField.CallCompletionStatus) == "B")
                     {
                         call.TerminateReason = EnumTerminateReason.UserBusy;
                     }
@@ -245,10 +249,10 @@ namespace QuataRo.Tariscope.Parser.Equipment2
 
                 case CallDirection.Internal:
                     call.Terminator = "L000000";
-                    string callerID = row.Substring(23, 5).Trim();
-                    string origAsClid = row.Substring(33, 5).Trim();
+                    string callerID = GetField(row, RecordField.CallingParty);
+                    string origAsClid = row.Substring(dialed, partyWidth).Trim();
                     call.Originator = origAsClid;
-                    string unformattedDialnumber = row.Substring(38, 21).Trim();
+                    string unformattedDialnumber = row.Substring(dialed + partyWidth, 26 - partyWidth).Trim();
                     if (unformattedDialnumber.IndexOf(" ") >0)
                     {
                         call.Dialnumber = unformattedDialnumber.Substring(0, unformattedDialnumber.IndexOf(" "));
@@ -257,7 +261,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                     {
                         call.Dialnumber = unformattedDialnumber;
                     }
-                    if (callerID != origAsClid && row.Substring(65, 1) == "X")
+                    if (callerID != origAsClid && GetField(row, RecordField.Transfer) == "X")
                     {
                         // Direction 3 matches the latest internal call from the same originator
                         // and dial number whose project code names this caller as the transfer
@@ -274,9 +278,9 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             // This text must stay byte-for-byte the same as the 'Tranfer to ' literal in the
             // GetParentID queries, or transfer legs stop linking. It also overwrites any project
             // code set in the switch above.
-            if (row.Substring(65, 1) == "X")
+            if (GetField(row, RecordField.Transfer) == "X")
             {
-                call.ProjectCode = "Tranfer to " + row.Substring(67, 4);
+                call.ProjectCode = "Tranfer to " + row.Substring(_fields[RecordField.ThirdParty].Position, _fields[RecordField.ThirdParty].Length);
             }
 
             WriteCallItemToLog(call);
@@ -850,7 +854,7 @@ namespace QuataRo.Tariscope.Parser.Equipment2
             }
             else
             {
-                direction = row.Substring(59, 1);
+                direction = row.Substring(_fields[RecordField.CallCompletionStatus].Position, 1);
             }
             switch (direction)
             {
@@ -872,9 +876,10 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                         }
                         return CallDirection.Incoming;
                     }
-                    // More than five dialed characters in a standard row means an external number,
-                    // so the call is inbound. Five or fewer means an extension was dialed.
-                    if (row.Substring(33, 10).Trim().Length > 5)
+                    // More dialed characters than a party field and its space (five, or eight with
+                    // the extended digit length) mean an external number, so the call is inbound.
+                    // That many or fewer mean an extension was dialed.
+                    if (row.Substring(_fields[RecordField.DigitsDialedOnTrunk].Position, 10).Trim().Length > _fields[RecordField.CalledParty].Length + 1)
                     {
                         return CallDirection.Incoming;
                     }
@@ -888,11 +893,11 @@ namespace QuataRo.Tariscope.Parser.Equipment2
                     {
                         return CallDirection.Incoming;
                     }
-                    if (row.Substring(61, 1) == " ")
+                    if (row.Substring(_fields[RecordField.CalledParty].Position, 1) == " ")
                     {
                         // A blank completion flag with no called party is internal when the
-                        // attendant and answer-time area at 28 is blank too.
-                        if (row.Substring(28, 4).Trim().Length == 0)
+                        // attendant and answer-time fields are blank too.
+                        if ((GetField(row, RecordField.Attendant) + GetField(row, RecordField.TimeToAnswer)).Length == 0)
                         {
                             return CallDirection.Internal;
                         }
