@@ -405,14 +405,16 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             Assert.Equal(new[] { 60, 30 }, writer.Saved.Select(c => c.CallDurationSeconds));
         }
 
-        [Fact]
-        public void SapBcm_IncomingCallAnsweredByAJoinBeforeAnyLegIsSaved()
+        [Theory]
+        [InlineData("2024-03-15 10:00:10.000 doJoin J1")]
+        [InlineData("2024-03-15 10:00:05.000 CALL_REJECTED {J1};")]
+        public void SapBcm_IncomingCallJoinedOrRejectedBeforeAnyLegIsSaved(string firstEvent)
         {
             var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };
             var errors = new List<ParserErrorEventArgs>();
             var writer = Prepare(p, errors);
             string rows = "2024-03-15 10:00:00.000 SipBridge> CALL_COMING {J1};IP=10.0.0.9;CALLER=5551234;CALLED=2001;\r\n"
-                        + "2024-03-15 10:00:10.000 doJoin J1\r\n"
+                        + firstEvent + "\r\n"
                         + "2024-03-15 10:02:30.000 CALL_DISCONNECT {J1};CAUSE=16;\r\n";
 
             p.ParseBlock(Encoding.ASCII.GetBytes(rows));
@@ -421,24 +423,6 @@ namespace QuataRo.Tariscope.Parser.Extended.Tests
             var c = Assert.Single(writer.Saved);
             Assert.Equal(CallDirection.Incoming, c.CallDirection);
             Assert.Equal(150, c.CallDurationSeconds);
-        }
-
-        [Fact]
-        public void SapBcm_IncomingCallRejectedBeforeAnyLegIsSaved()
-        {
-            var p = new ParserSapBCM { ConnectionString = StandInConnectionString() };
-            var errors = new List<ParserErrorEventArgs>();
-            var writer = Prepare(p, errors);
-            string rows = "2024-03-15 10:00:00.000 SipBridge> CALL_COMING {R1};IP=10.0.0.9;CALLER=5551234;CALLED=2001;\r\n"
-                        + "2024-03-15 10:00:05.000 CALL_REJECTED {R1};\r\n"
-                        + "2024-03-15 10:00:20.000 CALL_DISCONNECT {R1};CAUSE=21;\r\n";
-
-            p.ParseBlock(Encoding.ASCII.GetBytes(rows));
-
-            Assert.Empty(errors);
-            var c = Assert.Single(writer.Saved);
-            Assert.Equal(CallDirection.Incoming, c.CallDirection);
-            Assert.Equal(20, c.CallDurationSeconds);
         }
 
         [Fact]
