@@ -52,6 +52,24 @@ Public Class FileTransferTests
         Return text.ToString()
     End Function
 
+    ' An opened SFTP server source that serves the files of root matching mask.
+    Private Shared Function OpenSftpServer(root As String, port As Integer, mask As String) As SFtpServerSourse
+        Dim server As New SFtpServerSourse With {
+            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = mask}.ToString()
+        }
+        server.Open()
+        Return server
+    End Function
+
+    ' An SFTP client source that fetches the files matching mask from that server into local.
+    Private Shared Function SftpClientOf(port As Integer, mask As String, local As String, decompress As Boolean, deleteFile As Boolean) As SftpClientSource
+        Return New SftpClientSource With {
+            .Configuration = New SftpClientSourceSettings With {
+                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/",
+                .FileMask = mask, .FolderName = local, .Decompress7Zip = decompress, .DeleteFile = deleteFile}.ToString()
+        }
+    End Function
+
     <Fact>
     Public Sub FtpServer_ReceivesUploads_AndFtpClientFetchesThem()
         Dim root = NewFolder()
@@ -131,14 +149,8 @@ Public Class FileTransferTests
         Dim port = FreePort()
         File.WriteAllText(Path.Combine(root, "calls.cdr"), "102;202;15" & vbCrLf)
         File.WriteAllText(Path.Combine(local, "calls.cdr"), "100;200;35" & vbCrLf & "101;201;60" & vbCrLf)
-        Dim server As New SFtpServerSourse With {
-            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.cdr"}.ToString()
-        }
-        server.Open()
-        Dim client As New SftpClientSource With {
-            .Configuration = New SftpClientSourceSettings With {
-                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/", .FileMask = "*.cdr", .FolderName = local}.ToString()
-        }
+        Dim server = OpenSftpServer(root, port, "*.cdr")
+        Dim client = SftpClientOf(port, "*.cdr", local, False, False)
         Dim data = Collect(client)
         Dim saved = ScanEnds(client)
         Try
@@ -160,15 +172,8 @@ Public Class FileTransferTests
         Dim local = NewFolder()
         Dim port = FreePort()
         File.WriteAllText(Path.Combine(root, "calls.zip"), "102;202;15" & vbCrLf)
-        Dim server As New SFtpServerSourse With {
-            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.zip"}.ToString()
-        }
-        server.Open()
-        Dim client As New SftpClientSource With {
-            .Configuration = New SftpClientSourceSettings With {
-                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/",
-                .FileMask = "*.zip", .FolderName = local, .Decompress7Zip = True, .DeleteFile = True}.ToString()
-        }
+        Dim server = OpenSftpServer(root, port, "*.zip")
+        Dim client = SftpClientOf(port, "*.zip", local, True, True)
         Dim saved = ScanEnds(client)
         Try
             client.Open()
@@ -195,15 +200,8 @@ Public Class FileTransferTests
             End Using
         End Using
         Dim bytes = File.ReadAllBytes(Path.Combine(root, "calls.zip"))
-        Dim server As New SFtpServerSourse With {
-            .Configuration = New SFtpServerSourceSettings With {.PortNumber = port, .FolderName = root, .Login = "pbx", .Password = "secret", .FileMask = "*.zip"}.ToString()
-        }
-        server.Open()
-        Dim client As New SftpClientSource With {
-            .Configuration = New SftpClientSourceSettings With {
-                .ServerName = "127.0.0.1", .Port = port, .Login = "pbx", .Password = "secret", .RemoteFolder = "/",
-                .FileMask = "*.zip", .FolderName = local, .Decompress7Zip = True}.ToString()
-        }
+        Dim server = OpenSftpServer(root, port, "*.zip")
+        Dim client = SftpClientOf(port, "*.zip", local, True, False)
         Dim data = Collect(client)
         Dim saved = ScanEnds(client)
         Try
